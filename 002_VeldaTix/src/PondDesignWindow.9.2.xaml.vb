@@ -1,0 +1,385 @@
+Imports C1.WPF.FlexGrid
+Imports Microsoft.Win32
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Markup
+Imports System.Windows.Media
+Imports System.Windows.Media.Imaging
+Imports System.Xaml
+Imports C1.WPF.C1Chart
+Imports C1.WPF.C1Chart.Extended
+Imports System.IO
+
+
+Partial Public Class PondDesignWindow
+    Inherits System.Windows.Window
+
+
+    ''' <summary>
+    ''' Each canvas is rendered at 96 DPI, so the image is one pixel per device-independent unit of
+    ''' its current ActualWidth and ActualHeight. FileMode.Create replaces any file already at the
+    ''' chosen path.
+    ''' </summary>
+    Sub SaveChart(ByVal Chartname As String)
+        Dim dlg As New SaveFileDialog
+        dlg.Filter = "Jpeg files (*.jpg)|*.jpg|Bmp files (*.bmp)|*.bmp|Png files (*.png)|*.png"
+
+        Dim OK As Boolean? = dlg.ShowDialog()
+        If OK = True Then
+            Select Case Chartname
+                Case "Schematic"
+                    Dim bmp As New RenderTargetBitmap(Me.SchematicDiagram.ActualWidth, SchematicDiagram.ActualHeight, 96, 96, PixelFormats.Pbgra32)
+                    bmp.Render(Me.SchematicDiagram)
+
+                    Dim stream1 As New FileStream(dlg.FileName, FileMode.Create)
+                    Dim encoder1 As New BmpBitmapEncoder
+                    encoder1.Frames.Add(BitmapFrame.Create(bmp))
+                    encoder1.Save(stream1)
+                    stream1.Close()
+
+
+                Case "ChambersChart"
+                    Dim bmp As New RenderTargetBitmap(Me.CanvasUGL.ActualWidth, CanvasUGL.ActualHeight, 96, 96, PixelFormats.Pbgra32)
+                    bmp.Render(Me.CanvasUGL)
+
+                    Dim stream1 As New FileStream(dlg.FileName, FileMode.Create)
+                    Dim encoder1 As New BmpBitmapEncoder
+                    encoder1.Frames.Add(BitmapFrame.Create(bmp))
+                    encoder1.Save(stream1)
+                    stream1.Close()
+
+
+                Case "PondPlanChart"
+                    Dim bmp As New RenderTargetBitmap(Me.CanvasSch.ActualWidth, CanvasSch.ActualHeight, 96, 96, PixelFormats.Pbgra32)
+                    bmp.Render(Me.CanvasSch)
+
+                    Dim stream1 As New FileStream(dlg.FileName, FileMode.Create)
+                    Dim encoder1 As New BmpBitmapEncoder
+                    encoder1.Frames.Add(BitmapFrame.Create(bmp))
+                    encoder1.Save(stream1)
+                    stream1.Close()
+                Case "PondPlPrChart"
+                    Dim bmp As New RenderTargetBitmap(Me.CanvasPlPr.ActualWidth, CanvasPlPr.ActualHeight, 96, 96, PixelFormats.Pbgra32)
+                    bmp.Render(Me.CanvasPlPr)
+
+                    Dim stream1 As New FileStream(dlg.FileName, FileMode.Create)
+                    Dim encoder1 As New BmpBitmapEncoder
+                    encoder1.Frames.Add(BitmapFrame.Create(bmp))
+                    encoder1.Save(stream1)
+                    stream1.Close()
+
+                Case Else
+                    ' Any other name is looked up as a C1Chart inside MainGrid. The format comes
+                    ' from the chosen file name's ending, and the match is case-sensitive, so any
+                    ' ending other than ".jpg" or ".bmp" saves as PNG.
+                    Dim chart1 As C1Chart = MainGrid.FindName(Chartname)
+                    Using fs As System.IO.Stream = dlg.OpenFile()
+                        If dlg.SafeFileName.EndsWith(".jpg") Then
+                            chart1.SaveImage(fs, C1.WPF.C1Chart.Extended.ImageFormat.Jpeg)
+                        ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                            chart1.SaveImage(fs, C1.WPF.C1Chart.Extended.ImageFormat.Bmp)
+                        Else
+                            chart1.SaveImage(fs, C1.WPF.C1Chart.Extended.ImageFormat.Png)
+                        End If
+                    End Using
+            End Select
+        End If
+
+    End Sub
+    ''' <summary>
+    ''' The grid is found by name inside MainGrid. Any ending other than ".csv" or ".txt" is written
+    ''' as HTML.
+    ''' </summary>
+    Sub ExportGrid(ByVal Gridname As String)
+        Dim C1FlexGrid1 As C1FlexGrid = MainGrid.FindName(Gridname)
+        Dim dlg As New SaveFileDialog
+        dlg.Filter = "Csv files (*.csv)|*.csv|Txt files (*.txt)|*.txt|Html files (*.html)|*.html"
+
+        Dim OK As Boolean? = dlg.ShowDialog()
+        If OK = True Then
+
+            Using fs As System.IO.Stream = dlg.OpenFile()
+                If dlg.SafeFileName.EndsWith(".csv") Then
+                    C1FlexGrid1.Save(fs, FileFormat.Csv)
+                ElseIf dlg.SafeFileName.EndsWith(".txt") Then
+                    C1FlexGrid1.Save(fs, FileFormat.Text)
+                Else
+                    C1FlexGrid1.Save(fs, FileFormat.Html)
+                End If
+            End Using
+        End If
+    End Sub
+
+    Private Sub MenuExportTrialGrid_Click(sender As Object, e As RoutedEventArgs) Handles MenuExportTrialGrid.Click
+        ExportGrid("ExpTrialGrid")
+    End Sub
+    Private Sub MenuExportStgVQGrid_Click(sender As Object, e As RoutedEventArgs) Handles MenuExportStgVQGrid.Click
+        ExportGrid("OutletsOutputGrid")
+    End Sub
+    Private Sub MenuExportPondGrid_Click(sender As Object, e As RoutedEventArgs) Handles MenuExportPondGrid.Click
+        ExportGrid("PondContoursGrid")
+    End Sub
+    ''' <summary>
+    ''' Columns 0, 1, 2 and 4 send the selection to column 3 on the same row, so only column 3 can
+    ''' hold the selection. Re-selecting column 3 fires this handler again but matches no redirect,
+    ''' so it does not loop.
+    ''' </summary>
+    Private Sub EstStorGrid_SelectionChanged(sender As Object, e As CellRangeEventArgs) Handles EstStorGrid.SelectionChanged
+        Dim col As Integer
+        col = EstStorGrid.Selection.Column
+        Dim RowNum As Integer = EstStorGrid.Selection.TopRow
+        If col = 0 Or col = 1 Or col = 2 Or col = 4 Then
+            col = 3
+            EstStorGrid.Select(RowNum, col)
+        End If
+    End Sub
+    ''' <summary>
+    ''' Headers go back to their defaults first, so a slot that is empty on this reach does not keep
+    ''' the label from the previous one. Outlet slots 2, 3 and 4 map to menus 1, 2 and 3. Other
+    ''' slots in the range are skipped.
+    ''' </summary>
+    Private Sub LabelOrificeWeirDropDowns()
+        MenuOrif1.Header = "Orifice 1"
+        MenuOrif2.Header = "Orifice 2"
+        MenuOrif3.Header = "Orifice 3"
+        Dim label As String
+        For CI = 2 To MaxOutlets - 1
+            label = ""
+            ' A string equal to Nothing also matches "", so a blank type counts as no outlet. For
+            ' example, a size of 6.5 formats as "6.5", followed by "-", UnitIn, a space and the
+            ' type.
+            If CSR(CI, Rno) > 0 And CulvType(CI, Rno) <> Nothing Then
+                label = Format(CSR(CI, Rno), "0.#") & "-" & UnitIn & " "
+                Select Case CI
+                    Case 2
+                        MenuOrif1.Header = label & CulvType(CI, Rno)
+                    Case 3
+                        MenuOrif2.Header = label & CulvType(CI, Rno)
+                    Case 4
+                        MenuOrif3.Header = label & CulvType(CI, Rno)
+                End Select
+            End If
+        Next
+        ' CI is not local to this method, so it is set back to 2 here instead of keeping its loop
+        ' exit value.
+        CI = 2
+        MenuWeir1.Header = "Weir 1"
+        MenuWeir2.Header = "Weir 2"
+        MenuWeir3.Header = "Weir 3"
+        For WI = 2 To MaxOutlets
+            If WType(WI, Rno) <> Nothing Then
+                Select Case WI
+                    Case 2
+                        MenuWeir1.Header = WType(WI, Rno)
+                    Case 3
+                        MenuWeir2.Header = WType(WI, Rno)
+                    Case 4
+                        MenuWeir3.Header = WType(WI, Rno)
+                End Select
+            End If
+        Next
+        ' WI is reset in the same way as CI.
+        WI = 2
+    End Sub
+
+    Private Sub PondWindow_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
+        ' The diagram leaves room for twice the expander's height inside DetailGrid.
+        SchematicDiagram.Height = DetailGrid.ActualHeight - 2 * Expander1.ActualHeight
+        SchematicDiagram.Width = DetailGrid.ActualWidth
+        CanvasUGL.Height = UGLGrid.ActualHeight
+        CanvasUGL.Width = UGLGrid.ActualWidth
+        CanvasSch.Height = GridSch.ActualHeight
+        CanvasSch.Width = GridSch.ActualWidth
+    End Sub
+    Private Sub PondGrid_CellEditEnded(sender As Object, e As CellEditEventArgs) Handles PondGrid.CellEditEnded
+        ' Any edit disables the next step.
+        NextStep3But.IsEnabled = False
+        ' The chamber count is recomputed only for manufacturer chambers when chamber storage is
+        ' the selected type.
+        If UGByManuf(Rno) = True And StorageIndex = 2 Then
+            Dim R As Integer = PondGrid.Selection.Row
+            Select Case R
+                Case 5
+                    Nb(Rno) = Val(PondGrid.Item(5, 0))
+                    ' Val returns 0 for non-numeric text, so bad input and counts outside 1 to
+                    ' 100000 all become 1 chamber.
+                    If Nb(Rno) <= 0 Or Nb(Rno) > 100000 Then
+                        Nb(Rno) = 1
+                        PondGrid.Item(5, 0) = Format(Nb(Rno), "0.##")
+                    End If
+                    ' Total storage is count times the storage of one chamber. For example, 12
+                    ' chambers of 45.9 give 550.8.
+                    PondGrid.Item(6, 0) = Format(Nb(Rno) * UGChStor(Rno), FormatVol(Nb(Rno) * UGChStor(Rno)))
+                    PondGrid.Select(6, 0, True)
+            End Select
+        End If
+    End Sub
+
+    Private Sub PondName_TextChanged(sender As Object, e As TextChangedEventArgs) Handles PondName.TextChanged
+        NextStep3But.IsEnabled = False
+    End Sub
+    Private Sub PondCopyBut_Click(sender As Object, e As RoutedEventArgs) Handles PondCopyBut.Click
+        ' This only remembers the source reach. The data is copied when Paste is pressed.
+        RnoCopy = Rno
+    End Sub
+
+    Private Sub PondPasteBut_Click(sender As Object, e As RoutedEventArgs) Handles PondPasteBut.Click
+        ' Nothing is 0 for an Integer, so reach 0 also reads as "nothing copied" and cannot be a
+        ' source. A paste onto the source reach itself does nothing.
+        If Rno = RnoCopy Or RnoCopy = Nothing Then Exit Sub
+        ' " Copy" is added to the name before the combo is reloaded, so the combo lists the new
+        ' name.
+        Rv(Rno) = Rv(RnoCopy) & " Copy"
+        Call ReloadPondCombo()
+
+        For X = 1 To Idf
+            ReqStor(X, Rno) = ReqStor(X, RnoCopy)
+            StageTarget(X, Rno) = StageTarget(X, RnoCopy)
+            QTarget(X, Rno) = QTarget(X, RnoCopy)
+        Next X
+        EstStorInflow(Rno) = EstStorInflow(RnoCopy)
+        EstStorTarget(Rno) = EstStorTarget(RnoCopy)
+        '
+        For X = 0 To 3
+            StorageType(X, Rno) = StorageType(X, RnoCopy)
+            Elev(X, 0, Rno) = Elev(X, 0, RnoCopy)
+        Next X
+        CBtmElev(Rno) = CBtmElev(RnoCopy)
+        CVoids(Rno) = CVoids(RnoCopy)
+        BtmBtmElev(Rno) = BtmBtmElev(RnoCopy)
+        BtmLength(Rno) = BtmLength(RnoCopy)
+        BtmWidth(Rno) = BtmWidth(RnoCopy)
+        BtmSS(Rno) = BtmSS(RnoCopy)
+        BtmDepth(Rno) = BtmDepth(RnoCopy)
+        BtmVoids(Rno) = BtmVoids(RnoCopy)
+        UGInv(Rno) = UGInv(RnoCopy)
+        UGRise(Rno) = UGRise(RnoCopy)
+        UGSpan(Rno) = UGSpan(RnoCopy)
+        UGLength(Rno) = UGLength(RnoCopy)
+        Nb(Rno) = Nb(RnoCopy)
+        UGSlope(Rno) = UGSlope(RnoCopy)
+        Header(Rno) = Header(RnoCopy)
+        UGEncasement(Rno) = UGEncasement(RnoCopy)
+        UGEncElev(Rno) = UGEncElev(RnoCopy)
+        UGEncWidth(Rno) = UGEncWidth(RnoCopy)
+        UGEncHt(Rno) = UGEncHt(RnoCopy)
+        UGVoids(Rno) = UGVoids(RnoCopy)
+        UGRows(Rno) = UGRows(RnoCopy)
+        UGModel(Rno) = UGModel(RnoCopy)
+        UGSpacing(Rno) = UGSpacing(RnoCopy)
+        UGAbove(Rno) = UGAbove(RnoCopy)
+        UGBelow(Rno) = UGBelow(RnoCopy)
+        UGSides(Rno) = UGSides(RnoCopy)
+        UGEnds(Rno) = UGEnds(RnoCopy)
+        UGChStor(Rno) = UGChStor(RnoCopy)
+        UGByManuf(Rno) = UGByManuf(RnoCopy)
+        ' Chamber specs are reloaded for the copied model, since the model name alone is copied
+        ' here.
+        If UGByManuf(Rno) = True Then
+            GetChamberSpecs(UGModel(Rno))
+        End If
+        MBtmElev(Rno) = MBtmElev(RnoCopy)
+        For X = 0 To Grows
+            ' The scale increment is cleared for every row, so the copied pond starts unscaled.
+            PondScaleIncr(X) = 0
+            For Y = 0 To 3
+                Stg(Y, X, Rno) = Stg(Y, X, RnoCopy)
+                Elev(Y, X, Rno) = Elev(Y, X, RnoCopy)
+                Cnt(Y, X, Rno) = Cnt(Y, X, RnoCopy)
+                Ins(Y, X, Rno) = Ins(Y, X, RnoCopy)
+                Ts(Y, X, Rno) = Ts(Y, X, RnoCopy)
+            Next Y
+        Next X
+        For X = 0 To PondPts
+            Ele(X, Rno) = Ele(X, RnoCopy)
+            Cta(X, Rno) = Cta(X, RnoCopy)
+            Inst(X, Rno) = Inst(X, RnoCopy)
+            Acst(X, Rno) = Acst(X, RnoCopy)
+            Stag(X, Rno) = Stag(X, RnoCopy)
+        Next X
+        CurrentTopOfPond(Rno) = CurrentTopOfPond(RnoCopy)
+        For X = 1 To MaxOutlets
+            CSR(X, Rno) = CSR(X, RnoCopy)
+            CSS(X, Rno) = CSS(X, RnoCopy)
+            CSN(X, Rno) = CSN(X, RnoCopy)
+            CSI(X, Rno) = CSI(X, RnoCopy)
+            CSRPType(X, Rno) = CSRPType(X, RnoCopy)
+            CSRP(X, Rno) = CSRP(X, RnoCopy)
+            CSRPDia(X, Rno) = CSRPDia(X, RnoCopy)
+            RL(X, Rno) = RL(X, RnoCopy)
+            SINV(X, Rno) = SINV(X, RnoCopy)
+            NV(X, Rno) = NV(X, RnoCopy)
+            CSC(X, Rno) = CSC(X, RnoCopy)
+            ActiveCulv(X, Rno) = ActiveCulv(X, RnoCopy)
+            CSM(X, Rno) = CSM(X, RnoCopy)
+            CulvType(X, Rno) = CulvType(X, RnoCopy)
+            WType(X, Rno) = WType(X, RnoCopy)
+            RiserShape(Rno) = RiserShape(RnoCopy)
+            WSEL(X, Rno) = WSEL(X, RnoCopy)
+            WSEX(X, Rno) = WSEX(X, RnoCopy)
+            WSELUp(X, Rno) = WSELUp(X, RnoCopy)
+            WSL(X, Rno) = WSL(X, RnoCopy)
+            WSC(X, Rno) = WSC(X, RnoCopy)
+
+            WSM(X, Rno) = WSM(X, RnoCopy)
+            ActiveWeir(X, Rno) = ActiveWeir(X, RnoCopy)
+            WType(X, Rno) = WType(X, RnoCopy)
+            CulvShape(X, Rno) = CulvShape(X, RnoCopy)
+        Next X
+        ExfilRate(Rno) = ExfilRate(RnoCopy)
+        ExtractExfilOutflow(Rno) = ExtractExfilOutflow(RnoCopy)
+        For X = 0 To PondPts
+            Dis(X, Rno) = Dis(X, RnoCopy)
+            KnownQ(X, Rno) = KnownQ(X, RnoCopy)
+        Next X
+
+
+
+        ' The first storage type flagged true picks the toggle button, and any later flags are
+        ' ignored.
+        StorageIndex = -1
+        For X = 0 To 3
+            If StorageType(X, Rno) = True Then
+                StorageIndex = X
+                Select Case X
+                    Case 0
+                        PondContoursBut.IsChecked = True
+                        ImScaling = False
+                    Case 1
+                        PondTrapezoidBut.IsChecked = True
+                    Case 2
+                        PondChambersBut.IsChecked = True
+                    Case 3
+                        PondManualBut.IsChecked = True
+                End Select
+                Exit For
+            End If
+        Next X
+        ' If no type is flagged, the reach falls back to contours, and its top of pond is set to
+        ' 0.
+        If StorageIndex = -1 Then
+            ImScaling = False
+            StorageIndex = 0
+            CurrentTopOfPond(Rno) = 0
+            PondChambersBut.IsChecked = False
+            PondManualBut.IsChecked = False
+            PondTrapezoidBut.IsChecked = False
+            PondContoursBut.IsChecked = True
+            StorageIndex = 0
+        End If
+
+
+
+        ' The tab is rebuilt only after every array has been copied, so it shows the pasted
+        ' values.
+        Call SetupPondTab()
+
+        ' Marks the project as changed.
+        INeedSaved.ProjectFile = True
+
+        ' Clearing the source means the next paste needs a fresh copy.
+        RnoCopy = Nothing
+    End Sub
+
+
+End Class

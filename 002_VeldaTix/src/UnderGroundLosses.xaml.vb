@@ -1,0 +1,311 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Media
+Imports System.Windows.Shapes
+
+Partial Public Class PondDesignWindow
+    Inherits Window
+
+    Private Sub DrawChamberStructure(ByVal Adj As Single)
+
+        Dim ChamberFillBrush As New SolidColorBrush(Color.FromRgb(230, 230, 230))
+        Dim r As New Path
+
+        'Draw Orifice Chamber
+        If Resize = True Then
+            ' While resizing, the chamber ignores the mouse so events reach the elements beneath
+            ' it.
+            r.IsHitTestVisible = False
+        Else
+            r.IsHitTestVisible = True
+        End If
+        r.ToolTip = "Chamber Outlet Structure"
+        sData = ""
+        r.Stroke = Brushes.Gray
+        r.Fill = ChamberFillBrush
+        r.Opacity = 1.0
+        r.StrokeThickness = 2
+
+        'Draw chamber 
+        X1 = XCanvas(-1.0 * RiserWid * 0.5 + Adj)
+        Y1 = YCanvas(CurrentTopOfPond(Rno))
+
+        sData = " M " & X1 & "," & Y1
+        X2 = XCanvas(1.0 * RiserWid * 0.5 + Adj)
+        Y2 = Y1
+        sData = sData & " L " & X2 & "," & Y2
+        Dim Hstr As Single
+        ' The chamber bottom stops at the first culvert's invert only when that culvert is active,
+        ' has a positive rise and its invert lies above zero and below Ele(0); otherwise it goes
+        ' to Ele(0).
+        If CSR(1, Rno) > 0 And ActiveCulv(1, Rno) = True And CSI(1, Rno) < Ele(0, Rno) And CSI(1, Rno) > 0 Then
+            Hstr = YCanvas(CSI(1, Rno))
+        Else
+            Hstr = YCanvas(Ele(0, Rno))
+        End If
+        Y2 = Hstr
+        sData = sData & " L " & X2 & "," & Y2
+        X2 = X1
+        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & X1 & "," & Y1
+        r.Data = Geometry.Parse(sData)
+        SchematicDiagram.Children.Add(r)
+
+        r = New Path
+        r.ToolTip = "Chamber Structure Outside Walls"
+        sData = ""
+        r.Stroke = Brushes.Gray
+        r.Fill = Brushes.WhiteSmoke
+        r.StrokeThickness = 2
+        'From left corner of structure 
+        X1 = XCanvas(-1.0 * RiserWid * 0.5 - (0.33 * SIFeetFactor) + Adj)
+        Y1 = YCanvas(CurrentTopOfPond(Rno))
+        sData = " M " & X1 & "," & Y1
+        X2 = XCanvas(-1.0 * RiserWid * 0.5 + Adj)
+        Y2 = Y1
+        sData = sData & " L " & X2 & "," & Y2
+        ' Hstr is reused so the outside walls end at the same bottom as the chamber; it must be
+        ' set before this point.
+        Y2 = Hstr
+        sData = sData & " L " & X2 & "," & Y2
+        X2 = X1
+        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & X1 & "," & Y1
+        'From right corner of structure 
+        X1 = XCanvas(1.0 * RiserWid * 0.5 + Adj)
+        Y1 = YCanvas(CurrentTopOfPond(Rno))
+        ' A second M starts a separate figure, so both walls live in one Path.
+        sData = sData & " M " & X1 & "," & Y1
+        X2 = XCanvas(1.0 * RiserWid * 0.5 + (0.33 * SIFeetFactor) + Adj)
+        Y2 = Y1
+        sData = sData & " L " & X2 & "," & Y2
+        Y2 = Hstr
+        sData = sData & " L " & X2 & "," & Y2
+        X2 = X1
+        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & X1 & "," & Y1
+        r.Data = Geometry.Parse(sData)
+        SchematicDiagram.Children.Add(r)
+
+        Dim WeirFacingOrifce As Boolean
+        WeirFacingOrifce = False
+        ' Outlet 1 is left out; the search stops at the first active culvert with positive rise or
+        ' active weir with positive WSL among outlets 2 to MaxOutlets.
+        For j As Integer = 2 To MaxOutlets
+            If CSR(j, Rno) > 0 And ActiveCulv(j, Rno) = True Then
+                WeirFacingOrifce = True
+                Exit For
+            End If
+            If ActiveWeir(j, Rno) = True And WSL(j, Rno) > 0 Then
+                WeirFacingOrifce = True
+                Exit For
+            End If
+        Next
+
+
+        If SideView = True And WeirFacingOrifce = True Then
+
+            r = New Path
+            r.ToolTip = "Inside Weir Wall"
+            sData = ""
+            r.Stroke = Brushes.Gray
+            r.Fill = Brushes.WhiteSmoke
+            r.StrokeThickness = 2
+            ' The inside wall is 0.25*SIFeetFactor thick, centred on Adj.
+            X1 = XCanvas(-1.0 * 0.125 * SIFeetFactor + Adj)
+            Y1 = YCanvas(CurrentTopOfPond(Rno))
+            sData = sData & " M " & X1 & "," & Y1
+            X2 = XCanvas(1.0 * 0.125 * SIFeetFactor + Adj)
+            Y2 = Y1
+            sData = sData & " L " & X2 & "," & Y2
+            Y2 = Hstr
+            sData = sData & " L " & X2 & "," & Y2
+            X2 = X1
+            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & X1 & "," & Y1
+            r.Data = Geometry.Parse(sData)
+            SchematicDiagram.Children.Add(r)
+        End If
+
+    End Sub
+
+    Private Sub AddHResizeHandle(ByVal HxL As Single, ByVal HxR As Single, ByVal Hy As Single)
+        HhandleRt = New Path
+        HhandleRt.Name = "HhandleRt"
+        HhandleRt.Stroke = Brushes.Red
+        HhandleRt.StrokeThickness = 1
+        HhandleRt.Opacity = 0.75
+        HhandleRt.IsHitTestVisible = False
+        sData = ""
+        ' Offsets scale with canvas width, not height: with Width=600 the line runs 6 to 30 px
+        ' right of HxR and the dot is 9 px across.
+        sData = " M " & XCanvas(HxR) + (0.01 * SchematicDiagram.Width) & "," & YCanvas(Hy)
+        sData = sData & " L " & XCanvas(HxR) + (0.05 * SchematicDiagram.Width) & "," & YCanvas(Hy)
+        ' The path is built and stored in HhandleRt even when HxR is not positive, but it is only
+        ' added to the canvas when HxR > 0.
+        If HxR > 0 Then
+            HhandleRt.Data = Geometry.Parse(sData)
+            SchematicDiagram.Children.Add(HhandleRt)
+            ' Z-index 99 keeps handles above the structures drawn earlier.
+            Panel.SetZIndex(HhandleRt, 99)
+        End If
+
+        Dim ChandleRt As New Ellipse
+        ChandleRt.Name = "ChandleRt"
+        ChandleRt.Fill = Brushes.Red
+        ChandleRt.Stroke = Brushes.Red
+        ChandleRt.StrokeThickness = 1
+        ChandleRt.IsHitTestVisible = False
+        Y1 = YCanvas(Hy)
+        X1 = XCanvas(HxR) + (0.05 * SchematicDiagram.Width)
+        ChandleRt.Height = 0.015 * SchematicDiagram.Width
+        ChandleRt.Width = 0.015 * SchematicDiagram.Width
+        ' The dot's left edge sits at the end of the line.
+        Canvas.SetLeft(ChandleRt, X1)
+        Canvas.SetTop(ChandleRt, Y1 - (ChandleRt.Height * 0.5))
+        If HxR > 0 Then
+            SchematicDiagram.Children.Add(ChandleRt)
+            Panel.SetZIndex(ChandleRt, 99)
+        End If
+
+        ' Unlike the vertical handles, any nonzero HxL, including a negative one, gets a left
+        ' handle.
+        If HxL <> 0 Then
+            Dim HhandleLt As New Path
+            HhandleLt.Name = "HhandleLt"
+            HhandleLt.Stroke = Brushes.Red
+            HhandleLt.StrokeThickness = 1
+            HhandleLt.Opacity = 0.75
+            HhandleLt.IsHitTestVisible = False
+            sData = ""
+            sData = " M " & XCanvas(HxL) - (0.01 * SchematicDiagram.Width) & "," & YCanvas(Hy)
+            sData = sData & " L " & XCanvas(HxL) - (0.05 * SchematicDiagram.Width) & "," & YCanvas(Hy)
+
+            HhandleLt.Data = Geometry.Parse(sData)
+            SchematicDiagram.Children.Add(HhandleLt)
+            Panel.SetZIndex(HhandleLt, 99)
+
+            Dim ChandleLt As New Ellipse
+            ChandleLt.Name = "ChandleLt"
+            ChandleLt.Fill = Brushes.Red
+            ChandleLt.Stroke = Brushes.Red
+            ChandleLt.StrokeThickness = 1
+            ChandleLt.IsHitTestVisible = False
+            Y1 = YCanvas(Hy)
+            X1 = XCanvas(HxL) - (0.05 * SchematicDiagram.Width)
+            ChandleLt.Height = 0.015 * SchematicDiagram.Width
+            ChandleLt.Width = 0.015 * SchematicDiagram.Width
+            ' Shifting left by the dot's width puts its right edge at the end of the line,
+            ' mirroring the right handle.
+            Canvas.SetLeft(ChandleLt, X1 - ChandleLt.Width)
+            Canvas.SetTop(ChandleLt, Y1 - (ChandleLt.Height * 0.5))
+            Panel.SetZIndex(ChandleLt, 99)
+            SchematicDiagram.Children.Add(ChandleLt)
+        End If
+
+    End Sub
+
+    Private Sub AddVResizeHandle(ByVal HxL As Single, ByVal HxR As Single, ByVal Hy As Single)
+        Dim Adj As Integer = -1
+        ' Adj=1 draws the handle upward (smaller canvas Y) from Hy for these structures; every
+        ' other structure gets Adj=-1 and a handle pointing down.
+        If ResizeStructure = "Riser" Or ResizeStructure = "Culvert" Or ResizeStructure = "Orifice" Then Adj = 1
+        Dim VhandleRt As New Path
+        VhandleRt.Name = "VhandleRt"
+        VhandleRt.Stroke = Brushes.Red
+        VhandleRt.StrokeThickness = 1
+        VhandleRt.Opacity = 0.75
+        VhandleRt.IsHitTestVisible = False
+        sData = ""
+        sData = " M " & XCanvas(HxR) & "," & YCanvas(Hy) - (0.01 * Adj * SchematicDiagram.Width)
+        sData = sData & " L " & XCanvas(HxR) & "," & YCanvas(Hy) - (0.05 * Adj * SchematicDiagram.Width)
+        VhandleRt.Data = Geometry.Parse(sData)
+        SchematicDiagram.Children.Add(VhandleRt)
+        Panel.SetZIndex(VhandleRt, 99)
+        Dim CVhandleRt As New Ellipse
+        CVhandleRt.Name = "CVhandleRt"
+        CVhandleRt.Fill = Brushes.Red
+        CVhandleRt.Stroke = Brushes.Red
+        CVhandleRt.StrokeThickness = 1
+        CVhandleRt.IsHitTestVisible = False
+        ' The dot is centred on the end of the line, 5% of canvas width from Hy.
+        Y1 = YCanvas(Hy) - (0.05 * Adj * SchematicDiagram.Width)
+        X1 = XCanvas(HxR)
+        CVhandleRt.Height = 0.015 * SchematicDiagram.Width
+        CVhandleRt.Width = 0.015 * SchematicDiagram.Width
+        Canvas.SetLeft(CVhandleRt, X1 - (CVhandleRt.Width * 0.5))
+        Canvas.SetTop(CVhandleRt, Y1 - (CVhandleRt.Height * 0.5))
+        Panel.SetZIndex(CVhandleRt, 99)
+        SchematicDiagram.Children.Add(CVhandleRt)
+
+        ' The right handle is always drawn; the left one only when HxL is positive.
+        If HxL > 0 Then 'then add left handles
+            Dim VhandleLt As New Path
+            VhandleLt = New Path
+            VhandleLt.Name = "VhandleLt"
+            VhandleLt.Stroke = Brushes.Red
+            VhandleLt.StrokeThickness = 1
+            VhandleLt.Opacity = 0.75
+            VhandleLt.IsHitTestVisible = False
+            sData = ""
+            sData = " M " & XCanvas(HxL) & "," & YCanvas(Hy) - (0.01 * Adj * SchematicDiagram.Width)
+            sData = sData & " L " & XCanvas(HxL) & "," & YCanvas(Hy) - (0.05 * Adj * SchematicDiagram.Width)
+            VhandleLt.Data = Geometry.Parse(sData)
+            SchematicDiagram.Children.Add(VhandleLt)
+            Panel.SetZIndex(VhandleLt, 99)
+
+            ' The variable is reused for the left dot; its Name distinguishes it.
+            CVhandleRt = New Ellipse
+            CVhandleRt.Name = "CVhandleLt"
+            CVhandleRt.Fill = Brushes.Red
+            CVhandleRt.Stroke = Brushes.Red
+            CVhandleRt.StrokeThickness = 1
+            CVhandleRt.IsHitTestVisible = False
+            Y1 = YCanvas(Hy) - (0.05 * Adj * SchematicDiagram.Width)
+            X1 = XCanvas(HxL)
+            CVhandleRt.Height = 0.015 * SchematicDiagram.Width
+            CVhandleRt.Width = 0.015 * SchematicDiagram.Width
+            Canvas.SetLeft(CVhandleRt, X1 - (CVhandleRt.Width * 0.5))
+            Canvas.SetTop(CVhandleRt, Y1 - (CVhandleRt.Height * 0.5))
+            Panel.SetZIndex(CVhandleRt, 99)
+            SchematicDiagram.Children.Add(CVhandleRt)
+        End If
+
+    End Sub
+
+
+#Region "Canvas Coordinate Conversions"
+    Public Function XCanvasUGL(ByVal X As Single)
+        ' Same mapping as XCanvas, but for CanvasUGL using the xMinC..xMaxC range.
+        Return (X - xMinC) * CanvasUGL.Width / (xMaxC - xMinC)
+    End Function
+    Public Function YCanvasUGL(ByVal Y As Single)
+        Return CanvasUGL.Height - ((Y - yMinC) * CanvasUGL.Height / (yMaxC - yMinC))
+    End Function
+    Public Function XWorldUGL(ByVal X As Single)
+        Return ((X * (xMaxC - xMinC)) / CanvasUGL.Width) + xMinC
+    End Function
+    Public Function YWorldUGL(ByVal Y As Single)
+        Return yMinC - (Y - CanvasUGL.Height) * (yMaxC - yMinC) / CanvasUGL.Height
+    End Function
+
+    Public Function XCanvas(ByVal X As Single)
+        ' Maps xMin..xMax onto 0..Width; with xMin=-10, xMax=10 and Width=400, X=0 maps to 200.
+        ' The range must not be zero.
+        Return (X - xMin) * SchematicDiagram.Width / (xMax - xMin)
+    End Function
+    Public Function YCanvas(ByVal Y As Single)
+        ' Canvas Y grows downward, so the elevation is flipped: with yMin=100, yMax=110 and
+        ' Height=200, elevation 105 maps to 100 and yMax maps to 0 at the top.
+        Return SchematicDiagram.Height - ((Y - yMin) * SchematicDiagram.Height / (yMax - yMin))
+    End Function
+    Public Function XWorld(ByVal X As Single)
+        Return ((X * (xMax - xMin)) / SchematicDiagram.Width) + xMin
+    End Function
+    Public Function YWorld(ByVal Y As Single)
+        ' Inverse of YCanvas: with the same numbers, canvas Y=100 gives 100 - (-100)*10/200 = 105.
+        Return yMin - (Y - SchematicDiagram.Height) * (yMax - yMin) / SchematicDiagram.Height
+    End Function
+#End Region
+
+End Class

@@ -1,0 +1,17 @@
+Imports System.Windows
+
+Partial Public Class Application
+    Inherits System.Windows.Application
+
+    <STAThread()>
+    Public Shared Sub Main()
+        Dim splashScreen As New SplashScreen("images/culvert_splash.jpg")
+        ' True makes the splash close itself once application startup finishes loading.
+        splashScreen.Show(True)
+
+        Dim app As New Application()
+        app.InitializeComponent()
+        app.Run()
+    End Sub
+
+End Class

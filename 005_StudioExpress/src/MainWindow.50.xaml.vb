@@ -1,0 +1,6 @@
+Imports Microsoft.Win32
+
+Partial Public Class MainWindow
+    Inherits System.Windows.Window
+
+End Class

@@ -1,0 +1,10 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Markup
+Imports C1.WPF.FlexGrid
+
+Partial Public Class MainWindow
+    Inherits Window
+    Implements IComponentConnector
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class WindowIDF
+    Inherits System.Windows.Window
+
+End Class
