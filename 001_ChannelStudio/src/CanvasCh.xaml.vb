@@ -4,17 +4,12 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 
-Partial Public Class CanvasCh
+Partial Public Class ReportViewer
     Inherits Window
 
-    Private sData As String
 
-    Private Dx As Double
-    Private Dy As Double
 
-    Private CanvasCh As Canvas
 
-    Private Scx As Single
 
     ''' <summary>
     ''' Draws the scoured bed as one solid line from leftInt to rightInt, lowered by the scour depth

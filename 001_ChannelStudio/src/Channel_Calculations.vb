@@ -9,16 +9,9 @@ Imports System.Windows.Controls
 Imports System.Windows.Shapes
 Imports System.Windows.Ink
 Imports Microsoft.VisualBasic
-Partial Public Class Channel
+Partial Public Class ReportViewer
     Inherits System.Windows.Window
 
-    Private sData As String
-    Private Dx As Double
-    Private Dy As Double
-    Private CanvasCh As Canvas
-    Private xMaxS, xMinS, yMaxS, yMinS As Double
-    Private Scx As Single
-    Private IneffFlow As Boolean
 
     ''' <summary>
     ''' Writes the field Scx as well as returning it; DrawIneffectFlow adds Scx to every x, so call

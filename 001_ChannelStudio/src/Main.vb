@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 
-Partial Public Class Main
+Partial Public Class ReportViewer
     Inherits Window
 
     ''' <summary>

@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 
-Partial Public Class MainWindow
+Partial Public Class ReportViewer
     Inherits Window
 
     ''' <summary>

@@ -261,7 +261,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub PrintReports()
 
-        Dim ReportView As ReportView
+        Dim ReportView As ReportViewer
 
         '************* Print Reports
 
@@ -275,21 +275,21 @@ Partial Public Class MainWindow
                     Report.Standard = True
                     Report.Bridge = False
                     Report.Culvert = False
-                    ReportView = New ReportView()
+                    ReportView = New ReportViewer()
                     ReportView.ShowDialog()
                     Report.Standard = False
                 Case 1
                     Report.Standard = False
                     Report.Bridge = True
                     Report.Culvert = False
-                    ReportView = New ReportView()
+                    ReportView = New ReportViewer()
                     ReportView.ShowDialog()
                     Report.Bridge = False
                 Case 2
                     Report.Standard = False
                     Report.Bridge = False
                     Report.Culvert = True
-                    ReportView = New ReportView()
+                    ReportView = New ReportViewer()
                     ReportView.ShowDialog()
                     Report.Culvert = False
                 Case 3
@@ -297,7 +297,7 @@ Partial Public Class MainWindow
                     Report.Bridge = False
                     Report.Culvert = False
                     Report.Weir = True
-                    ReportView = New ReportView()
+                    ReportView = New ReportViewer()
                     ReportView.ShowDialog()
                     Report.Weir = False
             End Select
@@ -367,7 +367,7 @@ Partial Public Class MainWindow
             End Try
 
             Report.ModelView = True
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.ModelView = False
 
@@ -381,7 +381,7 @@ Partial Public Class MainWindow
             PlotScourSec = CheckScourSec.IsChecked.Value
             PlotOBFlowPath = CheckShowCentroids.IsChecked.Value
 
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.Sections = False
 
@@ -394,7 +394,7 @@ Partial Public Class MainWindow
             ReportImage.Width = CanvasPr.ActualWidth
             ReportImage.Source = RenBit
             Report.ProfileView = True
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.ProfileView = False
 
@@ -445,7 +445,7 @@ Partial Public Class MainWindow
             End Try
 
             Report.PlanView = True
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.PlanView = False
 
@@ -459,7 +459,7 @@ Partial Public Class MainWindow
             ReportImage.Source = RenBit
 
             Report.View3D = True
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.View3D = False
 

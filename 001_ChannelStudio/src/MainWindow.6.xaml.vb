@@ -11,7 +11,6 @@ Imports System.Windows.Shell
 Partial Public Class MainWindow
     Inherits Window
 
-    Private Property Tb As TextBox 'Text box being added to the plan
 
     ''' <summary>
     ''' Order matters: control-point, text-edit and add-section modes return before any hit test. A

@@ -7,17 +7,11 @@ Imports System.Windows.Media
 Imports System.Windows.Media.Media3D
 Imports System.Windows.Shapes
 
-Partial Public Class MainWindow
+Partial Public Class ReportViewer
     Inherits Window
 
-    Dim sData As String
-    Dim MyReport As FixedDocument
 
-    Dim MarginL, MarginT As Integer
-    Dim gs As Single ' size of grid square, in printer units
-    Dim gridLines As Path
 
-    Dim PageNo As Integer
 
     Public Sub BuildSectionsReport()
         Try

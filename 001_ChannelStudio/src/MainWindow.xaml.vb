@@ -12,7 +12,7 @@ Imports C1.WPF.FlexGrid
 Imports System.Deployment.Application
 Imports System.Windows.Controls.Primitives
 
-Partial Public Class MainWindow
+Partial Public Class ReportViewer
     Inherits Window
 
     Public Sub BuildWeirReport()

@@ -2,12 +2,9 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 
-Partial Public Class OpenChannelSec
+Partial Public Class ReportViewer
     Inherits System.Windows.Window
 
-    Private sData As String
-    Private CanvasCh As Canvas
-    Private Scx As Single
 
     Public Sub DrawWeir(SNo As Integer, Scx As Single)
         Dim TopEl As Single = 0.0

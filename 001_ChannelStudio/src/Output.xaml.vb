@@ -7,23 +7,10 @@ Imports System.Deployment.Application
 Imports System.Windows.Shapes
 Imports System.Windows
 
-Partial Public Class Output
+Partial Public Class ReportViewer
     Inherits Window
 
-    Dim sData As String
-    ''' <summary>
-    ''' This must already hold a FixedDocument; pages are appended to it and never cleared here.
-    ''' </summary>
-    Dim MyReport As FixedDocument
-    Dim MarginL As Integer
-    Dim MarginT As Integer
-    ''' <summary>
-    ''' The grid unit: every position is a multiple of it, and the table is 40 units wide.
-    ''' </summary>
-    Dim gs As Single
 
-    Dim gridLines As System.Windows.Shapes.Path
-    Dim PageNo As Integer
 
     ''' <summary>
     ''' This builds one landscape page per 22 sections. Pages run upstream to downstream, or in

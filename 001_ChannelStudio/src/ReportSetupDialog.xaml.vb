@@ -4,16 +4,10 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
 
-Partial Public Class ReportSetupDialog
+Partial Public Class ReportViewer
     Inherits Window
 
     ' Declarations for the Report Pages
-    Dim sData As String
-    Dim MyReport As FixedDocument
-    Dim MarginL, MarginT As Integer
-    Dim gs As Single
-    Dim gridLines As System.Windows.Shapes.Path
-    Dim PageNo As Integer
 
     Public Sub BuildBridgeReport()
         Try

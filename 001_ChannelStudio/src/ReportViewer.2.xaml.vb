@@ -9,8 +9,6 @@ Imports System.Windows.Shapes
 Partial Public Class ReportViewer
     Inherits System.Windows.Window
 
-    Private MarginL As Integer
-    Private MarginT As Integer  'Report margins
 
     Public Sub BuildPlanView()
 

@@ -5,7 +5,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Threading
 Imports System.Windows.Media.Effects
 
-Partial Public Class a
+Partial Public Class ReportViewer
     Inherits System.Windows.Window
 
     Private Sub DrawLineArrow(ByVal DnXcrd As Single, ByVal UpXcrd As Single, ByVal DnYcrd As Single, ByVal UpYcrd As Single)

@@ -3,14 +3,9 @@ Imports System.Windows.Shapes
 Imports System.Windows.Media
 Imports System.Windows.Controls
 
-Partial Public Class ViewResults
+Partial Public Class ReportViewer
     Inherits Window
 
-    Dim sData As String
-    Dim Dx As Double
-    Dim Dy As Double
-    Dim CanvasCh As Canvas
-    Dim Scx As Single
 
 #Region "Draw Bridge and Abutments"
 

@@ -4,18 +4,12 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Media
 
-Partial Public Class a
+Partial Public Class ReportViewer
     Inherits Window
 
-    Dim sData As String
-    Dim MyReport As FixedDocument
 
-    Dim MarginL%, MarginT%
 
-    Dim gs As Single
-    Dim gridLines As Shapes.Path
 
-    Dim PageNo As Integer
 
     Public Sub BuildCulvertReport()
 
