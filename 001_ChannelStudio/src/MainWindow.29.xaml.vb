@@ -67,7 +67,7 @@ Partial Public Class MainWindow
         If LabelNo > 0 And ImEditingText = False Then
             ImMovingText = True
             'The following code loops through the text boxes to get the one that is being dragged. This has to be identified by LabelNo to be safe as the name can change!
-            For Each tb In CanvasPl.Children.OfType(Of TextBlock)()
+            For Each tb As TextBlock In CanvasPl.Children.OfType(Of TextBlock)()
                 name = tb.GetValue(Canvas.NameProperty)
                 ' Every TextBlock on the canvas is parsed here, before the prefix test. Each name
                 ' must end in two digits, so label numbers run up to 99.
