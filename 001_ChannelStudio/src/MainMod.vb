@@ -125,7 +125,7 @@ Module MainMod
     Friend ArCh(MaxSec), ArLOB(MaxSec), ArROB(MaxSec), VelCh(MaxSec), VelLOB(MaxSec), VelROB(MaxSec) As Single
     Friend WpCh(MaxSec), WpLOB(MaxSec), WpROB(MaxSec), TopWid(MaxSec), TotConvey(MaxSec), Alpha(MaxSec), Shear(MaxSec) As Single
     Friend CentroidX(MaxSec), CentroidY(MaxSec), CentroidLOBX(MaxSec), CentroidLOBY(MaxSec), CentroidROBX(MaxSec), CentroidROBY(MaxSec) As Single
-    Friend LOBCent(MaxSec), ROBCent(MaxSec) As Point
+    Friend LOBCent(MaxSec), ChCent(MaxSec), ROBCent(MaxSec) As Point
     Friend AutoRlLOB(MaxSec), AutoRlROB(MaxSec) As Single
     'structure results, downstream (Dn), upstream (Up) and inside (J)
     Friend HgDn(MaxSec), HgUp(MaxSec), HgJ(MaxSec), HgJ1(MaxSec), HgJ2(MaxSec) As Single

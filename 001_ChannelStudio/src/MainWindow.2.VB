@@ -12,16 +12,6 @@ Imports System.Windows.Controls
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents SecList As System.Windows.Controls.ListBox
-    Friend WithEvents ReachInputGrid As C1.WPF.FlexGrid.C1FlexGrid
-    Friend WithEvents ButPrevReach As Button
-    Friend WithEvents ButNextReach As Button
-    Friend WithEvents ButAddNewReach As Button
-    Friend WithEvents ButReachOk As Button
-    Friend WithEvents ChInputGrid As C1.WPF.FlexGrid.C1FlexGrid
-    Friend WithEvents ButPrevSec As Button
-    Friend WithEvents ButNextSec As Button
-    Friend WithEvents ButChSectOk As Button
 
     Sub UpdateWeirInputGrid()
 

@@ -5,7 +5,6 @@ Partial Public Class MainWindow
 
     Private RepFirst As Integer
     Private RepLast As Integer
-    Friend WithEvents ResultsGrid As C1.WPF.FlexGrid.C1FlexGrid
 
 #Region "Final Results"
 

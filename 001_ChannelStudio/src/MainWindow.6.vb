@@ -12,27 +12,6 @@ Partial Public Class MainWindow
     Dim ImLoading As Boolean
     Dim DXFPlanPath As String
 
-    Friend WithEvents btnReport As Microsoft.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents SliderChWid As System.Windows.Controls.Slider
-    Friend WithEvents SliderSecLen As System.Windows.Controls.Slider
-    Friend WithEvents SliderSecNo As System.Windows.Controls.Slider
-    Friend WithEvents TabModel As System.Windows.Controls.TabItem
-    Friend WithEvents Canvas1 As System.Windows.Controls.Canvas
-    Friend WithEvents TabXSections As System.Windows.Controls.TabItem
-    Friend WithEvents CheckShowCentroids As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckCLSta As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckEGLCh As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckScourSec As System.Windows.Controls.CheckBox
-    Friend WithEvents TabProfile As System.Windows.Controls.TabItem
-    Friend WithEvents CanvasPr As System.Windows.Controls.Canvas
-    Friend WithEvents TabPlan As System.Windows.Controls.TabItem
-    Friend WithEvents ButDXFPlanOut As System.Windows.Controls.Button
-    Friend WithEvents MenuXMLPlanOut As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuRASGISOut As System.Windows.Controls.MenuItem
-    Friend WithEvents CanvasPl As System.Windows.Controls.Canvas
-    Friend WithEvents Tab3D As System.Windows.Controls.TabItem
-    Friend WithEvents Canvas3D As System.Windows.Controls.Canvas
-    Friend WithEvents TabResults As System.Windows.Controls.TabItem
 
     ''' <summary>
     ''' Writes the plan as a bare DXF ENTITIES section with no HEADER or TABLES, so every entity

@@ -41,12 +41,6 @@ Partial Public Class ReportViewer
     Const HeavyCheckMark As Char = ChrW(10004)
 
     Friend WithEvents ReportViewer As ReportViewer
-    Friend WithEvents PaperSize As RowDefinition
-    Friend WithEvents BtnLetter As ToggleButton
-    Friend WithEvents BtnTabloid As ToggleButton
-    Friend WithEvents BtnPortrait As ToggleButton
-    Friend WithEvents BtnLandscape As ToggleButton
-    Friend WithEvents documentViewer1 As DocumentViewer
 
     Sub New()
 

@@ -10,7 +10,6 @@ Imports System.Windows.Shapes
 Partial Public Class MainWindow
 	Inherits Window
     Dim Scx As Single
-    Friend WithEvents CanvasCh As Canvas
 
     ''' <summary>
     ''' Draws the general bed scour outline from leftInt to rightInt. It then draws a dashed hole at
