@@ -39,7 +39,6 @@ Module MainMod
         Friend Portrait, Tabloid As Boolean
     End Structure
     Friend Report As ReportName
-    Friend ReportImage As New Image
     Friend SecSelections(MaxSelections) As Integer
     Friend ProfName(3) As String
     Friend ProfileName As String
@@ -125,7 +124,7 @@ Module MainMod
     Friend ArCh(MaxSec), ArLOB(MaxSec), ArROB(MaxSec), VelCh(MaxSec), VelLOB(MaxSec), VelROB(MaxSec) As Single
     Friend WpCh(MaxSec), WpLOB(MaxSec), WpROB(MaxSec), TopWid(MaxSec), TotConvey(MaxSec), Alpha(MaxSec), Shear(MaxSec) As Single
     Friend CentroidX(MaxSec), CentroidY(MaxSec), CentroidLOBX(MaxSec), CentroidLOBY(MaxSec), CentroidROBX(MaxSec), CentroidROBY(MaxSec) As Single
-    Friend LOBCent(MaxSec), ChCent(MaxSec), ROBCent(MaxSec) As Point
+    Friend LOBCent(), ChCent(), ROBCent() As Point 'sized by the computation
     Friend AutoRlLOB(MaxSec), AutoRlROB(MaxSec) As Single
     'structure results, downstream (Dn), upstream (Up) and inside (J)
     Friend HgDn(MaxSec), HgUp(MaxSec), HgJ(MaxSec), HgJ1(MaxSec), HgJ2(MaxSec) As Single
@@ -172,7 +171,7 @@ Module MainMod
     Friend DXFBackOn, XMLBackOn As Boolean
     Friend DXFFilename, DXFFilePath, BGImageFilename, BGImageFilePath, LandXMLFilename, LandXMLFilePath As String
     Friend MapxMin, MapxMax, MapyMin, MapyMax As Double
-    Friend XMLL(,) As Point = New Point(2, 0) {}
+    Friend XMLL(,) As Point                     'sized by the LandXML import and the project reader
     Friend XMLC(,) As Double = New Double(7, 0) {}
     Friend XMLMinX, XMLMinY, XMLMaxX, XMLMaxY As Double
     Friend ControlPtIndex As Integer = 0
@@ -199,29 +198,360 @@ Module MainMod
     Friend XMLChannelIsGood As Boolean
     Friend TINCancel As Boolean = False
     Friend SurfName, TINSurfaceFilename, TINSurfaceFilePath As String
-    Friend TINary3d(0) As Media.Media3D.Point3D
-    Friend TINOrder(0) As Media.Media3D.Point3D
+    Friend TINary3d(), TINOrder() As Media.Media3D.Point3D 'sized by the TIN import and the project reader
     Friend elevMax3d, elevMin3d, xMin3DS, xMax3DS, yMin3DS, yMax3DS As Double
 #End Region
 
-#Region " Colours and brushes "
-    Friend LineDashArray As New DoubleCollection
-    Friend LineColor As SolidColorBrush = New SolidColorBrush(CType(ColorConverter.ConvertFromString("#FF293955"), Color))
-    Friend EditLineColor As SolidColorBrush = New SolidColorBrush(Colors.Red)
-    Friend HGLBrush As SolidColorBrush = New SolidColorBrush(Colors.DodgerBlue)
-    Friend ReachColor As SolidColorBrush = New SolidColorBrush(Colors.Blue)
-    Friend GreenReachBrushPlan As SolidColorBrush = New SolidColorBrush(Colors.LightGreen)
-    Friend CulvWallColor As SolidColorBrush = New SolidColorBrush(Colors.Gray)
-    Friend EmbankColor As New SolidColorBrush
-    Friend PavementColor As New SolidColorBrush
-    Friend ReachBrush, BrDeckBrush, PierBrush, AbutBrush, CulvMetalBrush, CulvBrush, BridgeBrushPlan As New LinearGradientBrush
-    Friend EmbankBrushSec, EmbankBrushPlan, ChannelBottomBrush As New LinearGradientBrush
-    Friend DarkColorGS1, DarkColorGS2, LightColorGS1, LightColorGS2 As New GradientStop
-    Friend ColorConc1, ColorConc2, ColorConc3, ColorConc4, ColorConc5, ColorConc6, ColorConc7, ColorConc8 As New GradientStop
-    Friend DarkColorPier1, DarkColorPier2, LightColorPier1, LightColorPier2, AbutColor1, AbutColor2 As New GradientStop
-    Friend MetalDarkColor1, MetalDarkColor2, MetalLightColor1, MetalLightColor2 As New GradientStop
-    Friend YellowGreenColor, YellowGreenColor1, YellowGreenColor2, DarkGreenColor, DarkGreenColor1, DarkGreenColor2 As New GradientStop
-    Friend ChDarkColor, ChLightColor As New GradientStop
+#Region " Colours, brushes and the report image "
+    'The WPF objects are made on first use, in Drawing, so that the module's other globals load
+    'without WPF (the tests reach them on machines that have none).
+    Friend CulvWallColor As Brush                'set by GetCulvWallColor
+
+    Private NotInheritable Class Drawing
+        Friend Shared ReadOnly LineDashArray As DoubleCollection = New DoubleCollection
+        Friend Shared ReadOnly LineColor As SolidColorBrush = New SolidColorBrush(CType(ColorConverter.ConvertFromString("#FF293955"), Color))
+        Friend Shared ReadOnly EditLineColor As SolidColorBrush = New SolidColorBrush(Colors.Red)
+        Friend Shared ReadOnly HGLBrush As SolidColorBrush = New SolidColorBrush(Colors.DodgerBlue)
+        Friend Shared ReadOnly ReachColor As SolidColorBrush = New SolidColorBrush(Colors.Blue)
+        Friend Shared ReadOnly GreenReachBrushPlan As SolidColorBrush = New SolidColorBrush(Colors.LightGreen)
+        Friend Shared ReadOnly EmbankColor As SolidColorBrush = New SolidColorBrush
+        Friend Shared ReadOnly PavementColor As SolidColorBrush = New SolidColorBrush
+        Friend Shared ReadOnly ReportImage As Image = New Image
+        Friend Shared ReadOnly ReachBrush As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly BrDeckBrush As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly PierBrush As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly AbutBrush As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly CulvMetalBrush As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly CulvBrush As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly BridgeBrushPlan As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly EmbankBrushSec As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly EmbankBrushPlan As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly ChannelBottomBrush As LinearGradientBrush = New LinearGradientBrush
+        Friend Shared ReadOnly DarkColorGS1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly DarkColorGS2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly LightColorGS1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly LightColorGS2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ColorConc1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ColorConc2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ColorConc3 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ColorConc4 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ColorConc5 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ColorConc6 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ColorConc7 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ColorConc8 As GradientStop = New GradientStop
+        Friend Shared ReadOnly DarkColorPier1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly DarkColorPier2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly LightColorPier1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly LightColorPier2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly AbutColor1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly AbutColor2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly MetalDarkColor1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly MetalDarkColor2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly MetalLightColor1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly MetalLightColor2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly YellowGreenColor As GradientStop = New GradientStop
+        Friend Shared ReadOnly YellowGreenColor1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly YellowGreenColor2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly DarkGreenColor As GradientStop = New GradientStop
+        Friend Shared ReadOnly DarkGreenColor1 As GradientStop = New GradientStop
+        Friend Shared ReadOnly DarkGreenColor2 As GradientStop = New GradientStop
+        Friend Shared ReadOnly ChDarkColor As GradientStop = New GradientStop
+        Friend Shared ReadOnly ChLightColor As GradientStop = New GradientStop
+    End Class
+
+    Friend ReadOnly Property LineDashArray As DoubleCollection
+        Get
+            Return Drawing.LineDashArray
+        End Get
+    End Property
+
+    Friend ReadOnly Property LineColor As SolidColorBrush
+        Get
+            Return Drawing.LineColor
+        End Get
+    End Property
+
+    Friend ReadOnly Property EditLineColor As SolidColorBrush
+        Get
+            Return Drawing.EditLineColor
+        End Get
+    End Property
+
+    Friend ReadOnly Property HGLBrush As SolidColorBrush
+        Get
+            Return Drawing.HGLBrush
+        End Get
+    End Property
+
+    Friend ReadOnly Property ReachColor As SolidColorBrush
+        Get
+            Return Drawing.ReachColor
+        End Get
+    End Property
+
+    Friend ReadOnly Property GreenReachBrushPlan As SolidColorBrush
+        Get
+            Return Drawing.GreenReachBrushPlan
+        End Get
+    End Property
+
+    Friend ReadOnly Property EmbankColor As SolidColorBrush
+        Get
+            Return Drawing.EmbankColor
+        End Get
+    End Property
+
+    Friend ReadOnly Property PavementColor As SolidColorBrush
+        Get
+            Return Drawing.PavementColor
+        End Get
+    End Property
+
+    Friend ReadOnly Property ReportImage As Image
+        Get
+            Return Drawing.ReportImage
+        End Get
+    End Property
+
+    Friend ReadOnly Property ReachBrush As LinearGradientBrush
+        Get
+            Return Drawing.ReachBrush
+        End Get
+    End Property
+
+    Friend ReadOnly Property BrDeckBrush As LinearGradientBrush
+        Get
+            Return Drawing.BrDeckBrush
+        End Get
+    End Property
+
+    Friend ReadOnly Property PierBrush As LinearGradientBrush
+        Get
+            Return Drawing.PierBrush
+        End Get
+    End Property
+
+    Friend ReadOnly Property AbutBrush As LinearGradientBrush
+        Get
+            Return Drawing.AbutBrush
+        End Get
+    End Property
+
+    Friend ReadOnly Property CulvMetalBrush As LinearGradientBrush
+        Get
+            Return Drawing.CulvMetalBrush
+        End Get
+    End Property
+
+    Friend ReadOnly Property CulvBrush As LinearGradientBrush
+        Get
+            Return Drawing.CulvBrush
+        End Get
+    End Property
+
+    Friend ReadOnly Property BridgeBrushPlan As LinearGradientBrush
+        Get
+            Return Drawing.BridgeBrushPlan
+        End Get
+    End Property
+
+    Friend ReadOnly Property EmbankBrushSec As LinearGradientBrush
+        Get
+            Return Drawing.EmbankBrushSec
+        End Get
+    End Property
+
+    Friend ReadOnly Property EmbankBrushPlan As LinearGradientBrush
+        Get
+            Return Drawing.EmbankBrushPlan
+        End Get
+    End Property
+
+    Friend ReadOnly Property ChannelBottomBrush As LinearGradientBrush
+        Get
+            Return Drawing.ChannelBottomBrush
+        End Get
+    End Property
+
+    Friend ReadOnly Property DarkColorGS1 As GradientStop
+        Get
+            Return Drawing.DarkColorGS1
+        End Get
+    End Property
+
+    Friend ReadOnly Property DarkColorGS2 As GradientStop
+        Get
+            Return Drawing.DarkColorGS2
+        End Get
+    End Property
+
+    Friend ReadOnly Property LightColorGS1 As GradientStop
+        Get
+            Return Drawing.LightColorGS1
+        End Get
+    End Property
+
+    Friend ReadOnly Property LightColorGS2 As GradientStop
+        Get
+            Return Drawing.LightColorGS2
+        End Get
+    End Property
+
+    Friend ReadOnly Property ColorConc1 As GradientStop
+        Get
+            Return Drawing.ColorConc1
+        End Get
+    End Property
+
+    Friend ReadOnly Property ColorConc2 As GradientStop
+        Get
+            Return Drawing.ColorConc2
+        End Get
+    End Property
+
+    Friend ReadOnly Property ColorConc3 As GradientStop
+        Get
+            Return Drawing.ColorConc3
+        End Get
+    End Property
+
+    Friend ReadOnly Property ColorConc4 As GradientStop
+        Get
+            Return Drawing.ColorConc4
+        End Get
+    End Property
+
+    Friend ReadOnly Property ColorConc5 As GradientStop
+        Get
+            Return Drawing.ColorConc5
+        End Get
+    End Property
+
+    Friend ReadOnly Property ColorConc6 As GradientStop
+        Get
+            Return Drawing.ColorConc6
+        End Get
+    End Property
+
+    Friend ReadOnly Property ColorConc7 As GradientStop
+        Get
+            Return Drawing.ColorConc7
+        End Get
+    End Property
+
+    Friend ReadOnly Property ColorConc8 As GradientStop
+        Get
+            Return Drawing.ColorConc8
+        End Get
+    End Property
+
+    Friend ReadOnly Property DarkColorPier1 As GradientStop
+        Get
+            Return Drawing.DarkColorPier1
+        End Get
+    End Property
+
+    Friend ReadOnly Property DarkColorPier2 As GradientStop
+        Get
+            Return Drawing.DarkColorPier2
+        End Get
+    End Property
+
+    Friend ReadOnly Property LightColorPier1 As GradientStop
+        Get
+            Return Drawing.LightColorPier1
+        End Get
+    End Property
+
+    Friend ReadOnly Property LightColorPier2 As GradientStop
+        Get
+            Return Drawing.LightColorPier2
+        End Get
+    End Property
+
+    Friend ReadOnly Property AbutColor1 As GradientStop
+        Get
+            Return Drawing.AbutColor1
+        End Get
+    End Property
+
+    Friend ReadOnly Property AbutColor2 As GradientStop
+        Get
+            Return Drawing.AbutColor2
+        End Get
+    End Property
+
+    Friend ReadOnly Property MetalDarkColor1 As GradientStop
+        Get
+            Return Drawing.MetalDarkColor1
+        End Get
+    End Property
+
+    Friend ReadOnly Property MetalDarkColor2 As GradientStop
+        Get
+            Return Drawing.MetalDarkColor2
+        End Get
+    End Property
+
+    Friend ReadOnly Property MetalLightColor1 As GradientStop
+        Get
+            Return Drawing.MetalLightColor1
+        End Get
+    End Property
+
+    Friend ReadOnly Property MetalLightColor2 As GradientStop
+        Get
+            Return Drawing.MetalLightColor2
+        End Get
+    End Property
+
+    Friend ReadOnly Property YellowGreenColor As GradientStop
+        Get
+            Return Drawing.YellowGreenColor
+        End Get
+    End Property
+
+    Friend ReadOnly Property YellowGreenColor1 As GradientStop
+        Get
+            Return Drawing.YellowGreenColor1
+        End Get
+    End Property
+
+    Friend ReadOnly Property YellowGreenColor2 As GradientStop
+        Get
+            Return Drawing.YellowGreenColor2
+        End Get
+    End Property
+
+    Friend ReadOnly Property DarkGreenColor As GradientStop
+        Get
+            Return Drawing.DarkGreenColor
+        End Get
+    End Property
+
+    Friend ReadOnly Property DarkGreenColor1 As GradientStop
+        Get
+            Return Drawing.DarkGreenColor1
+        End Get
+    End Property
+
+    Friend ReadOnly Property DarkGreenColor2 As GradientStop
+        Get
+            Return Drawing.DarkGreenColor2
+        End Get
+    End Property
+
+    Friend ReadOnly Property ChDarkColor As GradientStop
+        Get
+            Return Drawing.ChDarkColor
+        End Get
+    End Property
+
+    Friend ReadOnly Property ChLightColor As GradientStop
+        Get
+            Return Drawing.ChLightColor
+        End Get
+    End Property
 #End Region
 
 #Region " Undo and redo: one copy of the model per slot 0 to urMax "
