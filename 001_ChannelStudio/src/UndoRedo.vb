@@ -19,15 +19,15 @@ Module UndoRedo
             urStored = urIndex + 1 ' alter state available to undo
         End If
 
-        ' A full history holds urMax + 1 snapshots, in slots 0 to urMax. This branch runs once
-        ' urIndex has been held at urMax and another save pushes urStored to urMax + 1.
+        ' A full history holds urMax + 1 snapshots, in slots 0 to urMax; slot urIndex is kept for
+        ' the state that Undo saves. This branch runs once urIndex has reached urMax and another
+        ' save pushes urStored to urMax + 1.
         If urStored > urMax Then
             urStored = urMax
             'reorder storage arrays
             Dim vIndexPlusOne As Integer = 0
             ' Slot 0 is discarded and each slot i takes the contents of slot i + 1. Reading i + 1
-            ' up to urMax requires every u array to have a first bound of at least urMax. Slot
-            ' urMax keeps its old contents until the write below overwrites it.
+            ' up to urMax requires every u array to have a first bound of at least urMax.
             For i = 0 To urMax - 1
                 vIndexPlusOne = i + 1
                 undoToolTip(i) = undoToolTip(vIndexPlusOne)
@@ -136,13 +136,14 @@ Module UndoRedo
                     uMyLabel(i, X).Y = uMyLabel(vIndexPlusOne, X).Y
                 Next
             Next i
+            urIndex = urMax - 1
         End If
 
         ' ACTUAL DATA FOR CURRENT ITEM ----------------------------------------------------------------------------
 
         i = urIndex
-        ' i is urIndex. After a roll, urIndex is urMax, so the newest snapshot always lands in the
-        ' top slot.
+        ' i is urIndex. After a roll, urIndex is urMax - 1, so the newest snapshot lands below the
+        ' top slot, which stays free for the state that Undo saves.
         uTotRch(i) = TotRch
         uTotSec(i) = TotSec
         uRchNo(i) = RchNo
