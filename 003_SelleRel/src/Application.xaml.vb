@@ -14,4 +14,10 @@ Partial Public Class Application
         app.Run()
     End Sub
 
+    ' Application.xaml is compiled as a Page (this Main is the one start), and for such a page the
+    ' markup compiler leaves IComponentConnector.InitializeComponent unjoined.
+    Private Sub IComponentConnector_InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
+        InitializeComponent()
+    End Sub
+
 End Class

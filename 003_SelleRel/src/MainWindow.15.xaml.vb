@@ -8,10 +8,6 @@ Imports C1.WPF.FlexGrid
 Partial Public Class MainWindow
     Inherits Window
 
-    Private WithEvents CulvShape As ComboBox, CulvNv As ComboBox, CulvInlet As ComboBox,
-    CulvTw As ComboBox, DischargeMethodBox As ComboBox, CulvScour As ComboBox,
-    CulvTopType As ComboBox
-
     Private Sub SetupCulvInputGrid()
 
         ' Culvert numbers start at 1, so a zero or negative value is raised to 1 before it is

@@ -5,9 +5,6 @@ Imports System.Windows.Media
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents CanvasCu As System.Windows.Controls.Canvas
-    Friend WithEvents CanvasCh As System.Windows.Controls.Canvas
-    Friend WithEvents ChRedCircle As System.Windows.Shapes.Ellipse
 
     'Variables used for HydCanvas drawing Home Routine
     Dim xMax As Double, xMin As Double, yMax As Double, yMin As Double

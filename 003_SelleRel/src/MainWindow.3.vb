@@ -6,8 +6,6 @@ Imports C1.WPF.FlexGrid
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents MenuPasteChList As System.Windows.Controls.MenuItem
-    Friend WithEvents ChOutputGrid As C1.WPF.FlexGrid.C1FlexGrid
 
     ''' <summary>
     ''' Validates the current channel, builds its result table by the chosen method, then refreshes

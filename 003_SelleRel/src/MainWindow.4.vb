@@ -8,12 +8,6 @@ Partial Public Class MainWindow
 #Region "MAIN WINDOW STUFF"
 
 #Region "MainWindow CONTROLS"
-    Friend WithEvents PrimaryGrid As System.Windows.Controls.Grid
-    Friend WithEvents Ribbon As Microsoft.Windows.Controls.Ribbon.Ribbon
-    Friend WithEvents MenuNew As Microsoft.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents MenuOpen As Microsoft.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents MenuSave As Microsoft.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents MenuSaveAs As Microsoft.Windows.Controls.Ribbon.RibbonApplicationMenuItem
 
 #End Region
 
@@ -518,7 +512,6 @@ Partial Public Class MainWindow
 
 
     End Sub
-    Friend WithEvents CulvInputGrid As C1.WPF.FlexGrid.C1FlexGrid
 
 
     Private Sub CulvScour_DropDownClosed(sender As Object, e As EventArgs) Handles CulvScour.DropDownClosed

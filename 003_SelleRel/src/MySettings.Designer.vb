@@ -2,6 +2,8 @@ Option Strict On
 Option Explicit On
 
 
+Namespace My
+
 <Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(), _
  Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "15.9.0.0"), _
  Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
@@ -293,3 +295,4 @@ Partial Friend NotInheritable Class MySettings
         End Set
     End Property
 End Class
+End Namespace

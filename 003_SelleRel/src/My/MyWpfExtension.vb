@@ -7,32 +7,8 @@ Namespace My
         ''' Each provider hands out one instance per thread, so these objects are not shared across
         ''' threads.
         ''' </summary>
-        Private s_Computer As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Devices.Computer)
-        Private s_User As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.ApplicationServices.User)
         Private s_Windows As New ThreadSafeObjectProvider(Of MyWindows)
         Private s_Log As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Logging.Log)
-
-        ''' <summary>
-        ''' Casts the running WPF application to the project's Application class. With no running
-        ''' application this returns Nothing.
-        ''' </summary>
-        Friend ReadOnly Property Application() As Global.SelleRel.Application
-            Get
-                Return CType(Global.System.Windows.Application.Current, Global.SelleRel.Application)
-            End Get
-        End Property
-
-        Friend ReadOnly Property Computer() As Global.Microsoft.VisualBasic.Devices.Computer
-            Get
-                Return s_Computer.GetInstance()
-            End Get
-        End Property
-
-        Friend ReadOnly Property User() As Global.Microsoft.VisualBasic.ApplicationServices.User
-            Get
-                Return s_User.GetInstance()
-            End Get
-        End Property
 
         Friend ReadOnly Property Log() As Global.Microsoft.VisualBasic.Logging.Log
             Get
