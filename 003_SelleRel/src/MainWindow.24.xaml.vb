@@ -176,6 +176,8 @@ Partial Public Class MainWindow
                     ' Create a file stream for saving image
                     Dim stream As New FileStream(dlg.FileName, FileMode.Create)
                     Dim encoder As BitmapEncoder = New BmpBitmapEncoder()
+                    If LCase(dlg.FileName).EndsWith(".jpg") Then encoder = New JpegBitmapEncoder()
+                    If LCase(dlg.FileName).EndsWith(".png") Then encoder = New PngBitmapEncoder()
 
                     ' Push the rendered bitmap to it
                     encoder.Frames.Add(BitmapFrame.Create(rtb))
@@ -190,6 +192,8 @@ Partial Public Class MainWindow
                     ' Create a file stream for saving image
                     Dim stream As New FileStream(dlg.FileName, FileMode.Create)
                     Dim encoder As BitmapEncoder = New BmpBitmapEncoder()
+                    If LCase(dlg.FileName).EndsWith(".jpg") Then encoder = New JpegBitmapEncoder()
+                    If LCase(dlg.FileName).EndsWith(".png") Then encoder = New PngBitmapEncoder()
 
                     ' Push the rendered bitmap to it
                     encoder.Frames.Add(BitmapFrame.Create(rtb))
@@ -296,7 +300,7 @@ Partial Public Class MainWindow
     Private Sub btnReportCh_Click(sender As Object, e As RoutedEventArgs) Handles btnReportCh.Click
         'Create channel image
         ChannelImage.Source = Nothing
-        Dim rtb As RenderTargetBitmap = New RenderTargetBitmap(CType(CanvasCu.ActualWidth, Integer), CType(CanvasCu.ActualHeight, Integer), 96, 96, PixelFormats.Pbgra32)
+        Dim rtb As RenderTargetBitmap = New RenderTargetBitmap(CType(CanvasCh.ActualWidth, Integer), CType(CanvasCh.ActualHeight, Integer), 96, 96, PixelFormats.Pbgra32)
         rtb.Render(CanvasCh)
         ChannelImage.Height = CanvasCh.ActualHeight
         ChannelImage.Width = CanvasCh.ActualWidth
