@@ -135,8 +135,8 @@ Module MainMod
         Friend IDF, Culvert, ScourReport, ApronReport, Channel As Boolean
     End Structure
     Friend Report As ReportName
-    Friend CulvertImage As New System.Windows.Controls.Image
-    Friend ChannelImage As New System.Windows.Controls.Image
+    Friend CulvertImage As System.Windows.Controls.Image
+    Friend ChannelImage As System.Windows.Controls.Image
     Sub Startup()
         If System.Deployment.Application.ApplicationDeployment.IsNetworkDeployed Then
             With System.Deployment.Application.ApplicationDeployment.CurrentDeployment

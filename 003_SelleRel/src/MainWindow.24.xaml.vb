@@ -271,7 +271,7 @@ Partial Public Class MainWindow
 
     Private Sub btnReportCulv_Click(sender As Object, e As RoutedEventArgs) Handles btnReportCulv.Click
         'Create culvert image
-        CulvertImage.Source = Nothing
+        CulvertImage = New Image
         ' The current plot is captured into CulvertImage before the report window opens.
         Dim rtb As RenderTargetBitmap = New RenderTargetBitmap(CType(CanvasCu.ActualWidth, Integer), CType(CanvasCu.ActualHeight, Integer), 96, 96, PixelFormats.Pbgra32)
         rtb.Render(CanvasCu)
@@ -299,7 +299,7 @@ Partial Public Class MainWindow
 
     Private Sub btnReportCh_Click(sender As Object, e As RoutedEventArgs) Handles btnReportCh.Click
         'Create channel image
-        ChannelImage.Source = Nothing
+        ChannelImage = New Image
         Dim rtb As RenderTargetBitmap = New RenderTargetBitmap(CType(CanvasCh.ActualWidth, Integer), CType(CanvasCh.ActualHeight, Integer), 96, 96, PixelFormats.Pbgra32)
         rtb.Render(CanvasCh)
         ChannelImage.Height = CanvasCh.ActualHeight
