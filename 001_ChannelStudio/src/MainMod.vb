@@ -13,9 +13,9 @@ Module MainMod
     Friend MaxRch As Integer = 100              'reaches
     Friend MaxSecPts As Integer = 100           'station-elevation points in a section
     Friend MaxPiers As Integer = 4              'piers in a bridge section
-    Friend MaxLabels As Integer = 25            'user labels on the plan
-    Friend MaxSelections As Integer = 6         'sections picked for a report
-    Friend MaxStaIndex As Integer = 100
+    Friend MaxLabels As Integer = 99            'user labels on the plan (named UserLab01 to UserLab99)
+    Friend MaxSelections As Integer = MaxSec    'sections picked for a report (Print All picks every one)
+    Friend MaxStaIndex As Integer = MaxSecPts   'points of a section in the 3D view
     Friend MaxVertices As Integer = 50000       'TIN points
     Friend MaxTriangles As Integer = 100000     'TIN faces
     Friend MinReachLen As Single = 1
