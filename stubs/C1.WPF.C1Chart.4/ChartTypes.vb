@@ -87,7 +87,12 @@ Namespace C1.WPF.C1Chart
         Public Property IsDependent As Boolean
         Public Property DependentAxisConverter As AxisConverter
         Public Property IsTime As Boolean
-        Public Property ScrollBar As Object
+        Public Property ScrollBar As Object = New AxisScrollBar
+    End Class
+
+    ''' <summary>The scroll bar that an axis carries.</summary>
+    Public Class AxisScrollBar
+        Inherits Global.System.Windows.Controls.Primitives.ScrollBar
     End Class
 
     Public Class ChartView

@@ -168,6 +168,7 @@ Namespace C1.WPF.FlexGrid
         Private _fontWeight As FontWeight = FontWeights.Normal
         Private _merge As Boolean
         Private _selected As Boolean
+        Private _headerAlign As HorizontalAlignment?
 
         Public Property Name As String
 
@@ -197,6 +198,17 @@ Namespace C1.WPF.FlexGrid
                 _align = value : Changed()
             End Set
         End Property
+
+        Public Property HeaderHorizontalAlignment As HorizontalAlignment
+            Get
+                Return If(_headerAlign, If(AlignmentSet, HorizontalAlignment.Center))
+            End Get
+            Set(value As HorizontalAlignment)
+                _headerAlign = value : Changed()
+            End Set
+        End Property
+
+        Public Property HeaderFontFamily As FontFamily
 
         ''' <summary>The alignment, or Nothing when none was set.</summary>
         Friend ReadOnly Property AlignmentSet As HorizontalAlignment?
@@ -323,7 +335,6 @@ Namespace C1.WPF.FlexGrid
         Private _minWidth As Double
         Private _maxWidth As Double = Double.PositiveInfinity
         Private _header As Object
-        Private _headerAlign As HorizontalAlignment? = Nothing
 
         Public Property Width As GridLength
             Get
@@ -364,16 +375,6 @@ Namespace C1.WPF.FlexGrid
         Public Property ColumnName As String
         Public Property Format As String
 
-        Public Property HeaderHorizontalAlignment As HorizontalAlignment
-            Get
-                Return If(_headerAlign, If(AlignmentSet, HorizontalAlignment.Center))
-            End Get
-            Set(value As HorizontalAlignment)
-                _headerAlign = value : Changed()
-            End Set
-        End Property
-
-        Public Property HeaderFontFamily As FontFamily
     End Class
 
     Public Class RowColCollection(Of T As RowCol)

@@ -60,6 +60,17 @@ Namespace Microsoft.Windows.Controls.Ribbon
 
     Public Class RibbonMenuButton
         Inherits Global.System.Windows.Controls.Ribbon.RibbonMenuButton
+
+        ''' <summary>
+        ''' The application menu is a menu button (the programs cast Ribbon.ApplicationMenu to
+        ''' RibbonMenuButton to close it): the result's IsDropDownOpen is bound to the menu's.
+        ''' </summary>
+        Public Shared Narrowing Operator CType(menu As Global.System.Windows.Controls.Ribbon.RibbonApplicationMenu) As RibbonMenuButton
+            Dim button As New RibbonMenuButton
+            BindingOperations.SetBinding(button, IsDropDownOpenProperty,
+                New Binding("IsDropDownOpen") With {.Source = menu, .Mode = BindingMode.TwoWay})
+            Return button
+        End Operator
     End Class
 
     Public Class RibbonSplitButton
