@@ -32,6 +32,19 @@ Namespace C1.WPF.C1Chart
         Public Property Footer As Object
         Public Property Palette As ColorGeneration
 
+        Private _legend As C1ChartLegend
+        ''' <summary>The chart's legend, shown among its children.</summary>
+        Public Property Legend As C1ChartLegend
+            Get
+                Return _legend
+            End Get
+            Set(value As C1ChartLegend)
+                If _legend IsNot Nothing Then Children.Remove(_legend)
+                _legend = value
+                If value IsNot Nothing AndAlso Not Children.Contains(value) Then Children.Add(value)
+            End Set
+        End Property
+
         Private _chartType As ChartType = ChartType.Line
         Public Property ChartType As ChartType
             Get

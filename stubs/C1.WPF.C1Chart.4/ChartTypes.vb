@@ -134,6 +134,23 @@ Namespace C1.WPF.C1Chart
         Public Property Dock As Dock = Dock.Right
         Public Property Offset As Point
         Public Property Visible As Boolean = True
+        Public Property ItemBrushSize As Size
+        Public Property ItemStroke As Brush
+        Public Property ItemStrokeThickness As Double
+    End Class
+
+    ''' <summary>The title above a chart.</summary>
+    Public Class ChartHeader
+        Inherits ContentControl
+
+        Public Property Visible As Boolean = True
+    End Class
+
+    ''' <summary>The note below a chart.</summary>
+    Public Class ChartFooter
+        Inherits ContentControl
+
+        Public Property Visible As Boolean = True
     End Class
 
     ''' <summary>A mouse action the user can take on a chart (zoom, pan).</summary>

@@ -60,6 +60,11 @@ Namespace C1.WPF.FlexGrid
 
         Public Property ItemsSource As IEnumerable
         Public Property IsReadOnly As Boolean
+        Public Property AllowEditing As Boolean = True
+        Public Property ShowSort As Boolean
+        Public Property ShowErrors As Boolean
+        Public Property HorizontalGridLinesBrush As Brush
+        Public Property VerticalGridLinesBrush As Brush
         Public Property AllowMerging As AllowMerging
         Public Property AllowDragging As AllowDragging
         Public Property AllowResizing As AllowResizing
@@ -115,6 +120,20 @@ Namespace C1.WPF.FlexGrid
             End Set
         End Property
 
+        ''' <summary>Which scroll bars show: always (Both, Horizontal, Vertical), when needed (Automatic), or none.</summary>
+        Public Property ScrollBars As ScrollBars
+            Get
+                Return _scrollBars
+            End Get
+            Set(value As ScrollBars)
+                _scrollBars = value
+                Dim show = Function(always As Boolean) If(value = ScrollBars.Automatic, ScrollBarVisibility.Auto, If(always, ScrollBarVisibility.Visible, ScrollBarVisibility.Disabled))
+                _scroll.HorizontalScrollBarVisibility = show(value = ScrollBars.Both OrElse value = ScrollBars.Horizontal)
+                _scroll.VerticalScrollBarVisibility = show(value = ScrollBars.Both OrElse value = ScrollBars.Vertical)
+            End Set
+        End Property
+        Private _scrollBars As ScrollBars = ScrollBars.Automatic
+
         ''' <summary>Makes the on-screen cells; Nothing gives back the plain one.</summary>
         Public Property CellFactory As CellFactory
             Get
@@ -167,7 +186,7 @@ Namespace C1.WPF.FlexGrid
         Public Function StartEditing(fullEdit As Boolean) As Boolean
             Dim r = _selection.Row, c = _selection.Column
             If r < 0 OrElse c < 0 OrElse r >= Rows.Count OrElse c >= Columns.Count Then Return False
-            If IsReadOnly OrElse Rows(r).IsReadOnly OrElse Columns(c).IsReadOnly OrElse TypeOf Me(r, c) Is UIElement Then Return False
+            If IsReadOnly OrElse Not AllowEditing OrElse Rows(r).IsReadOnly OrElse Columns(c).IsReadOnly OrElse TypeOf Me(r, c) Is UIElement Then Return False
             Dim e As New CellEditEventArgs(Cells, New CellRange(r, c))
             RaiseEvent BeginningEdit(Me, e)
             If e.Cancel Then Return False

@@ -10,7 +10,7 @@ Namespace C1.WPF.FlexGrid
         Public Overridable Function CreateCell(grid As C1FlexGrid, cellType As CellType, range As CellRange) As FrameworkElement
             Dim panel = grid.GetPanel(cellType)
             Dim row = panel.Rows(range.Row), col = panel.Columns(range.Column)
-            Dim bdr As New Border With {.BorderBrush = Brushes.LightGray, .Padding = New Thickness(2, 0, 2, 0)}
+            Dim bdr As New Border With {.BorderBrush = If(grid.HorizontalGridLinesBrush, If(grid.VerticalGridLinesBrush, Brushes.LightGray)), .Padding = New Thickness(2, 0, 2, 0)}
             Dim lines = grid.GridLinesVisibility
             Dim v = If(lines = GridLinesVisibility.All OrElse lines = GridLinesVisibility.Vertical, 1, 0)
             Dim h = If(lines = GridLinesVisibility.All OrElse lines = GridLinesVisibility.Horizontal, 1, 0)

@@ -49,6 +49,14 @@ Namespace C1.WPF.FlexGrid
         Html
     End Enum
 
+    Public Enum ScrollBars
+        None
+        Horizontal
+        Vertical
+        Both
+        Automatic
+    End Enum
+
     Public Enum CellType
         None
         Cell

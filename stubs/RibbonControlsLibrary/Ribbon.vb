@@ -1,5 +1,6 @@
 ' Stand-in for the outside assembly RibbonControlsLibrary (not served): each ribbon class
 ' hands on to the framework's System.Windows.Controls.Ribbon class of the same name.
+Imports System.Windows.Controls.Ribbon
 Imports System.Windows.Markup
 
 <Assembly: XmlnsDefinition("http://schemas.microsoft.com/winfx/2006/xaml/presentation/ribbon", "Microsoft.Windows.Controls.Ribbon")>
@@ -8,6 +9,15 @@ Namespace Microsoft.Windows.Controls.Ribbon
 
     Public Class Ribbon
         Inherits Global.System.Windows.Controls.Ribbon.Ribbon
+
+        Public Property CanMinimize As Boolean = True
+
+        ''' <summary>The ribbon's tabs: its items.</summary>
+        Public ReadOnly Property Tabs As ItemCollection
+            Get
+                Return Items
+            End Get
+        End Property
     End Class
 
     Public Class RibbonTab
@@ -20,6 +30,34 @@ Namespace Microsoft.Windows.Controls.Ribbon
 
     Public Class RibbonButton
         Inherits Global.System.Windows.Controls.Ribbon.RibbonButton
+
+        ''' <summary>
+        ''' The button's size as the views write it ("Large", "Middle", "Small", or a list whose
+        ''' first entry counts), handed on to the framework's ControlSizeDefinition.
+        ''' </summary>
+        Public Property SizeDefinition As String
+            Get
+                Return _sizeDefinition
+            End Get
+            Set(value As String)
+                _sizeDefinition = value
+                Dim size = If(value, "").Split(","c)(0).Trim()
+                ControlSizeDefinition = New RibbonControlSizeDefinition With {
+                    .ImageSize = If(size = "Large", RibbonImageSize.Large, RibbonImageSize.Small),
+                    .IsLabelVisible = size <> "Small"}
+            End Set
+        End Property
+        Private _sizeDefinition As String
+
+        ''' <summary>Whether the user may add the control to the quick access toolbar.</summary>
+        Public Property CanAddToQuickAccessToolBar As Boolean
+            Get
+                Return CanAddToQuickAccessToolBarDirectly
+            End Get
+            Set(value As Boolean)
+                CanAddToQuickAccessToolBarDirectly = value
+            End Set
+        End Property
     End Class
 
     Public Class RibbonToggleButton
@@ -28,6 +66,16 @@ Namespace Microsoft.Windows.Controls.Ribbon
 
     Public Class RibbonCheckBox
         Inherits Global.System.Windows.Controls.Ribbon.RibbonCheckBox
+
+        ''' <summary>Whether the user may add the control to the quick access toolbar.</summary>
+        Public Property CanAddToQuickAccessToolBar As Boolean
+            Get
+                Return CanAddToQuickAccessToolBarDirectly
+            End Get
+            Set(value As Boolean)
+                CanAddToQuickAccessToolBarDirectly = value
+            End Set
+        End Property
     End Class
 
     Public Class RibbonRadioButton
