@@ -4,7 +4,6 @@
 Imports System.IO
 Imports System.Net
 Imports System.Text
-Imports System.Windows.Threading
 
 Namespace C1.WPF.FlexGrid
 
@@ -14,6 +13,7 @@ Namespace C1.WPF.FlexGrid
         Private ReadOnly _scroll As New ScrollViewer With {.HorizontalScrollBarVisibility = ScrollBarVisibility.Auto,
             .VerticalScrollBarVisibility = ScrollBarVisibility.Auto, .Focusable = False}
         Private ReadOnly _table As New Grid
+        Private ReadOnly _frame As New Border
         Private _pending As Boolean
         Private _selection As New CellRange(-1, -1)
         Private _factory As CellFactory
@@ -39,7 +39,11 @@ Namespace C1.WPF.FlexGrid
             Watch(Rows) : Watch(Columns) : Watch(headerRows) : Watch(headerColumns)
             Focusable = True
             _scroll.Content = _table
-            AddVisualChild(_scroll)
+            _frame.Child = _scroll
+            For Each dp In {BackgroundProperty, BorderBrushProperty, BorderThicknessProperty}
+                _frame.SetBinding(dp, New Binding(dp.Name) With {.Source = Me})
+            Next
+            AddVisualChild(_frame)
         End Sub
 
         Default Public Property Item(row As Integer, column As Integer) As Object
@@ -251,17 +255,17 @@ Namespace C1.WPF.FlexGrid
         End Property
 
         Protected Overrides Function GetVisualChild(index As Integer) As Visual
-            Return _scroll
+            Return _frame
         End Function
 
         Protected Overrides Function MeasureOverride(constraint As Size) As Size
             If _pending Then Rebuild()
-            _scroll.Measure(constraint)
-            Return _scroll.DesiredSize
+            _frame.Measure(constraint)
+            Return _frame.DesiredSize
         End Function
 
         Protected Overrides Function ArrangeOverride(arrangeBounds As Size) As Size
-            _scroll.Arrange(New Rect(arrangeBounds))
+            _frame.Arrange(New Rect(arrangeBounds))
             Return arrangeBounds
         End Function
 
@@ -270,11 +274,11 @@ Namespace C1.WPF.FlexGrid
             AddHandler list.ItemChanged, Sub() InvalidateView()
         End Sub
 
-        ''' <summary>Asks for the cells to be laid out again once the current work is done.</summary>
+        ''' <summary>Asks for the cells to be laid out again at the next layout pass.</summary>
         Friend Sub InvalidateView()
             If _pending OrElse _editor IsNot Nothing Then Return
             _pending = True
-            Dispatcher.BeginInvoke(DispatcherPriority.Render, New Action(AddressOf Rebuild))
+            InvalidateMeasure()
         End Sub
 
         Private Class CellTag
@@ -401,7 +405,7 @@ Namespace C1.WPF.FlexGrid
                     Grid.SetRowSpan(element, rowSpan)
                     Grid.SetColumnSpan(element, colSpan)
                     If panel.CellType = CellType.Cell Then
-                        AddHandler element.MouseLeftButtonDown, AddressOf CellMouseDown
+                        AddHandler element.PreviewMouseLeftButtonDown, AddressOf CellMouseDown
                     End If
                     _table.Children.Add(element)
                 Next
@@ -412,14 +416,22 @@ Namespace C1.WPF.FlexGrid
 #Region "Mouse and keyboard"
         Private Sub CellMouseDown(sender As Object, e As MouseButtonEventArgs)
             Dim tag = CType(CType(sender, FrameworkElement).Tag, CellTag)
-            If _editor IsNot Nothing Then FinishEditing(True)
+            If _editor IsNot Nothing Then
+                If tag.Range.Equals(_editRange) Then Return
+                FinishEditing(True)
+            End If
             If Keyboard.Modifiers = ModifierKeys.Shift AndAlso _selection.IsValid AndAlso SelectionMode = SelectionMode.CellRange Then
                 [Select](New CellRange(_selection.Row, _selection.Column, tag.Range.Row, tag.Range.Column), False)
             Else
                 [Select](tag.Range.Row, tag.Range.Column, False)
             End If
-            If e.ClickCount = 2 OrElse TypeOf Me(tag.Range.Row, tag.Range.Column) Is Boolean Then StartEditing(True)
-            If Not TypeOf Me(tag.Range.Row, tag.Range.Column) Is UIElement Then Focus()
+            Dim value = Me(tag.Range.Row, tag.Range.Column)
+            If TypeOf value Is UIElement Then Return
+            Focus()
+            If e.ClickCount = 2 OrElse TypeOf value Is Boolean Then
+                StartEditing(True)
+                e.Handled = True
+            End If
         End Sub
 
         Protected Overrides Sub OnMouseLeftButtonUp(e As MouseButtonEventArgs)
@@ -542,12 +554,6 @@ Namespace C1.WPF.FlexGrid
             Next
             Return result
         End Function
-
-        Public Sub Save(fileName As String, format As FileFormat)
-            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
-                Save(fs, format)
-            End Using
-        End Sub
 
         ''' <summary>Writes the shown cells as comma-separated, tab-separated or HTML-table text.</summary>
         Public Sub Save(stream As Stream, format As FileFormat)

@@ -1,6 +1,7 @@
 ' Stand-in for the outside grid library C1.WPF.FlexGrid.4 (not served): the hook that
-' makes the on-screen element of each cell. A program's subclass overrides CreateCell
-' or CreateCellContent to change how a cell looks or which element shows it.
+' makes the on-screen element of each cell. This plain factory shows a cell's value as
+' text (a check box for a Boolean); a program's subclass overrides CreateCellContent to
+' put a cell whose value is an element (a ComboBox ...) on screen itself, or CreateCell.
 
 Namespace C1.WPF.FlexGrid
 
@@ -34,7 +35,7 @@ Namespace C1.WPF.FlexGrid
             Return bdr
         End Function
 
-        ''' <summary>Puts the value of a cell of the cells panel into its Border.</summary>
+        ''' <summary>Puts the value of a cell of the cells panel into its Border, as text.</summary>
         Public Overridable Sub CreateCellContent(grid As C1FlexGrid, bdr As Border, range As CellRange)
             Dim row = grid.Rows(range.Row), col = grid.Columns(range.Column)
             Dim align = If(row.AlignmentSet, col.HorizontalAlignment)
@@ -42,14 +43,6 @@ Namespace C1.WPF.FlexGrid
         End Sub
 
         Private Shared Sub ShowValue(bdr As Border, value As Object, row As Row, col As Column, align As HorizontalAlignment, font As FontFamily)
-            Dim element = TryCast(value, UIElement)
-            If element IsNot Nothing Then
-                ' An element stored as a cell value (a ComboBox, a Button ...) is shown itself.
-                Dim oldParent = TryCast(VisualTreeHelper.GetParent(element), Border)
-                If oldParent IsNot Nothing Then oldParent.Child = Nothing
-                bdr.Child = element
-                Return
-            End If
             If TypeOf value Is Boolean Then
                 bdr.Child = New CheckBox With {.IsChecked = CBool(value), .HorizontalAlignment = HorizontalAlignment.Center,
                     .VerticalAlignment = VerticalAlignment.Center, .IsHitTestVisible = False}
