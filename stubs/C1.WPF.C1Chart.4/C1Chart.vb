@@ -73,7 +73,31 @@ Namespace C1.WPF.C1Chart
         End Sub
 
         Private Sub Redraw()
-            If _updating = 0 Then InvalidateVisual()
+            If _updating > 0 Then Return
+            FillLegends()
+            InvalidateVisual()
+        End Sub
+
+        Private Shared ReadOnly LegendTag As New Object
+
+        ''' <summary>Lists each labelled series, in its line colour, in the legends that show no content of their own.</summary>
+        Private Sub FillLegends()
+            For Each lg In Children.OfType(Of C1ChartLegend)()
+                If lg.Content IsNot Nothing AndAlso TryCast(lg.Content, FrameworkElement)?.Tag IsNot LegendTag Then Continue For
+                If lg.ReadLocalValue(HorizontalAlignmentProperty) Is DependencyProperty.UnsetValue Then
+                    lg.HorizontalAlignment = If(lg.Dock = Dock.Left, HorizontalAlignment.Left, If(lg.Dock = Dock.Right, HorizontalAlignment.Right, HorizontalAlignment.Center))
+                    lg.VerticalAlignment = If(lg.Dock = Dock.Bottom, VerticalAlignment.Bottom, VerticalAlignment.Top)
+                End If
+                Dim list As New StackPanel With {.Orientation = lg.Orientation, .Tag = LegendTag}
+                For Each series In Data.Children.Where(Function(x) Not String.IsNullOrEmpty(x.Label))
+                    Dim entry As New StackPanel With {.Orientation = Orientation.Horizontal, .Margin = New Thickness(2)}
+                    entry.Children.Add(New Shapes.Rectangle With {.Width = 14, .Height = 3, .Margin = New Thickness(0, 0, 4, 0),
+                        .Fill = If(series.ConnectionStroke, Brushes.Black)})
+                    entry.Children.Add(New TextBlock With {.Text = series.Label})
+                    list.Children.Add(entry)
+                Next
+                lg.Content = list
+            Next
         End Sub
 
         Private Sub ChildrenChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
@@ -88,6 +112,7 @@ Namespace C1.WPF.C1Chart
                     _layer.Children.Add(item)
                 Next
             End If
+            Redraw()
         End Sub
 
         Protected Overrides ReadOnly Property VisualChildrenCount As Integer
@@ -156,6 +181,10 @@ Namespace C1.WPF.C1Chart
             Dim dpi = VisualTreeHelper.GetDpi(Me).PixelsPerDip
             If View.AxisX.Title IsNot Nothing Then
                 dc.DrawText(New FormattedText(View.AxisX.Title.ToString(), CultureInfo.CurrentCulture, FlowDirection.LeftToRight, font, 11, Brushes.Black, dpi), New Point(plot.Left, plot.Bottom + 20))
+            End If
+            If TypeOf Header Is String Then
+                Dim title As New FormattedText(CStr(Header), CultureInfo.CurrentCulture, FlowDirection.LeftToRight, font, 13, Brushes.Black, dpi)
+                dc.DrawText(title, New Point(Math.Max(0, (w - title.Width) / 2), 2))
             End If
             If View.AxisY.Title IsNot Nothing Then
                 dc.DrawText(New FormattedText(View.AxisY.Title.ToString(), CultureInfo.CurrentCulture, FlowDirection.LeftToRight, font, 11, Brushes.Black, dpi), New Point(2, 2))

@@ -133,7 +133,16 @@ Namespace C1.WPF.C1Chart
         Public Property Position As LegendPosition
         Public Property Dock As Dock = Dock.Right
         Public Property Offset As Point
-        Public Property Visible As Boolean = True
+
+        Public Property Visible As Boolean
+            Get
+                Return Visibility = Visibility.Visible
+            End Get
+            Set(value As Boolean)
+                Visibility = If(value, Visibility.Visible, Visibility.Collapsed)
+            End Set
+        End Property
+
         Public Property ItemBrushSize As Size
         Public Property ItemStroke As Brush
         Public Property ItemStrokeThickness As Double
@@ -143,14 +152,28 @@ Namespace C1.WPF.C1Chart
     Public Class ChartHeader
         Inherits ContentControl
 
-        Public Property Visible As Boolean = True
+        Public Property Visible As Boolean
+            Get
+                Return Visibility = Visibility.Visible
+            End Get
+            Set(value As Boolean)
+                Visibility = If(value, Visibility.Visible, Visibility.Collapsed)
+            End Set
+        End Property
     End Class
 
     ''' <summary>The note below a chart.</summary>
     Public Class ChartFooter
         Inherits ContentControl
 
-        Public Property Visible As Boolean = True
+        Public Property Visible As Boolean
+            Get
+                Return Visibility = Visibility.Visible
+            End Get
+            Set(value As Boolean)
+                Visibility = If(value, Visibility.Visible, Visibility.Collapsed)
+            End Set
+        End Property
     End Class
 
     ''' <summary>A mouse action the user can take on a chart (zoom, pan).</summary>
