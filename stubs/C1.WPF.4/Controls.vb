@@ -34,12 +34,6 @@ Namespace C1.WPF
         Inherits ContextMenu
     End Class
 
-    Public Class C1TabItem
-        Inherits TabItem
-
-        Public Property HeaderVisibility As Visibility = Visibility.Visible
-    End Class
-
     Public Class C1Expander
         Inherits Expander
 

@@ -157,10 +157,8 @@ Namespace C1.WPF.C1Chart
 
         Private Shared Function Range(axis As Axis, values As IEnumerable(Of Double)) As (Lo As Double, Hi As Double)
             Dim finite = values.Where(Function(v) Not Double.IsNaN(v) AndAlso Not Double.IsInfinity(v)).ToList()
-            Dim lo = If(Not axis.AutoMin AndAlso Not Double.IsNaN(axis.Min), axis.Min, If(finite.Count > 0, finite.Min(), 0))
-            Dim hi = If(Not axis.AutoMax AndAlso Not Double.IsNaN(axis.Max), axis.Max, If(finite.Count > 0, finite.Max(), 1))
-            If Not Double.IsNaN(axis.Min) AndAlso axis.AutoMin AndAlso finite.Count = 0 Then lo = axis.Min
-            If Not Double.IsNaN(axis.Max) AndAlso axis.AutoMax AndAlso finite.Count = 0 Then hi = axis.Max
+            Dim lo = If(Not axis.AutoMin, axis.Min, If(finite.Count > 0, finite.Min(), 0))
+            Dim hi = If(Not axis.AutoMax, axis.Max, If(finite.Count > 0, finite.Max(), 1))
             If hi <= lo Then hi = lo + 1
             Return (lo, hi)
         End Function

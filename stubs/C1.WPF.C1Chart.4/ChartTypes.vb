@@ -66,10 +66,28 @@ Namespace C1.WPF.C1Chart
         Inherits FrameworkElement
 
         Public Property Title As Object
+        ''' <summary>The axis' lower end; a number fixes it, NaN leaves it to the data.</summary>
         Public Property Min As Double = Double.NaN
         Public Property Max As Double = Double.NaN
-        Public Property AutoMin As Boolean = True
-        Public Property AutoMax As Boolean = True
+
+        ''' <summary>True takes the lower end from the data again.</summary>
+        Public Property AutoMin As Boolean
+            Get
+                Return Double.IsNaN(Min)
+            End Get
+            Set(value As Boolean)
+                If value Then Min = Double.NaN
+            End Set
+        End Property
+
+        Public Property AutoMax As Boolean
+            Get
+                Return Double.IsNaN(Max)
+            End Get
+            Set(value As Boolean)
+                If value Then Max = Double.NaN
+            End Set
+        End Property
         Public Property MinScale As Double
         Public Property Scale As Double = 1
         Public Property Value As Double

@@ -77,7 +77,7 @@ Namespace C1.WPF.FlexGrid
         Public Property SelectionMode As SelectionMode = SelectionMode.CellRange
         Public Property GridLinesVisibility As GridLinesVisibility = GridLinesVisibility.All
         Public Property HeadersVisibility As HeadersVisibility = HeadersVisibility.All
-        Public Property ColumnHeaderBackground As Brush
+        Public Property ColumnHeaderBackground As Brush = Brushes.Gainsboro
         Public Property RowBackground As Brush
         Public Property AlternatingRowBackground As Brush
         Public Property CursorBackground As Brush

@@ -28,7 +28,7 @@ Namespace C1.WPF.FlexGrid
                 End If
                 CreateCellContent(grid, bdr, range)
             Else
-                bdr.Background = If(row.Background, If(grid.ColumnHeaderBackground, Brushes.Gainsboro))
+                bdr.Background = If(row.Background, grid.ColumnHeaderBackground)
                 Dim align = If(row.AlignmentSet, If(cellType = CellType.RowHeader, col.HorizontalAlignment, col.HeaderHorizontalAlignment))
                 ShowValue(bdr, panel(range.Row, range.Column), row, col, align, If(row.FontFamily, col.HeaderFontFamily))
             End If
