@@ -32,6 +32,19 @@ Namespace C1.WPF.C1Chart
         Public Property Footer As Object
         Public Property Palette As ColorGeneration
 
+        Private _legend As C1ChartLegend
+        ''' <summary>The chart's legend, shown among its children.</summary>
+        Public Property Legend As C1ChartLegend
+            Get
+                Return _legend
+            End Get
+            Set(value As C1ChartLegend)
+                If _legend IsNot Nothing Then Children.Remove(_legend)
+                _legend = value
+                If value IsNot Nothing AndAlso Not Children.Contains(value) Then Children.Add(value)
+            End Set
+        End Property
+
         Private _chartType As ChartType = ChartType.Line
         Public Property ChartType As ChartType
             Get
@@ -60,7 +73,31 @@ Namespace C1.WPF.C1Chart
         End Sub
 
         Private Sub Redraw()
-            If _updating = 0 Then InvalidateVisual()
+            If _updating > 0 Then Return
+            FillLegends()
+            InvalidateVisual()
+        End Sub
+
+        Private Shared ReadOnly LegendTag As New Object
+
+        ''' <summary>Lists each labelled series, in its line colour, in the legends that show no content of their own.</summary>
+        Private Sub FillLegends()
+            For Each lg In Children.OfType(Of C1ChartLegend)()
+                If lg.Content IsNot Nothing AndAlso TryCast(lg.Content, FrameworkElement)?.Tag IsNot LegendTag Then Continue For
+                If lg.ReadLocalValue(HorizontalAlignmentProperty) Is DependencyProperty.UnsetValue Then
+                    lg.HorizontalAlignment = If(lg.Dock = Dock.Left, HorizontalAlignment.Left, If(lg.Dock = Dock.Right, HorizontalAlignment.Right, HorizontalAlignment.Center))
+                    lg.VerticalAlignment = If(lg.Dock = Dock.Bottom, VerticalAlignment.Bottom, VerticalAlignment.Top)
+                End If
+                Dim list As New StackPanel With {.Orientation = lg.Orientation, .Tag = LegendTag}
+                For Each series In Data.Children.Where(Function(x) Not String.IsNullOrEmpty(x.Label))
+                    Dim entry As New StackPanel With {.Orientation = Orientation.Horizontal, .Margin = New Thickness(2)}
+                    entry.Children.Add(New Shapes.Rectangle With {.Width = 14, .Height = 3, .Margin = New Thickness(0, 0, 4, 0),
+                        .Fill = If(series.ConnectionStroke, Brushes.Black)})
+                    entry.Children.Add(New TextBlock With {.Text = series.Label})
+                    list.Children.Add(entry)
+                Next
+                lg.Content = list
+            Next
         End Sub
 
         Private Sub ChildrenChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
@@ -75,6 +112,7 @@ Namespace C1.WPF.C1Chart
                     _layer.Children.Add(item)
                 Next
             End If
+            Redraw()
         End Sub
 
         Protected Overrides ReadOnly Property VisualChildrenCount As Integer
@@ -119,10 +157,8 @@ Namespace C1.WPF.C1Chart
 
         Private Shared Function Range(axis As Axis, values As IEnumerable(Of Double)) As (Lo As Double, Hi As Double)
             Dim finite = values.Where(Function(v) Not Double.IsNaN(v) AndAlso Not Double.IsInfinity(v)).ToList()
-            Dim lo = If(Not axis.AutoMin AndAlso Not Double.IsNaN(axis.Min), axis.Min, If(finite.Count > 0, finite.Min(), 0))
-            Dim hi = If(Not axis.AutoMax AndAlso Not Double.IsNaN(axis.Max), axis.Max, If(finite.Count > 0, finite.Max(), 1))
-            If Not Double.IsNaN(axis.Min) AndAlso axis.AutoMin AndAlso finite.Count = 0 Then lo = axis.Min
-            If Not Double.IsNaN(axis.Max) AndAlso axis.AutoMax AndAlso finite.Count = 0 Then hi = axis.Max
+            Dim lo = If(Not axis.AutoMin, axis.Min, If(finite.Count > 0, finite.Min(), 0))
+            Dim hi = If(Not axis.AutoMax, axis.Max, If(finite.Count > 0, finite.Max(), 1))
             If hi <= lo Then hi = lo + 1
             Return (lo, hi)
         End Function
@@ -143,6 +179,10 @@ Namespace C1.WPF.C1Chart
             Dim dpi = VisualTreeHelper.GetDpi(Me).PixelsPerDip
             If View.AxisX.Title IsNot Nothing Then
                 dc.DrawText(New FormattedText(View.AxisX.Title.ToString(), CultureInfo.CurrentCulture, FlowDirection.LeftToRight, font, 11, Brushes.Black, dpi), New Point(plot.Left, plot.Bottom + 20))
+            End If
+            If TypeOf Header Is String Then
+                Dim title As New FormattedText(CStr(Header), CultureInfo.CurrentCulture, FlowDirection.LeftToRight, font, 13, Brushes.Black, dpi)
+                dc.DrawText(title, New Point(Math.Max(0, (w - title.Width) / 2), 2))
             End If
             If View.AxisY.Title IsNot Nothing Then
                 dc.DrawText(New FormattedText(View.AxisY.Title.ToString(), CultureInfo.CurrentCulture, FlowDirection.LeftToRight, font, 11, Brushes.Black, dpi), New Point(2, 2))
