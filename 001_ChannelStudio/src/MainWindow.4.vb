@@ -264,10 +264,10 @@ Partial Public Class MainWindow
                 If PIn.StartsWith("TIN") And SurfaceON = True Then
                     SurfName = LineInput(FileNum)
                     PIn = LineInput(FileNum)   'This is Extent line.
-                    xMin3D = LineInput(FileNum)
-                    yMin3D = LineInput(FileNum)
-                    xMax3D = LineInput(FileNum)
-                    yMax3D = LineInput(FileNum)
+                    xMin3DS = LineInput(FileNum)
+                    yMin3DS = LineInput(FileNum)
+                    xMax3DS = LineInput(FileNum)
+                    yMax3DS = LineInput(FileNum)
                     PIn = LineInput(FileNum)   'This is #points line.
                     Dim ntp As Integer = 0
                     Dim notIntervals As Integer = 0

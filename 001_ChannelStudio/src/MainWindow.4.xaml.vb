@@ -283,7 +283,7 @@ Partial Public Class MainWindow
                         ' Seven-day grace period: expiring on the 1st, the 8th is 7 days past and
                         ' still passes; from the 9th, 8 days past, activation is tried.
                         If (TodayDate.Date - My.Settings.ExpDate.Date).Days > 7 Then
-                            ActivateWELNETORProduct("License Check", My.Settings.SerialNumber)
+                            ActivateEDDProduct("License Check", My.Settings.SerialNumber)
                             ' ExpDate is read again after the activation call, so only an expiry
                             ' date still more than 7 days past clears the registration.
                             If (TodayDate.Date - My.Settings.ExpDate.Date).Days > 7 Then
