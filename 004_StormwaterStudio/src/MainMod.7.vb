@@ -2,6 +2,42 @@ Imports System.Windows, System.Windows.Media
 
 Partial Module MainMod
 
+    ' Line type codes of LType() and inlet type codes of Inltype(), numbered as the naming
+    ' functions number them (GetCustomRepValue "Line Type", GetInletName).
+    Public Const jCIRCULAR As Integer = 0
+    Public Const jRECTANGULAR As Integer = 1
+    Public Const jCONDUIT As Integer = 2 ' elliptical conduit
+    Public Const jCHANNEL As Integer = 3
+    Public Const jARCH As Integer = 4
+    Public Const iWEIR As Integer = 7 ' headwall with overtopping weir
+    Public Const iOUTLET As Integer = 8 ' none: free outlet
+    Public Const CR As String = vbCr
+
+    Public Enum ShapeType
+        Rectangle = jRECTANGULAR
+        Elliptical = jCONDUIT
+        Arch = jARCH
+    End Enum
+
+    ' No line of this program is an orifice or an overflow, so these codes fall outside LType's 0-4.
+    Public Enum LineTypes
+        ltOrifice = 5
+        ltOverflow = 6
+    End Enum
+
+    ' Inlet kinds of the surface data view, on this program's Inltype codes.
+    Public Enum InletTypes
+        tyBC = 0 ' manhole: no surface inlet
+        tyS = 1 ' curb
+        tyI = 2 ' grate
+        tySweeper = 3 ' combination (a sweeper when the grate is shorter than the curb opening)
+        tyBrick = 4 ' drop curb
+        tyMultiple_Inlets = 5 ' drop grate
+        tyC = 6 ' generic
+        tyCB_Weir = iWEIR
+        tyS0 = iOUTLET
+    End Enum
+
     Public Structure ReportName
         Friend IDF As Boolean
         Friend PlanView As Boolean
@@ -28,15 +64,15 @@ Partial Module MainMod
     End Structure
 
     Public Structure MyCrossing
-        Friend StartX As Double
-        Friend StartY As Double
-        Friend EndX As Double
-        Friend EndY As Double
-        Friend StartZ As Single
-        Friend EndZ As Single
+        Friend X1 As Double
+        Friend Y1 As Double
+        Friend X2 As Double
+        Friend Y2 As Double
+        Friend Z1 As Single
+        Friend Z2 As Single
         Friend Shape As Integer
-        Friend Width As Single
-        Friend Height As Single
+        Friend Wid As Single
+        Friend Ht As Single
         Friend Exist As Boolean
         Friend Id As String ' holds line number for storage line it is connected or crashed with
         Friend ConflictX As Double ' (where downstream and upstream lines collide
@@ -108,12 +144,12 @@ Partial Module MainMod
 
 
     Public Structure MyAASHTO
-        Friend InletDischarge As Single ' Pipe inflow Q
-        Friend InletVelocity As Single
+        Friend Qi As Single ' Pipe inflow Q
+        Friend Vi As Single
         Friend ViDepth As String
-        Friend OutletHead As Single
-        Friend InletHead As Single
-        Friend BendHead As Single
+        Friend Ho As Single
+        Friend Hi As Single
+        Friend Hb As Single
         Friend Plunge As Boolean
         Friend Shape As Boolean
         Friend BendLossLine As Integer
@@ -121,8 +157,8 @@ Partial Module MainMod
     End Structure
 
     Public Structure PlanLabel
-        Friend LabelX As Single
-        Friend LabelY As Single
+        Friend X As Single
+        Friend Y As Single
         Friend Text As String
         Friend FName As FontFamily
         Friend FSize As Double

@@ -15,7 +15,6 @@ Imports System.Deployment.Application
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Private Property EditTextBox As TextBox
 
     Private Sub ButRedo_Click(sender As Object, e As RoutedEventArgs) Handles ButRedo.Click
         Redo()

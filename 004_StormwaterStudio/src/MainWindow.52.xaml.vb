@@ -565,7 +565,7 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Private Sub RadHEC22_Click(sender As Object, e As RoutedEventArgs) Handles RadHEC22.Click
+    Private Sub RadHEC22_Click(sender As Object, e As RoutedEventArgs) Handles Hec22Radio.Click
         ResultsAreCurrent = False
         UseAASHTO = False
 
