@@ -14,18 +14,6 @@ Imports C1.WPF.FlexGrid
 Partial Public Class CompositeReportWindow
     Inherits System.Windows.Window
 
-#Region "Controls"
-
-    Friend WithEvents ReportViewer As CompositeReportWindow
-    Friend WithEvents PaperSize As System.Windows.Controls.RowDefinition
-    Friend WithEvents BtnLetter As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents BtnLegal As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents BtnTabloid As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents BtnPortrait As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents BtnLandscape As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents documentViewer1 As System.Windows.Controls.DocumentViewer
-
-#End Region
 
 #Region "Objects"
 
