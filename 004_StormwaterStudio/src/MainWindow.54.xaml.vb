@@ -61,6 +61,8 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub PlanTab_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles PlanTab.MouseUp
+        ' Clicks in the plan itself bubble up here too; only the tab header switches the view.
+        If e.Source IsNot sender Then Exit Sub
         SetInputTabs(0)
         Canvas1.Height = ScrollViewer1.ActualHeight
         Canvas1.Width = ScrollViewer1.ActualWidth
@@ -68,7 +70,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ProfileTab_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles ProfileTab.MouseUp
-        If IsEditingProfile = True Then Exit Sub
+        If e.Source IsNot sender Or IsEditingProfile = True Then Exit Sub
         SetInputTabs(0)
         SetButLinesPrevNext()
         HidePlanGroups()
@@ -82,6 +84,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ResultsTab_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles ResultsTab.MouseUp
+        If e.Source IsNot sender Then Exit Sub
         SetInputTabs(0)
         HidePlanGroups()
         ReportNumber = 0
@@ -127,6 +130,7 @@ Partial Public Class MainWindow
         INeedSaved.ProjectFile = False
         Initialize()
         DrawingExtents()
+        RefreshPlan()
         UpdateLinesInputGrid()
     End Sub
 
