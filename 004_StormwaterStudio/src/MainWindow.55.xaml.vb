@@ -201,8 +201,7 @@ Partial Public Class MainWindow
         MLDropcmb.DropDownClosed, DfBenchcmb.DropDownClosed, ClogCurbcmb.DropDownClosed, ClogGratecmb.DropDownClosed, ClogCurbSagcmb.DropDownClosed,
         ClogGrateSagcmb.DropDownClosed, GDDepthcmb.DropDownClosed, SpreadMaxcmb.DropDownClosed, MinTccmb.DropDownClosed,
         MinCoverZeroChk.Click, PipeDecreaseChk.Click, Omit21Chk.Click, Omit27Chk.Click, Omit33Chk.Click, MatchCrownsRad.Checked, MatchInvRad.Checked,
-        AccumKnownQsChk.Click, UseInletCapCkh.Click, SuppressPipeTimeCkh.Click, ChkInletControl.Click, ChkSuperCrit.Click, ResetInvChk.Click,
-        NotifyVD.Click, NotifyCap.Click, NotifySlope.Click, NotifySpread.Click
+        AccumKnownQsChk.Click, UseInletCapCkh.Click, SuppressPipeTimeCkh.Click, ChkInletControl.Click, ChkSuperCrit.Click, ResetInvChk.Click
         If MinPipeSizeG.SelectedItem IsNot Nothing Then MnPS = Val(MinPipeSizeG.SelectedItem)
         If MaxPipeSizeG.SelectedItem IsNot Nothing Then MxPS = Val(MaxPipeSizeG.SelectedItem)
         If DesignVelG.SelectedItem IsNot Nothing Then VD = Val(DesignVelG.SelectedItem)
@@ -234,6 +233,11 @@ Partial Public Class MainWindow
         ComputeSuper = ChkSuperCrit.IsChecked
         HoldOutfallInvChk.IsEnabled = ResetInvChk.IsChecked
         ResultsAreCurrent = False
+    End Sub
+
+    ' The plan marks the lines that break the checked design limits.
+    Private Sub Notify_Click(sender As Object, e As RoutedEventArgs) Handles NotifyVD.Click, NotifyCap.Click, NotifySlope.Click, NotifySpread.Click
+        If PlanTab.IsSelected Then RefreshPlan()
     End Sub
 
     Private Sub DefaultNvComboBox_DropDownClosed(sender As Object, e As EventArgs) Handles DefaultNvComboBox.DropDownClosed, InletNvComboBox.DropDownClosed
