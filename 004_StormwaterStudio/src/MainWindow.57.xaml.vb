@@ -110,11 +110,11 @@ Partial Public Class MainWindow
         StatusBarNoLines.Text = "Total Lines = " & Format(LastLineNo, "##0")
     End Sub
 
-    ' Copies line L's entry of every per-line array of MainMod (those sized by Max) into line N.
+    ' Copies line L's entry of every per-line array of MainMod (those sized like DnsLn) into line N.
     Private Sub CopyLine(L As Integer, N As Integer)
         For Each F As System.Reflection.FieldInfo In GetType(MainMod).GetFields()
             Dim A As Array = TryCast(F.GetValue(Nothing), Array)
-            If A Is Nothing OrElse A.GetLength(0) <> Max + 1 Then Continue For
+            If A Is Nothing OrElse A.GetLength(0) <> DnsLn.Length Then Continue For
             If A.Rank = 1 Then
                 A.SetValue(A.GetValue(L), N)
             ElseIf A.Rank = 2 Then
