@@ -269,9 +269,6 @@ Partial Public Class PondDesignWindow
         FindFirstExistingOutlet()
     End Sub
 
-    Private Sub BackStep1But_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles BackStep1But.Click
-        Step1.IsSelected = True
-    End Sub
 
     Private Sub BackStep2But_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles BackStep2But.Click
         Step2.IsSelected = True
@@ -299,33 +296,6 @@ Partial Public Class PondDesignWindow
         StageVQChart.EndUpdate()
     End Sub
 
-    Private Sub FindFirstExistingOutlet()
-
-        ' Culverts are searched first; weirs are searched only when no culvert exists. WI stays 0
-        ' whenever a culvert is found.
-        CI = 0
-        WI = 0
-        For X = 1 To MaxOutlets
-            If CulvType(X, Rno) <> Nothing Then
-                CI = X : OutletType = CulvType(CI, Rno)
-                If CI = 1 Then OutletsCulvBut.IsChecked = True
-                Exit For
-            End If
-        Next
-        If CI = 0 Then
-            For X = 1 To MaxOutlets
-                If WType(X, Rno) <> Nothing Then
-                    WI = X
-                    ' Only a riser checks a button; any other weir type sets OutletType to "Weir"
-                    ' and leaves the buttons as they are.
-                    If WType(X, Rno) = "Riser" Then OutletType = "Riser" : OutletsRiserBut.IsChecked = True Else OutletType = "Weir"
-                    Exit For
-                End If
-            Next
-        End If
-        ' With no outlets at all, the window falls back to culvert slot 1.
-        If CI = 0 And WI = 0 Then CI = 1 : OutletType = "Culvert" : OutletsCulvBut.IsChecked = True
-    End Sub
 
     Private Sub PondDeleteBut_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles PondDeleteBut.Click
         Dim Answer = MessageBox.Show("Clear this Pond?", "Clear Pond Data", MessageBoxButton.YesNo, MessageBoxImage.Question)

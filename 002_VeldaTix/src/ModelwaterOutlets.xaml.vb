@@ -330,18 +330,6 @@ Partial Public Class PondDesignWindow
 #End Region
 
 #Region "Structures Tab"
-    Private Sub StructHGCheck_Checked(sender As Object, e As System.Windows.RoutedEventArgs) Handles StructHGCheck.Checked
-        If Me.IsLoaded Then
-            ' Only the plot on the visible tab is redrawn: index 2 is stage-discharge and 4 is the
-            ' schematic. Other tabs are left alone.
-            Select Case OutletsTab.SelectedIndex
-                Case 2  'Plot of the stage discharge curve
-                    PlotStageDischarge()
-                Case 4  ' Schematic diagram
-                    PlotNewSchematic()
-            End Select
-        End If
-    End Sub
 
     Private Sub StructHGCheck_Unchecked(sender As Object, e As System.Windows.RoutedEventArgs) Handles StructHGCheck.Unchecked
         If Me.IsLoaded Then

@@ -419,29 +419,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    ''' <summary>
-    ''' Closing the list before the window has loaded is ignored. Picking a pond resets the view to
-    ''' contour input and clears its current top of pond.
-    ''' </summary>
-    Private Sub PondNocmb_DropDownClosed(sender As Object, e As EventArgs) Handles PondNocmb.DropDownClosed
-        If IsLoaded = False Then Exit Sub
-        Rno = PondNocmb.SelectedIndex + 1
-        ' Next step stays off until Apply succeeds for the newly chosen pond.
-        NextStep3But.IsEnabled = False
-        PondName.Text = Rv(Rno)
-        ReloadPondCombo()
-        CurrentTopOfPond(Rno) = 0
-        StorageIndex = 0
-        PondContoursBut.IsChecked = True
-        PondChambersBut.IsChecked = False
-        PondManualBut.IsChecked = False
-        PondTrapezoidBut.IsChecked = False
-        SetupPondTab()
-        If PondTab.SelectedIndex = 2 Then PlotPondSchematicPlan()
-        PondName.Focus()
-        Me.Title = "Pond No. " + Rno.ToString()
-        If Rv(Rno) <> "" Then Me.Title = Me.Title + " : " + Rv(Rno)
-    End Sub
 
     ''' <summary>
     ''' This rebuilds the list with MaxPonds entries as "number - name", so entry X-1 is pond X. It

@@ -6,7 +6,6 @@ Imports Microsoft.Windows.Controls.Ribbon
 Partial Public Class PondDesignWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents GridEstSt As System.Windows.Controls.Grid
 
     ''' <summary>
     ''' Copies one device's discharge column into the user rating for the current Rno, then switches

@@ -276,60 +276,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Public Sub SetupPondTab()
-        ' Rno is 1-based, while combo indices are 0-based.
-        PondNocmb.SelectedIndex = Rno - 1
-        PondName.Text = Rv(Rno)
-        Call HighlightPondButs()
-        ' The first true StorageType decides the button. Index 1 is Trapezoid and index 3 is
-        ' Manual. If none is true, StorageIndex keeps its previous value and no button is checked.
-        ' Exit For inside Select Case leaves the For loop.
-        For i As Integer = 0 To 3
-            If StorageType(i, Rno) = True Then
-                StorageIndex = i
-                Select Case i
-                    Case 0
-                        PondContoursBut.IsChecked = True
-                        Exit For
-                    Case 1
-                        PondTrapezoidBut.IsChecked = True
-                        Exit For
-                    Case 2
-                        PondChambersBut.IsChecked = True
-                        Exit For
-                    Case 3
-                        PondManualBut.IsChecked = True
-                        Exit For
-                End Select
-            End If
-        Next
-
-        StorageWarning.Visibility = System.Windows.Visibility.Hidden
-        StorageWarning2.Visibility = System.Windows.Visibility.Hidden
-
-        Call SetupPondInput()
-        Call SetupPondTable()
-        Call PlotStageStorage()
-
-    End Sub
-
-
-    Private Sub PondInputRadBut_Checked(sender As Object, e As RoutedEventArgs) Handles PondInputRadBut.Checked
-        ' Checked can fire while the window is still being built from markup, before the tab
-        ' control is ready.
-        If Not Me.IsLoaded Then Exit Sub
-        PondTab.SelectedIndex = 0
-        ' Tab indices are: 0 input, 1 2D chart, 2 3D chart, 3 help, 4 underground layout. Only tab
-        ' 4 shows the axis labels.
-        UgXAxisLabel.Visibility = System.Windows.Visibility.Collapsed
-        UgYAxisLabel.Visibility = System.Windows.Visibility.Collapsed
-    End Sub
-
-    Private Sub PondChart2DRadBut_Checked(sender As Object, e As RoutedEventArgs) Handles PondChart2DRadBut.Checked
-        PondTab.SelectedIndex = 1
-        UgXAxisLabel.Visibility = System.Windows.Visibility.Collapsed
-        UgYAxisLabel.Visibility = System.Windows.Visibility.Collapsed
-    End Sub
 
     Private Sub PondChart3DRadBut_Checked(sender As Object, e As RoutedEventArgs) Handles PondChart3DRadBut.Checked
         PondTab.SelectedIndex = 2
@@ -339,12 +285,6 @@ Partial Public Class PondDesignWindow
         Call Plot3DSurface()
     End Sub
 
-    Private Sub PondHelpRadBut_Checked(sender As Object, e As RoutedEventArgs) Handles PondHelpRadBut.Checked
-        PondTab.SelectedIndex = 3
-        Call SetPondDiagramImage()
-        UgXAxisLabel.Visibility = System.Windows.Visibility.Collapsed
-        UgYAxisLabel.Visibility = System.Windows.Visibility.Collapsed
-    End Sub
 
     Private Sub PondUGLayRadBut_Checked(sender As Object, e As RoutedEventArgs) Handles PondUGLayRadBut.Checked
 

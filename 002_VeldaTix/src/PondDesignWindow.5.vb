@@ -68,17 +68,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Private Sub EDClearBut_Click(sender As Object, e As Windows.RoutedEventArgs) Handles EDClearBut.Click
-        ' Zones 1 to 4 map to grid rows 0 to 3.
-        For X As Integer = 1 To 4
-            FSpVol(X, Rno) = 0
-            FSpDescr(X, Rno) = ""
-            EDGrid.Item(X - 1, 0) = ""
-        Next
-        SetupEDGrid()
-        EDGrid.Select(-1, -1, False)
-
-    End Sub
 
     Private Sub OutletDrainTimeRadBut_Checked(sender As Object, e As Windows.RoutedEventArgs) Handles OutletDrainTimeRadBut.Checked
         ' Tab 5 is Drain Time. EDLinesCheck_Click relies on the same tab indices.
@@ -248,16 +237,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Private Sub DTChart_MouseDoubleClick(sender As Object, e As Windows.Input.MouseButtonEventArgs) Handles DTChart.MouseDoubleClick
-        DTChart.BeginUpdate()
-        ' A scale of 1 with a value of 0.5 shows the full, centred range.
-        DTChart.View.AxisX.Scale = 1
-        DTChart.View.AxisX.Value = 0.5
-        DTChart.View.AxisY.Scale = 1
-        DTChart.View.AxisY.Value = 0.5
-        UpdateDTScrollbars()
-        DTChart.EndUpdate()
-    End Sub
 
     Private Sub UpdateDTScrollbars()
         'Purpose: After a doubleclick or zoom-out, hide the X scroll bar when the chart is fully zoomed out.
@@ -271,15 +250,6 @@ Partial Public Class PondDesignWindow
         End If
     End Sub
 
-    Private Sub DTChart_ActionEnter(sender As Object, e As EventArgs) Handles DTChart.ActionEnter
-        DTChart.Cursor = System.Windows.Input.Cursors.Hand
-    End Sub
-
-    Private Sub DTChart_ActionLeave(sender As Object, e As EventArgs) Handles DTChart.ActionLeave
-        DTChart.Cursor = System.Windows.Input.Cursors.Arrow
-        ' Scroll bar visibility is rechecked after each zoom or pan.
-        UpdateDTScrollbars()
-    End Sub
 
     Private Sub EDLinesCheck_Click(sender As Object, e As Windows.RoutedEventArgs) Handles EDLinesCheck.Click
         'Reload

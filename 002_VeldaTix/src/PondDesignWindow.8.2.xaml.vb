@@ -7,19 +7,6 @@ Imports System.Windows.Controls.Primitives
 Partial Public Class PondDesignWindow
     Inherits System.Windows.Window
 
-    Private Property OutletTypeCombo As ComboBox
-
-    ''' <summary>
-    ''' Cells holding an embedded control or a Boolean value are changed through the control or
-    ''' checkbox, so text editing is cancelled for them.
-    ''' </summary>
-    Private Sub OutletsInputGrid_BeginningEdit(sender As Object, e As CellEditEventArgs) Handles OutletsInputGrid.BeginningEdit
-        Dim ctrl As Control = TryCast(OutletsInputGrid(e.Row, e.Column), Control)
-        If Not IsNothing(ctrl) _
-        Then e.Cancel = True
-        If TypeOf OutletsInputGrid(e.Row, e.Column) Is System.Boolean _
-        Then e.Cancel = True
-    End Sub
 
     ''' <summary>
     ''' For user curves, editing a point invalidates the interpolated discharges around it. Grid row

@@ -5,7 +5,6 @@ Partial Public Class PondDesignWindow
 
     'UG Layout
 
-    Private Property ShapeCombo As System.Windows.Controls.ComboBox
 
     Private Sub CanvasUGL_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Input.MouseWheelEventArgs) Handles CanvasUGL.MouseWheel
         IsEditingUGLay = True
@@ -49,26 +48,6 @@ Partial Public Class PondDesignWindow
         End If
     End Sub
 
-    ''' <summary>
-    ''' Every button is reset to regular first, so a type whose data was cleared loses its bold.
-    ''' </summary>
-    Private Sub HighlightPondButs()
-        'highlight buttons with data
-        PondContoursBut.FontFamily = New System.Windows.Media.FontFamily("Segoe UI")
-        PondTrapezoidBut.FontFamily = New System.Windows.Media.FontFamily("Segoe UI")
-        PondChambersBut.FontFamily = New System.Windows.Media.FontFamily("Segoe UI")
-        PondManualBut.FontFamily = New System.Windows.Media.FontFamily("Segoe UI")
-        For i = 0 To 3
-            If StorageType(i, Rno) = True Then
-                Select Case i
-                    Case 0 : PondContoursBut.FontFamily = New System.Windows.Media.FontFamily("Segoe UI Bold")
-                    Case 1 : PondTrapezoidBut.FontFamily = New System.Windows.Media.FontFamily("Segoe UI Bold")
-                    Case 2 : PondChambersBut.FontFamily = New System.Windows.Media.FontFamily("Segoe UI Bold")
-                    Case 3 : PondManualBut.FontFamily = New System.Windows.Media.FontFamily("Segoe UI Bold")
-                End Select
-            End If
-        Next
-    End Sub
 
     Private Sub HighlightOutletsButs()
         'highlight buttons with data

@@ -86,29 +86,6 @@ Partial Public Class PondDesignWindow
         End If
 
     End Sub
-    ''' <summary>
-    ''' The grid is found by name inside MainGrid. Any ending other than ".csv" or ".txt" is written
-    ''' as HTML.
-    ''' </summary>
-    Sub ExportGrid(ByVal Gridname As String)
-        Dim C1FlexGrid1 As C1FlexGrid = MainGrid.FindName(Gridname)
-        Dim dlg As New SaveFileDialog
-        dlg.Filter = "Csv files (*.csv)|*.csv|Txt files (*.txt)|*.txt|Html files (*.html)|*.html"
-
-        Dim OK As Boolean? = dlg.ShowDialog()
-        If OK = True Then
-
-            Using fs As System.IO.Stream = dlg.OpenFile()
-                If dlg.SafeFileName.EndsWith(".csv") Then
-                    C1FlexGrid1.Save(fs, FileFormat.Csv)
-                ElseIf dlg.SafeFileName.EndsWith(".txt") Then
-                    C1FlexGrid1.Save(fs, FileFormat.Text)
-                Else
-                    C1FlexGrid1.Save(fs, FileFormat.Html)
-                End If
-            End Using
-        End If
-    End Sub
 
     Private Sub MenuExportTrialGrid_Click(sender As Object, e As RoutedEventArgs) Handles MenuExportTrialGrid.Click
         ExportGrid("ExpTrialGrid")
@@ -118,68 +95,6 @@ Partial Public Class PondDesignWindow
     End Sub
     Private Sub MenuExportPondGrid_Click(sender As Object, e As RoutedEventArgs) Handles MenuExportPondGrid.Click
         ExportGrid("PondContoursGrid")
-    End Sub
-    ''' <summary>
-    ''' Columns 0, 1, 2 and 4 send the selection to column 3 on the same row, so only column 3 can
-    ''' hold the selection. Re-selecting column 3 fires this handler again but matches no redirect,
-    ''' so it does not loop.
-    ''' </summary>
-    Private Sub EstStorGrid_SelectionChanged(sender As Object, e As CellRangeEventArgs) Handles EstStorGrid.SelectionChanged
-        Dim col As Integer
-        col = EstStorGrid.Selection.Column
-        Dim RowNum As Integer = EstStorGrid.Selection.TopRow
-        If col = 0 Or col = 1 Or col = 2 Or col = 4 Then
-            col = 3
-            EstStorGrid.Select(RowNum, col)
-        End If
-    End Sub
-    ''' <summary>
-    ''' Headers go back to their defaults first, so a slot that is empty on this reach does not keep
-    ''' the label from the previous one. Outlet slots 2, 3 and 4 map to menus 1, 2 and 3. Other
-    ''' slots in the range are skipped.
-    ''' </summary>
-    Private Sub LabelOrificeWeirDropDowns()
-        MenuOrif1.Header = "Orifice 1"
-        MenuOrif2.Header = "Orifice 2"
-        MenuOrif3.Header = "Orifice 3"
-        Dim label As String
-        For CI = 2 To MaxOutlets - 1
-            label = ""
-            ' A string equal to Nothing also matches "", so a blank type counts as no outlet. For
-            ' example, a size of 6.5 formats as "6.5", followed by "-", UnitIn, a space and the
-            ' type.
-            If CSR(CI, Rno) > 0 And CulvType(CI, Rno) <> Nothing Then
-                label = Format(CSR(CI, Rno), "0.#") & "-" & UnitIn & " "
-                Select Case CI
-                    Case 2
-                        MenuOrif1.Header = label & CulvType(CI, Rno)
-                    Case 3
-                        MenuOrif2.Header = label & CulvType(CI, Rno)
-                    Case 4
-                        MenuOrif3.Header = label & CulvType(CI, Rno)
-                End Select
-            End If
-        Next
-        ' CI is not local to this method, so it is set back to 2 here instead of keeping its loop
-        ' exit value.
-        CI = 2
-        MenuWeir1.Header = "Weir 1"
-        MenuWeir2.Header = "Weir 2"
-        MenuWeir3.Header = "Weir 3"
-        For WI = 2 To MaxOutlets
-            If WType(WI, Rno) <> Nothing Then
-                Select Case WI
-                    Case 2
-                        MenuWeir1.Header = WType(WI, Rno)
-                    Case 3
-                        MenuWeir2.Header = WType(WI, Rno)
-                    Case 4
-                        MenuWeir3.Header = WType(WI, Rno)
-                End Select
-            End If
-        Next
-        ' WI is reset in the same way as CI.
-        WI = 2
     End Sub
 
     Private Sub PondWindow_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
@@ -191,36 +106,9 @@ Partial Public Class PondDesignWindow
         CanvasSch.Height = GridSch.ActualHeight
         CanvasSch.Width = GridSch.ActualWidth
     End Sub
-    Private Sub PondGrid_CellEditEnded(sender As Object, e As CellEditEventArgs) Handles PondGrid.CellEditEnded
-        ' Any edit disables the next step.
-        NextStep3But.IsEnabled = False
-        ' The chamber count is recomputed only for manufacturer chambers when chamber storage is
-        ' the selected type.
-        If UGByManuf(Rno) = True And StorageIndex = 2 Then
-            Dim R As Integer = PondGrid.Selection.Row
-            Select Case R
-                Case 5
-                    Nb(Rno) = Val(PondGrid.Item(5, 0))
-                    ' Val returns 0 for non-numeric text, so bad input and counts outside 1 to
-                    ' 100000 all become 1 chamber.
-                    If Nb(Rno) <= 0 Or Nb(Rno) > 100000 Then
-                        Nb(Rno) = 1
-                        PondGrid.Item(5, 0) = Format(Nb(Rno), "0.##")
-                    End If
-                    ' Total storage is count times the storage of one chamber. For example, 12
-                    ' chambers of 45.9 give 550.8.
-                    PondGrid.Item(6, 0) = Format(Nb(Rno) * UGChStor(Rno), FormatVol(Nb(Rno) * UGChStor(Rno)))
-                    PondGrid.Select(6, 0, True)
-            End Select
-        End If
-    End Sub
 
     Private Sub PondName_TextChanged(sender As Object, e As TextChangedEventArgs) Handles PondName.TextChanged
         NextStep3But.IsEnabled = False
-    End Sub
-    Private Sub PondCopyBut_Click(sender As Object, e As RoutedEventArgs) Handles PondCopyBut.Click
-        ' This only remembers the source reach. The data is copied when Paste is pressed.
-        RnoCopy = Rno
     End Sub
 
     Private Sub PondPasteBut_Click(sender As Object, e As RoutedEventArgs) Handles PondPasteBut.Click
@@ -334,7 +222,6 @@ Partial Public Class PondDesignWindow
         Next X
 
 
-
         ' The first storage type flagged true picks the toggle button, and any later flags are
         ' ignored.
         StorageIndex = -1
@@ -367,7 +254,6 @@ Partial Public Class PondDesignWindow
             PondContoursBut.IsChecked = True
             StorageIndex = 0
         End If
-
 
 
         ' The tab is rebuilt only after every array has been copied, so it shows the pasted

@@ -172,53 +172,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Sub DrawLineArrow(ByVal DnXcrd As Single, ByVal UpXcrd As Single, DnYcrd As Single, ByVal UpYcrd As Single)
-        'Draws a line from UpXcrd to DnXcrd and adds an arrow head to DnXcrd,DnYcrd.
-        'Requires aData and a path and then adds the current path to the SchemDia
-        Dim ar As Single
-        Dim Widthe As Double = SchematicDiagram.Width / SchematicDiagram.Height
-
-        DragDeltaX = DnXcrd - UpXcrd
-        DragDeltaY = DnYcrd - UpYcrd
-        'Arrow Length
-        If Math.Abs(DragDeltaX) > Math.Abs(DragDeltaY) Then
-            ar = Math.Abs(DragDeltaX) * 0.2
-        Else
-            ar = Math.Abs(DragDeltaY) * 0.2 * Widthe
-        End If
-
-        If ar > 8 Then ar = 8
-        If ar < 3 Then ar = 3
-        'Arrow Angle
-        Dim ang As Single
-        ' Atan covers only two quadrants, so leftward lines add pi; a zero run is handled apart to
-        ' avoid dividing by zero.
-        If DragDeltaX <> 0 Then
-            ang = Math.Atan(DragDeltaY / DragDeltaX)
-            If DragDeltaX < 0 Then ang = ang + Math.PI
-        Else
-            If DragDeltaY < 0 Then
-                ang = Math.PI * 1.5
-            Else
-                ang = Math.PI * 0.5
-            End If
-        End If
-        ' The angle is kept in 0..2 pi.
-        If ang < 0 Then ang = ang + 2 * Math.PI
-
-        Dim ang1 As Single = (ang + 25 * Math.PI / 180) '25 degree half angle
-        Dim ang2 As Single = (ang - 25 * Math.PI / 180)
-        Dim Y3 As Single = (DnYcrd - (ar * Math.Sin(ang1)))
-        Dim Y4 As Single = (DnYcrd - (ar * Math.Sin(ang2)))
-        Dim X3 As Single = (DnXcrd - (ar * Math.Cos(ang1)))
-        Dim X4 As Single = (DnXcrd - (ar * Math.Cos(ang2)))
-        ' Only path text is appended; the caller must place aData in a Path and add it to the
-        ' canvas.
-        aData = aData & " M " & X3 & "," & Y3 'Start at arrowhead 1
-        aData = aData & " L " & DnXcrd & "," & DnYcrd   'line to end of line if it is with a closed shape
-        aData = aData & " L " & X4 & "," & Y4 & " Z"   'line to close the arrow
-        'Don't draw line yet, add more before drawing.
-    End Sub
 
 #End Region
 

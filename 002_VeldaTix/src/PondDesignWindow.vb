@@ -7,7 +7,6 @@ Imports C1.WPF.C1Chart
 Partial Public Class PondDesignWindow
     Inherits Window
 
-    Friend WithEvents EstStorGrid As C1FlexGrid
 
     'Estimate stage targets given the required storage
     Public Sub ComputeStageTarget()

@@ -10,7 +10,6 @@ Partial Public Class PondDesignWindow
     Dim HGLOn As Boolean
 #End Region
 
-    Friend WithEvents PlanProfRadBut As System.Windows.Controls.RadioButton
 
     ''' <summary>
     ''' Raises the field on the selected grid row of the current outlet, then clears old routing

@@ -15,10 +15,6 @@ Partial Public Class PondDesignWindow
 
     'The Extents of the drawing are contained in these variables
 
-    Friend WithEvents DetailGrid As System.Windows.Controls.Grid
-    Friend WithEvents Expander1 As System.Windows.Controls.Expander
-    Friend WithEvents GridPlanProf As System.Windows.Controls.Grid
-    Friend WithEvents Expander2 As System.Windows.Controls.Expander
 
     ''' <summary>
     ''' Draws the headwall as a filled rectangle BW wide, centred at Adj.
@@ -130,52 +126,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Private Sub InflowHydcmb_DropDownClosed(sender As Object, e As EventArgs) Handles InflowHydcmb.DropDownClosed
-
-        ' Set up hydrographs
-        InflHyd = InflowHydcmb.SelectedIndex + 1
-        'Initialize Pond Variables
-        For X = 1 To Idf
-            If ActiveP(X) Then
-                Qpk(0, X) = 0
-                Mel(0, X) = 0
-                Mstor(0, X) = 0
-                Vol(0, X) = 0
-                For Y = 0 To Pts
-                    Hyd(Y, 0, X) = 0.0!
-                Next
-            End If
-        Next
-        If OutletTrialRadBut.IsChecked Then PlotTrialHyd()
-        SetupTrialTable()
-    End Sub
-    Private Sub btnPrint_Click(sender As Object, e As RoutedEventArgs) Handles btnPrint.Click
-        ' Rv(Rno) is evaluated even when Rno is 0, because Or does not short circuit.
-        If Rv(Rno) = "" Or Rno = 0 Then
-            System.Windows.MessageBox.Show("Insufficient Pond Data", "Report Error", MessageBoxButton.OK, MessageBoxImage.Error)
-            Exit Sub
-        End If
-        ' These flags are set only while the modal report window is open. ShowDialog blocks until
-        ' that window closes, and then they are cleared.
-        Report.PondReport = True
-        MyOrigin = "PondWindow"
-        Dim pr = New PondReportWindow
-        pr.ShowDialog()
-        Report.PondReport = False
-        MyOrigin = ""
-    End Sub
-    Private Sub btnHelp_Click(sender As Object, e As RoutedEventArgs) Handles btnHelp.Click
-        GetHelp()
-    End Sub
-    Private Sub MenuExit_Click(sender As Object, e As RoutedEventArgs) Handles MenuExit.Click
-        Me.Close()
-    End Sub
-    Private Sub OrificeDropDown_Click(sender As Object, e As RoutedEventArgs) Handles OrificeDropDown.Click
-        OrificeDropDown.ContextMenu.IsOpen = True
-    End Sub
-    Private Sub WeirDropDown_Click(sender As Object, e As RoutedEventArgs) Handles WeirDropDown.Click
-        WeirDropDown.ContextMenu.IsOpen = True
-    End Sub
 
     'Routines for the Schematic Diagram on the Outlets Step 3 Tab
 

@@ -6,10 +6,6 @@ Imports Microsoft.Windows.Controls.Ribbon
 Partial Public Class PondDesignWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents CheckSkipStep1 As Controls.CheckBox
-    friend WithEvents FlowPathCheck As Controls.CheckBox
-    friend WithEvents ShowPostHyd As Controls.CheckBox
-    friend WithEvents ExpanderTrial As Controls.Expander
     friend WithEvents StructurePlotGrid As C1.WPF.FlexGrid.C1FlexGrid
     friend WithEvents PlanProfGrid As C1.WPF.FlexGrid.C1FlexGrid
 

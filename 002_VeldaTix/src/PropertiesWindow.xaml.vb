@@ -391,73 +391,15 @@ Partial Public Class PondDesignWindow
         EstStorChart.EndUpdate()
     End Sub
 
-    Private Sub EstStorChart_ActionEnter(ByVal sender As Object, ByVal e As EventArgs) Handles EstStorChart.ActionEnter
-        EstStorChart.Cursor = Input.Cursors.Hand
-    End Sub
     Private Sub EstStorChart_ActionLeave(ByVal sender As Object, ByVal e As EventArgs) Handles EstStorChart.ActionLeave
         EstStorChart.Cursor = Input.Cursors.Arrow
         ' The scrollbars are synced again after each zoom or pan.
         UpdateScrollbars()
     End Sub
 
-    Private Sub EstStorChart_MouseDoubleClick(ByVal sender As Object, ByVal e As Input.MouseButtonEventArgs) Handles EstStorChart.MouseDoubleClick
-        EstStorChart.BeginUpdate()
-        ' Scale 1 with Value 0.5 shows the whole range again on both axes.
-        EstStorChart.View.AxisX.Scale = 1
-        EstStorChart.View.AxisX.Value = 0.5
-        EstStorChart.View.AxisY.Scale = 1
-        EstStorChart.View.AxisY.Value = 0.5
-        UpdateScrollbars()
-        EstStorChart.EndUpdate()
-    End Sub
 
 #End Region
 
-
-    ''' <summary>
-    ''' IdfIndex runs 1 to 8 across the eight return-period buttons in this order.
-    ''' </summary>
-    Private Sub Year001_Checked(sender As Object, e As RoutedEventArgs) Handles Year001.Checked
-        IdfIndex = 1
-        PlotEstStorHyd()
-    End Sub
-
-    Private Sub Year002_Checked(sender As Object, e As RoutedEventArgs) Handles Year002.Checked
-        IdfIndex = 2
-        ' Only this handler waits for IsLoaded, so a Checked event raised before load does not
-        ' plot.
-        If IsLoaded Then PlotEstStorHyd()
-    End Sub
-
-    Private Sub Year003_Checked(sender As Object, e As RoutedEventArgs) Handles Year003.Checked
-        IdfIndex = 3
-        PlotEstStorHyd()
-    End Sub
-
-    Private Sub Year005_Checked(sender As Object, e As RoutedEventArgs) Handles Year005.Checked
-        IdfIndex = 4
-        PlotEstStorHyd()
-    End Sub
-
-    Private Sub Year010_Checked(sender As Object, e As RoutedEventArgs) Handles Year010.Checked
-        IdfIndex = 5
-        PlotEstStorHyd()
-    End Sub
-
-    Private Sub Year025_Checked(sender As Object, e As RoutedEventArgs) Handles Year025.Checked
-        IdfIndex = 6
-        PlotEstStorHyd()
-    End Sub
-
-    Private Sub Year050_Checked(sender As Object, e As RoutedEventArgs) Handles Year050.Checked
-        IdfIndex = 7
-        PlotEstStorHyd()
-    End Sub
-
-    Private Sub Year100_Checked(sender As Object, e As RoutedEventArgs) Handles Year100.Checked
-        IdfIndex = 8
-        PlotEstStorHyd()
-    End Sub
 
     Private Sub PondWindow_ContentRendered(sender As Object, e As EventArgs) Handles Me.ContentRendered
 

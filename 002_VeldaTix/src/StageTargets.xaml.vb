@@ -416,37 +416,5 @@ nextlun:
 
     End Sub
 
-    Private Sub StageVDTChart_ActionEnter(sender As Object, e As EventArgs) Handles StageVDTChart.ActionEnter
-        StageVDTChart.Cursor = Input.Cursors.Hand
-    End Sub
-
-    Private Sub StageVDTChart_ActionLeave(sender As Object, e As EventArgs) Handles StageVDTChart.ActionLeave
-        StageVDTChart.Cursor = Input.Cursors.Arrow
-        UpdateStgDTScrollbars()
-    End Sub
-
-    Private Sub UpdateStgDTScrollbars()
-        Dim XumDTScale = StageVDTChart.View.AxisX.Scale
-        Dim xScrBar = DirectCast(StageVDTChart.View.AxisX.ScrollBar, C1.WPF.C1Chart.AxisScrollBar)
-        ' A scale of 1 or more means fully zoomed out, so the scrollbar is not needed.
-        If XumDTScale >= 1 Then
-            xScrBar.Visibility = Windows.Visibility.Collapsed
-        Else
-            xScrBar.Visibility = Windows.Visibility.Visible
-        End If
-    End Sub
-
-    ''' <summary>
-    ''' Double-click restores the full, centred view on both axes.
-    ''' </summary>
-    Private Sub StageVDTChart_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles StageVDTChart.MouseDoubleClick
-        StageVDTChart.BeginUpdate()
-        StageVDTChart.View.AxisX.Scale = 1
-        StageVDTChart.View.AxisX.Value = 0.5
-        StageVDTChart.View.AxisY.Scale = 1
-        StageVDTChart.View.AxisY.Value = 0.5
-        UpdateStgDTScrollbars()
-        StageVDTChart.EndUpdate()
-    End Sub
 
 End Class

@@ -435,93 +435,11 @@ Partial Public Class PondDesignWindow
 
 #Region "Canvas UG Events"
 
-    Private Sub CanvasUGL_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles CanvasUGL.MouseDown
-        MousePoint = Mouse.GetPosition(CanvasUGL)
-        HitPathName = ""
-        Dim hitTest As HitTestResult = VisualTreeHelper.HitTest(CanvasUGL, MousePoint)
-
-        ' Only a TextBlock named Plan or Section acts; any other hit does nothing.
-        If hitTest.VisualHit.GetType = GetType(TextBlock) Then
-            HitPathName = hitTest.VisualHit.GetValue(FrameworkElement.NameProperty)
-            Select Case HitPathName
-                Case "Plan"
-                    SectionView = False
-                    IsEditingUGLay = False
-                    If UGByManuf(Rno) Then
-                        Call DrawUGLayout()
-                    Else
-                        Call DrawUGGenericLayout()
-                    End If
-                Case "Section"
-                    IsEditingUGLay = False
-                    SectionView = True
-                    Call DrawUGSection()
-            End Select
-        End If
-    End Sub
-
-    Private Sub CanvasUGL_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles CanvasUGL.MouseMove
-
-        MousePoint = Mouse.GetPosition(CanvasUGL)
-        UGX.Content = "X = " & Format(XWorldUGL(MousePoint.X), UnitFormat) & " " & UnitFeet
-        If SectionView Then
-            If UGByManuf(Rno) Then
-                ' Section heights are offset to elevations: the encasement base when by
-                ' manufacturer or encased, otherwise the invert. Plan view shows raw world Y.
-                UGY.Content = "Y = " & Format(YWorldUGL(MousePoint.Y) + UGEncElev(Rno), UnitFormat) & " " & UnitFeet
-            ElseIf UGEncasement(Rno) Then
-                UGY.Content = "Y = " & Format(YWorldUGL(MousePoint.Y) + UGEncElev(Rno), UnitFormat) & " " & UnitFeet
-            Else
-                UGY.Content = "Y = " & Format(YWorldUGL(MousePoint.Y) + UGInv(Rno), UnitFormat) & " " & UnitFeet
-            End If
-        Else
-            UGY.Content = "Y = " & Format(YWorldUGL(MousePoint.Y), UnitFormat) & " " & UnitFeet
-        End If
-
-    End Sub
 
     ''' <summary>
     ''' The locals Dx and Dy in DrawUGGenericLayout hide these fields.
     ''' </summary>
     Dim Dx, Dy As Double
-    Private Sub CanvasUGL_MouseWheel(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseWheelEventArgs) Handles CanvasUGL.MouseWheel
-
-        ' Set before redrawing so the layout keeps these extents instead of refitting.
-        IsEditingUGLay = True
-
-        Dx = xMaxC - xMinC
-        Dy = yMaxC - yMinC
-
-        ' Each notch changes each range by 10%, 5% per side, e.g. a range of 100 becomes 110 when
-        ' zooming out and 90 when zooming in. A delta of zero redraws with no change.
-        If e.Delta < 0 Then
-            xMinC = xMinC - 0.05 * Dx
-            xMaxC = xMaxC + 0.05 * Dx
-            yMinC = yMinC - 0.05 * Dy
-            yMaxC = yMaxC + 0.05 * Dy
-        ElseIf e.Delta > 0 Then
-            ' Zooming in stops with a beep once either range reaches 1 world unit.
-            If Dx <= 1 Or Dy <= 1 Then
-                Beep()
-                Exit Sub
-            End If
-            xMinC = xMinC + 0.05 * Dx
-            xMaxC = xMaxC - 0.05 * Dx
-            yMinC = yMinC + 0.05 * Dy
-            yMaxC = yMaxC - 0.05 * Dy
-        End If
-
-        If SectionView = True Then
-            Call DrawUGSection()
-        Else
-            If UGByManuf(Rno) Then
-                Call DrawUGLayout()
-            Else
-                Call DrawUGGenericLayout()
-            End If
-        End If
-
-    End Sub
 
 #End Region
 

@@ -12,65 +12,6 @@ Partial Public Class PondDesignWindow
     Dim StorageIndex As Integer
     Dim OutletType As String
 
-    Friend WithEvents EstStorInflowcmb As Global.System.Windows.Controls.ComboBox
-
-    Friend WithEvents EstStorTargetcmb As Global.System.Windows.Controls.ComboBox
-
-    Friend WithEvents EstStorChart As Global.C1.WPF.C1Chart.C1Chart
-
-    Friend WithEvents Year001 As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents Year002 As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents Year003 As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents Year005 As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents Year010 As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents Year025 As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents Year050 As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents Year100 As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents Pond2DChart As Global.C1.WPF.C1Chart.C1Chart
-
-    Friend WithEvents PondDiagram As Global.System.Windows.Controls.Canvas
-
-    Friend WithEvents ContourImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents TrapezoidImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents ManualImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents ChamberImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents ManufChamberImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents InflowHydcmb As Global.System.Windows.Controls.ComboBox
-
-    Friend WithEvents StageVDTChart As Global.C1.WPF.C1Chart.C1Chart
-
-    Friend WithEvents StageVQChart As Global.C1.WPF.C1Chart.C1Chart
-
-    Friend WithEvents OutletDiagram As Global.System.Windows.Controls.Canvas
-
-    Friend WithEvents CulvertImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents RiserImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents WeirImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents ExfilImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents PerfImage As Global.System.Windows.Controls.Image
-
-    Friend WithEvents SlopedRiser As Global.System.Windows.Controls.Image
-
-    Friend WithEvents RectRiser As Global.System.Windows.Controls.Image
-
-    Friend WithEvents DTChart As Global.C1.WPF.C1Chart.C1Chart
 
     ''' <summary>
     ''' Routes the selected inflow hydrograph through the pond for each active storm. Results for
@@ -226,72 +167,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
     ''' <summary>
-    ''' Lists only hydrographs numbered below HNo as possible inflows. Item X - 1 is hydrograph X.
-    ''' </summary>
-    Public Sub LoadTRInflowHydComboBox()
-        Dim TR As String
-        InflowHydcmb.Items.Clear()
-        TR = ""
-        InflHyd = InflowA(HNo)
-        For X = 1 To HNo - 1
-            Select Case HydName(X)
-                ' An unnamed or placeholder name shows the hydrograph type instead.
-                Case "", "<name>"
-                    TR = HydType(X)
-                Case Else
-                    TR = HydName(X)
-            End Select
-            InflowHydcmb.Items.Add(Format(X, "##0") & " - " & TR)
-        Next
-        ' Zero means no inflow chosen yet and defaults to the first entry.
-        If InflHyd = 0 Then InflHyd = 1
-        InflowHydcmb.SelectedIndex = InflHyd - 1
-    End Sub
-    Public Sub LoadEstStorComboBoxes()
-        EstStorInflowcmb.Items.Clear()
-        'first run through list to find last hydrograph
-        Y = 1
-        ' This finds the highest hydrograph number in use. If none is in use, Y stays 1.
-        For X = MaxHyd To 1 Step -1
-            If HydType(X) <> "" Then
-                Y = X
-                Exit For
-            End If
-        Next
-        ' Unused numbers are listed as "Empty" so that item X - 1 is always hydrograph X.
-        For X = 1 To Y
-            If HydType(X) <> "" Then
-                EstStorInflowcmb.Items.Add(Format(X, "##0") & " - " & HydType(X) & " " & HydName(X))
-            Else
-                EstStorInflowcmb.Items.Add("Empty")
-            End If
-        Next
-        ' Zero defaults to hydrograph 1.
-        If EstStorInflow(Rno) = 0 Then EstStorInflow(Rno) = 1
-        EstStorInflowcmb.SelectedIndex = EstStorInflow(Rno) - 1
-
-        'first run through list to find last hydrograph
-        EstStorTargetcmb.Items.Clear()
-        ' The leading entry shifts the list by one, so the selected index equals the hydrograph
-        ' number. Index 0 means targets are entered by hand.
-        EstStorTargetcmb.Items.Add("Enter Target Qs")
-        Y = 1
-        For X = MaxHyd To 1 Step -1
-            If HydType(X) <> "" Then
-                Y = X
-                Exit For
-            End If
-        Next
-        For X = 1 To Y
-            If HydType(X) <> "" Then
-                EstStorTargetcmb.Items.Add(Format(X, "##0") & " - " & HydType(X) & " " & HydName(X))
-            Else
-                EstStorTargetcmb.Items.Add("Empty")
-            End If
-        Next
-        EstStorTargetcmb.SelectedIndex = (EstStorTarget(Rno))
-    End Sub
-    ''' <summary>
     ''' Storm slots 1 to 8 map to the buttons in order, so Year005 is ActiveP(4). Inactive storms
     ''' are disabled and dimmed to 0.65.
     ''' </summary>
@@ -371,88 +246,6 @@ Partial Public Class PondDesignWindow
         Next
     End Sub
 
-    Private Sub FinishBut_Click(sender As Object, e As Windows.RoutedEventArgs) Handles FinishBut.Click
-        Close()
-    End Sub
-    ''' <summary>
-    ''' Centres the storage-type help images on the canvas and shows only the one for StorageIndex.
-    ''' </summary>
-    Public Sub SetPondDiagramImage()
-        Dim OldW, OldH As Double
-        OldW = PondDiagram.ActualWidth
-        OldH = PondDiagram.ActualHeight
-        ' A canvas not yet laid out reports 0. The images are then sized to EstStorChart instead.
-        If OldW = 0 Then
-            OldW = EstStorChart.ActualWidth
-            ContourImage.Width = OldW
-            TrapezoidImage.Width = OldW
-            ManualImage.Width = OldW
-            ChamberImage.Width = OldW
-            ManufChamberImage.Width = OldW
-        End If
-        If OldH = 0 Then
-            OldH = EstStorChart.ActualHeight
-            ContourImage.Height = OldH
-            TrapezoidImage.Height = OldH
-            ManualImage.Height = OldH
-            ChamberImage.Height = OldH
-            ManufChamberImage.Height = OldH
-        End If
-        ' Left = half the canvas minus half the image. Example: canvas 600 and image 400 give Left
-        ' 100.
-        ContourImage.SetValue(Canvas.LeftProperty, 0.0 + (OldW * 0.5) - (Me.ContourImage.Width * 0.5))
-        ContourImage.SetValue(Canvas.TopProperty, 0.0 + (OldH * 0.5) - (Me.ContourImage.Height * 0.5))
-
-        TrapezoidImage.SetValue(Canvas.LeftProperty, 0.0 + (OldW * 0.5) - (Me.TrapezoidImage.Width * 0.5))
-        TrapezoidImage.SetValue(Canvas.TopProperty, 0.0 + (OldH * 0.5) - (Me.TrapezoidImage.Height * 0.5))
-
-        ManualImage.SetValue(Canvas.LeftProperty, 0.0 + (OldW * 0.5) - (Me.ManualImage.Width * 0.5))
-        ManualImage.SetValue(Canvas.TopProperty, 0.0 + (OldH * 0.5) - (Me.ManualImage.Height * 0.5))
-        ChamberImage.SetValue(Canvas.LeftProperty, 0.0 + (OldW * 0.5) - (Me.ChamberImage.Width * 0.5))
-        ChamberImage.SetValue(Canvas.TopProperty, 0.0 + (OldH * 0.5) - (Me.ChamberImage.Height * 0.5))
-        ManufChamberImage.SetValue(Canvas.LeftProperty, 0.0 + (OldW * 0.5) - (Me.ManufChamberImage.Width * 0.5))
-        ManufChamberImage.SetValue(Canvas.TopProperty, 0.0 + (OldH * 0.5) - (Me.ManufChamberImage.Height * 0.5))
-        ' Values 0 to 3 each select one image. Any other value hides them all.
-        Select Case StorageIndex
-            Case 0
-                ContourImage.Visibility = Windows.Visibility.Visible
-                TrapezoidImage.Visibility = Windows.Visibility.Hidden
-                ManualImage.Visibility = Windows.Visibility.Hidden
-                ChamberImage.Visibility = Windows.Visibility.Hidden
-                ManufChamberImage.Visibility = Windows.Visibility.Hidden
-            Case 1
-                ContourImage.Visibility = Windows.Visibility.Hidden
-                TrapezoidImage.Visibility = Windows.Visibility.Visible
-                ManualImage.Visibility = Windows.Visibility.Hidden
-                ChamberImage.Visibility = Windows.Visibility.Hidden
-                ManufChamberImage.Visibility = Windows.Visibility.Hidden
-            Case 2
-                ContourImage.Visibility = Windows.Visibility.Hidden
-                TrapezoidImage.Visibility = Windows.Visibility.Hidden
-                ManualImage.Visibility = Windows.Visibility.Hidden
-                ' Storage type 2 shows either the manufacturer chamber image or the plain chamber
-                ' image.
-                If UGByManuf(Rno) = True Then
-                    ChamberImage.Visibility = Windows.Visibility.Hidden
-                    ManufChamberImage.Visibility = Windows.Visibility.Visible
-                Else
-                    ChamberImage.Visibility = Windows.Visibility.Visible
-                    ManufChamberImage.Visibility = Windows.Visibility.Hidden
-                End If
-            Case 3
-                ContourImage.Visibility = Windows.Visibility.Hidden
-                TrapezoidImage.Visibility = Windows.Visibility.Hidden
-                ManualImage.Visibility = Windows.Visibility.Visible
-                ChamberImage.Visibility = Windows.Visibility.Hidden
-                ManufChamberImage.Visibility = Windows.Visibility.Hidden
-            Case Else
-                ContourImage.Visibility = Windows.Visibility.Hidden
-                TrapezoidImage.Visibility = Windows.Visibility.Hidden
-                ManualImage.Visibility = Windows.Visibility.Hidden
-                ChamberImage.Visibility = Windows.Visibility.Hidden
-                ManufChamberImage.Visibility = Windows.Visibility.Hidden
-        End Select
-    End Sub
     ''' <summary>
     ''' Centres the outlet help images and shows the one matching OutletType.
     ''' </summary>
@@ -583,34 +376,6 @@ Partial Public Class PondDesignWindow
                 PerfImage.Visibility = Windows.Visibility.Hidden
                 ExfilImage.Visibility = Windows.Visibility.Hidden
         End Select
-    End Sub
-
-
-    Private Sub MenuSaveEstStor_Click(sender As Object, e As Windows.RoutedEventArgs) Handles MenuSaveEstStor.Click
-        SaveChart("EstStorChart")
-    End Sub
-
-    Private Sub MenuSavePondChart_Click(sender As Object, e As Windows.RoutedEventArgs) Handles MenuSavePondChart.Click
-        SaveChart("Pond2DChart")
-    End Sub
-
-    Private Sub MenuSaveStgVDTChart_Click(sender As Object, e As Windows.RoutedEventArgs) Handles MenuSaveStgVDTChart.Click
-        SaveChart("StageVDTChart")
-    End Sub
-
-    Private Sub MenuSaveStgVQChart_Click(sender As Object, e As Windows.RoutedEventArgs) Handles MenuSaveStgVQChart.Click
-        SaveChart("StageVQChart")
-    End Sub
-    Private Sub MenuSaveSchematic_Click(sender As Object, e As Windows.RoutedEventArgs) Handles MenuSaveSchematic.Click
-        SaveChart("Schematic")
-    End Sub
-
-    Private Sub MenuSaveDTChart_Click(sender As Object, e As Windows.RoutedEventArgs) Handles MenuSaveDTChart.Click
-        SaveChart("DTChart")
-    End Sub
-
-    Private Sub MenuSaveUGLayout_Click(sender As Object, e As Windows.RoutedEventArgs) Handles MenuSaveUGLayout.Click
-        SaveChart("ChambersChart")
     End Sub
 
 

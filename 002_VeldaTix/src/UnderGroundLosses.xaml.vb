@@ -205,88 +205,11 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Private Sub AddVResizeHandle(ByVal HxL As Single, ByVal HxR As Single, ByVal Hy As Single)
-        Dim Adj As Integer = -1
-        ' Adj=1 draws the handle upward (smaller canvas Y) from Hy for these structures; every
-        ' other structure gets Adj=-1 and a handle pointing down.
-        If ResizeStructure = "Riser" Or ResizeStructure = "Culvert" Or ResizeStructure = "Orifice" Then Adj = 1
-        Dim VhandleRt As New Path
-        VhandleRt.Name = "VhandleRt"
-        VhandleRt.Stroke = Brushes.Red
-        VhandleRt.StrokeThickness = 1
-        VhandleRt.Opacity = 0.75
-        VhandleRt.IsHitTestVisible = False
-        sData = ""
-        sData = " M " & XCanvas(HxR) & "," & YCanvas(Hy) - (0.01 * Adj * SchematicDiagram.Width)
-        sData = sData & " L " & XCanvas(HxR) & "," & YCanvas(Hy) - (0.05 * Adj * SchematicDiagram.Width)
-        VhandleRt.Data = Geometry.Parse(sData)
-        SchematicDiagram.Children.Add(VhandleRt)
-        Panel.SetZIndex(VhandleRt, 99)
-        Dim CVhandleRt As New Ellipse
-        CVhandleRt.Name = "CVhandleRt"
-        CVhandleRt.Fill = Brushes.Red
-        CVhandleRt.Stroke = Brushes.Red
-        CVhandleRt.StrokeThickness = 1
-        CVhandleRt.IsHitTestVisible = False
-        ' The dot is centred on the end of the line, 5% of canvas width from Hy.
-        Y1 = YCanvas(Hy) - (0.05 * Adj * SchematicDiagram.Width)
-        X1 = XCanvas(HxR)
-        CVhandleRt.Height = 0.015 * SchematicDiagram.Width
-        CVhandleRt.Width = 0.015 * SchematicDiagram.Width
-        Canvas.SetLeft(CVhandleRt, X1 - (CVhandleRt.Width * 0.5))
-        Canvas.SetTop(CVhandleRt, Y1 - (CVhandleRt.Height * 0.5))
-        Panel.SetZIndex(CVhandleRt, 99)
-        SchematicDiagram.Children.Add(CVhandleRt)
-
-        ' The right handle is always drawn; the left one only when HxL is positive.
-        If HxL > 0 Then 'then add left handles
-            Dim VhandleLt As New Path
-            VhandleLt = New Path
-            VhandleLt.Name = "VhandleLt"
-            VhandleLt.Stroke = Brushes.Red
-            VhandleLt.StrokeThickness = 1
-            VhandleLt.Opacity = 0.75
-            VhandleLt.IsHitTestVisible = False
-            sData = ""
-            sData = " M " & XCanvas(HxL) & "," & YCanvas(Hy) - (0.01 * Adj * SchematicDiagram.Width)
-            sData = sData & " L " & XCanvas(HxL) & "," & YCanvas(Hy) - (0.05 * Adj * SchematicDiagram.Width)
-            VhandleLt.Data = Geometry.Parse(sData)
-            SchematicDiagram.Children.Add(VhandleLt)
-            Panel.SetZIndex(VhandleLt, 99)
-
-            ' The variable is reused for the left dot; its Name distinguishes it.
-            CVhandleRt = New Ellipse
-            CVhandleRt.Name = "CVhandleLt"
-            CVhandleRt.Fill = Brushes.Red
-            CVhandleRt.Stroke = Brushes.Red
-            CVhandleRt.StrokeThickness = 1
-            CVhandleRt.IsHitTestVisible = False
-            Y1 = YCanvas(Hy) - (0.05 * Adj * SchematicDiagram.Width)
-            X1 = XCanvas(HxL)
-            CVhandleRt.Height = 0.015 * SchematicDiagram.Width
-            CVhandleRt.Width = 0.015 * SchematicDiagram.Width
-            Canvas.SetLeft(CVhandleRt, X1 - (CVhandleRt.Width * 0.5))
-            Canvas.SetTop(CVhandleRt, Y1 - (CVhandleRt.Height * 0.5))
-            Panel.SetZIndex(CVhandleRt, 99)
-            SchematicDiagram.Children.Add(CVhandleRt)
-        End If
-
-    End Sub
-
 
 #Region "Canvas Coordinate Conversions"
     Public Function XCanvasUGL(ByVal X As Single)
         ' Same mapping as XCanvas, but for CanvasUGL using the xMinC..xMaxC range.
         Return (X - xMinC) * CanvasUGL.Width / (xMaxC - xMinC)
-    End Function
-    Public Function YCanvasUGL(ByVal Y As Single)
-        Return CanvasUGL.Height - ((Y - yMinC) * CanvasUGL.Height / (yMaxC - yMinC))
-    End Function
-    Public Function XWorldUGL(ByVal X As Single)
-        Return ((X * (xMaxC - xMinC)) / CanvasUGL.Width) + xMinC
-    End Function
-    Public Function YWorldUGL(ByVal Y As Single)
-        Return yMinC - (Y - CanvasUGL.Height) * (yMaxC - yMinC) / CanvasUGL.Height
     End Function
 
     Public Function XCanvas(ByVal X As Single)
@@ -298,13 +221,6 @@ Partial Public Class PondDesignWindow
         ' Canvas Y grows downward, so the elevation is flipped: with yMin=100, yMax=110 and
         ' Height=200, elevation 105 maps to 100 and yMax maps to 0 at the top.
         Return SchematicDiagram.Height - ((Y - yMin) * SchematicDiagram.Height / (yMax - yMin))
-    End Function
-    Public Function XWorld(ByVal X As Single)
-        Return ((X * (xMax - xMin)) / SchematicDiagram.Width) + xMin
-    End Function
-    Public Function YWorld(ByVal Y As Single)
-        ' Inverse of YCanvas: with the same numbers, canvas Y=100 gives 100 - (-100)*10/200 = 105.
-        Return yMin - (Y - SchematicDiagram.Height) * (yMax - yMin) / SchematicDiagram.Height
     End Function
 #End Region
 
