@@ -2106,4 +2106,14 @@ Module PondCalcs
         End If
     End Function
 
+    ''' <summary>Pond whose stage-storage table GetElevFromStorage reads; the pond report sets it to the pond it plots.</summary>
+    Public ElevPond As Integer
+    ''' <summary>
+    ''' Elevation at a storage volume of pond ElevPond, the inverse of GetVolFromStage. It labels
+    ''' a chart's elevation axis that depends on the storage axis (an AxisConverter).
+    ''' </summary>
+    Public Function GetElevFromStorage(ByVal Storage As Double) As Double
+        Return GetFSPStage(CSng(Storage), ElevPond) + Ele(0, ElevPond)
+    End Function
+
 End Module
