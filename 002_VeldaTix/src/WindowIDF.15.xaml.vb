@@ -1,4 +1,3 @@
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class WindowIDF
     Inherits System.Windows.Window
 
@@ -16,9 +15,4 @@ Partial Public Class WindowIDF
     Dim _twoYearCoeffZ As Single
     Dim _hundredYearCoeffZ As Single
 
-    Friend WithEvents groupSet As Microsoft.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents btnSettings As Microsoft.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents RainMap As Microsoft.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents btnRainMaps As Microsoft.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents Custom As System.Windows.Controls.TreeViewItem
 End Class

@@ -19,7 +19,6 @@ Partial Public Class WindowIDF
     Private PowerEq As Boolean = False
     Private FHAEq As Boolean = False
 
-    Friend WithEvents Custom As TreeViewItem
 #End Region
 
 #Region "Custom Commands"

@@ -10,7 +10,6 @@ Imports System.Windows.Media
 Partial Public Class WindowIDF
     Inherits System.Windows.Window
 
-    Friend WithEvents Custom As System.Windows.Controls.TreeViewItem
 
     ''' <summary>
     ''' Rebuilds the whole table: row 0 holds return-period flags, column 0 holds each storm's

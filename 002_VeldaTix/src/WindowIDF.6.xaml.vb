@@ -156,82 +156,11 @@ Partial Public Class WindowIDF
         End If
     End Sub
 
-    Private Sub TreeView_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles TreeView.MouseDoubleClick
-        Try
-            Dim tviString As String
-            selectedTVI = TreeView.SelectedItem()
-            tviString = Convert.ToString(selectedTVI.Name)
-            ' StormIndex comes from the last two characters of the item's Name, so names must end
-            ' in two digits. Only storms above 20 can be renamed.
-            StormIndex = Val(Right(tviString, 2))
-            If StormIndex > 20 Then
-                selectedTVI = TreeView.SelectedItem()
-                textbox.Focusable = True
-                textbox.Focus()
-                textbox.Text = selectedTVI.Header
-                ' The header is swapped for the textbox; textbox_LostFocus writes the name back.
-                selectedTVI.Header = textbox
-            End If
-        Catch
-            ' If anything above fails, the stored name is put back as the header.
-            textbox.Text = DistName(StormIndex)
-            selectedTVI.Header = textbox.Text
-        End Try
-    End Sub
 
     'User can change the name of a custom storm
-    Private Sub textbox_LostFocus(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles textbox.LostFocus
-        ' A blank name is refused and the stored name is restored.
-        If textbox.Text = "" Then
-            MsgBox("Name cannot be blank")
-            textbox.Text = DistName(StormIndex)
-            selectedTVI.Header = textbox.Text
-        Else
-            selectedTVI.Header = textbox.Text
-            DistName(StormIndex) = textbox.Text
-        End If
-    End Sub
 
     'When user selects a different standard design storm from the TreeView, plot the data
-    Private Sub TreeView_SelectedItemChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object)) Handles TreeView.SelectedItemChanged
-        ' While WaitAMinute is True the change is ignored and StormIndex keeps its old value.
-        If WaitAMinute = True Then Exit Sub
-        Dim tviString As String
-        selectedTVI = TreeView.SelectedItem
-        tviString = Convert.ToString(selectedTVI.Name)
-        StormIndex = Val(Right(tviString, 2))
-        SetupStormTable()
-        ' Index 0 only sets up the table and is not plotted.
-        If StormIndex > 0 Then
-            PlotStorm()
-        Else
-            'Don't plot yet
-        End If
-    End Sub
 
-    Private Sub Year000_Click(sender As Object, e As RoutedEventArgs) Handles Year000.Click
-        FIndex = 0
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year001_Click(sender As Object, e As RoutedEventArgs) Handles Year001.Click
-        FIndex = 1
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year002_Click(sender As Object, e As RoutedEventArgs) Handles Year002.Click
-        FIndex = 2
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year003_Click(sender As Object, e As RoutedEventArgs) Handles Year003.Click
-        FIndex = 3
-        SetupStormTable()
-        PlotStorm()
-    End Sub
 
     Private Sub Year005_Click(sender As Object, e As RoutedEventArgs) Handles Year005.Click
         ' FIndex is the button's position, not its year, so the 5-year button maps to 4.
@@ -240,29 +169,6 @@ Partial Public Class WindowIDF
         PlotStorm()
     End Sub
 
-    Private Sub Year010_Click(sender As Object, e As RoutedEventArgs) Handles Year010.Click
-        FIndex = 5
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year025_Click(sender As Object, e As RoutedEventArgs) Handles Year025.Click
-        FIndex = 6
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year050_Click(sender As Object, e As RoutedEventArgs) Handles Year050.Click
-        FIndex = 7
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year100_Click(sender As Object, e As RoutedEventArgs) Handles Year100.Click
-        FIndex = 8
-        SetupStormTable()
-        PlotStorm()
-    End Sub
 
     Private Sub YearAll_Checked(sender As Object, e As RoutedEventArgs) Handles YearAll.Checked
         ' The All option shares FIndex 0 with the first button.
@@ -345,11 +251,6 @@ Partial Public Class WindowIDF
 
     End Sub
 
-    Private Sub btnCum_Click(sender As Object, e As RoutedEventArgs) Handles btnCum.Click
-        YearAll.Visibility = Visibility.Visible
-        PlotStorm()
-        SetupStormTable()
-    End Sub
 
     Private Sub btnInc_Click(sender As Object, e As RoutedEventArgs) Handles btnInc.Click
         ' The All option exists only in the cumulative view, so the first return period is
@@ -420,9 +321,6 @@ Partial Public Class WindowIDF
         End If
     End Sub
 
-    Private Sub btnSaveStorm_Click(sender As Object, e As RoutedEventArgs) Handles btnSaveStorm.Click
-        SaveCustomDialog()
-    End Sub
 
     Public Sub SaveCustomStorm()
 
@@ -472,49 +370,6 @@ Partial Public Class WindowIDF
         End Try
     End Sub
 
-    Private Sub btnOpenStorm_Click(sender As Object, e As RoutedEventArgs) Handles btnOpenStorm.Click
-        Dim Dlg As New Microsoft.Win32.OpenFileDialog() With {
-            .DefaultExt = ".cds",
-            .Filter = "Custom Design Storm file (.cds)|*.cds"
-        }
-        Dim Result = Dlg.ShowDialog
-        If Result = True Then
-            OpenCustomStormFile(Dlg.FileName)
-            CustomStormFilename = System.IO.Path.GetFileName(Dlg.FileName)
-            CustomStormFilePath = Dlg.FileName
-            My.Settings.CustomStormFilePathSetting = CustomStormFilePath
-            CustomStorm()
-            SetupStormTable()
-            PlotStorm()
-            Title = "Storm Builder - " & CustomStormFilename
-        End If
-    End Sub
-
-    Private Sub btnStormClear_Click1(sender As Object, e As RoutedEventArgs) Handles btnStormClear.Click
-        Msg = "Clear this storm?"
-        Beep()
-        Dim ClearStorm As Integer
-        ClearStorm = MsgBox(Msg, vbQuestion + vbYesNo, "Clear Storm Data")
-        If ClearStorm = vbYes Then
-            For X = 0 To StormTable.Rows.Count - 1
-                StormTable.Item(X, 1) = "0"
-            Next
-            For Y = 0 To Idf
-                For X = 0 To Pts
-                    Pt(StormIndex, X, Y) = 0
-                    Pr(StormIndex, X, Y) = 0
-                Next
-            Next
-            ' Str puts a leading space before positive numbers, so index 21 gives "My Custom Storm
-            ' 1" with two spaces.
-            DistName(StormIndex) = "My Custom Storm " & Str(StormIndex - 20)
-            StmDur(StormIndex) = 0
-            StmTI(StormIndex) = 0
-            SetupStormTable()
-            StormTable.Focus()
-            StormTable.Select(1, 1, True)
-        End If
-    End Sub
 
     Private Sub StormTable_CellEditEnded(sender As Object, e As C1.WPF.FlexGrid.CellEditEventArgs) Handles StormTable.CellEditEnded
         Dim R As Integer
@@ -547,9 +402,6 @@ Partial Public Class WindowIDF
         End Select
     End Sub
 
-    Private Sub MenuExit_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles MenuExit.Click
-        Me.Close()
-    End Sub
 
     Private Sub btnPrint_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnPrint.Click
         ' Report.IDF is True only while the modal dialog is open.

@@ -7,89 +7,6 @@ Imports Microsoft.Win32
 Partial Public Class WindowIDF
     Inherits System.Windows.Window
 
-    ''' <summary>
-    ''' Each cancel returns to the first tab and redraws the chart and table from the current
-    ''' values.
-    ''' </summary>
-    Private Sub Btn3WizCancel_Click(sender As Object, e As RoutedEventArgs) Handles Btn3WizCancel.Click
-        FinishMe = False
-        MainTab.SelectedIndex = 0
-        PlotIDF()
-        SetupIDFTable()
-    End Sub
-
-    Private Sub Btn4WizCancel_Click(sender As Object, e As RoutedEventArgs) Handles Btn4WizCancel.Click
-        FinishMe = False
-        MainTab.SelectedIndex = 0
-        PlotIDF()
-        SetupIDFTable()
-    End Sub
-
-    Private Sub BtnCoeffCancel_Click(sender As Object, e As RoutedEventArgs) Handles BtnCoeffCancel.Click
-        FinishMe = False
-        MainTab.SelectedIndex = 0
-        PlotIDF()
-        SetupIDFTable()
-    End Sub
-
-
-    Public Sub PlotIDF()
-        Dim TimeMin() As Single
-        Dim DesignIntense() As Single
-        Dim MaxIntense As Single
-        Dim ItemNo As Single
-        Dim SeriesIDF As Object
-        Dim MaxTime As Integer
-
-        ' Reset clears the previous series before the curves are rebuilt.
-        IDFChart.Reset(True)
-        IDFChart.BeginUpdate()
-
-        'loop through all curves and return intensity values
-        MaxTime = 120
-        ' Series are added from the highest index down. Each curve has one point per minute from 0
-        ' to 120 minutes.
-        For X = Idf To 1 Step -1
-            ReDim DesignIntense(0 To MaxTime)
-            ReDim TimeMin(0 To MaxTime)
-            MaxIntense = 0 'reset maximum intensity for series range
-            For ItemNo = 0 To MaxTime
-                TimeMin(ItemNo) = ItemNo
-                DesignIntense(ItemNo) = Intensity(X, ItemNo)
-                If DesignIntense(ItemNo) > MaxIntense Then MaxIntense = DesignIntense(ItemNo)
-            Next
-            'if max>0 then make series, so that straight lines don't end up in graph
-            If MaxIntense > 0 Then
-                SeriesIDF = New XYDataSeries
-                SeriesIDF.XValuesSource = TimeMin
-                SeriesIDF.ValuesSource = DesignIntense
-                SeriesIDF.Label = GetReturnPeriod(X) & "yr"
-                SeriesIDF.ConnectionStrokeThickness = 3
-                SeriesIDF.ConnectionStroke = IDFColors(X)
-                IDFChart.Data.Children.Add(SeriesIDF)
-            End If
-        Next
-
-        'set chart window
-        IDFChart.View.AxisX.MinorUnit = MaxTime / 60
-        IDFChart.View.AxisX.MajorUnit = MaxTime / 12
-        IDFChart.View.AxisX.MinorGridStroke = New SolidColorBrush(Colors.LightGray)
-        IDFChart.View.AxisX.MinorGridStrokeThickness = 0.5
-        IDFChart.View.AxisX.MajorGridStroke = New SolidColorBrush(Colors.DarkGray)
-        IDFChart.View.AxisX.MajorGridStrokeDashes = Nothing
-        IDFChart.View.AxisY.MajorGridStroke = New SolidColorBrush(Colors.DarkGray)
-        IDFChart.View.AxisY.MajorGridStrokeDashes = Nothing
-        IDFChart.View.AxisX.MajorTickHeight = 6
-        IDFChart.View.AxisX.MinorTickHeight = 4
-        IDFChart.View.AxisY.MajorTickHeight = 6
-        IDFChart.View.AxisY.MinorTickHeight = 4
-        IDFChart.View.AxisX.Title = "Time (min)"
-        IDFChart.View.AxisY.Title = "Intensity (" & UnitIn & "/hr)"
-        LineAreaOptions.SetOptimizationRadius(IDFChart, 1.0)
-        IDFChart.View.AxisY.LogBase = Double.NaN
-        IDFChart.ChartType = CType(6, ChartType)
-        IDFChart.EndUpdate()
-    End Sub
 
     Public Sub PlotStorm()
         Dim po, PlotYear, X As Integer
@@ -270,24 +187,6 @@ Partial Public Class WindowIDF
         StormChart.Visibility = Visibility.Visible
     End Sub
 
-    Private Sub btnNOAA_Click(sender As Object, e As RoutedEventArgs)
-        Process.Start("https://hdsc.nws.noaa.gov/hdsc/pfds/index.html")
-    End Sub
-
-    Private Sub btnNOAAPrecip_Click(sender As Object, e As RoutedEventArgs) Handles btnNOAAPrecip.Click
-        Process.Start("https://hdsc.nws.noaa.gov/hdsc/pfds/index.html")
-    End Sub
-
-    Private Sub Btn4Import_Click(sender As Object, e As RoutedEventArgs) Handles Btn4Import.Click
-        Btn4Import.ContextMenu.IsEnabled = True
-        Btn4Import.ContextMenu.IsOpen = True
-        ' The imported menu item is enabled only when GoMetric is true.
-        MenuImportBODIdf.IsEnabled = GoMetric
-    End Sub
-
-    Private Sub btnSave_Click(sender As Object, e As RoutedEventArgs)
-        SaveIDFDialog()
-    End Sub
 
     Public Sub SaveIDFCurves()
         Dim LineNo As Integer
@@ -348,9 +247,6 @@ Partial Public Class WindowIDF
 
     End Sub
 
-    Private Sub btnSavePrecip_Click(sender As Object, e As RoutedEventArgs) Handles btnSavePrecip.Click
-        SavePrecipDialog()
-    End Sub
 
     Public Sub SavePrecipFile()
         Dim LineNo As Integer
@@ -480,12 +376,5 @@ Partial Public Class WindowIDF
         End If
     End Sub
 
-    Private Sub btnPrecipPrint_Click(sender As Object, e As RoutedEventArgs) Handles btnPrecipPrint.Click
-        Dim wndReport As New PondReportWindow
-        ' The flag is set only while the modal report is open and is cleared when it closes.
-        Report.Precipitation = True
-        wndReport.ShowDialog()
-        Report.Precipitation = False
-    End Sub
 
 End Class

@@ -10,7 +10,6 @@ Imports System.Linq
 Partial Public Class WindowIDF
     Inherits System.Windows.Window
 
-    Friend WithEvents MenuImportBODPrecip As System.Windows.Controls.MenuItem
 
     ' the expanded view creates problems with name flashes; work-around for tvi item mistakes...
 
@@ -286,13 +285,6 @@ Partial Public Class WindowIDF
 
     End Sub
 
-    Private Sub btnPrecipImport_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnPrecipImport.Click
-        ' A WPF Button does not open its ContextMenu on a left click, so the menu is opened here.
-        ' The import item is enabled only when GoMetric is True.
-        btnPrecipImport.ContextMenu.IsEnabled = True
-        btnPrecipImport.ContextMenu.IsOpen = True
-        MenuImportBODPrecip.IsEnabled = GoMetric
-    End Sub
 
     Private Sub TreeView_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles TreeView.MouseDoubleClick
         ' this Sub provides renaming of the User-Defined Storms
@@ -387,16 +379,6 @@ Partial Public Class WindowIDF
         PlotStorm()
     End Sub
 
-    ''' <summary>
-    ''' FIndex is the button's position in the return-period list, not the year: Year005 sets 4 and
-    ''' Year100 sets 8.
-    ''' </summary>
-    Private Sub Year005_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Year005.Click
-        ' this radiobutton sub is Table-view-specific and is linked to SetupYearRadButs
-        FIndex = 4
-        SetupStormTable()
-        PlotStorm()
-    End Sub
 
     Private Sub Year010_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Year010.Click
         ' this radiobutton sub is Table-view-specific and is linked to SetupYearRadButs
@@ -422,17 +404,6 @@ Partial Public Class WindowIDF
     Private Sub Year100_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Year100.Click
         ' this radiobutton sub is Table-view-specific and is linked to SetupYearRadButs 
         FIndex = 8
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    ''' <summary>
-    ''' This handles Checked rather than Click, so it also runs when the button is checked from
-    ''' code. It selects the same FIndex 0 as Year000.
-    ''' </summary>
-    Private Sub YearAll_Checked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles YearAll.Checked
-        ' this radiobutton sub is Table-view-specific and is linked to SetupYearRadButs 
-        FIndex = 0
         SetupStormTable()
         PlotStorm()
     End Sub

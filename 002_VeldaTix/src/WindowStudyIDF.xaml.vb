@@ -116,45 +116,6 @@ Partial Public Class WindowIDF
         End Select
     End Sub
 
-    ''' <summary>
-    ''' Each tree handler hides the storm chart and uses the clicked item's text as the chart title.
-    ''' The text is read late-bound from sender.
-    ''' </summary>
-    Private Sub TreeSCS_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeSCS.MouseUp
-        StormChart.Visibility = Windows.Visibility.Hidden
-        ChartTitleStorm.Content = sender.text
-    End Sub
-    Private Sub TreeIDF_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeIDF.MouseUp
-        StormChart.Visibility = Windows.Visibility.Hidden
-        ChartTitleStorm.Content = sender.Text
-    End Sub
-
-    Private Sub TreeHuff1_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeHuff1.MouseUp
-        StormChart.Visibility = Windows.Visibility.Hidden
-        ChartTitleStorm.Content = sender.text
-    End Sub
-    Private Sub TreeHuff2_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeHuff2.MouseUp
-        StormChart.Visibility = Windows.Visibility.Hidden
-        ChartTitleStorm.Content = sender.text
-    End Sub
-    Private Sub TreeHuff3_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeHuff3.MouseUp
-        StormChart.Visibility = Windows.Visibility.Hidden
-        ChartTitleStorm.Content = sender.text
-    End Sub
-    Private Sub TreeCustom_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeCustom.MouseUp
-        StormChart.Visibility = Windows.Visibility.Hidden
-        ChartTitleStorm.Content = sender.text
-    End Sub
-
-    Private Sub btnHelpIDF_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpIDF.Click
-        GetHelp()
-    End Sub
-    Private Sub btnHelpPrecip_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpPrecip.Click
-        GetHelp()
-    End Sub
-    Private Sub btnHelpStorm_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpStorm.Click
-        GetHelp()
-    End Sub
 
 #Region "Ribbon"
     Private Sub MenuActivate_Click(sender As Object, e As RoutedEventArgs) Handles MenuActivate.Click
