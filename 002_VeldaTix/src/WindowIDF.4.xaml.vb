@@ -238,4 +238,25 @@ Partial Public Class WindowIDF
 
 #End Region
 
+#Region "Settings, rain maps and imports from the ribbon and the table menus"
+    Private Sub btnSettings_Click(sender As Object, e As RoutedEventArgs) Handles btnSettings.Click, btnSettingsPrecip.Click, btnSettingsStorm.Click
+        Dim Dlg As New IDFSettings
+        Dlg.Owner = Me
+        Dlg.ShowDialog()
+    End Sub
+
+    Private Sub btnRainMaps_Click(sender As Object, e As RoutedEventArgs) Handles btnRainMaps.Click, BtnRainMapsPrecip.Click
+        System.Diagnostics.Process.Start("https://www.stormdata.example/rainfall/")
+    End Sub
+
+    ''' <summary>An IDF table from a file goes in as existing points, through the wizard's import.</summary>
+    Private Sub MenuImportIdf_Click(sender As Object, e As RoutedEventArgs) Handles MenuImportNOAAIdf.Click, MenuImportBODIdf.Click
+        OptionExistingPts.IsChecked = True
+        SetupExistingTable()
+        MainTab.SelectedIndex = 4
+        Btn4Import_Click(sender, e)
+    End Sub
+#End Region
+
+
 End Class

@@ -4,7 +4,7 @@ Imports C1.WPF.FlexGrid
 Partial Public Class WindowIDF
     Inherits Window
 
-    Private Sub btnPrecipImport_Click(sender As Object, e As RoutedEventArgs) Handles btnPrecipImport.Click
+    Private Sub btnPrecipImport_Click(sender As Object, e As RoutedEventArgs) Handles btnPrecipImport.Click, MenuImportNOAAPrecip.Click, MenuImportBODPrecip.Click
         Dim i As Integer
         Dim FN As Integer
         Dim txtArr As String()
