@@ -220,7 +220,7 @@ Partial Public Class PondDesignWindow
             ' closes.
             Report.PondReport = True
             MyOrigin = "PondWindow"
-            Dim ReportForm As New CustomStormDialog
+            Dim ReportForm As New PondReportWindow
             ReportForm.ShowDialog()
             Report.PondReport = False
             MyOrigin = ""

@@ -6,8 +6,6 @@ Imports Microsoft.Windows.Controls.Ribbon
 Partial Public Class PondDesignWindow
     Inherits System.Windows.Window
 
-    friend WithEvents StructurePlotGrid As C1.WPF.FlexGrid.C1FlexGrid
-    friend WithEvents PlanProfGrid As C1.WPF.FlexGrid.C1FlexGrid
 
     Private Sub PondWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' The ribbon's visual tree exists only once its template is applied, so this has to run in

@@ -26,7 +26,7 @@ Partial Public Class PondDesignWindow
                 Dim ScaledInflow(Pts) As Single
                 ' The i array is resized for every storm and receives the carried term for each
                 ' step.
-                ReDim i(Pts)
+                Dim i(Pts) As Single
                 Dim OutflowEnd(Pts) As Single
                 Dim Inflbeg, Qmax, Omax, Eb, Eb1, Smax, InflRise, OutRise, hScaled, ElevRise As Single
                 Dim i1 As Integer

@@ -169,7 +169,7 @@ Partial Public Class WindowIDF
 
     Private Sub btnPrecipPrint_Click(sender As Object, e As RoutedEventArgs) Handles btnPrecipPrint.Click
 
-        Dim testreport As New CustomStormDialog
+        Dim testreport As New PondReportWindow
 
         ' The flag is set only while the modal dialog is open and is cleared once it closes.
         Report.Precipitation = True

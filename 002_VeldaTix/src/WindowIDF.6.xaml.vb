@@ -406,7 +406,7 @@ Partial Public Class WindowIDF
     Private Sub btnPrint_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnPrint.Click
         ' Report.IDF is True only while the modal dialog is open.
         Report.IDF = True
-        Dim PrintDialog As New CustomStormDialog
+        Dim PrintDialog As New PondReportWindow
         PrintDialog.ShowDialog()
         Report.IDF = False
     End Sub

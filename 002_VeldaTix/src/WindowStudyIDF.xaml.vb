@@ -18,7 +18,7 @@ Partial Public Class WindowIDF
             ' set back to 0 after the dialog closes.
             If YearAll.IsChecked = True Then FIndex = Idf + 1
             MyOrigin = "WindowIDF"
-            Dim MyReportPreview As New CustomStormDialog
+            Dim MyReportPreview As New PondReportWindow
             MyReportPreview.ShowDialog()
             If YearAll.IsChecked = True Then FIndex = 0
             Report.CustomStorm = False

@@ -184,7 +184,7 @@ Partial Public Class PondDesignWindow
         End If
 
         If StorageType(2, Rno) And UGByManuf(Rno) Then
-            Dim ChamberBrush As SolidColorBrush = GetChamberBrush(UGModel(Rno))
+            GetChamberBrush(UGModel(Rno))
 
             ReDim xs(2), ys(2)
             ys(0) = 0
