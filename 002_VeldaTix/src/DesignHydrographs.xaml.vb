@@ -354,4 +354,219 @@ Partial Public Class PondDesignWindow
         End If
     End Sub
 
+
+    ' Moved from DetentionPond.xaml.vb, which stays out of the build with its poorer copies.
+    ''' <summary>
+    ''' Converts a volume to a stage above Ele(0) by linear interpolation in Acst and Ele. With Acst
+    ''' 1000 and 3000 at Ele 101 and 102, and Ele(0) = 100, a volume of 2000 gives 1.5. A volume of
+    ''' zero or less returns 0.
+    ''' </summary>
+    Function GetFSPStageOld(ByVal fspvol As Single) As Single
+
+        'Rno is set before calling this functions
+        Dim jvol, dj, datop As Single
+
+        If fspvol > 0 Then
+
+            For X = 1 To PondPts
+                ' This stops at the first row whose volume exceeds fspvol. The segment used is
+                ' from row X-1 to row X.
+                If Acst(X, Rno) > fspvol Then Exit For
+            Next X
+
+            ' When no row exceeds fspvol, the last segment is used, so the result is extrapolated
+            ' past the table.
+            If X > PondPts Then X = PondPts 'should not ever happen but just in case
+
+            'need to convert vol to elev
+            dj = Acst(X, Rno) - Acst(X - 1, Rno)
+            datop = Ele(X, Rno) - Ele(X - 1, Rno)
+            ' A flat or falling volume segment would divide by zero or less, so the upper
+            ' elevation is taken instead.
+            If dj > 0 Then
+                jvol = datop * (fspvol - Acst(X - 1, Rno)) / dj + Ele(X - 1, Rno)
+            Else
+                jvol = Ele(X, Rno)
+            End If
+
+            jvol = jvol - Ele(0, Rno)
+
+            Return jvol
+
+        Else
+            Return 0
+        End If
+
+    End Function
+    ''' <summary>
+    ''' Converts a discharge to an elevation by linear interpolation in Dis and Ele. Unlike the
+    ''' volume version, Ele(0) is not subtracted. With Dis 2 and 6 at Ele 101 and 103, Q = 4 gives
+    ''' 102. Q of zero or less returns 0, which is not an elevation.
+    ''' </summary>
+    Function GetElevatTargetQ(ByVal Q As Single) As Single
+
+        If Q > 0 Then
+
+            Dim ddis, dj As Single
+
+            For X = 1 To PondPts
+                If Dis(X, Rno) > Q Then Exit For 'pond stage elev table
+            Next
+
+            ' When no row exceeds Q, the last segment is used, so larger flows are extrapolated.
+            If X > PondPts Then X = PondPts 'should not ever happen but just in case
+
+            ddis = Dis(X, Rno) - Dis(X - 1, Rno)
+            dj = Ele(X, Rno) - Ele(X - 1, Rno)
+            If ddis > 0 Then
+                Return dj * (Q - Dis(X - 1, Rno)) / ddis + Ele(X - 1, Rno)
+            Else
+                Return Ele(X, Rno)
+
+            End If
+
+        Else
+            Return 0
+        End If
+
+    End Function
+
+
+    ' Moved from PondDesignWindow.2.2.vb, which stays out of the build with its poorer copies.
+#Region "Storage Units"
+#End Region
+    Private Sub cmbShape_DropDownClosed(ByVal sender As Object, ByVal e As EventArgs) Handles cmbShape.DropDownClosed
+        If cmbShape.SelectedItem = "Circular" Then
+            ' Selecting Circular copies the value in row 2 into row 4 of the grid. Focus then
+            ' moves to row 5.
+            PondGrid(4, 0) = PondGrid(2, 0)
+            CType(Me.PondGrid, System.Windows.UIElement).Focus()
+            PondGrid.Select(5, 0, True)
+        End If
+    End Sub
+
+
+    ' Moved from General_Dialogs.xaml.vb, which stays out of the build with its poorer copies.
+    Dim HydraulicGradeLineOn As Boolean
+
+
+#Region " Pond Control Tab Handlers "
+
+
+    ''' <summary>
+    ''' Switching ponds reloads the name, resets the storage type to Contours and rebuilds the tab
+    ''' for pond Rno.
+    ''' </summary>
+    Private Sub PondNocmb_DropDownClosed(sender As Object, e As EventArgs) Handles PondNocmb.DropDownClosed
+        ' Events raised before the window has loaded are ignored.
+        If Not Me.IsLoaded Then Exit Sub
+
+        Rno = PondNocmb.SelectedIndex + 1
+
+        NextStep3But.IsEnabled = False
+        PondName.Text = Rv(Rno)
+
+        ReloadPondCombo()
+
+        ' The new pond's top of pond is reset to 0 and the storage type starts on Contours.
+        CurrentTopOfPond(Rno) = 0
+        StorageIndex = 0
+
+        PondContoursBut.IsChecked = True
+        PondChambersBut.IsChecked = False
+        PondManualBut.IsChecked = False
+        PondTrapezoidBut.IsChecked = False
+
+        SetupPondTab()
+
+        ' The 3D preview is redrawn only when it is the visible tab.
+        If PondTab.SelectedIndex = 2 Then Plot3DSurface() 'If user is in Preview Tab, plot it up
+
+        PondName.Focus()
+
+        Me.Title = "Pond No. " + Rno.ToString
+        If Rv(Rno) <> "" Then Me.Title = Me.Title + " : " + Rv(Rno)
+
+    End Sub
+
+
+#End Region
+
+
+    ' Moved from PondDesignWindow.4.xaml.vb, which stays out of the build with its poorer copies.
+    Private Sub StructHGCheck_Checked(sender As Object, e As RoutedEventArgs) Handles StructHGCheck.Checked
+        ' Checked and Unchecked can fire while the XAML is still initialising. Plotting is skipped
+        ' until the window has loaded.
+        If Me.IsLoaded = True Then
+            ' Only the chart tab (2) and the schematic tab (4) depend on this option. Other tabs
+            ' are left as they are.
+            Select Case OutletsTab.SelectedIndex
+                Case 2
+                    PlotStageDischarge()
+                Case 4
+                    PlotNewSchematic()
+            End Select
+        End If
+    End Sub
+
+
+    Private Sub BackStep1But_Click(sender As Object, e As RoutedEventArgs) Handles BackStep1But.Click
+        Step1.IsSelected = True
+
+    End Sub
+
+    ''' <summary>
+    ''' Culverts take precedence: weirs are searched only when no culvert type is set. When neither
+    ''' exists, culvert 1 is selected by default.
+    ''' </summary>
+    Private Sub FindFirstExistingOutlet()
+        'this routine finds the first OutletNo Type from a pond with more than one outlet or finds the first weir or riser
+        CI = 0
+        WI = 0
+        For X = 1 To MaxOutlets
+            If CulvType(X, Rno) <> Nothing Then
+                CI = X
+                OutletType = CulvType(CI, Rno)
+                ' The culvert button is checked here only when the first culvert is in slot 1.
+                If CI = 1 Then OutletsCulvBut.IsChecked = True
+                Exit For
+            End If
+        Next
+        If CI = 0 Then
+            For X = 1 To MaxOutlets
+                If WType(X, Rno) <> Nothing Then
+                    WI = X
+                    ' Only a Riser checks a button. Any other weir type sets OutletType to "Weir"
+                    ' and leaves the buttons unchanged.
+                    If WType(X, Rno) = "Riser" Then
+                        OutletType = "Riser"
+                        OutletsRiserBut.IsChecked = True
+                    Else
+                        OutletType = "Weir"
+                    End If
+                    Exit For
+                End If
+            Next
+
+        End If
+        If CI = 0 And WI = 0 Then
+            CI = 1   ' select the first culvert 
+            OutletType = "Culvert"
+            OutletsCulvBut.IsChecked = True
+        End If
+
+    End Sub
+
+
+    ' Moved from PondDesignWindow.3.xaml.vb, which stays out of the build with its poorer copies.
+    Private Sub OutletsInputGrid_BeginningEdit(sender As Object, e As CellEditEventArgs) Handles OutletsInputGrid.BeginningEdit
+        ' Cells holding a control or a Boolean are not opened for text editing.
+        Dim C As Control = TryCast(OutletsInputGrid(e.Row, e.Column), Control)
+        If Not IsNothing(C) Then e.Cancel = True
+        Dim Value As Object = OutletsInputGrid(e.Row, e.Column)
+        If TypeOf Value Is Boolean Then
+            e.Cancel = True
+        End If
+    End Sub
+
 End Class

@@ -600,4 +600,13 @@ Partial Public Class PondDesignWindow
     End Sub
 #End Region
 
+
+    ' Moved from D1Hyd.xaml.vb, which stays out of the build with its poorer copies.
+    ''' <summary>
+    ''' End-cap storage and length are set by GetChamberSpecs. After a metric call they hold the
+    ''' converted values, not the catalog ones.
+    ''' </summary>
+    Dim EndCapStor As Single
+    Dim EndCapLen As Single
+
 End Class
