@@ -609,4 +609,274 @@ Partial Public Class PondDesignWindow
     Dim EndCapStor As Single
     Dim EndCapLen As Single
 
+
+    ' Moved from PopulateBasinWindow.xaml.vb, which stays out of the build with its poorer copies.
+#Region "Populate Underground Storage Tables"
+
+    ''' <summary>
+    ''' Rebuilds the incremental and total volumes from the typed-in rows for contours (index 0) or
+    ''' manual entry (index 3), then stacks all storage types into one curve and refreshes the grid
+    ''' and plot.
+    ''' </summary>
+    Private Sub DoneBut_Click(sender As Object, e As RoutedEventArgs) Handles DoneBut.Click
+
+        Dim lastrow As Integer
+        Dim VolSum As Single
+        Dim VolumeMet As String
+
+        Select Case StorageIndex
+            Case 0
+                ' While scaling, the scaled areas replace the current contour areas before volumes
+                ' are recomputed.
+                If ImScaling = True Then
+                    For X = 0 To Grows
+                        Cnt(StorageIndex, X, Rno) = NewContour(X)
+                    Next
+                End If
+                For X = 1 To Grows
+                    ' A row with no positive stage or no positive area is blanked rather than
+                    ' used, so it adds no volume.
+                    If Stg(StorageIndex, X, Rno) > 0! And Cnt(StorageIndex, X, Rno) > 0! Then
+                        VolSum = Stg(StorageIndex, X, Rno) - Stg(StorageIndex, X - 1, Rno)
+                        VolumeMet = CVolumeBy(Rno)
+                        Select Case VolumeMet
+                            ' Conic method: (A1 + A2 + sqrt(A1*A2)) * h / 3. Example: areas 100
+                            ' and 400 over 2 ft give (100 + 400 + 200) * 2 / 3 = about 467.
+                            Case "Conic"
+                                Ins(StorageIndex, X, Rno) = (Cnt(StorageIndex, X - 1, Rno) * Cnt(StorageIndex, X, Rno)) ^ 0.5
+                                Ins(StorageIndex, X, Rno) = Ins(StorageIndex, X, Rno) + Cnt(StorageIndex, X - 1, Rno) + Cnt(StorageIndex, X, Rno)
+                                Ins(StorageIndex, X, Rno) = Ins(StorageIndex, X, Rno) * 0.3333 * VolSum
+                            ' Average end area. Example: areas 100 and 400 over 2 ft give 250 * 2
+                            ' = 500.
+                            Case Else
+                                Ins(StorageIndex, X, Rno) = (Cnt(StorageIndex, X - 1, Rno) + Cnt(StorageIndex, X, Rno)) * 0.5
+                                Ins(StorageIndex, X, Rno) = Ins(StorageIndex, X, Rno) * VolSum
+                        End Select
+                        ' Voids are entered in percent, so 40 keeps 40% of the geometric volume.
+                        Ins(StorageIndex, X, Rno) = Ins(StorageIndex, X, Rno) * CVoids(Rno) * 0.01
+
+                        Ts(StorageIndex, X, Rno) = Ts(StorageIndex, X - 1, Rno) + Ins(StorageIndex, X, Rno)
+                        lastrow = X
+                    Else
+                        Stg(StorageIndex, X, Rno) = 0!
+                        Elev(StorageIndex, X, Rno) = 0!
+                        Cnt(StorageIndex, X, Rno) = 0!
+                        Ins(StorageIndex, X, Rno) = 0!
+                        Ts(StorageIndex, X, Rno) = 0!
+                    End If
+                Next
+                For X = 0 To Grows
+                    If Elev(StorageIndex, X, Rno) > 0 And Cnt(StorageIndex, X, Rno) <= 0! Then
+                        MessageBox.Show("Contour Areas should be > zero." & vbCr &
+                                      "Pond Profile plots may not render properly.",
+                                      "Data Warning", MessageBoxButton.OK, MessageBoxImage.Warning)
+                        Exit For
+                    End If
+                Next
+            Case 3
+                ' While scaling, the scaled total storages replace the typed-in totals before the
+                ' increments are recomputed.
+                If ImScaling = True Then
+                    For X = 0 To Grows
+                        Ts(StorageIndex, X, Rno) = NewTotStor(X)
+                    Next
+                End If
+                Ins(StorageIndex, 0, Rno) = 0
+                Ts(StorageIndex, 0, Rno) = 0
+                For X = 1 To Grows
+                    If Val(Stg(StorageIndex, X, Rno)) > 0 And Val(Ts(StorageIndex, X, Rno)) > 0 Then
+                        VolSum = Stg(StorageIndex, X, Rno) - Stg(StorageIndex, X - 1, Rno)
+                        ' For manual entry the totals are the input, and each increment is the
+                        ' difference from the row below.
+                        Ins(StorageIndex, X, Rno) = Ts(StorageIndex, X, Rno) - Ts(StorageIndex, X - 1, Rno)
+                        lastrow = X
+                    Else
+                        Stg(StorageIndex, X, Rno) = 0!
+                        Elev(StorageIndex, X, Rno) = 0!
+                        Cnt(StorageIndex, X, Rno) = 0!
+                        Ins(StorageIndex, X, Rno) = 0!
+                        Ts(StorageIndex, X, Rno) = 0!
+                    End If
+                Next
+        End Select
+        ' Everything from the first row with zero stage, elevation or total storage is cleared, so
+        ' the table always ends at its first gap.
+        For X = 1 To Grows
+            If Stg(StorageIndex, X, Rno) = 0! Or Elev(StorageIndex, X, Rno) = 0 Or Ts(StorageIndex, X, Rno) = 0! Then
+                For Y = X To Grows
+                    Stg(StorageIndex, Y, Rno) = 0!
+                    Elev(StorageIndex, Y, Rno) = 0!
+                    Cnt(StorageIndex, Y, Rno) = 0!
+                    Ins(StorageIndex, Y, Rno) = 0!
+                    Ts(StorageIndex, Y, Rno) = 0!
+                Next
+                Exit For
+            End If
+        Next
+
+        ComputeIntermediate()
+        FillPondTable()
+        PlotStageStorage()
+
+        ' Rows are counted from 0, so a last valid row of 2 means three rows.
+        If lastrow < 2 Then
+            MessageBox.Show("At least three (3) rows of data are required for accurate results", "Data Warning", MessageBoxButton.OK, MessageBoxImage.Warning)
+        Else
+            SetupPondInput()
+            PondContoursGrid.ShowMarquee = False
+            PondContoursGrid.Select(1, 0, True)
+            NextStep3But.IsEnabled = True
+        End If
+
+        ' Each scale step is 1% of the current area or total storage, stored as a whole number.
+        ' Example: an area of 12,345 gives a step of 123.
+        For X = 0 To Grows
+            If StorageIndex = 0 Then
+                PondScaleIncr(X) = Cnt(StorageIndex, X, Rno) * 0.01
+            ElseIf StorageIndex = 3 Then
+                PondScaleIncr(X) = Ts(StorageIndex, X, Rno) * 0.01
+            End If
+        Next
+        ImScaling = False
+        ButScalePondUp.Visibility = Visibility.Visible
+        ButScalePondDn.Visibility = Visibility.Visible
+    End Sub
+
+
+#End Region
+
+#Region "Post-Processing Subs"
+
+
+#End Region
+
+
+    ' Moved from MainWindow.4.2.xaml.vb, which stays out of the build with its poorer copies.
+    ''' <summary>
+    ''' Unlike the horizontal version, the right handle is always drawn. The left one needs HxL &gt;
+    ''' 0.
+    ''' </summary>
+    Private Sub AddVResizeHandle(ByVal HxL As Single, ByVal HxR As Single, ByVal Hy As Single)
+        ' Plot the right side resizing handle, and the left one when given
+        Dim Mult As Integer = -1
+        ' These items only satisfactory to edit by dragging handle left or right
+        If ResizeStructure = "Riser" Or ResizeStructure = "Culvert" Or _
+            ResizeStructure = "Orifice" Then Mult = 1
+        Dim VhandleRt As New Path()
+        VhandleRt.Name = "VhandleRt"
+        VhandleRt.Stroke = Brushes.Red
+        VhandleRt.StrokeThickness = 1
+        VhandleRt.Opacity = 0.75
+        VhandleRt.IsHitTestVisible = False
+        sData = ""
+        ' Draw vertical bar
+        sData = " M " & XCanvas(HxR) & "," & YCanvas(Hy) - 0.01 * Mult * SchematicDiagram.Width
+        sData &= " L " & XCanvas(HxR) & "," & YCanvas(Hy) - 0.05 * Mult * SchematicDiagram.Width
+        VhandleRt.Data = Geometry.Parse(sData)
+        SchematicDiagram.Children.Add(VhandleRt)
+        Canvas.SetZIndex(VhandleRt, 99)
+
+        ' Draw handle end circle Right
+        Dim CVhandle As New Ellipse
+        CVhandle.Name = "CVhandleRt"
+        CVhandle.Fill = Brushes.Red
+        CVhandle.Stroke = Brushes.Red
+        CVhandle.StrokeThickness = 1
+        CVhandle.IsHitTestVisible = False
+        Y1 = YCanvas(Hy) - 0.05 * Mult * SchematicDiagram.Width
+        X1 = XCanvas(HxR)
+        CVhandle.Height = 0.015 * SchematicDiagram.Width
+        CVhandle.Width = 0.015 * SchematicDiagram.Width
+        Canvas.SetLeft(CVhandle, X1 - CVhandle.Width * 0.5)
+        Canvas.SetTop(CVhandle, Y1 - CVhandle.Height * 0.5)
+        Canvas.SetZIndex(CVhandle, 99)
+        SchematicDiagram.Children.Add(CVhandle)
+
+        If HxL > 0 Then
+            Dim VhandleLt As New Path()
+            VhandleLt = New Path()
+            VhandleLt.Name = "VhandleLt"
+            VhandleLt.Stroke = Brushes.Red
+            VhandleLt.StrokeThickness = 1
+            VhandleLt.Opacity = 0.75
+            VhandleLt.IsHitTestVisible = False
+            sData = ""
+            ' Draw vertical bar
+            sData = " M " & XCanvas(HxL) & "," & YCanvas(Hy) - 0.01 * Mult * SchematicDiagram.Width
+            sData &= " L " & XCanvas(HxL) & "," & YCanvas(Hy) - 0.05 * Mult * SchematicDiagram.Width
+            VhandleLt.Data = Geometry.Parse(sData)
+            SchematicDiagram.Children.Add(VhandleLt)
+            Canvas.SetZIndex(VhandleLt, 99)
+
+            ' Draw handle end circle Left
+            CVhandle = New Ellipse
+            CVhandle.Name = "CVhandleLt"
+            CVhandle.Fill = Brushes.Red
+            CVhandle.Stroke = Brushes.Red
+            CVhandle.StrokeThickness = 1
+            CVhandle.IsHitTestVisible = False
+            Y1 = YCanvas(Hy) - 0.05 * Mult * SchematicDiagram.Width
+            X1 = XCanvas(HxL)
+            CVhandle.Height = 0.015 * SchematicDiagram.Width
+            CVhandle.Width = 0.015 * SchematicDiagram.Width
+            Canvas.SetLeft(CVhandle, X1 - CVhandle.Width * 0.5)
+            Canvas.SetTop(CVhandle, Y1 - CVhandle.Height * 0.5)
+            Canvas.SetZIndex(CVhandle, 99)
+            SchematicDiagram.Children.Add(CVhandle)
+        End If
+
+    End Sub
+    Public Function YCanvasUGL(ByVal Y As Single) As Single
+        YCanvasUGL = CanvasUGL.Height - (Y - yMinC) * _
+            CanvasUGL.Height / (yMaxC - yMinC)
+    End Function
+    Public Function XWorldUGL(ByVal X As Single) As Single
+        XWorldUGL = X * (xMaxC - xMinC) / CanvasUGL.Width + xMinC
+    End Function
+    Public Function YWorldUGL(ByVal Y As Single) As Single
+        YWorldUGL = yMinC - (Y - CanvasUGL.Height) * _
+            (yMaxC - yMinC) / CanvasUGL.Height
+    End Function
+    Public Function XWorld(ByVal X As Single) As Single
+        XWorld = X * (xMax - xMin) / SchematicDiagram.Width + xMin
+    End Function
+    Public Function YWorld(ByVal Y As Single) As Single
+        YWorld = yMin - (Y - SchematicDiagram.Height) * _
+            (yMax - yMin) / SchematicDiagram.Height
+    End Function
+
+    ''' <summary>
+    ''' This shares the schematic's world extents but scales to CanvasPlPr's own size.
+    ''' </summary>
+    Public Function XCanvasPlPr(ByVal X As Single) As Single
+        XCanvasPlPr = (X - xMin) * CanvasPlPr.Width / _
+            (xMax - xMin)
+    End Function
+    Public Function YCanvasPlPr(ByVal Y As Single) As Single
+        YCanvasPlPr = CanvasPlPr.Height - (Y - yMin) * _
+            CanvasPlPr.Height / (yMax - yMin)
+    End Function
+    Public Function XWorldPlPr(ByVal X As Single) As Single
+        XWorldPlPr = X * (xMax - xMin) / CanvasPlPr.Width + xMin
+    End Function
+    Public Function YWorldPlPr(ByVal Y As Single) As Single
+        YWorldPlPr = yMin - (Y - CanvasPlPr.Height) * _
+            (yMax - yMin) / CanvasPlPr.Height
+    End Function
+    Public Function XCanvasSch(ByVal X As Single) As Single
+        XCanvasSch = (X - xMin) * CanvasSch.Width / _
+            (xMax - xMin)
+    End Function
+    Public Function YCanvasSch(ByVal Y As Single) As Single
+        YCanvasSch = CanvasSch.Height - (Y - yMin) * _
+            CanvasSch.Height / (yMax - yMin)
+    End Function
+    Public Function XWorldSch(ByVal X As Single) As Single
+        XWorldSch = X * (xMax - xMin) / CanvasSch.Width + xMin
+    End Function
+    Public Function YWorldSch(ByVal Y As Single) As Single
+        YWorldSch = yMin - (Y - CanvasSch.Height) * _
+            (yMax - yMin) / CanvasSch.Height
+    End Function
+
 End Class

@@ -9,6 +9,46 @@ Imports System
 Partial Public Class WindowIDF
     Inherits System.Windows.Window
 
+    Private Property StateRegionBox As ComboBox
+
+    Public Sub SetupHydro35Table()
+        'Column widths
+        With Hydro35Table.RowHeaders
+            .Columns(0).Width = New GridLength(100)
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Right
+        End With
+        ' Grid columns are zero-based, so X - 1 maps the three durations to columns 0 to 2.
+        For X = 1 To 3
+            Hydro35Table.Columns(X - 1).Width = New GridLength(80)
+            Hydro35Table.Columns(X - 1).HorizontalAlignment = HorizontalAlignment.Center
+        Next
+        With Hydro35Table
+            'Column Headers
+            .ColumnHeaders.Rows(0).Height = "35"
+            .ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders(0, 0) = "5-min"
+            .ColumnHeaders(0, 1) = "15-min"
+            .ColumnHeaders(0, 2) = "60-min"
+            'Row Headers
+            .RowHeaders(0, 0) = "2-year (" & UnitIn & ")"
+            .RowHeaders(1, 0) = "100-year (" & UnitIn & ")"
+        End With
+        Hydro35Table.Rows(0).Height = "28"
+        Hydro35Table.Rows(1).Height = "28"
+        'Input data
+        Hydro35Table(0, 0) = Format(Min5(2), GetFormat(Min5(2)))
+        Hydro35Table(0, 1) = Format(Min15(2), GetFormat(Min15(2)))
+        Hydro35Table(0, 2) = Format(Min60(2), GetFormat(Min60(2)))
+        Hydro35Table(1, 0) = Format(Min5(8), GetFormat(Min5(8)))
+        Hydro35Table(1, 1) = Format(Min15(8), GetFormat(Min15(8)))
+        Hydro35Table(1, 2) = Format(Min60(8), GetFormat(Min60(8)))
+        Hydro35Label3.Content = "Note: Enter rainfall amounts in whole " & UnitIn & "."
+    End Sub
+
+    Private Sub Btn3Back_Click(sender As Object, e As RoutedEventArgs) Handles Btn3Back.Click
+        MainTab.SelectedIndex = 1
+    End Sub
 
     Public Sub SetupNOAATable()
         'Column widths
@@ -108,60 +148,126 @@ Partial Public Class WindowIDF
         End If
     End Sub
 
-
-
-    ' Moved from WindowGageMngr.xaml.vb, which stays out of the build with its poorer copies.
-    Private Sub btnNew_Click(sender As Object, e As RoutedEventArgs) Handles btnNew.Click
-        MainTab.SelectedIndex = 1
-        FinishMe = False
-        ' IDFDevMethod 1 to 5 restores the saved choice. Any other value leaves the options as
-        ' they were.
-        Select Case IDFDevMethod
-            Case 1
-                OptionMapData.IsChecked = True
-                OptionHydro35.IsChecked = True
-            Case 2
-                OptionMapData.IsChecked = True
-                OptionNOAA.IsChecked = True
-            Case 3
-                OptionExistingPts.IsChecked = True
-            Case 4
-                OptionCoeff.IsChecked = True
-                OptionCoeffBDE.IsChecked = True
-            Case 5
-                OptionCoeff.IsChecked = True
-                OptionCoeffPoly.IsChecked = True
-        End Select
-        ' Sub-options are only usable while their parent option is checked.
-        OptionHydro35.IsEnabled = OptionMapData.IsChecked
-        OptionNOAA.IsEnabled = OptionMapData.IsChecked
-        OptionCoeffBDE.IsEnabled = OptionCoeff.IsChecked
-        OptionCoeffPoly.IsEnabled = OptionCoeff.IsChecked
+    Public Sub SetupIDFTable()
+        Dim I As Integer, N As Integer, F As Single
+        With IDFTable
+            'Column widths
+            .RowHeaders.Columns(0).Width = New GridLength(123)
+            .RowHeaders.Columns(0).HorizontalAlignment = HorizontalAlignment.Right
+            'Widths of curve columns.
+            For X = 1 To Idf
+                .Columns(X - 1).Width = New GridLength(70)
+                .Columns(X - 1).HorizontalAlignment = HorizontalAlignment.Center
+            Next
+            'Column Headers
+            .ColumnHeaders.Rows(0).Height = "30"
+            .ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders(0, 0) = "1-yr"
+            .ColumnHeaders(0, 1) = "2-yr"
+            .ColumnHeaders(0, 2) = "3-yr"
+            .ColumnHeaders(0, 3) = "5-yr"
+            .ColumnHeaders(0, 4) = "10-yr"
+            .ColumnHeaders(0, 5) = "25-yr"
+            .ColumnHeaders(0, 6) = "50-yr"
+            .ColumnHeaders(0, 7) = "100-yr"
+            'Row Headers
+            .RowHeaders(0, 0) = "Correction Factor, Cf"
+            'Set row headers for duration values.
+            For X = 1 To 24
+                .RowHeaders(X, 0) = (X * 5).ToString & "-min"
+            Next
+            ' Rows 0 to 24 cover the Cf row plus the 24 duration rows.
+            For X = 0 To 24
+                .Rows(X).Height = "26"
+            Next
+            'Input data
+            For X = 1 To Idf
+                ' Cf always shows two decimals, while intensities use GetFormat for their
+                ' magnitude.
+                IDFTable(0, X - 1) = Format(Cf(X), "0.00")
+                N = 0
+                ' N counts rows 1 to 24 as Y steps 5 to 120 minutes, so row N holds Y = 5 * N
+                ' minutes. For example, Y = 60 lands in row 12. This matches the row headers set
+                ' above, and row 0 stays reserved for Cf.
+                For Y = 5 To 120 Step 5
+                    N = N + 1
+                    F = Intensity(X, Y)
+                    IDFTable(N, X - 1) = Format(F, GetFormat(F))
+                Next
+            Next
+            ' Any other IdfType leaves TableLabel unchanged.
+            Select Case IdfType
+                Case "FHA"
+                    TableLabel.Content = "I = B/(Tc + D) ^ E"
+                Case "Poly"
+                    TableLabel.Content = "I = A + BX + CX^2 + DX^3"
+            End Select
+            SmallTableLabel.Content = "Note: Rainfall intensities in " & UnitIn & "/hr."
+        End With
     End Sub
 
-    ''' <summary>
-    ''' All three parent-option handlers re-sync both sets of sub-options, because choosing one
-    ''' parent unchecks the others.
-    ''' </summary>
-    Private Sub OptionMapData_Click(sender As Object, e As RoutedEventArgs) Handles OptionMapData.Click
-        OptionHydro35.IsEnabled = OptionMapData.IsChecked
-        OptionNOAA.IsEnabled = OptionMapData.IsChecked
-        OptionCoeffBDE.IsEnabled = OptionCoeff.IsChecked
-        OptionCoeffPoly.IsEnabled = OptionCoeff.IsChecked
+    Public Sub SetupExistingTable()
+        With ExistingIDFTable
+            ' Column widths
+            .RowHeaders.Columns(0).Width = New GridLength(96)
+            .RowHeaders.Columns(0).HorizontalAlignment = HorizontalAlignment.Right
+            ' Widths of curve columns.
+            For X = 1 To Idf
+                .Columns(X - 1).Width = New GridLength(70)
+                .Columns(X - 1).HorizontalAlignment = HorizontalAlignment.Center
+            Next
+            'Column Headers
+            .ColumnHeaders.Rows(0).Height = "30"
+            .ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders(0, 0) = "1-yr"
+            .ColumnHeaders(0, 1) = "2-yr"
+            .ColumnHeaders(0, 2) = "3-yr"
+            .ColumnHeaders(0, 3) = "5-yr"
+            .ColumnHeaders(0, 4) = "10-yr"
+            .ColumnHeaders(0, 5) = "25-yr"
+            .ColumnHeaders(0, 6) = "50-yr"
+            .ColumnHeaders(0, 7) = "100-yr"
+            ' Row Headers
+            .RowHeaders(0, 0) = "5-min"
+            .RowHeaders(1, 0) = "15-min"
+            .RowHeaders(2, 0) = "30-min"
+            .RowHeaders(3, 0) = "60-min"
+            ' Set row heights.
+            For X = 0 To 3
+                .Rows(X).Height = "26"
+            Next
+            ' Input computed 5, 15, 30, and 60-min intensity values.
+            For X = 1 To Idf
+                .Item(0, X - 1) = Format(Intensity(X, 5), GetFormat(Intensity(X, 5)))
+                .Item(1, X - 1) = Format(Intensity(X, 15), GetFormat(Intensity(X, 15)))
+                .Item(2, X - 1) = Format(Intensity(X, 30), GetFormat(Intensity(X, 30)))
+                .Item(3, X - 1) = Format(Intensity(X, 60), GetFormat(Intensity(X, 60)))
+            Next
+            ' The grid is editable, with Clear and the marquee enabled, only when existing curve
+            ' points are the source. Map-data sources show computed values read-only.
+            If OptionExistingPts.IsChecked = True Then
+                ExistingLabel.Content = "Enter Intensities from Existing IDF Curves or NOAA Atlas 14"
+                ExistingIDFLabel.Content = "Note: Enter rainfall intensities in " & UnitIn & "/hr."
+                .IsReadOnly = False
+                Btn4Clear.IsEnabled = True
+                .ShowMarquee = True
+            Else
+                .IsReadOnly = True
+                Btn4Clear.IsEnabled = False
+                .ShowMarquee = False
+                ExistingIDFLabel.Content = "Note: Rainfall intensities in " & UnitIn & "/hr."
+                If OptionHydro35.IsChecked = True Then
+                    ExistingLabel.Content = "Computed Intermediate Intensity Values"
+                ElseIf OptionNOAA.IsChecked = True Then
+                    ExistingLabel.Content = "Computed Intermediate Intensity Values"
+                End If
+            End If
+            ' Apply always starts disabled after this setup, whatever the source option.
+            Btn4Apply.IsEnabled = False
+        End With
     End Sub
 
-    Private Sub OptionCoeff_Click(sender As Object, e As RoutedEventArgs) Handles OptionCoeff.Click
-        OptionHydro35.IsEnabled = OptionMapData.IsChecked
-        OptionNOAA.IsEnabled = OptionMapData.IsChecked
-        OptionCoeffBDE.IsEnabled = OptionCoeff.IsChecked
-        OptionCoeffPoly.IsEnabled = OptionCoeff.IsChecked
-    End Sub
-
-    Private Sub OptionExistingPts_Click(sender As Object, e As RoutedEventArgs) Handles OptionExistingPts.Click
-        OptionHydro35.IsEnabled = OptionMapData.IsChecked
-        OptionNOAA.IsEnabled = OptionMapData.IsChecked
-        OptionCoeffBDE.IsEnabled = OptionCoeff.IsChecked
-        OptionCoeffPoly.IsEnabled = OptionCoeff.IsChecked
-    End Sub
 
 End Class

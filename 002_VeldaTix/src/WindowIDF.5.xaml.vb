@@ -153,6 +153,59 @@ Partial Public Class WindowIDF
         SaveIDFDialog()
     End Sub
 
+    Public Sub SaveIDFCurves()
+        Dim FNum As Integer
+
+        Try
+            FNum = FreeFile()
+            ' Write to .idf file
+            FileOpen(FNum, IDFFilePath, OpenMode.Output)
+            ' The line order here is the file layout: header, units, method, type, title, equation
+            ' text, Idf coefficient rows, a label, then Idf intensity rows.
+            PrintLine(FNum, "VeldaTix IDF File")
+            PrintLine(FNum, GoMetric)
+            PrintLine(FNum, IDFDevMethod)
+            PrintLine(FNum, IdfType)
+            PrintLine(FNum, ChartTitle.Text)
+            ' Any IdfType other than FHA or Poly writes no equation lines, so the coefficient rows
+            ' follow the title directly.
+            Select Case IdfType
+                Case "FHA"
+                    PrintLine(FNum, "I = B/(Tc + D)^E)")
+                    PrintLine(FNum, "Equation Coefficients = B, D, E, n/a")
+                Case "Poly"
+                    PrintLine(FNum, "I = A + BX + CX^2 + DX^3")
+                    PrintLine(FNum, "Equation Coefficients = A, B, C, D")
+
+            End Select
+
+            For X = 1 To Idf
+                ' WriteLine writes comma-separated fields with strings quoted, unlike the
+                ' PrintLine text lines above.
+                WriteLine(FNum, Cf(X), CoeffB(X), CoeffD(X), CoeffE(X), CoeffF(X))
+            Next
+
+            PrintLine(FNum, "Intermediate Intensity Values = 5-min, 15-min, 30-min, 60-min")
+
+            For X = 1 To Idf
+                WriteLine(FNum, Min5(X), Min15(X), Min30(X), Min60(X))
+            Next
+
+            FileClose(FNum)
+            ' The title, saved flag and path setting change only after the file closes without
+            ' error. A failed write leaves the file marked unsaved.
+            Me.Title = "Rainfall Wizard - " + IdfFilename
+            IDFChartTitle = ChartTitle.Text
+            INeedSaved.IDFFile = False
+            My.Settings.IDFFilePathSetting = IDFFilePath
+
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        Finally
+            FileClose(FNum)
+        End Try
+
+    End Sub
 
 #End Region
 
@@ -166,10 +219,96 @@ Partial Public Class WindowIDF
         SavePrecipDialog()
     End Sub
 
+    Public Sub SavePrecipFile()
+        Dim FNum As Integer
+
+        Try
+            FNum = FreeFile()
+
+            ' Write to .pcp file
+            FileOpen(FNum, PrecipFilePath, OpenMode.Output)
+            PrintLine(FNum, "VeldaTix Precipitation File")
+            PrintLine(FNum, GoMetric)
+
+            For Y = 1 To NoStorms
+                PrintLine(FNum, DistName(Y))
+                PrintLine(FNum, StmDur(Y))
+                PrintLine(FNum, ActiveStorm(Y))
+                For X = 1 To Idf
+                    ' ActiveP does not depend on Y, so the same row of values is written again for
+                    ' every storm.
+                    PrintLine(FNum, ActiveP(X))
+                    WriteLine(FNum, Precip(Y, X))
+                Next
+            Next
+
+            'Finish Up
+            FileClose(FNum)
+
+            Me.Title = "Precipitation Manager - " + PrecipFilename
+            INeedSaved.PrecipFile = False
+            My.Settings.PrecipFilePathSetting = PrecipFilePath
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        Finally
+            FileClose(FNum)
+        End Try
+
+
+    End Sub
+
+    Private Sub btnOpen_Click(sender As Object, e As RoutedEventArgs) Handles btnOpen.Click
+
+        Dim OpenStudyFile = New OpenFileDialog()
+        OpenStudyFile.DefaultExt = ".idf"
+        OpenStudyFile.Filter = "Rainfall file (.idf)|*.idf"
+        Dim OpenSuccess = OpenStudyFile.ShowDialog()
+
+        If OpenSuccess = True Then
+            ' The file is read before the name, path and chart title are updated. The tables and
+            ' chart are then rebuilt from what it loaded.
+            OpenIDFFile(OpenStudyFile.FileName)
+
+            IdfFilename = System.IO.Path.GetFileName(OpenStudyFile.FileName)
+            IDFFilePath = OpenStudyFile.FileName
+            RebuildStorms()
+            PlotIDF()
+            SetupIDFTable()
+
+            Me.Title = "Rainfall Wizard - " + IdfFilename
+            ChartTitle.Text = IDFChartTitle
+            My.Settings.IDFFilePathSetting = IDFFilePath
+        End If
+
+    End Sub
+
+    Private Sub btnOpenPrecip_Click(sender As Object, e As RoutedEventArgs) Handles btnOpenPrecip.Click
+
+        Dim OpenPrecipDialog = New OpenFileDialog()
+        OpenPrecipDialog.DefaultExt = ".pcp"
+        OpenPrecipDialog.Filter = "Precipitation file (.pcp)|*.pcp"
+        Dim OpenSuccess = OpenPrecipDialog.ShowDialog()
+
+        If OpenSuccess = True Then
+            OpenPrecipFile(OpenPrecipDialog.FileName)
+
+            PrecipFilename = System.IO.Path.GetFileName(OpenPrecipDialog.FileName)
+            PrecipFilePath = OpenPrecipDialog.FileName
+            My.Settings.PrecipFilePathSetting = PrecipFilePath
+
+            RebuildStorms()
+            SetUpPrecipTable()
+
+            Me.Title = "Precipitation Manager - " + PrecipFilename
+            SetupYearRadButs()
+
+        End If
+
+    End Sub
 
     Private Sub btnPrecipPrint_Click(sender As Object, e As RoutedEventArgs) Handles btnPrecipPrint.Click
 
-        Dim testreport As New PondReportWindow
+        Dim testreport As New CustomStormDialog
 
         ' The flag is set only while the modal dialog is open and is cleared once it closes.
         Report.Precipitation = True
@@ -182,8 +321,148 @@ Partial Public Class WindowIDF
 
 #Region "Precip Table Final"
 
+    Private Sub BtnPrecipApply_Click(sender As Object, e As RoutedEventArgs) Handles BtnPrecipApply.Click
+
+        ' Grid row 0 holds ActiveP and column 0 holds each storm's active flag. Grid rows map to
+        ' storm numbers in groups, skipping rows 1, 8, 15, 20, 23 and 26. The offset grows by one
+        ' per group, so grid row 16 becomes storm 13 and grid row 27 becomes storm 21.
+        For X = 1 To Idf
+            ActiveP(X) = PrecipTable(0, X)
+
+            'Small
+            For Y = 2 To 7
+                Precip(Y - 1, X) = Val(PrecipTable(Y, X))
+                ActiveStorm(Y - 1) = PrecipTable(Y, 0)
+            Next Y
+            'Medium
+            For Y = 9 To 14
+                ActiveStorm(Y - 2) = PrecipTable(Y, 0)
+            Next Y
+            'Large
+            For Y = 16 To 19
+                Precip(Y - 3, X) = Val(PrecipTable(Y, X))
+                ActiveStorm(Y - 3) = PrecipTable(Y, 0)
+            Next Y
+            'X Large
+            For Y = 21 To 22
+                Precip(Y - 4, X) = Val(PrecipTable(Y, X))
+                ActiveStorm(Y - 4) = PrecipTable(Y, 0)
+            Next Y
+            'Small
+            For Y = 24 To 25
+                Precip(Y - 5, X) = Val(PrecipTable(Y, X))
+                ActiveStorm(Y - 5) = PrecipTable(Y, 0)
+            Next Y
+
+            For Y = 21 To NoStorms
+                Precip(Y, X) = Val(PrecipTable(Y + 6, X))
+                ActiveStorm(Y) = PrecipTable(Y + 6, 0)
+            Next Y
+        Next X
+
+        ' The storm arrays have already been overwritten from the grid at this point, even if the
+        ' warning below is shown.
+        Dim Found As Boolean = False
+        Dim FoundCount As Integer = 0
+
+        For Y = 1 To NoStorms
+            Found = ActiveStorm(Y)
+            If Found Then Exit For
+
+        Next Y
+
+        ' With no active storm, nothing is rebuilt and the file is not marked as needing a save.
+        If Found = False Then
+            MessageBox.Show("Please activate a Design Storm", "No storms selected")
+
+
+        Else
+
+
+            ' Only the first active storm is kept and later ones are switched off. FoundCount
+            ' still counts all of them. For example, with storms 3 and 8 checked, storm 3 stays
+            ' active and the message reads "2 Storms were activated".
+            For Y = 1 To NoStorms
+                If ActiveStorm(Y) = True Then
+                    FoundCount = FoundCount + 1
+                    If FoundCount > 1 Then ActiveStorm(Y) = False
+                End If
+            Next Y
+
+            If FoundCount > 1 Then
+                MessageBox.Show("You may activate only one Design Storm at a time", Format(FoundCount, "#0") + " Storms were activated")
+                FoundCount = 0
+            End If
+
+            RebuildStorms()
+            SetUpPrecipTable()
+            SetupYearRadButs()
+            INeedSaved.PrecipFile = True
+        End If
+    End Sub
+
+    Private Sub BtnPrecipClear_Click(sender As Object, e As RoutedEventArgs) Handles BtnPrecipClear.Click
+
+        Msg = "Clear this table?"
+        Beep()
+        Dim MsgStyle = MsgBoxStyle.YesNo + MsgBoxStyle.Question
+        Dim Result = MsgBox(Msg, MsgStyle, "Clear Precipitation Table")
+
+        If Result = MsgBoxResult.Yes Then
+            ' Uses the same row map as Apply. Only the grid is cleared; the storm arrays keep
+            ' their values until Apply is pressed.
+            For X = 1 To Idf
+                PrecipTable(0, X) = False
+                'small
+                For Y = 2 To 7
+                    PrecipTable(Y, X) = ""
+                    PrecipTable(Y, 0) = False
+                Next Y
+                'medium
+                For Y = 9 To 14
+                    PrecipTable(Y, X) = ""
+                    PrecipTable(Y, 0) = False
+                Next Y
+
+                'large
+                For Y = 16 To 19
+                    PrecipTable(Y, X) = ""
+                    PrecipTable(Y, 0) = False
+                Next Y
+
+                'XLarge
+                For Y = 21 To 22
+                    PrecipTable(Y, X) = ""
+                    PrecipTable(Y, 0) = False
+                Next Y
+
+                'Small
+                For Y = 24 To 25
+                    PrecipTable(Y, X) = ""
+                    PrecipTable(Y, 0) = False
+                Next
+
+                For Y = 21 To NoStorms
+                    PrecipTable(Y + 6, X) = ""
+                    PrecipTable(Y + 6, 0) = False
+                Next
+            Next
+        End If
+    End Sub
 
 #End Region
 
+    Private Sub PrecipTable_BeginningEdit(sender As Object, e As CellEditEventArgs) Handles PrecipTable.BeginningEdit
+        Dim ctrl As Control = TryCast(PrecipTable(e.Row, e.Column), Control)
+
+        If Not IsNothing(ctrl) Then
+            e.Cancel = True
+        End If
+        ' Cells holding a control or a Boolean never enter edit mode; only text and number cells
+        ' can be edited.
+        If TypeOf PrecipTable(e.Row, e.Column) Is Boolean Then
+            e.Cancel = True
+        End If
+    End Sub
 
 End Class
