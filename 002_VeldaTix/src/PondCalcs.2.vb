@@ -2106,14 +2106,14 @@ Module PondCalcs
         End If
     End Function
 
-    ''' <summary>Pond whose stage-storage table GetElevFromStorage reads; the pond report sets it to the pond it plots.</summary>
+    ''' <summary>Pond whose bottom GetElevFromStorage measures from; the pond report sets it to the pond it plots.</summary>
     Public ElevPond As Integer
     ''' <summary>
-    ''' Elevation at a storage volume of pond ElevPond, the inverse of GetVolFromStage. It labels
-    ''' a chart's elevation axis that depends on the storage axis (an AxisConverter).
+    ''' Converter (an AxisConverter) of the stage axis that the pond report's stage-storage chart
+    ''' hangs on its elevation axis: the stage of an elevation above the bottom of pond ElevPond.
     ''' </summary>
-    Public Function GetElevFromStorage(ByVal Storage As Double) As Double
-        Return GetFSPStage(CSng(Storage), ElevPond) + Ele(0, ElevPond)
+    Public Function GetElevFromStorage(ByVal Elevation As Double) As Double
+        Return Elevation - Ele(0, ElevPond)
     End Function
 
 End Module
