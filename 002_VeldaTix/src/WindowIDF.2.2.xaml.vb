@@ -19,7 +19,6 @@ Partial Public Class WindowIDF
     Private PowerEq As Boolean = False
     Private FHAEq As Boolean = False
 
-    Friend WithEvents Custom As TreeViewItem
 #End Region
 
 #Region "Custom Commands"
@@ -306,6 +305,21 @@ Partial Public Class WindowIDF
 
     End Sub
 
+#End Region
+
+
+    ' Moved from WindowIDF.xaml.vb, which stays out of the build with its poorer copies.
+#Region "Initialization"
+    Private FinishMe As Boolean = False
+
+
+#End Region
+
+    Private StormChartStyle As Integer = 0
+
+
+#Region "Controls"
+    Private WithEvents StateRegionBox As New ComboBox
 #End Region
 
 End Class

@@ -10,169 +10,6 @@ Partial Public Class WindowIDF
     Inherits System.Windows.Window
 
 
-    Public Sub SetupCoeffTable()
-
-        With CoeffTable.RowHeaders
-            .Columns(0).Width = New GridLength(80)
-            .Columns(0).HorizontalAlignment = HorizontalAlignment.Right
-        End With
-
-        ' Grid column X-1 shows array slot X. The eight headers below match slots 1 to 8.
-        For X = 1 To Idf
-            CoeffTable.Columns(X - 1).Width = New GridLength(72)
-            CoeffTable.Columns(X - 1).HorizontalAlignment = HorizontalAlignment.Center
-        Next X
-
-        With CoeffTable
-            .ColumnHeaders.Rows(0).Height = "30"
-            .ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
-            .Columns(0).HorizontalAlignment = HorizontalAlignment.Center
-
-            .ColumnHeaders(0, 0) = "1-yr"
-            .ColumnHeaders(0, 1) = "2-yr"
-            .ColumnHeaders(0, 2) = "3-yr"
-            .ColumnHeaders(0, 3) = "5-yr"
-            .ColumnHeaders(0, 4) = "10-yr"
-            .ColumnHeaders(0, 5) = "25-yr"
-            .ColumnHeaders(0, 6) = "50-yr"
-            .ColumnHeaders(0, 7) = "100-yr"
-
-            ' In polynomial entry mode, A, B, C and D are held in CoeffB, CoeffD, CoeffE and
-            ' CoeffF. Row 4 is used only in that mode.
-            If OptionCoeff.IsChecked = True And OptionCoeffPoly.IsChecked = True Then
-                .RowHeaders(0, 0) = "Cf"
-                .RowHeaders(1, 0) = "A"
-                .RowHeaders(2, 0) = "B"
-                .RowHeaders(3, 0) = "C"
-                .RowHeaders(4, 0) = "D"
-            Else
-                .RowHeaders(0, 0) = "Cf"
-                .RowHeaders(1, 0) = "B"
-                .RowHeaders(2, 0) = "D"
-                .RowHeaders(3, 0) = "E"
-                .RowHeaders(4, 0) = ""
-            End If
-        End With
-
-        For X = 0 To 4
-            CoeffTable.Rows(X).Height = "26"
-        Next
-
-        For X = 1 To Idf
-            CoeffTable(0, X - 1) = Format(Cf(X), "0.00")
-            CoeffTable(1, X - 1) = Format(CoeffB(X), "0.0000")
-            CoeffTable(2, X - 1) = Format(CoeffD(X), "0.0000")
-            CoeffTable(3, X - 1) = Format(CoeffE(X), "0.0000")
-            If OptionCoeff.IsChecked = True And OptionCoeffPoly.IsChecked = True Then
-                CoeffTable(4, X - 1) = Format(CoeffF(X), "0.0000")
-            Else
-                CoeffTable(4, X - 1) = ("-")
-            End If
-        Next
-
-        If OptionCoeff.IsChecked = True Then
-            If OptionCoeffBDE.IsChecked = True Then
-                CoeffLabel.Content = "Enter Known Equation Coefficients, I = B/(Tc + D)^E"
-            Else
-                CoeffLabel.Content = "Enter Known Equation Coefficients, I = (A + BX + CX^2 + DX^3)"
-            End If
-        Else
-                ' The computed path always fits the B/(Tc + D)^E form.
-                CoeffLabel.Content = "Computed IDF Equation Coefficients, I = B/(Tc + D)^E"
-        End If
-
-        BtnCoeffApply.IsEnabled = False
-            BtnCoeffFinish.IsEnabled = True
-            BtnCoeffNext.IsEnabled = False
-
-    End Sub
-
-    ''' <summary>
-    ''' Row 0 of the grid holds the 2-yr depths and row 1 the 100-yr depths, in columns for 5, 15
-    ''' and 60 min. They fill slots 2 and 8, which match the 2-yr and 100-yr column headers.
-    ''' </summary>
-    Public Sub ComputeIDFHydro35()
-
-        Min5(2) = Val(Hydro35Table(0, 0))
-        Min15(2) = Val(Hydro35Table(0, 1))
-        Min60(2) = Val(Hydro35Table(0, 2))
-
-        Min5(8) = Val(Hydro35Table(1, 0))
-        Min15(8) = Val(Hydro35Table(1, 1))
-        Min60(8) = Val(Hydro35Table(1, 2))
-
-        For X = 2 To 8 Step 6
-            ' This loop visits only slots 2 and 8, the two values the user entered.
-            If Min5(X) <= 0 Or Min15(X) <= 0 Or Min60(X) <= 0 Then
-                Msg = "Precipitation value(s) out of realistic range."
-                MsgBox(Msg, vbExclamation, "Data Error")
-                Exit Sub
-            End If
-        Next X
-
-        For X = 2 To 8 Step 6
-            ' Depths grow with duration while intensities shrink. A strictly falling 5 > 15 > 60
-            ' sequence therefore means the user typed intensities.
-            If Min5(X) > Min15(X) And Min15(X) > Min60(X) Then
-                Msg = "Data values appear to be intensity rather than whole " & UnitIn & "."
-                MsgBox(Msg, vbExclamation, "Data Error")
-                Exit Sub
-            End If
-        Next X
-
-        ' The 1-yr and 3-yr slots are left at zero and are skipped by the Case 2, 4 To 8 filters
-        ' below.
-        Min5(1) = 0
-        Min15(1) = 0
-        Min60(1) = 0
-        Min5(3) = 0
-        Min15(3) = 0
-        Min60(3) = 0
-
-        Array.Clear(Min30, 0, Idf)
-        Array.Clear(Min5, 4, 4)
-        Array.Clear(Min15, 4, 4)
-        Array.Clear(Min60, 4, 4)
-
-        ' Each intermediate return period is a weighted mix of the 100-yr and 2-yr depths. For
-        ' example, with P2 = 1.0 and P100 = 3.0, the 10-yr depth is 0.449*3.0 + 0.496*1.0 = 1.843.
-        Min5(4) = 0.278 * Min5(8) + 0.674 * Min5(2)
-        Min5(5) = 0.449 * Min5(8) + 0.496 * Min5(2)
-        Min5(6) = 0.669 * Min5(8) + 0.293 * Min5(2)
-        Min5(7) = 0.835 * Min5(8) + 0.146 * Min5(2)
-        Min15(4) = 0.278 * Min15(8) + 0.674 * Min15(2)
-        Min15(5) = 0.449 * Min15(8) + 0.496 * Min15(2)
-        Min15(6) = 0.669 * Min15(8) + 0.293 * Min15(2)
-        Min15(7) = 0.835 * Min15(8) + 0.146 * Min15(2)
-        Min60(4) = 0.278 * Min60(8) + 0.674 * Min60(2)
-        Min60(5) = 0.449 * Min60(8) + 0.496 * Min60(2)
-        Min60(6) = 0.669 * Min60(8) + 0.293 * Min60(2)
-        Min60(7) = 0.835 * Min60(8) + 0.146 * Min60(2)
-
-        For X = 1 To Idf
-            Select Case X
-                Case 2, 4 To 8
-                    ' The 30-min depth blends the 60-min and 15-min depths. It must use the depths
-                    ' before the step below scales Min15 to an intensity.
-                    Min30(X) = 0.49 * Min60(X) + 0.51 * Min15(X)
-            End Select
-        Next X
-
-        ' This turns depths into hourly intensities: 5 min times 12, 15 min times 4, 30 min times
-        ' 2. The 60-min depth already equals its intensity.
-        For X = 1 To Idf
-            Select Case X
-                Case 2, 4 To 8
-                    Min5(X) = Min5(X) * 12
-                    Min15(X) = Min15(X) * 4
-                    Min30(X) = Min30(X) * 2
-            End Select
-        Next X
-
-        ComputeBDECoeffs()  'Compute IDF coefficients from 5-10-15-30-60 data
-
-    End Sub
-
     Public Sub ComputeWesternIDFCurves()
 
         Dim TempA As Single
@@ -371,6 +208,162 @@ Partial Public Class WindowIDF
 
         End Select
 
+    End Sub
+
+
+    ' Moved from WindowIDF.2.xaml.vb, which stays out of the build with its poorer copies.
+    Public Sub SetupNOAATable()
+        'Column widths
+        With NOAATable.RowHeaders
+            .Columns(0).Width = New GridLength(102)
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Right
+        End With
+        For X = 1 To 2
+            NOAATable.Columns(X - 1).Width = New GridLength(79)
+        Next
+        With NOAATable
+            'Column Headers
+            .ColumnHeaders.Rows(0).Height = "35"
+            .ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders(0, 0) = "6-hour"
+            .ColumnHeaders(0, 1) = "24-hour"
+            'Row Headers
+            .RowHeaders(0, 0) = "2-year (" & UnitIn & ")"
+            .RowHeaders(1, 0) = "100-year (" & UnitIn & ")"
+            ' The row headers are set out of order, but the indexes match the rows filled below.
+            ' Row 2 holds the state-region box and row 3 holds elevation.
+            .RowHeaders(3, 0) = "Ave. elevation (" & UnitFeet & ")"
+            .RowHeaders(2, 0) = "State-Region"
+        End With
+        'Row heights and alignment
+        NOAATable.Rows(0).Height = "28"
+        NOAATable.Rows(1).Height = "28"
+        NOAATable.Rows(2).Height = "28"
+        NOAATable.Rows(3).Height = "28"
+        NOAATable.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
+        NOAATable.Rows(1).HorizontalAlignment = HorizontalAlignment.Center
+        NOAATable.Rows(2).HorizontalAlignment = HorizontalAlignment.Center
+        NOAATable.Rows(3).HorizontalAlignment = HorizontalAlignment.Left
+        'State-Region selection
+        StateRegionBox.SelectedIndex = 0
+        StateRegionBox.Margin = New Thickness(0, 3, 0, 3)
+        StateRegionBox.Items.Add("Please choose...")
+        StateRegionBox.Items.Add("Colorado-1")
+        StateRegionBox.Items.Add("Colorado-2")
+        StateRegionBox.Items.Add("Colorado-3")
+        StateRegionBox.Items.Add("Colorado-4")
+        StateRegionBox.Items.Add("Wyoming-1")
+        StateRegionBox.Items.Add("Wyoming-2")
+        StateRegionBox.Items.Add("Wyoming-3")
+        StateRegionBox.Items.Add("Montana-1")
+        StateRegionBox.Items.Add("Montana-2")
+        StateRegionBox.Items.Add("Montana-3")
+        StateRegionBox.Items.Add("Montana-4")
+        StateRegionBox.Items.Add("Idaho-1")
+        StateRegionBox.Items.Add("Idaho-2")
+        StateRegionBox.Items.Add("Idaho-3")
+        StateRegionBox.Items.Add("Oregon-1")
+        StateRegionBox.Items.Add("Oregon-2")
+        StateRegionBox.Items.Add("Oregon-3")
+        StateRegionBox.Items.Add("Oregon-4")
+        StateRegionBox.Items.Add("Oregon-5")
+        StateRegionBox.Items.Add("Washington-1")
+        StateRegionBox.Items.Add("Washington-2")
+        StateRegionBox.Items.Add("Washington-3")
+        StateRegionBox.Items.Add("Washington-4")
+        ToolTipService.SetToolTip(StateRegionBox, "Select State and Region. See NOAA Atlas 2.")
+        ' The same ComboBox goes into both cells of row 2. With AllowMerging on, the grid merges
+        ' adjacent cells of equal content, so the box spans both columns.
+        NOAATable(2, 0) = StateRegionBox
+        NOAATable(2, 1) = StateRegionBox
+        NOAATable.Rows(2).AllowMerging = True
+        NOAATable.CellFactory = New MyCellFactory()
+        'Input data
+        NOAATable(0, 0) = Format(Hr1, GetFormat(Hr1))
+        NOAATable(1, 0) = Format(Hr2, GetFormat(Hr2))
+        NOAATable(0, 1) = Format(Hr3, GetFormat(Hr3))
+        NOAATable(1, 1) = Format(Hr4, GetFormat(Hr4))
+        ' Elevation is written to both columns for the same reason. The merged row 3 then shows
+        ' one value across the table.
+        NOAATable(3, 0) = Format(HrElev, GetFormat(HrElev))
+        NOAATable(3, 1) = Format(HrElev, GetFormat(HrElev))
+        NOAATable.Rows(3).AllowMerging = True
+        ' The last character of HrState is read as the list index, so "Colorado-3" selects item 3.
+        ' A non-digit last character gives Val 0, which selects "Please choose...". Only one digit
+        ' is read.
+        StateRegionBox.SelectedIndex = CInt(Val(Right(HrState, 1)))
+        NOAALabel3.Content = "Note: Enter rainfall amounts in whole " & UnitIn & "."
+    End Sub
+
+    Private Sub Btn4Back_Click(sender As Object, e As RoutedEventArgs) Handles Btn4Back.Click
+        ' Back returns to the tab that supplied the data: tab 2 for Hydro-35, tab 3 for NOAA, and
+        ' tab 1 for existing points. If map data is checked with neither sub-option, the tab does
+        ' not change.
+        If OptionMapData.IsChecked = True Then
+            If OptionHydro35.IsChecked = True Then
+                MainTab.SelectedIndex = 2
+            ElseIf OptionNOAA.IsChecked = True Then
+                MainTab.SelectedIndex = 3
+            End If
+        ElseIf OptionExistingPts.IsChecked = True Then
+            MainTab.SelectedIndex = 1
+        End If
+    End Sub
+
+
+
+    ' Moved from WindowGageMngr.xaml.vb, which stays out of the build with its poorer copies.
+    Private Sub btnNew_Click(sender As Object, e As RoutedEventArgs) Handles btnNew.Click
+        MainTab.SelectedIndex = 1
+        FinishMe = False
+        ' IDFDevMethod 1 to 5 restores the saved choice. Any other value leaves the options as
+        ' they were.
+        Select Case IDFDevMethod
+            Case 1
+                OptionMapData.IsChecked = True
+                OptionHydro35.IsChecked = True
+            Case 2
+                OptionMapData.IsChecked = True
+                OptionNOAA.IsChecked = True
+            Case 3
+                OptionExistingPts.IsChecked = True
+            Case 4
+                OptionCoeff.IsChecked = True
+                OptionCoeffBDE.IsChecked = True
+            Case 5
+                OptionCoeff.IsChecked = True
+                OptionCoeffPoly.IsChecked = True
+        End Select
+        ' Sub-options are only usable while their parent option is checked.
+        OptionHydro35.IsEnabled = OptionMapData.IsChecked
+        OptionNOAA.IsEnabled = OptionMapData.IsChecked
+        OptionCoeffBDE.IsEnabled = OptionCoeff.IsChecked
+        OptionCoeffPoly.IsEnabled = OptionCoeff.IsChecked
+    End Sub
+
+    ''' <summary>
+    ''' All three parent-option handlers re-sync both sets of sub-options, because choosing one
+    ''' parent unchecks the others.
+    ''' </summary>
+    Private Sub OptionMapData_Click(sender As Object, e As RoutedEventArgs) Handles OptionMapData.Click
+        OptionHydro35.IsEnabled = OptionMapData.IsChecked
+        OptionNOAA.IsEnabled = OptionMapData.IsChecked
+        OptionCoeffBDE.IsEnabled = OptionCoeff.IsChecked
+        OptionCoeffPoly.IsEnabled = OptionCoeff.IsChecked
+    End Sub
+
+    Private Sub OptionCoeff_Click(sender As Object, e As RoutedEventArgs) Handles OptionCoeff.Click
+        OptionHydro35.IsEnabled = OptionMapData.IsChecked
+        OptionNOAA.IsEnabled = OptionMapData.IsChecked
+        OptionCoeffBDE.IsEnabled = OptionCoeff.IsChecked
+        OptionCoeffPoly.IsEnabled = OptionCoeff.IsChecked
+    End Sub
+
+    Private Sub OptionExistingPts_Click(sender As Object, e As RoutedEventArgs) Handles OptionExistingPts.Click
+        OptionHydro35.IsEnabled = OptionMapData.IsChecked
+        OptionNOAA.IsEnabled = OptionMapData.IsChecked
+        OptionCoeffBDE.IsEnabled = OptionCoeff.IsChecked
+        OptionCoeffPoly.IsEnabled = OptionCoeff.IsChecked
     End Sub
 
 End Class
