@@ -130,46 +130,67 @@ Module Hydraulics
         Next
         brk = brk.Where(Function(v) v >= xs(0) And v <= xs(xs.Length - 1)).Distinct().OrderBy(Function(v) v).ToList()
 
-        For I As Integer = 1 To brk.Count - 1
-            Dim xa As Double = brk(I - 1), xb As Double = brk(I)
-            If xb - xa <= 0 Then Continue For
-            Dim mid As Double = 0.5 * (xa + xb)
-            Dim za As Double = GroundAt(xs, zs, xa), zb As Double = GroundAt(xs, zs, xb)
-            Dim j As Integer = 1
-            If mid < bl Then j = 0 Else If mid > br Then j = 2
-            If ineffL And mid < StaInEffL(0, sec) Then
-                If InEffLB(sec) Then
-                    za = Math.Max(za, eL) : zb = Math.Max(zb, eL)
-                ElseIf wse <= eL Then
-                    Continue For
-                End If
+        ' Each ground segment is cut at the break stations; a piece is classed by its middle. A
+        ' vertical step (two points at one station) adds only its wetted height to the perimeter.
+        Dim Piece = Sub(xa As Double, za As Double, xb As Double, zb As Double)
+                        Dim mid As Double = 0.5 * (xa + xb)
+                        Dim j As Integer = 1
+                        If mid < bl Then j = 0 Else If mid > br Then j = 2
+                        If ineffL And mid < StaInEffL(0, sec) Then
+                            If InEffLB(sec) Then
+                                za = Math.Max(za, eL) : zb = Math.Max(zb, eL)
+                            ElseIf wse <= eL Then
+                                Exit Sub
+                            End If
+                        End If
+                        If ineffR And mid > StaInEffR(0, sec) Then
+                            If InEffRB(sec) Then
+                                za = Math.Max(za, eR) : zb = Math.Max(zb, eR)
+                            ElseIf wse <= eR Then
+                                Exit Sub
+                            End If
+                        End If
+                        If opening Then
+                            If StaAbR(sec) > StaAbL(sec) And (mid < StaAbL(sec) Or mid > StaAbR(sec)) Then Exit Sub
+                            For p As Integer = 1 To MaxPiers
+                                If PierStaWid(p, 0, sec) > 0 And Math.Abs(mid - PierStaWid(p, 0, sec)) < 0.5 * PierStaWid(p, 1, sec) Then Exit Sub
+                            Next
+                        End If
+                        If xb > xa Then
+                            AddWetStrip(h, j, xa, za, xb, zb, w)
+                        Else
+                            h.P(j) += Math.Max(0, Math.Min(w, Math.Max(za, zb)) - Math.Min(za, zb))
+                        End If
+                    End Sub
+        For I As Integer = 1 To xs.Length - 1
+            Dim x1 As Double = xs(I - 1), z1 As Double = zs(I - 1), x2 As Double = xs(I), z2 As Double = zs(I)
+            If x2 <= x1 Then
+                Piece(x1, z1, x1, z2)
+                Continue For
             End If
-            If ineffR And mid > StaInEffR(0, sec) Then
-                If InEffRB(sec) Then
-                    za = Math.Max(za, eR) : zb = Math.Max(zb, eR)
-                ElseIf wse <= eR Then
-                    Continue For
-                End If
-            End If
-            If opening Then
-                If StaAbR(sec) > StaAbL(sec) And (mid < StaAbL(sec) Or mid > StaAbR(sec)) Then Continue For
-                Dim inPier As Boolean = False
-                For p As Integer = 1 To MaxPiers
-                    If PierStaWid(p, 0, sec) > 0 And Math.Abs(mid - PierStaWid(p, 0, sec)) < 0.5 * PierStaWid(p, 1, sec) Then inPier = True
-                Next
-                If inPier Then
-                    ' each pier face adds its wetted height to the perimeter
-                    h.P(j) += 2 * Math.Max(0, w - Math.Min(za, zb))
-                    Continue For
-                End If
-            End If
-            AddWetStrip(h, j, xa, za, xb, zb, w)
+            Dim cuts As New List(Of Double) From {x1}
+            cuts.AddRange(brk.Where(Function(v) v > x1 And v < x2))
+            cuts.Add(x2)
+            For c As Integer = 1 To cuts.Count - 1
+                Piece(cuts(c - 1), z1 + (z2 - z1) * (cuts(c - 1) - x1) / (x2 - x1), cuts(c), z1 + (z2 - z1) * (cuts(c) - x1) / (x2 - x1))
+            Next
         Next
-        ' Vertical walls where the water stands above the end points or against the abutments
-        h.P(0) += Math.Max(0, w - zs(0))
-        h.P(2) += Math.Max(0, w - zs(zs.Length - 1))
-        If opening And StaAbR(sec) > StaAbL(sec) Then
-            h.P(1) += Math.Max(0, w - GroundAt(xs, zs, StaAbL(sec))) + Math.Max(0, w - GroundAt(xs, zs, StaAbR(sec)))
+        ' Walls where the water stands above the end points, against the abutments and the piers
+        Piece(xs(0), Math.Max(w, zs(0)), xs(0), zs(0))
+        Piece(xs(xs.Length - 1), zs(zs.Length - 1), xs(xs.Length - 1), Math.Max(w, zs(zs.Length - 1)))
+        If opening Then
+            Dim walls As New List(Of Double)
+            If StaAbR(sec) > StaAbL(sec) Then walls.Add(StaAbL(sec)) : walls.Add(StaAbR(sec))
+            For p As Integer = 1 To MaxPiers
+                If PierStaWid(p, 0, sec) > 0 Then
+                    walls.Add(PierStaWid(p, 0, sec) - 0.5 * PierStaWid(p, 1, sec))
+                    walls.Add(PierStaWid(p, 0, sec) + 0.5 * PierStaWid(p, 1, sec))
+                End If
+            Next
+            For Each xw As Double In walls
+                Dim jw As Integer = If(xw < bl, 0, If(xw > br, 2, 1))
+                h.P(jw) += Math.Max(0, w - GroundAt(xs, zs, xw))
+            Next
         End If
         If wse > lid Then
             For j As Integer = 0 To 2
@@ -344,7 +365,7 @@ Module Hydraulics
                 End Function
         Dim wc As Double = CriticalWs(sec, Q, opening)
         crit = False
-        If (Not super And F(wc) >= 0) Or (super And F(wc) <= 0) Then
+        If (Not super And F(wc) >= 0) Or (super And F(wc) > 0) Then
             crit = True
             F(wc) : Sf = sfOut
             Return StateAt(sec, wc, Q, opening)
@@ -447,6 +468,10 @@ Module Hydraulics
             End Select
             Sn += stp
         End While
+        ' scour last, once the approach sections upstream of each bridge hold their levels
+        For X As Integer = 1 To TotSec
+            If SectionType(X) = "Bridge" Then ComputeScour(X, QTot(X))
+        Next
         ResultsAreCurrent = True
         INeedSaved = True
     End Sub
@@ -511,10 +536,11 @@ Module Hydraulics
                     Dim m As Double = 0.5 * (lo + hi)
                     If Qp(m) + Qw(m) < Q Then lo = m Else hi = m
                 Next
-                Dim E As Double = Math.Max(0.5 * (lo + hi), up.Eg)
+                Dim E As Double = 0.5 * (lo + hi)
                 qOver = Math.Min(Q, Qw(E))
                 If qOver > 0 Then CrestLen(X) = CSng(WidthAt(X, E))
                 up = StateAt(X, WsFromEnergy(X, E, Q), Q)
+                dn = StateAt(X, tw, Q)
             End If
         End If
         Dim hd As SecHyd = SectionProps(X, dn.Ws, True), hu As SecHyd = SectionProps(X, up.Ws, True)
@@ -525,7 +551,6 @@ Module Hydraulics
         FillSectionResults(X, Q, up.Ws, up.Eg, Sf, True)
         TopWid(X) = CSng(hu.Tt)
         Cd(X) = CSng(CriticalWs(X, Q, True) - InvertOf(X))
-        ComputeScour(X, Q)
         Return If(super, dn, up)
     End Function
 
@@ -861,7 +886,7 @@ Module Hydraulics
     ''' <summary>
     ''' The ground under section sec's line from the TIN surface (TINary3d points, TINOrder
     ''' faces): each face edge that the line crosses gives a point, station measured from the ST
-    ''' end, into GrndSta/GrndEl (0-based). Unless justLook, they become the section's points
+    ''' end and shifted so that the first is 0, into GrndSta/GrndEl (0-based). Unless justLook, they become the section's points
     ''' (StaEl from index 1), with its invert, depth and centre-line station.
     ''' </summary>
     Public Sub GetGroundProfPts(sec As Integer, justLook As Boolean)
@@ -885,21 +910,21 @@ Module Hydraulics
         Next
         Dim n As Integer = Math.Min(pts.Count, MaxSecPts)
         ReDim GrndSta(Math.Max(n - 1, 0)), GrndEl(Math.Max(n - 1, 0))
-        Dim k As Integer = 0
+        Dim k As Integer = 0, s0 As Double = If(n > 0, pts.Keys.First(), 0)
         For Each kv In pts
             If k >= n Then Exit For
-            GrndSta(k) = CSng(kv.Key) : GrndEl(k) = CSng(kv.Value) : k += 1
+            GrndSta(k) = CSng(kv.Key - s0) : GrndEl(k) = CSng(kv.Value) : k += 1
         Next
         If justLook Or n = 0 Then Exit Sub
         For I As Integer = 1 To MaxSecPts
             StaEl(I, 0, sec) = 0 : StaEl(I, 1, sec) = 0
         Next
         For I As Integer = 0 To n - 1
-            StaEl(I + 1, 0, sec) = GrndSta(I) - GrndSta(0) : StaEl(I + 1, 1, sec) = GrndEl(I)
+            StaEl(I + 1, 0, sec) = GrndSta(I) : StaEl(I + 1, 1, sec) = GrndEl(I)
         Next
         ChType(sec) = 1
         ChInvEl(sec) = GrndEl.Min() : ChDepth(sec) = GrndEl.Max() - ChInvEl(sec)
-        CLSta(sec) = CSng((New Point(XcrdSCL(sec), YcrdSCL(sec)) - p1).Length - GrndSta(0))
+        CLSta(sec) = CSng((New Point(XcrdSCL(sec), YcrdSCL(sec)) - p1).Length - s0)
         If BStaR(sec) <= 0 Or BStaR(sec) > StaEl(n, 0, sec) Then BStaR(sec) = StaEl(n, 0, sec)
         ResultsAreCurrent = False
     End Sub
@@ -929,7 +954,7 @@ Module Hydraulics
     ''' <summary>
     ''' Base rating curve of culvert SecNo: the headwater HgJ for flows from 0 to twice its
     ''' profile-1 flow (or the full-barrel flow at 3 m/s / 10 ft/s) with the tailwater at the
-    ''' outlet invert. The culvert's own results are restored afterwards.
+    ''' outlet invert. Its flow and levels (QCh, HgJ, EgJ, HgUp, HgDn) are put back afterwards.
     ''' </summary>
     Public Sub CalcBaseCurve()
         Dim S As Integer = SecNo
