@@ -1,6 +1,7 @@
 ' Stand-in for the outside grid library C1.WPF.FlexGrid.4 (not served): the hook that
-' makes the on-screen element of each cell. A program's subclass overrides CreateCell
-' or CreateCellContent to change how a cell looks or which element shows it.
+' makes the on-screen element of each cell. This plain factory shows a cell's value as
+' text (a check box for a Boolean); a program's subclass overrides CreateCellContent to
+' put a cell whose value is an element (a ComboBox ...) on screen itself, or CreateCell.
 
 Namespace C1.WPF.FlexGrid
 
@@ -10,7 +11,7 @@ Namespace C1.WPF.FlexGrid
         Public Overridable Function CreateCell(grid As C1FlexGrid, cellType As CellType, range As CellRange) As FrameworkElement
             Dim panel = grid.GetPanel(cellType)
             Dim row = panel.Rows(range.Row), col = panel.Columns(range.Column)
-            Dim bdr As New Border With {.BorderBrush = Brushes.LightGray, .Padding = New Thickness(2, 0, 2, 0)}
+            Dim bdr As New Border With {.BorderBrush = If(grid.HorizontalGridLinesBrush, If(grid.VerticalGridLinesBrush, Brushes.LightGray)), .Padding = New Thickness(2, 0, 2, 0)}
             Dim lines = grid.GridLinesVisibility
             Dim v = If(lines = GridLinesVisibility.All OrElse lines = GridLinesVisibility.Vertical, 1, 0)
             Dim h = If(lines = GridLinesVisibility.All OrElse lines = GridLinesVisibility.Horizontal, 1, 0)
@@ -27,14 +28,14 @@ Namespace C1.WPF.FlexGrid
                 End If
                 CreateCellContent(grid, bdr, range)
             Else
-                bdr.Background = If(row.Background, If(grid.ColumnHeaderBackground, Brushes.Gainsboro))
+                bdr.Background = If(row.Background, grid.ColumnHeaderBackground)
                 Dim align = If(row.AlignmentSet, If(cellType = CellType.RowHeader, col.HorizontalAlignment, col.HeaderHorizontalAlignment))
                 ShowValue(bdr, panel(range.Row, range.Column), row, col, align, If(row.FontFamily, col.HeaderFontFamily))
             End If
             Return bdr
         End Function
 
-        ''' <summary>Puts the value of a cell of the cells panel into its Border.</summary>
+        ''' <summary>Puts the value of a cell of the cells panel into its Border, as text.</summary>
         Public Overridable Sub CreateCellContent(grid As C1FlexGrid, bdr As Border, range As CellRange)
             Dim row = grid.Rows(range.Row), col = grid.Columns(range.Column)
             Dim align = If(row.AlignmentSet, col.HorizontalAlignment)
@@ -42,14 +43,6 @@ Namespace C1.WPF.FlexGrid
         End Sub
 
         Private Shared Sub ShowValue(bdr As Border, value As Object, row As Row, col As Column, align As HorizontalAlignment, font As FontFamily)
-            Dim element = TryCast(value, UIElement)
-            If element IsNot Nothing Then
-                ' An element stored as a cell value (a ComboBox, a Button ...) is shown itself.
-                Dim oldParent = TryCast(VisualTreeHelper.GetParent(element), Border)
-                If oldParent IsNot Nothing Then oldParent.Child = Nothing
-                bdr.Child = element
-                Return
-            End If
             If TypeOf value Is Boolean Then
                 bdr.Child = New CheckBox With {.IsChecked = CBool(value), .HorizontalAlignment = HorizontalAlignment.Center,
                     .VerticalAlignment = VerticalAlignment.Center, .IsHitTestVisible = False}
