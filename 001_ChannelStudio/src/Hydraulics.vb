@@ -893,7 +893,8 @@ Module Hydraulics
         Dim p1 As New Point(XcrdST(sec), YcrdST(sec)), p2 As New Point(XcrdSB(sec), YcrdSB(sec))
         Dim dl As Vector = p2 - p1
         Dim pts As New SortedDictionary(Of Double, Double)
-        For t As Integer = 1 To UBound(TINOrder)
+        Dim faces As Integer = If(TINOrder Is Nothing OrElse TINary3d Is Nothing, 0, UBound(TINOrder))
+        For t As Integer = 1 To faces
             Dim v() As Integer = {CInt(TINOrder(t).X), CInt(TINOrder(t).Y), CInt(TINOrder(t).Z)}
             For e As Integer = 0 To 2
                 Dim a As Media.Media3D.Point3D = TINary3d(v(e)), b As Media.Media3D.Point3D = TINary3d(v((e + 1) Mod 3))
