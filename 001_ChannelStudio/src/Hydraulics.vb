@@ -787,6 +787,7 @@ Module Hydraulics
                 Case "Bridge"
                     l = StaAbL(X) : r = StaAbR(X)
                 Case "Culvert"
+                    SetCulvWallThickness(X)
                     Dim half As Single = 0.5 * Nb(X) * Math.Max(PSpan(X), PRise(X)) * PWT
                     l = CLStaCulv(X) - half : r = CLStaCulv(X) + half
                 Case Else
