@@ -18,18 +18,22 @@ Namespace C1.WPF.FlexGrid
             If cellType <> CellType.Cell Then v = 1 : h = 1
             bdr.BorderThickness = New Thickness(0, 0, v, h)
             If cellType = CellType.Cell Then
-                Dim selected = grid.Selection.Contains(range.Row, range.Column) OrElse row.Selected
+                Dim sel = grid.Selection
+                Dim byRow = grid.SelectionMode = SelectionMode.Row OrElse grid.SelectionMode = SelectionMode.RowRange OrElse grid.SelectionMode = SelectionMode.ListBox
+                Dim selected = row.Selected OrElse sel.Contains(range.Row, If(byRow, sel.LeftColumn, range.Column))
                 If range.Row = grid.Selection.Row AndAlso range.Column = grid.Selection.Column AndAlso grid.CursorBackground IsNot Nothing Then
                     bdr.Background = grid.CursorBackground
                 ElseIf selected AndAlso grid.SelectionMode <> SelectionMode.None Then
                     bdr.Background = If(grid.SelectionBackground, Brushes.LightSteelBlue)
                 Else
-                    bdr.Background = If(row.Background, If(col.Background, If(grid.RowBackground, Brushes.Transparent)))
+                    Dim alternate = If(range.Row Mod 2 = 1, grid.AlternatingRowBackground, Nothing)
+                    bdr.Background = If(row.Background, If(col.Background, If(alternate, If(grid.RowBackground, Brushes.Transparent))))
                 End If
                 CreateCellContent(grid, bdr, range)
             Else
-                bdr.Background = If(row.Background, grid.ColumnHeaderBackground)
-                Dim align = If(row.AlignmentSet, If(cellType = CellType.RowHeader, col.HorizontalAlignment, col.HeaderHorizontalAlignment))
+                Dim rowHeader = cellType = CellType.RowHeader
+                bdr.Background = If(rowHeader, grid.ColumnHeaderBackground, If(row.Background, grid.ColumnHeaderBackground))
+                Dim align = If(rowHeader, col.HorizontalAlignment, If(row.AlignmentSet, col.HeaderHorizontalAlignment))
                 ShowValue(bdr, panel(range.Row, range.Column), row, col, align, If(row.FontFamily, col.HeaderFontFamily))
             End If
             Return bdr
