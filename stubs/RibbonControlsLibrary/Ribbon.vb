@@ -10,7 +10,13 @@ Namespace Microsoft.Windows.Controls.Ribbon
     Public Class Ribbon
         Inherits Global.System.Windows.Controls.Ribbon.Ribbon
 
+        ''' <summary>False keeps the ribbon from being minimized.</summary>
         Public Property CanMinimize As Boolean = True
+
+        Protected Overrides Sub OnPropertyChanged(e As DependencyPropertyChangedEventArgs)
+            MyBase.OnPropertyChanged(e)
+            If e.Property Is IsMinimizedProperty AndAlso IsMinimized AndAlso Not CanMinimize Then IsMinimized = False
+        End Sub
 
         ''' <summary>The ribbon's tabs: its items.</summary>
         Public ReadOnly Property Tabs As ItemCollection
