@@ -4,7 +4,6 @@
 Imports System.IO
 Imports System.Net
 Imports System.Text
-Imports System.Windows.Threading
 
 Namespace C1.WPF.FlexGrid
 
@@ -14,6 +13,7 @@ Namespace C1.WPF.FlexGrid
         Private ReadOnly _scroll As New ScrollViewer With {.HorizontalScrollBarVisibility = ScrollBarVisibility.Auto,
             .VerticalScrollBarVisibility = ScrollBarVisibility.Auto, .Focusable = False}
         Private ReadOnly _table As New Grid
+        Private ReadOnly _frame As New Border
         Private _pending As Boolean
         Private _selection As New CellRange(-1, -1)
         Private _factory As CellFactory
@@ -39,7 +39,11 @@ Namespace C1.WPF.FlexGrid
             Watch(Rows) : Watch(Columns) : Watch(headerRows) : Watch(headerColumns)
             Focusable = True
             _scroll.Content = _table
-            AddVisualChild(_scroll)
+            _frame.Child = _scroll
+            For Each dp In {BackgroundProperty, BorderBrushProperty, BorderThicknessProperty}
+                _frame.SetBinding(dp, New Binding(dp.Name) With {.Source = Me})
+            Next
+            AddVisualChild(_frame)
         End Sub
 
         Default Public Property Item(row As Integer, column As Integer) As Object
@@ -60,6 +64,11 @@ Namespace C1.WPF.FlexGrid
 
         Public Property ItemsSource As IEnumerable
         Public Property IsReadOnly As Boolean
+        Public Property AllowEditing As Boolean = True
+        Public Property ShowSort As Boolean
+        Public Property ShowErrors As Boolean
+        Public Property HorizontalGridLinesBrush As Brush
+        Public Property VerticalGridLinesBrush As Brush
         Public Property AllowMerging As AllowMerging
         Public Property AllowDragging As AllowDragging
         Public Property AllowResizing As AllowResizing
@@ -68,7 +77,7 @@ Namespace C1.WPF.FlexGrid
         Public Property SelectionMode As SelectionMode = SelectionMode.CellRange
         Public Property GridLinesVisibility As GridLinesVisibility = GridLinesVisibility.All
         Public Property HeadersVisibility As HeadersVisibility = HeadersVisibility.All
-        Public Property ColumnHeaderBackground As Brush
+        Public Property ColumnHeaderBackground As Brush = Brushes.Gainsboro
         Public Property RowBackground As Brush
         Public Property AlternatingRowBackground As Brush
         Public Property CursorBackground As Brush
@@ -114,6 +123,20 @@ Namespace C1.WPF.FlexGrid
                 _scroll.VerticalScrollBarVisibility = value
             End Set
         End Property
+
+        ''' <summary>Which scroll bars show: always (Both, Horizontal, Vertical), when needed (Automatic), or none.</summary>
+        Public Property ScrollBars As ScrollBars
+            Get
+                Return _scrollBars
+            End Get
+            Set(value As ScrollBars)
+                _scrollBars = value
+                Dim show = Function(always As Boolean) If(value = ScrollBars.Automatic, ScrollBarVisibility.Auto, If(always, ScrollBarVisibility.Visible, ScrollBarVisibility.Disabled))
+                _scroll.HorizontalScrollBarVisibility = show(value = ScrollBars.Both OrElse value = ScrollBars.Horizontal)
+                _scroll.VerticalScrollBarVisibility = show(value = ScrollBars.Both OrElse value = ScrollBars.Vertical)
+            End Set
+        End Property
+        Private _scrollBars As ScrollBars = ScrollBars.Automatic
 
         ''' <summary>Makes the on-screen cells; Nothing gives back the plain one.</summary>
         Public Property CellFactory As CellFactory
@@ -167,7 +190,7 @@ Namespace C1.WPF.FlexGrid
         Public Function StartEditing(fullEdit As Boolean) As Boolean
             Dim r = _selection.Row, c = _selection.Column
             If r < 0 OrElse c < 0 OrElse r >= Rows.Count OrElse c >= Columns.Count Then Return False
-            If IsReadOnly OrElse Rows(r).IsReadOnly OrElse Columns(c).IsReadOnly OrElse TypeOf Me(r, c) Is UIElement Then Return False
+            If IsReadOnly OrElse Not AllowEditing OrElse Rows(r).IsReadOnly OrElse Columns(c).IsReadOnly OrElse TypeOf Me(r, c) Is UIElement Then Return False
             Dim e As New CellEditEventArgs(Cells, New CellRange(r, c))
             RaiseEvent BeginningEdit(Me, e)
             If e.Cancel Then Return False
@@ -232,17 +255,17 @@ Namespace C1.WPF.FlexGrid
         End Property
 
         Protected Overrides Function GetVisualChild(index As Integer) As Visual
-            Return _scroll
+            Return _frame
         End Function
 
         Protected Overrides Function MeasureOverride(constraint As Size) As Size
             If _pending Then Rebuild()
-            _scroll.Measure(constraint)
-            Return _scroll.DesiredSize
+            _frame.Measure(constraint)
+            Return _frame.DesiredSize
         End Function
 
         Protected Overrides Function ArrangeOverride(arrangeBounds As Size) As Size
-            _scroll.Arrange(New Rect(arrangeBounds))
+            _frame.Arrange(New Rect(arrangeBounds))
             Return arrangeBounds
         End Function
 
@@ -251,11 +274,11 @@ Namespace C1.WPF.FlexGrid
             AddHandler list.ItemChanged, Sub() InvalidateView()
         End Sub
 
-        ''' <summary>Asks for the cells to be laid out again once the current work is done.</summary>
+        ''' <summary>Asks for the cells to be laid out again at the next layout pass.</summary>
         Friend Sub InvalidateView()
             If _pending OrElse _editor IsNot Nothing Then Return
             _pending = True
-            Dispatcher.BeginInvoke(DispatcherPriority.Render, New Action(AddressOf Rebuild))
+            InvalidateMeasure()
         End Sub
 
         Private Class CellTag
@@ -382,7 +405,7 @@ Namespace C1.WPF.FlexGrid
                     Grid.SetRowSpan(element, rowSpan)
                     Grid.SetColumnSpan(element, colSpan)
                     If panel.CellType = CellType.Cell Then
-                        AddHandler element.MouseLeftButtonDown, AddressOf CellMouseDown
+                        AddHandler element.PreviewMouseLeftButtonDown, AddressOf CellMouseDown
                     End If
                     _table.Children.Add(element)
                 Next
@@ -393,14 +416,22 @@ Namespace C1.WPF.FlexGrid
 #Region "Mouse and keyboard"
         Private Sub CellMouseDown(sender As Object, e As MouseButtonEventArgs)
             Dim tag = CType(CType(sender, FrameworkElement).Tag, CellTag)
-            If _editor IsNot Nothing Then FinishEditing(True)
+            If _editor IsNot Nothing Then
+                If tag.Range.Equals(_editRange) Then Return
+                FinishEditing(True)
+            End If
             If Keyboard.Modifiers = ModifierKeys.Shift AndAlso _selection.IsValid AndAlso SelectionMode = SelectionMode.CellRange Then
                 [Select](New CellRange(_selection.Row, _selection.Column, tag.Range.Row, tag.Range.Column), False)
             Else
                 [Select](tag.Range.Row, tag.Range.Column, False)
             End If
-            If e.ClickCount = 2 OrElse TypeOf Me(tag.Range.Row, tag.Range.Column) Is Boolean Then StartEditing(True)
-            If Not TypeOf Me(tag.Range.Row, tag.Range.Column) Is UIElement Then Focus()
+            Dim value = Me(tag.Range.Row, tag.Range.Column)
+            If TypeOf value Is UIElement Then Return
+            Focus()
+            If e.ClickCount = 2 OrElse TypeOf value Is Boolean Then
+                StartEditing(True)
+                e.Handled = True
+            End If
         End Sub
 
         Protected Overrides Sub OnMouseLeftButtonUp(e As MouseButtonEventArgs)
@@ -523,12 +554,6 @@ Namespace C1.WPF.FlexGrid
             Next
             Return result
         End Function
-
-        Public Sub Save(fileName As String, format As FileFormat)
-            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
-                Save(fs, format)
-            End Using
-        End Sub
 
         ''' <summary>Writes the shown cells as comma-separated, tab-separated or HTML-table text.</summary>
         Public Sub Save(stream As Stream, format As FileFormat)
