@@ -44,6 +44,29 @@ Partial Public Class MainWindow
     Private DoNotRefresh As Boolean = False
     Private PlanViewPond As Boolean = False
     Private UpperPondView As Boolean = True
+    ' State that this version shares with the window's oldest piece (MainWindow.3.xaml.vb, not built).
+    Public ExitFromMenu As Boolean = False
+    Public LetsCancel As Boolean = False
+    Private WorkHt As Double = SystemParameters.WorkArea.Height
+    Private WorkWd As Double = SystemParameters.WorkArea.Width
+    Public ChartVolOn As Boolean = False
+    Public ElvTOn As Boolean = False
+    Public ChartGridOn As Boolean = False
+    Private labelContent As String = "Label"
+    Private ModelHasBeenModified As Boolean = False
+    Private BaseX As Single = 0
+    Private BaseY As Single = 0
+    Private MousePoint As Point = New Point
+    Private IsDragging As Boolean = False
+    Private DragSelector As Boolean = False
+    Private ImHit As Boolean = False
+
+    ''' <summary>
+    ''' Runs on every activation, so the title and status bar refresh each time a dialog closes.
+    ''' </summary>
+    Private Sub MainWindow_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+        Initialize()
+    End Sub
 
 
     Public Sub New()
