@@ -141,7 +141,7 @@ AddItems:
         sender.SelectAll()
     End Sub
 
-    Private Sub ratc_GotFocus(sender As Object, e As RoutedEventArgs) Handles ratc.GotFocus
+    Private Sub ratc_GotFocus(sender As Object, e As RoutedEventArgs) Handles RationalCoefficient.GotFocus
         sender.SelectAll()
     End Sub
 

@@ -7,12 +7,6 @@ Imports System.Windows.Documents
 Partial Public Class MainWindow
     Inherits Window
 
-    Friend WithEvents RadManPre As RadioButton
-    Friend WithEvents RadManPost As RadioButton
-    Friend WithEvents RadManNone As RadioButton
-    Friend WithEvents RadDivPre As RadioButton
-    Friend WithEvents RadDivPost As RadioButton
-    Friend WithEvents RadDivNone As RadioButton
 
     ''' <summary>
     ''' First enables fields by section type. The routing-method block then runs last, so its

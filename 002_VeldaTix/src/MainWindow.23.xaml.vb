@@ -13,11 +13,6 @@ Imports System.Windows.Media.Animation
 Partial Public Class MainWindow
     Inherits Window
 
-    Friend WithEvents ChartButPond As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents CanvasPlPr As Canvas
-    Friend WithEvents RationalCoefficient As TextBox
-    Friend WithEvents malcomda As TextBox
-    Friend WithEvents malcomc As TextBox
 
     ''' <summary>
     ''' With ChartButPond checked, the image is rendered from CanvasPlPr; otherwise HydroChart is

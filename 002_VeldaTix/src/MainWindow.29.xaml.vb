@@ -8,10 +8,6 @@ Imports System.Windows.Threading
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents GroupFont As Global.Microsoft.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents GridSettings As Global.Microsoft.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents ButLockUnlock As Global.System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents C1ChartButRain As Global.System.Windows.Controls.Primitives.ToggleButton
 
     Public Sub NewProject()
         StartUp()

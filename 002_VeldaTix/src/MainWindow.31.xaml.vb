@@ -9,19 +9,12 @@ Imports System.Windows.Media
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents FontNamecmb As System.Windows.Controls.ComboBox
 
-    Friend WithEvents FontSizecmb As System.Windows.Controls.ComboBox
 
-    Friend WithEvents FontColorcmb As System.Windows.Controls.ComboBox
 
-    Friend WithEvents ShowGridCheck As Microsoft.Windows.Controls.Ribbon.RibbonCheckBox
 
-    Friend WithEvents GridSizecmb As System.Windows.Controls.ComboBox
 
-    Friend WithEvents InputBorder As System.Windows.Controls.Border
 
-    Friend WithEvents FPOptGrid As C1.WPF.FlexGrid.C1FlexGrid
 
     Public Sub UpdateQuickResultsGrid(Zz As Integer)
         Try

@@ -4,7 +4,6 @@ Imports System.Windows.Media
 Imports System.Windows.Media.Imaging
 Imports System.Windows.Shapes
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated>
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
@@ -25,9 +24,4 @@ Partial Public Class MainWindow
     Dim yMax As Single
     Dim yMin As Single
 
-    Friend WithEvents RadRouteOptInter As System.Windows.Controls.RadioButton
-    Friend WithEvents RadRouteOptWet As System.Windows.Controls.RadioButton
-    Friend WithEvents RadRouteOptTw As System.Windows.Controls.RadioButton
-    Friend WithEvents LowerPond As System.Windows.Controls.Label
-    Friend WithEvents FPOptBorder As System.Windows.Controls.Border
 End Class
