@@ -11,9 +11,6 @@ Imports System.Windows.Controls
 Partial Public Class PondReportWindow
     Inherits Window
 
-    Friend WithEvents ReportViewer As PondReportWindow
-    Friend WithEvents documentViewer1 As DocumentViewer
-    Dim _contentLoaded As Boolean
 
     Public Sub BuildTableofContents()
         Dim fp As FixedPage
@@ -341,17 +338,6 @@ Partial Public Class PondReportWindow
             canvas.Children.Add(tb)
         End If
 
-    End Sub
-
-    Public Sub InitializeComponent()
-        If _contentLoaded Then
-            Return
-        End If
-        _contentLoaded = True
-
-        ReportViewer = Me
-        documentViewer1 = New DocumentViewer()
-        Me.Content = documentViewer1
     End Sub
 
 End Class
