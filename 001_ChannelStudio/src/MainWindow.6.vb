@@ -12,27 +12,6 @@ Partial Public Class MainWindow
     Dim ImLoading As Boolean
     Dim DXFPlanPath As String
 
-    Friend WithEvents btnReport As Microsoft.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents SliderChWid As System.Windows.Controls.Slider
-    Friend WithEvents SliderSecLen As System.Windows.Controls.Slider
-    Friend WithEvents SliderSecNo As System.Windows.Controls.Slider
-    Friend WithEvents TabModel As System.Windows.Controls.TabItem
-    Friend WithEvents Canvas1 As System.Windows.Controls.Canvas
-    Friend WithEvents TabXSections As System.Windows.Controls.TabItem
-    Friend WithEvents CheckShowCentroids As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckCLSta As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckEGLCh As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckScourSec As System.Windows.Controls.CheckBox
-    Friend WithEvents TabProfile As System.Windows.Controls.TabItem
-    Friend WithEvents CanvasPr As System.Windows.Controls.Canvas
-    Friend WithEvents TabPlan As System.Windows.Controls.TabItem
-    Friend WithEvents ButDXFPlanOut As System.Windows.Controls.Button
-    Friend WithEvents MenuXMLPlanOut As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuRASGISOut As System.Windows.Controls.MenuItem
-    Friend WithEvents CanvasPl As System.Windows.Controls.Canvas
-    Friend WithEvents Tab3D As System.Windows.Controls.TabItem
-    Friend WithEvents Canvas3D As System.Windows.Controls.Canvas
-    Friend WithEvents TabResults As System.Windows.Controls.TabItem
 
     ''' <summary>
     ''' Writes the plan as a bare DXF ENTITIES section with no HEADER or TABLES, so every entity
@@ -261,7 +240,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub PrintReports()
 
-        Dim ReportView As ReportView
+        Dim ReportView As ReportViewer
 
         '************* Print Reports
 
@@ -275,21 +254,21 @@ Partial Public Class MainWindow
                     Report.Standard = True
                     Report.Bridge = False
                     Report.Culvert = False
-                    ReportView = New ReportView()
+                    ReportView = New ReportViewer()
                     ReportView.ShowDialog()
                     Report.Standard = False
                 Case 1
                     Report.Standard = False
                     Report.Bridge = True
                     Report.Culvert = False
-                    ReportView = New ReportView()
+                    ReportView = New ReportViewer()
                     ReportView.ShowDialog()
                     Report.Bridge = False
                 Case 2
                     Report.Standard = False
                     Report.Bridge = False
                     Report.Culvert = True
-                    ReportView = New ReportView()
+                    ReportView = New ReportViewer()
                     ReportView.ShowDialog()
                     Report.Culvert = False
                 Case 3
@@ -297,7 +276,7 @@ Partial Public Class MainWindow
                     Report.Bridge = False
                     Report.Culvert = False
                     Report.Weir = True
-                    ReportView = New ReportView()
+                    ReportView = New ReportViewer()
                     ReportView.ShowDialog()
                     Report.Weir = False
             End Select
@@ -367,7 +346,7 @@ Partial Public Class MainWindow
             End Try
 
             Report.ModelView = True
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.ModelView = False
 
@@ -381,7 +360,7 @@ Partial Public Class MainWindow
             PlotScourSec = CheckScourSec.IsChecked.Value
             PlotOBFlowPath = CheckShowCentroids.IsChecked.Value
 
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.Sections = False
 
@@ -394,7 +373,7 @@ Partial Public Class MainWindow
             ReportImage.Width = CanvasPr.ActualWidth
             ReportImage.Source = RenBit
             Report.ProfileView = True
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.ProfileView = False
 
@@ -445,7 +424,7 @@ Partial Public Class MainWindow
             End Try
 
             Report.PlanView = True
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.PlanView = False
 
@@ -459,7 +438,7 @@ Partial Public Class MainWindow
             ReportImage.Source = RenBit
 
             Report.View3D = True
-            ReportView = New ReportView()
+            ReportView = New ReportViewer()
             ReportView.ShowDialog()
             Report.View3D = False
 

@@ -435,93 +435,11 @@ Partial Public Class PondDesignWindow
 
 #Region "Canvas UG Events"
 
-    Private Sub CanvasUGL_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles CanvasUGL.MouseDown
-        MousePoint = Mouse.GetPosition(CanvasUGL)
-        HitPathName = ""
-        Dim hitTest As HitTestResult = VisualTreeHelper.HitTest(CanvasUGL, MousePoint)
-
-        ' Only a TextBlock named Plan or Section acts; any other hit does nothing.
-        If hitTest.VisualHit.GetType = GetType(TextBlock) Then
-            HitPathName = hitTest.VisualHit.GetValue(FrameworkElement.NameProperty)
-            Select Case HitPathName
-                Case "Plan"
-                    SectionView = False
-                    IsEditingUGLay = False
-                    If UGByManuf(Rno) Then
-                        Call DrawUGLayout()
-                    Else
-                        Call DrawUGGenericLayout()
-                    End If
-                Case "Section"
-                    IsEditingUGLay = False
-                    SectionView = True
-                    Call DrawUGSection()
-            End Select
-        End If
-    End Sub
-
-    Private Sub CanvasUGL_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles CanvasUGL.MouseMove
-
-        MousePoint = Mouse.GetPosition(CanvasUGL)
-        UGX.Content = "X = " & Format(XWorldUGL(MousePoint.X), UnitFormat) & " " & UnitFeet
-        If SectionView Then
-            If UGByManuf(Rno) Then
-                ' Section heights are offset to elevations: the encasement base when by
-                ' manufacturer or encased, otherwise the invert. Plan view shows raw world Y.
-                UGY.Content = "Y = " & Format(YWorldUGL(MousePoint.Y) + UGEncElev(Rno), UnitFormat) & " " & UnitFeet
-            ElseIf UGEncasement(Rno) Then
-                UGY.Content = "Y = " & Format(YWorldUGL(MousePoint.Y) + UGEncElev(Rno), UnitFormat) & " " & UnitFeet
-            Else
-                UGY.Content = "Y = " & Format(YWorldUGL(MousePoint.Y) + UGInv(Rno), UnitFormat) & " " & UnitFeet
-            End If
-        Else
-            UGY.Content = "Y = " & Format(YWorldUGL(MousePoint.Y), UnitFormat) & " " & UnitFeet
-        End If
-
-    End Sub
 
     ''' <summary>
     ''' The locals Dx and Dy in DrawUGGenericLayout hide these fields.
     ''' </summary>
     Dim Dx, Dy As Double
-    Private Sub CanvasUGL_MouseWheel(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseWheelEventArgs) Handles CanvasUGL.MouseWheel
-
-        ' Set before redrawing so the layout keeps these extents instead of refitting.
-        IsEditingUGLay = True
-
-        Dx = xMaxC - xMinC
-        Dy = yMaxC - yMinC
-
-        ' Each notch changes each range by 10%, 5% per side, e.g. a range of 100 becomes 110 when
-        ' zooming out and 90 when zooming in. A delta of zero redraws with no change.
-        If e.Delta < 0 Then
-            xMinC = xMinC - 0.05 * Dx
-            xMaxC = xMaxC + 0.05 * Dx
-            yMinC = yMinC - 0.05 * Dy
-            yMaxC = yMaxC + 0.05 * Dy
-        ElseIf e.Delta > 0 Then
-            ' Zooming in stops with a beep once either range reaches 1 world unit.
-            If Dx <= 1 Or Dy <= 1 Then
-                Beep()
-                Exit Sub
-            End If
-            xMinC = xMinC + 0.05 * Dx
-            xMaxC = xMaxC - 0.05 * Dx
-            yMinC = yMinC + 0.05 * Dy
-            yMaxC = yMaxC - 0.05 * Dy
-        End If
-
-        If SectionView = True Then
-            Call DrawUGSection()
-        Else
-            If UGByManuf(Rno) Then
-                Call DrawUGLayout()
-            Else
-                Call DrawUGGenericLayout()
-            End If
-        End If
-
-    End Sub
 
 #End Region
 
@@ -560,6 +478,79 @@ Partial Public Class PondDesignWindow
 #End Region
 
 #Region "Canvases Child Controls"
+
+#End Region
+
+
+    ' Moved from UnderGroundStorageEditor.xaml.vb, which stays out of the build with its poorer copies.
+#Region "Global Declarations"
+
+#End Region
+
+#Region "Manufactured UG Layout"
+
+    'Generic cross-section used for editing layouts
+
+    'called in response to clicking on canvas. Used to toggle between Plan and Section views
+    Private Sub CanvasUGL_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles CanvasUGL.MouseDown
+
+        Dim HitPath As HitTestResult
+
+        'get mouse position, detect if mouse is over one of the view labels
+        MousePoint = Mouse.GetPosition(CanvasUGL)
+        HitPathName = ""
+
+        HitPath = VisualTreeHelper.HitTest(CanvasUGL, MousePoint)
+        ' Only an exact TextBlock hit counts, and only the names "Plan" and "Section" change the
+        ' view.
+        If HitPath.VisualHit.GetType Is GetType(TextBlock) Then
+            HitPathName = CStr(HitPath.VisualHit.GetValue(FrameworkElement.NameProperty))
+            'if clicked on Plan then set SectionView=false
+            If HitPathName = "Plan" Then
+                SectionView = False
+                ' Clearing the editing flag lets the redraw recompute plotting limits for the new
+                ' view.
+                IsEditingUGLay = False
+                ' The plan is redrawn with the manufacturer layout or the generic layout,
+                ' depending on UGByManuf.
+                If UGByManuf(Rno) Then
+                    DrawUGLayout()
+                Else
+                    DrawUGGenericLayout()
+                End If
+                'If clicked on Section then set SectionView=true
+            ElseIf HitPathName = "Section" Then
+                IsEditingUGLay = False
+                SectionView = True
+                DrawUGSection()
+            End If
+        End If
+
+    End Sub
+
+    Private Sub CanvasUGL_MouseMove(sender As Object, e As MouseEventArgs) Handles CanvasUGL.MouseMove
+
+        'update the mouse location
+        MousePoint = Mouse.GetPosition(CanvasUGL)
+        ' X is converted from canvas pixels to world units with the current plotting limits.
+        UgXAxisLabel.Content = "X = " & Format(XWorldUGL(CSng(MousePoint.X)), UnitFormat) & " " & UnitFeet
+        ' In section view the Y readout is offset by the encasement elevation, or by the invert
+        ' when there is no stone, so it reads as an elevation. Plan Y is shown unshifted.
+        If SectionView Then
+            If UGByManuf(Rno) Then
+                UgYAxisLabel.Content = "Y = " & Format(YWorldUGL(CSng(MousePoint.Y)) + UGEncElev(Rno), UnitFormat) & " " & UnitFeet
+            Else
+                If UGEncasement(Rno) Then
+                    UgYAxisLabel.Content = "Y = " & Format(YWorldUGL(CSng(MousePoint.Y)) + UGEncElev(Rno), UnitFormat) & " " & UnitFeet
+                Else
+                    UgYAxisLabel.Content = "Y = " & Format(YWorldUGL(CSng(MousePoint.Y)) + UGInv(Rno), UnitFormat) & " " & UnitFeet
+                End If
+            End If
+        Else
+            UgYAxisLabel.Content = "Y = " & Format(YWorldUGL(CSng(MousePoint.Y)), UnitFormat) & " " & UnitFeet
+        End If
+
+    End Sub
 
 #End Region
 
