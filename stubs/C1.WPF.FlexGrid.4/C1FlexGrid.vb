@@ -86,6 +86,9 @@ Namespace C1.WPF.FlexGrid
         Public Property ColumnHeaderHeight As Double = Double.NaN
         Public Property RowHeaderWidth As Double = Double.NaN
         Public Property ShowMarquee As Boolean
+
+        ''' <summary>The context menu of the column header cells.</summary>
+        Public Property ColumnHeaderContextMenu As ContextMenu
         Public ReadOnly Property Marquee As New Shapes.Rectangle With {.Stroke = Brushes.Black, .StrokeThickness = 2, .IsHitTestVisible = False}
 
         Public Property FrozenRows As Integer

@@ -35,6 +35,7 @@ Namespace C1.WPF.FlexGrid
                 bdr.Background = If(rowHeader, grid.ColumnHeaderBackground, If(row.Background, grid.ColumnHeaderBackground))
                 Dim align = If(rowHeader, col.HorizontalAlignment, If(row.AlignmentSet, col.HeaderHorizontalAlignment))
                 ShowValue(bdr, panel(range.Row, range.Column), row, col, align, If(row.FontFamily, col.HeaderFontFamily))
+                If cellType = CellType.ColumnHeader Then bdr.ContextMenu = grid.ColumnHeaderContextMenu
             End If
             Return bdr
         End Function
