@@ -23,7 +23,7 @@ Partial Public Class Register
             TryBut.Content = "Deactivate..."
             TryBut.ToolTip = "Deactivates the license for this computer"
         Else
-            Text1.Text = "You must register to unlock the full capabilities of Culvert Studio or continue in trial mode to evaluate the software."
+            Text1.Text = "You must register to unlock the full capabilities of this program or continue in trial mode to evaluate the software."
             PurchaseBut.ToolTip = "Purchase a License Key online"
             TryBut.ToolTip = "Use software in trial mode"
         End If
