@@ -4,7 +4,7 @@ Imports C1.WPF.FlexGrid
 Partial Public Class WindowIDF
     Inherits Window
 
-    Private Sub btnPrecipImport_Click(sender As Object, e As RoutedEventArgs) Handles btnPrecipImport.Click
+    Private Sub btnPrecipImport_Click(sender As Object, e As RoutedEventArgs) Handles btnPrecipImport.Click, MenuImportNOAAPrecip.Click, MenuImportBODPrecip.Click
         Dim i As Integer
         Dim FN As Integer
         Dim txtArr As String()
@@ -156,82 +156,11 @@ Partial Public Class WindowIDF
         End If
     End Sub
 
-    Private Sub TreeView_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles TreeView.MouseDoubleClick
-        Try
-            Dim tviString As String
-            selectedTVI = TreeView.SelectedItem()
-            tviString = Convert.ToString(selectedTVI.Name)
-            ' StormIndex comes from the last two characters of the item's Name, so names must end
-            ' in two digits. Only storms above 20 can be renamed.
-            StormIndex = Val(Right(tviString, 2))
-            If StormIndex > 20 Then
-                selectedTVI = TreeView.SelectedItem()
-                textbox.Focusable = True
-                textbox.Focus()
-                textbox.Text = selectedTVI.Header
-                ' The header is swapped for the textbox; textbox_LostFocus writes the name back.
-                selectedTVI.Header = textbox
-            End If
-        Catch
-            ' If anything above fails, the stored name is put back as the header.
-            textbox.Text = DistName(StormIndex)
-            selectedTVI.Header = textbox.Text
-        End Try
-    End Sub
 
     'User can change the name of a custom storm
-    Private Sub textbox_LostFocus(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles textbox.LostFocus
-        ' A blank name is refused and the stored name is restored.
-        If textbox.Text = "" Then
-            MsgBox("Name cannot be blank")
-            textbox.Text = DistName(StormIndex)
-            selectedTVI.Header = textbox.Text
-        Else
-            selectedTVI.Header = textbox.Text
-            DistName(StormIndex) = textbox.Text
-        End If
-    End Sub
 
     'When user selects a different standard design storm from the TreeView, plot the data
-    Private Sub TreeView_SelectedItemChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object)) Handles TreeView.SelectedItemChanged
-        ' While WaitAMinute is True the change is ignored and StormIndex keeps its old value.
-        If WaitAMinute = True Then Exit Sub
-        Dim tviString As String
-        selectedTVI = TreeView.SelectedItem
-        tviString = Convert.ToString(selectedTVI.Name)
-        StormIndex = Val(Right(tviString, 2))
-        SetupStormTable()
-        ' Index 0 only sets up the table and is not plotted.
-        If StormIndex > 0 Then
-            PlotStorm()
-        Else
-            'Don't plot yet
-        End If
-    End Sub
 
-    Private Sub Year000_Click(sender As Object, e As RoutedEventArgs) Handles Year000.Click
-        FIndex = 0
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year001_Click(sender As Object, e As RoutedEventArgs) Handles Year001.Click
-        FIndex = 1
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year002_Click(sender As Object, e As RoutedEventArgs) Handles Year002.Click
-        FIndex = 2
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year003_Click(sender As Object, e As RoutedEventArgs) Handles Year003.Click
-        FIndex = 3
-        SetupStormTable()
-        PlotStorm()
-    End Sub
 
     Private Sub Year005_Click(sender As Object, e As RoutedEventArgs) Handles Year005.Click
         ' FIndex is the button's position, not its year, so the 5-year button maps to 4.
@@ -240,29 +169,6 @@ Partial Public Class WindowIDF
         PlotStorm()
     End Sub
 
-    Private Sub Year010_Click(sender As Object, e As RoutedEventArgs) Handles Year010.Click
-        FIndex = 5
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year025_Click(sender As Object, e As RoutedEventArgs) Handles Year025.Click
-        FIndex = 6
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year050_Click(sender As Object, e As RoutedEventArgs) Handles Year050.Click
-        FIndex = 7
-        SetupStormTable()
-        PlotStorm()
-    End Sub
-
-    Private Sub Year100_Click(sender As Object, e As RoutedEventArgs) Handles Year100.Click
-        FIndex = 8
-        SetupStormTable()
-        PlotStorm()
-    End Sub
 
     Private Sub YearAll_Checked(sender As Object, e As RoutedEventArgs) Handles YearAll.Checked
         ' The All option shares FIndex 0 with the first button.
@@ -345,11 +251,6 @@ Partial Public Class WindowIDF
 
     End Sub
 
-    Private Sub btnCum_Click(sender As Object, e As RoutedEventArgs) Handles btnCum.Click
-        YearAll.Visibility = Visibility.Visible
-        PlotStorm()
-        SetupStormTable()
-    End Sub
 
     Private Sub btnInc_Click(sender As Object, e As RoutedEventArgs) Handles btnInc.Click
         ' The All option exists only in the cumulative view, so the first return period is
@@ -420,9 +321,6 @@ Partial Public Class WindowIDF
         End If
     End Sub
 
-    Private Sub btnSaveStorm_Click(sender As Object, e As RoutedEventArgs) Handles btnSaveStorm.Click
-        SaveCustomDialog()
-    End Sub
 
     Public Sub SaveCustomStorm()
 
@@ -472,49 +370,6 @@ Partial Public Class WindowIDF
         End Try
     End Sub
 
-    Private Sub btnOpenStorm_Click(sender As Object, e As RoutedEventArgs) Handles btnOpenStorm.Click
-        Dim Dlg As New Microsoft.Win32.OpenFileDialog() With {
-            .DefaultExt = ".cds",
-            .Filter = "Custom Design Storm file (.cds)|*.cds"
-        }
-        Dim Result = Dlg.ShowDialog
-        If Result = True Then
-            OpenCustomStormFile(Dlg.FileName)
-            CustomStormFilename = System.IO.Path.GetFileName(Dlg.FileName)
-            CustomStormFilePath = Dlg.FileName
-            My.Settings.CustomStormFilePathSetting = CustomStormFilePath
-            CustomStorm()
-            SetupStormTable()
-            PlotStorm()
-            Title = "Storm Builder - " & CustomStormFilename
-        End If
-    End Sub
-
-    Private Sub btnStormClear_Click1(sender As Object, e As RoutedEventArgs) Handles btnStormClear.Click
-        Msg = "Clear this storm?"
-        Beep()
-        Dim ClearStorm As Integer
-        ClearStorm = MsgBox(Msg, vbQuestion + vbYesNo, "Clear Storm Data")
-        If ClearStorm = vbYes Then
-            For X = 0 To StormTable.Rows.Count - 1
-                StormTable.Item(X, 1) = "0"
-            Next
-            For Y = 0 To Idf
-                For X = 0 To Pts
-                    Pt(StormIndex, X, Y) = 0
-                    Pr(StormIndex, X, Y) = 0
-                Next
-            Next
-            ' Str puts a leading space before positive numbers, so index 21 gives "My Custom Storm
-            ' 1" with two spaces.
-            DistName(StormIndex) = "My Custom Storm " & Str(StormIndex - 20)
-            StmDur(StormIndex) = 0
-            StmTI(StormIndex) = 0
-            SetupStormTable()
-            StormTable.Focus()
-            StormTable.Select(1, 1, True)
-        End If
-    End Sub
 
     Private Sub StormTable_CellEditEnded(sender As Object, e As C1.WPF.FlexGrid.CellEditEventArgs) Handles StormTable.CellEditEnded
         Dim R As Integer
@@ -547,16 +402,150 @@ Partial Public Class WindowIDF
         End Select
     End Sub
 
-    Private Sub MenuExit_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles MenuExit.Click
-        Me.Close()
-    End Sub
 
     Private Sub btnPrint_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnPrint.Click
         ' Report.IDF is True only while the modal dialog is open.
         Report.IDF = True
-        Dim PrintDialog As New CustomStormDialog
+        Dim PrintDialog As New PondReportWindow
         PrintDialog.ShowDialog()
         Report.IDF = False
     End Sub
+
+
+    ' Moved from WindowIDF.10.xaml.vb, which stays out of the build with its poorer copies.
+    Private Sub btnCum_Click(sender As Object, e As RoutedEventArgs) Handles btnCum.Click
+        YearAll.Visibility = Windows.Visibility.Visible
+        PlotStorm()
+        SetupStormTable()
+    End Sub
+
+
+    Private Sub btnSaveStorm_Click(sender As Object, e As RoutedEventArgs) Handles btnSaveStorm.Click
+        SaveCustomDialog()
+    End Sub
+
+
+    Private Sub btnOpenStorm_Click(sender As Object, e As RoutedEventArgs) Handles btnOpenStorm.Click
+        Dim myOFD As Microsoft.Win32.OpenFileDialog = New Microsoft.Win32.OpenFileDialog()
+
+        myOFD.DefaultExt = ".cds" ' Required file extension
+        myOFD.Filter = "Custom Design Storm file (.cds)|*.cds" ' Optional file extensions
+        If myOFD.ShowDialog() Then
+            ' All ten custom slots are reset before reading, so a failed read leaves them empty
+            ' and keeps the previous file name.
+            For I As Integer = 21 To 30
+                Y = 0
+                For X = 0 To Pts
+                    Pt(I, X, Y) = 0
+                    Pr(I, X, Y) = 0
+                Next X
+                DistName(I) = "My Custom Storm " + Str(I - 20)
+                StmDur(I) = 0
+                StmTI(I) = 0
+            Next I
+            NoSolution = False
+            OpenCustomStormFile(myOFD.FileName)
+            If NoSolution = True Then
+                NoSolution = False
+                Exit Sub
+            End If
+            CustomStormFilename = IO.Path.GetFileName(myOFD.FileName)
+            CustomStormFilePath = myOFD.FileName
+            My.Settings.CustomStormFilePathSetting = CustomStormFilePath
+            ' StormIndex is the loop variable because CustomStorm works on the current StormIndex;
+            ' the user's selection is restored afterwards.
+            Dim SI As Integer = StormIndex
+            For StormIndex = 21 To 30
+                CustomStorm()
+            Next StormIndex
+            StormIndex = SI
+            SetupStormTable()
+            PlotStorm()
+            Me.Title = "Storm Builder - " + CustomStormFilename
+        End If
+    End Sub
+
+    Private Sub btnStormClear_Click1(sender As Object, e As RoutedEventArgs) Handles btnStormClear.Click
+
+        Msg = "Clear this storm?"
+        Beep()
+        If MsgBox(Msg, MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Clear Storm Data") = MsgBoxResult.Yes Then
+
+
+            For X = 0 To StormTable.Rows.Count - 1
+                StormTable(X, 1) = "0"
+            Next X
+            For Y = 0 To Idf
+                For X = 0 To Pts
+                    Pt(StormIndex, X, Y) = 0
+                    Pr(StormIndex, X, Y) = 0
+                Next X
+            Next Y
+
+            ' Str puts a leading space before a positive number, so the slot number follows two
+            ' spaces.
+            DistName(StormIndex) = "My Custom Storm " + Str(StormIndex - 20)
+            StmDur(StormIndex) = 0
+            StmTI(StormIndex) = 0
+
+            SetupStormTable()
+            StormTable.Focus()
+            StormTable.Select(1, 1, True)
+
+        End If
+
+    End Sub
+
+
+    Private Sub MenuExit_Click(sender As Object, e As RoutedEventArgs)
+        Me.Close()
+    End Sub
+
+
+    ''' <summary>
+    ''' Picking a tree item hides the chart and shows the item's text as the chart title.
+    ''' </summary>
+    Private Sub TreeSCS_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeSCS.MouseUp
+        StormChart.Visibility = Windows.Visibility.Hidden
+        ChartTitleStorm.Content = sender.text
+    End Sub
+
+    Private Sub TreeIDF_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeIDF.MouseUp
+        StormChart.Visibility = Windows.Visibility.Hidden
+        ChartTitleStorm.Content = sender.Text
+    End Sub
+
+    Private Sub TreeHuff1_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeHuff1.MouseUp
+        StormChart.Visibility = Windows.Visibility.Hidden
+        ChartTitleStorm.Content = sender.text
+    End Sub
+
+    Private Sub TreeHuff2_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeHuff2.MouseUp
+        StormChart.Visibility = Windows.Visibility.Hidden
+        ChartTitleStorm.Content = sender.text
+    End Sub
+
+    Private Sub TreeHuff3_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeHuff3.MouseUp
+        StormChart.Visibility = Windows.Visibility.Hidden
+        ChartTitleStorm.Content = sender.text
+    End Sub
+
+    Private Sub TreeCustom_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles TreeCustom.MouseUp
+        StormChart.Visibility = Windows.Visibility.Hidden
+        ChartTitleStorm.Content = sender.text
+    End Sub
+
+    Private Sub btnHelpIDF_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpIDF.Click
+        GetHelp()
+    End Sub
+
+    Private Sub btnHelpPrecip_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpPrecip.Click
+        GetHelp()
+    End Sub
+
+    Private Sub btnHelpStorm_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpStorm.Click
+        GetHelp()
+    End Sub
+
 
 End Class

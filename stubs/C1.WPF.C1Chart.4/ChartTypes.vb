@@ -66,10 +66,28 @@ Namespace C1.WPF.C1Chart
         Inherits FrameworkElement
 
         Public Property Title As Object
+        ''' <summary>The axis' lower end; a number fixes it, NaN leaves it to the data.</summary>
         Public Property Min As Double = Double.NaN
         Public Property Max As Double = Double.NaN
-        Public Property AutoMin As Boolean = True
-        Public Property AutoMax As Boolean = True
+
+        ''' <summary>True takes the lower end from the data again.</summary>
+        Public Property AutoMin As Boolean
+            Get
+                Return Double.IsNaN(Min)
+            End Get
+            Set(value As Boolean)
+                If value Then Min = Double.NaN
+            End Set
+        End Property
+
+        Public Property AutoMax As Boolean
+            Get
+                Return Double.IsNaN(Max)
+            End Get
+            Set(value As Boolean)
+                If value Then Max = Double.NaN
+            End Set
+        End Property
         Public Property MinScale As Double
         Public Property Scale As Double = 1
         Public Property Value As Double
@@ -87,7 +105,12 @@ Namespace C1.WPF.C1Chart
         Public Property IsDependent As Boolean
         Public Property DependentAxisConverter As AxisConverter
         Public Property IsTime As Boolean
-        Public Property ScrollBar As Object
+        Public Property ScrollBar As Object = New AxisScrollBar
+    End Class
+
+    ''' <summary>The scroll bar that an axis carries.</summary>
+    Public Class AxisScrollBar
+        Inherits Global.System.Windows.Controls.Primitives.ScrollBar
     End Class
 
     Public Class ChartView
@@ -128,7 +151,47 @@ Namespace C1.WPF.C1Chart
         Public Property Position As LegendPosition
         Public Property Dock As Dock = Dock.Right
         Public Property Offset As Point
-        Public Property Visible As Boolean = True
+
+        Public Property Visible As Boolean
+            Get
+                Return Visibility = Visibility.Visible
+            End Get
+            Set(value As Boolean)
+                Visibility = If(value, Visibility.Visible, Visibility.Collapsed)
+            End Set
+        End Property
+
+        Public Property ItemBrushSize As Size
+        Public Property ItemStroke As Brush
+        Public Property ItemStrokeThickness As Double
+    End Class
+
+    ''' <summary>The title above a chart.</summary>
+    Public Class ChartHeader
+        Inherits ContentControl
+
+        Public Property Visible As Boolean
+            Get
+                Return Visibility = Visibility.Visible
+            End Get
+            Set(value As Boolean)
+                Visibility = If(value, Visibility.Visible, Visibility.Collapsed)
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>The note below a chart.</summary>
+    Public Class ChartFooter
+        Inherits ContentControl
+
+        Public Property Visible As Boolean
+            Get
+                Return Visibility = Visibility.Visible
+            End Get
+            Set(value As Boolean)
+                Visibility = If(value, Visibility.Visible, Visibility.Collapsed)
+            End Set
+        End Property
     End Class
 
     ''' <summary>A mouse action the user can take on a chart (zoom, pan).</summary>
