@@ -323,6 +323,64 @@ Module MainMod
    'DATA
    Friend UnitWeightWater As Single = 62.4
    Friend AppVersion As String
+   Friend CR As String = vbCr
+   ' Shape and type codes as the Get*Name and Get*Shape functions number them.
+   Enum ChannelType
+       Rectangular = 1
+       Trapez
+       Triang
+       UserDef
+       Parabolic
+       CircleP
+       RectP
+       EllipseP
+       ArchP
+   End Enum
+   Enum WeirType
+       RectSharp = 1
+       RectBroad
+       Trapez
+       VnCrest
+       Compound
+   End Enum
+   Enum OrifType
+       Circular = 1
+       Rectangular
+       PlateEd
+   End Enum
+   Enum Intyp
+       Curb = 1
+       Grate
+       Combo
+       SlDrop
+       GrDrop
+   End Enum
+   ' Hydrograph types (GetHydName), the user Tc code and the last SCS type storm (DistName 4).
+   Enum All
+       TcUser = 0
+       Rational = 1
+       ModRational
+       NRCS
+       Type4
+   End Enum
+   ' Return periods as HyFrequencycmb lists them after "Please choose...".
+   Enum RpIndex
+       One = 1
+       Two
+       Three
+       Five
+       Ten
+       TwentyFive
+       Fifty
+       Hundred
+   End Enum
+   ' Tc methods in the order of Tccmb.
+   Enum TcIndex
+       User = 0
+       TR55
+       Lag
+       Kirpich
+   End Enum
    Friend ChannelImage As New Image
    Friend WeirImage As New Image
    Friend OrificeImage As New Image

@@ -17,8 +17,6 @@ Imports System.Windows.Shapes
 Partial Public Class MainWindow
     Inherits Window
 
-    Friend WithEvents Ribbon As Microsoft.Windows.Controls.Ribbon.Ribbon
-    Friend WithEvents MainTab As TabControl
 
     Dim WorkHt As Double = SystemParameters.WorkArea.Height
     Dim WorkWd As Double = SystemParameters.WorkArea.Width

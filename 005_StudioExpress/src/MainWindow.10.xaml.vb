@@ -478,7 +478,7 @@ Partial Public Class MainWindow
 
 #Region "Channel Definition"
 
-    Private Sub ChStaEl_Click(sender As Object, e As RoutedEventArgs) Handles ChStaEl.Click
+    Private Sub ChStaEl_Click(sender As Object, e As RoutedEventArgs) Handles StationElevButton.Click
         Dim DefChl As New DefineChannel
         DefChl.ShowDialog()
         ' Redefining the channel makes earlier results stale, so they are marked not current and

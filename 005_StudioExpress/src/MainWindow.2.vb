@@ -9,11 +9,6 @@ Partial Public Class MainWindow
 
     Inherits Window
 
-    ''' <summary>
-    ''' One canvas serves both sketches. Each plot sub clears it first, so only the most recent
-    ''' diagram is ever shown.
-    ''' </summary>
-    Friend WithEvents CanvasOr As Canvas
 
     ''' <summary>
     ''' Draws the plate profile on a 0–100 by 0–60 grid. Every position below is in those units, so

@@ -6,7 +6,6 @@ Imports System.Windows.Controls
 Partial Public Class MainWindow
     Inherits Window
 
-    Friend WithEvents CanvasCh As Canvas
 
     ' Draw user-defined CHANNEL diagram
     Private Sub PlotChUserDefDiagram()

@@ -3,7 +3,6 @@ Imports System.Windows.Controls
 Partial Public Class MainWindow
     Inherits Window
 
-    Private WithEvents InlTypecmb, InlLoccmb, InMethodcmb As ComboBox
 
 #Region "    Input "
 

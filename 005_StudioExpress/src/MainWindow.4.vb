@@ -11,9 +11,6 @@ Partial Public Class MainWindow
     '*************************************************************************
     Dim LastRow As Integer
 
-    Friend WithEvents WrList As System.Windows.Controls.ListBox
-    Friend WithEvents MenuPasteWrList As System.Windows.Controls.MenuItem
-    Friend WithEvents WrInputGrid As C1.WPF.FlexGrid.C1FlexGrid
 
     Private Sub WrInputGrid_SelectionChanged(sender As Object, e As C1.WPF.FlexGrid.CellRangeEventArgs) Handles WrInputGrid.SelectionChanged
         Dim ri As Integer

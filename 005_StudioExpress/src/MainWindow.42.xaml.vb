@@ -437,7 +437,7 @@ Partial Public Class MainWindow
         GetHelp()
     End Sub
 
-    Private Sub btnHelpWr_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpWr.Click
+    Private Sub btnHelpWr_Click(sender As Object, e As RoutedEventArgs) Handles WeirHelpButton.Click
         GetHelp()
     End Sub
 
@@ -456,7 +456,7 @@ Partial Public Class MainWindow
 
 #Region "Report"
 
-    Private Sub btnHelpGw_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpGw.Click
+    Private Sub btnHelpGw_Click(sender As Object, e As RoutedEventArgs) Handles GroundwaterHelpButton.Click
         GetHelp()
     End Sub
 

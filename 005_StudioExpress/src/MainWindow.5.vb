@@ -5,10 +5,6 @@ Imports C1.WPF.FlexGrid
 Partial Public Class MainWindow
     Inherits Window
 
-    Friend WithEvents OrList As System.Windows.Controls.ListBox
-    Friend WithEvents OrOutputGrid As C1.WPF.FlexGrid.C1FlexGrid
-    Friend WithEvents OrInputGrid As C1.WPF.FlexGrid.C1FlexGrid
-    Friend WithEvents OrTvLabel As System.Windows.Controls.Label
 
 #Region "ORIFICE INPUT ======================================================================================================"
     ''' <summary>

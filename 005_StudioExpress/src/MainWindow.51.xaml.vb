@@ -5,6 +5,5 @@ Imports C1.WPF.FlexGrid
 
 Partial Public Class MainWindow
     Inherits Window
-    Implements IComponentConnector
 
 End Class

@@ -6,20 +6,8 @@ Imports C1.WPF.FlexGrid
 Partial Public Class MainWindow
     Inherits Window
 
-    '''<summary>
-    '''InlList control.
-    '''</summary>
-    Friend WithEvents InlList As Global.System.Windows.Controls.ListBox
 
-    '''<summary>
-    '''InInputGrid control.
-    '''</summary>
-    Friend WithEvents InInputGrid As Global.C1.WPF.FlexGrid.C1FlexGrid
 
-    '''<summary>
-    '''InTvLabel control.
-    '''</summary>
-    Friend WithEvents InTvLabel As Global.System.Windows.Controls.Label
 
     ''' <summary>
     ''' Refreshes the input grid from the arrays for inlet InNo. It also writes defaults back into

@@ -688,7 +688,7 @@ Partial Public Class MainWindow
                     tPath.Stroke = Brushes.Gray
                     tPath.Fill = New SolidColorBrush(System.Windows.Media.Color.FromRgb(232, 232, 232))
                     tPath.StrokeThickness = 2
-                    tPath.ToolTip = Inlets.GetInletName(Inltype(InNo)) + " Inlet"
+                    tPath.ToolTip = StudioExpress.Inlets.GetInletName(Inltype(InNo)) + " Inlet"
                     ' The inclined curb block is set back by the throat's horizontal run,
                     ' ThroatHeight × cos 45°.
                     If DCurbOpening = "Inclined" And Inltype(InNo) = 1 Then
@@ -905,7 +905,7 @@ Partial Public Class MainWindow
                         If Inltype(InNo) = 1 Then
                             tlabel.Content = "Horizontal Throat Curb Inlet"
                         Else
-                            tlabel.Content = Inlets.GetInletName(Inltype(InNo)) + " Inlet"
+                            tlabel.Content = StudioExpress.Inlets.GetInletName(Inltype(InNo)) + " Inlet"
                         End If
                     End If
                     ' InlSag = 1 marks an inlet in sag; any other value is treated as on grade.
@@ -1046,7 +1046,7 @@ Partial Public Class MainWindow
                     CanvasIn.Children.Add(lPath)
 
                     tlabel = New Label()
-                    tlabel.Content = "Upstream of " + Inlets.GetInletName(Inltype(InNo)) + " Inlet"
+                    tlabel.Content = "Upstream of " + StudioExpress.Inlets.GetInletName(Inltype(InNo)) + " Inlet"
                     If InlSag(InNo) = 1 Then
                         tlabel.Content = tlabel.Content & " In Sag"
                     Else
@@ -1242,7 +1242,7 @@ Partial Public Class MainWindow
                 CanvasIn.Children.Add(tPath)
 
                 tlabel = New Label()
-                tlabel.Content = Inlets.GetInletName(Inltype(InNo)) + " Inlet In Sag"
+                tlabel.Content = StudioExpress.Inlets.GetInletName(Inltype(InNo)) + " Inlet In Sag"
                 InLabel = tlabel.Content
                 tlabel.Foreground = Brushes.Gray
                 tlabel.FontFamily = New System.Windows.Media.FontFamily("Arial Italic")
@@ -1675,7 +1675,7 @@ Partial Public Class MainWindow
 
                 'Addlabel
                 tlabel = New Label()
-                tlabel.Content = Inlets.GetInletName(Inltype(InNo)) + " Inlet"
+                tlabel.Content = StudioExpress.Inlets.GetInletName(Inltype(InNo)) + " Inlet"
                 If InlSag(InNo) = 1 Then
                     tlabel.Content = tlabel.Content & " In Sag"
                 Else
@@ -1734,7 +1734,7 @@ Partial Public Class MainWindow
             lId1 = InId(InNo)
         End If
         If InId(InNo) = "" Then
-            lId1 = lId1 + " - " + Inlets.GetInletName(Inltype(InNo))
+            lId1 = lId1 + " - " + StudioExpress.Inlets.GetInletName(Inltype(InNo))
         Else
             lId1 = lId1 + " - " + InId(InNo)
         End If

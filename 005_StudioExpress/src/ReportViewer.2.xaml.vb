@@ -5,7 +5,6 @@ Imports System.Windows.Media
 Partial Public Class ReportViewerWindow
     Inherits Window
 
-    Private MarginT As Integer
 
     ''' <summary>
     ''' Stamps nothing once registered; each call adds another label, so repeated calls stack

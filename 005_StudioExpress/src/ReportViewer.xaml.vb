@@ -5,7 +5,6 @@ Imports System.Windows.Shapes, C1.WPF, System.Windows.Controls
 <Microsoft.VisualBasic.CompilerServices.DesignerGenerated>
 Partial Public Class ReportViewerWindow
     Inherits System.Windows.Window
-    Implements System.Windows.Markup.IComponentConnector
 
     Dim chart As New C1Chart
     Dim legend As New C1ChartLegend

@@ -10,8 +10,6 @@ Partial Public Class ReportViewerWindow
     Inherits Window
 
 #Region "BuildReport"
-    Private MarginR As Integer
-    Private MarginB As Integer
 
 
     ''' <summary>

@@ -22,9 +22,6 @@ Partial Public Class MainWindow
     Private _scaleX As Single
     Private XTicks As Integer
 
-    Friend WithEvents WrDockPanel As System.Windows.Controls.DockPanel
-    Friend WithEvents CanvasWr As System.Windows.Controls.Canvas
-    Friend WithEvents WrRedCircle As System.Windows.Shapes.Ellipse
 
     Public Sub PlotWrRating()
 
