@@ -9,7 +9,6 @@ Imports System.Windows.Annotations
 Imports System.Resources
 Imports Microsoft.Windows.Controls.Ribbon
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class WindowIDF
     Inherits System.Windows.Window
 
