@@ -22,6 +22,13 @@ Partial Public Class MainWindow
         GoMetric = My.Settings.GoMetric
         InitializeUnits()
         UpdateMRF()
+        ' A page is laid out only while it is shown, so each is shown once to give its plot grid a
+        ' size; the canvases then take those sizes as after a resize.
+        For Page = MainTab.Items.Count - 1 To 0 Step -1
+            MainTab.SelectedIndex = Page
+            MainTab.UpdateLayout()
+        Next
+        MainWindow_SizeChanged(Me, Nothing)
         NewProject()
     End Sub
 
