@@ -17,6 +17,7 @@ Public Class CompositeDialog
         CompGrid.ColumnHeaders(0, 0) = "Surface Description"
         CompGrid.ColumnHeaders(0, 1) = "Area (" & UnitAcre & ")"
         CompGrid.ColumnHeaders(0, 2) = If(MyOrigin = "SCS", "CN", "C")
+        ' One row a sub-area, then the read-only composite row.
         For R = 0 To MaxComposite
             CompGrid.Rows.Add(New Row())
         Next
@@ -31,15 +32,12 @@ Public Class CompositeDialog
         ShowComposite()
     End Sub
 
-    ''' <summary>Reads the sub-areas into the arrays and returns their total area; Comp gets the weighted value.</summary>
+    ''' <summary>Total area of the sub-areas in the grid; Weighted gets their area-weighted C or CN.</summary>
     Private Function ComputeComposite(ByRef Weighted As Single) As Single
         Dim Area As Single = 0, Sum As Single = 0
-        For R = 1 To MaxComposite
-            CompDesc(HyNo, R) = CStr(CompGrid(R - 1, 0))
-            CompA(HyNo, R) = Val(CompGrid(R - 1, 1))
-            CompC(HyNo, R) = Val(CompGrid(R - 1, 2))
-            Area += CompA(HyNo, R)
-            Sum += CompA(HyNo, R) * CompC(HyNo, R)
+        For R = 0 To MaxComposite - 1
+            Area += Val(CompGrid(R, 1))
+            Sum += Val(CompGrid(R, 1)) * Val(CompGrid(R, 2))
         Next
         Weighted = 0
         If Area > 0 Then
@@ -63,17 +61,24 @@ Public Class CompositeDialog
     Private Sub OkBut_Click(sender As Object, e As RoutedEventArgs) Handles OkBut.Click
         Dim W As Single
         Dim A As Single = ComputeComposite(W)
+        For R = 1 To MaxComposite
+            CompDesc(HyNo, R) = CStr(CompGrid(R - 1, 0))
+            CompA(HyNo, R) = Val(CompGrid(R - 1, 1))
+            CompC(HyNo, R) = Val(CompGrid(R - 1, 2))
+        Next
+        ' With no sub-areas the area and coefficient typed in the hydrograph grid stay.
         If A > 0 Then
             TotalA = A : Comp = W
             DArea(HyNo) = TotalA
             RunoffCoefficients(HyNo) = Comp
             HyCurrentCalc(HyNo) = False
-            INeedSaved = True
         End If
+        INeedSaved = True
         DialogResult = True
     End Sub
 
     Private Sub ClearBut_Click(sender As Object, e As RoutedEventArgs) Handles ClearBut.Click
+        ' Only the grid is blanked; the stored sub-areas change on OK.
         For R = 0 To MaxComposite - 1
             For C = 0 To 2
                 CompGrid(R, C) = ""
