@@ -269,9 +269,6 @@ Partial Public Class PondDesignWindow
         FindFirstExistingOutlet()
     End Sub
 
-    Private Sub BackStep1But_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles BackStep1But.Click
-        Step1.IsSelected = True
-    End Sub
 
     Private Sub BackStep2But_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles BackStep2But.Click
         Step2.IsSelected = True
@@ -299,33 +296,6 @@ Partial Public Class PondDesignWindow
         StageVQChart.EndUpdate()
     End Sub
 
-    Private Sub FindFirstExistingOutlet()
-
-        ' Culverts are searched first; weirs are searched only when no culvert exists. WI stays 0
-        ' whenever a culvert is found.
-        CI = 0
-        WI = 0
-        For X = 1 To MaxOutlets
-            If CulvType(X, Rno) <> Nothing Then
-                CI = X : OutletType = CulvType(CI, Rno)
-                If CI = 1 Then OutletsCulvBut.IsChecked = True
-                Exit For
-            End If
-        Next
-        If CI = 0 Then
-            For X = 1 To MaxOutlets
-                If WType(X, Rno) <> Nothing Then
-                    WI = X
-                    ' Only a riser checks a button; any other weir type sets OutletType to "Weir"
-                    ' and leaves the buttons as they are.
-                    If WType(X, Rno) = "Riser" Then OutletType = "Riser" : OutletsRiserBut.IsChecked = True Else OutletType = "Weir"
-                    Exit For
-                End If
-            Next
-        End If
-        ' With no outlets at all, the window falls back to culvert slot 1.
-        If CI = 0 And WI = 0 Then CI = 1 : OutletType = "Culvert" : OutletsCulvBut.IsChecked = True
-    End Sub
 
     Private Sub PondDeleteBut_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles PondDeleteBut.Click
         Dim Answer = MessageBox.Show("Clear this Pond?", "Clear Pond Data", MessageBoxButton.YesNo, MessageBoxImage.Question)
@@ -488,6 +458,24 @@ Partial Public Class PondDesignWindow
         PondNocmb.SelectedIndex = Rno - 1
         SetupPondTab()
 
+    End Sub
+
+
+    ' Moved from PondDesignWindow.6.xaml.vb, which stays out of the build with its poorer copies.
+    Private Sub EDClearBut_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles EDClearBut.Click
+        FSpVol(1, Rno) = 0
+        FSpVol(2, Rno) = 0
+        ' Clearing leaves both descriptions empty. The defaults are applied only by
+        ' EDApplyBut_Click.
+        FSpDescr(1, Rno) = ""
+        FSpDescr(2, Rno) = ""
+        EDGrid(0, 0) = ""
+        EDGrid(0, 1) = ""
+        EDGrid(1, 0) = ""
+        EDGrid(1, 1) = ""
+        ' The grid is rebuilt after its cells are emptied so it reflects the cleared arrays.
+        SetupEDGrid()
+        EDGrid.Select(-1, -1, False)
     End Sub
 
 End Class

@@ -2106,4 +2106,14 @@ Module PondCalcs
         End If
     End Function
 
+    ''' <summary>Pond whose bottom GetElevFromStorage measures from; the pond report sets it to the pond it plots.</summary>
+    Public ElevPond As Integer
+    ''' <summary>
+    ''' Converter (an AxisConverter) of the stage axis that the pond report's stage-storage chart
+    ''' hangs on its elevation axis: the stage of an elevation above the bottom of pond ElevPond.
+    ''' </summary>
+    Public Function GetElevFromStorage(ByVal Elevation As Double) As Double
+        Return Elevation - Ele(0, ElevPond)
+    End Function
+
 End Module

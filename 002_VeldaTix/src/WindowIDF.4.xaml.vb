@@ -8,108 +8,9 @@ Partial Public Class WindowIDF
 
 #Region "Durations, #intervals control"
 
-    Sub ComputeBDECoeffs()
-
-        Dim x1 As Single
-        Dim x2 As Single
-        Dim y1 As Single
-        Dim y2 As Single
-        Dim X3 As Single
-        Dim y3 As Single
-        Dim m1, m2 As Single
-        Dim C, D, E, K As Single
-        Dim B, DD, EE, F As Single
-        Dim tc As Single
-
-        For X = 1 To Idf
-            ' Rows missing a 15, 30 or 60 minute value get all-zero B, D and E. PlotIDF then skips
-            ' those rows because their intensities never rise above zero.
-            If Min15(X) > 0 And Min30(X) > 0 And Min60(X) > 0 Then
-                D = 0.1
-                Do
-                    ' When this fires, return periods before X already hold new coefficients and
-                    ' later ones keep their old values. IdfType, the buttons and the tab are not
-                    ' updated.
-                    If D > 1000 Then
-                        Msg = "No Solution: Values may be non-uniform or unrealistic." & vbCr & "Values should increase with return period."
-                        MsgBox(Msg, vbExclamation, "Data Error")
-                        Exit Sub
-                    End If
-                    x1 = Math.Log(5 + D)
-                    y1 = Math.Log(Min5(X))
-
-                    x2 = Math.Log(30 + D)
-                    y2 = Math.Log(Min30(X))
-
-                    X3 = Math.Log(60 + D)
-                    y3 = Math.Log(Min60(X))
-
-                    ' Slopes are taken in log space with the sign flipped, so m1 (5 to 30 min) and
-                    ' m2 (30 to 60 min) come out positive when intensity falls with duration; D
-                    ' grows until the two segments line up well enough that m1 reaches m2.
-                    m1 = (y1 - y2) / (x2 - x1)
-                    m2 = (y2 - y3) / (X3 - x2)
-                    EE = (y2 - y3) / (X3 - x2)
-                    If m1 >= m2 Then Exit Do
-                    D = D + 0.1F
-                Loop Until D > 1001
-                ' The fit is ln i = F - E*ln(t + D), so F is ln B, taken at the 60-minute point.
-                ' For example, E = 0.8, D = 10 and i60 = 2 give F = 0.8*ln 70 + ln 2, about 4.09,
-                ' so B is about 59.8, and 59.8 / 70^0.8 returns 2.
-                F = EE * X3 + y3
-                B = Math.Exp(F)
-            Else
-                D = 0
-                EE = 0
-                F = 0
-                B = 0
-            End If
-            CoeffB(X) = B
-            CoeffD(X) = D
-            CoeffE(X) = EE
-        Next
-
-        IdfType = "FHA"
-        INeedSaved.IDFFile = True
-        SetupExistingTable()
-
-        Btn4Apply.IsEnabled = False
-        Btn4Finish.IsEnabled = True
-        Btn4Next.IsEnabled = True
-        ' FinishMe is set only by the Finish handlers. It is cleared here so that a later Apply
-        ' stays in the wizard at tab 4 instead of jumping to the results.
-        If FinishMe = True Then
-            FinishMe = False
-            MainTab.SelectedIndex = 0
-            PlotIDF()
-            SetupIDFTable()
-        Else
-            MainTab.SelectedIndex = 4
-        End If
-    End Sub
 #End Region
 
 #Region "IDF Tables"
-
-    Private Sub Btn2Next_Click(sender As Object, e As RoutedEventArgs) Handles Btn2Next.Click
-        ComputeIDFHydro35()
-    End Sub
-
-    Private Sub Btn3Next_Click(sender As Object, e As RoutedEventArgs) Handles Btn3Next.Click
-        ComputeWesternIDFCurves()
-    End Sub
-
-    Private Sub Btn4Apply_Click(sender As Object, e As RoutedEventArgs) Handles Btn4Apply.Click
-        For X = 1 To Idf
-            ' Columns 0 to 3 hold the 5, 15, 30 and 60 minute intensities, and row X - 1 is return
-            ' period X. Val turns text that is not numeric into 0.
-            Min5(X) = Val(ExistingIDFTable.Item(0, X - 1))
-            Min15(X) = Val(ExistingIDFTable.Item(1, X - 1))
-            Min30(X) = Val(ExistingIDFTable.Item(2, X - 1))
-            Min60(X) = Val(ExistingIDFTable.Item(3, X - 1))
-        Next
-        ComputeBDECoeffs()
-    End Sub
 
 
     Private Sub ExistingIDFTable_CellEditEnded(sender As Object, e As C1.WPF.FlexGrid.CellEditEventArgs) Handles ExistingIDFTable.CellEditEnded
@@ -182,21 +83,6 @@ Partial Public Class WindowIDF
         BtnCoeffApply.Focus()
     End Sub
 
-    Private Sub BtnCoeffClear_Click(sender As Object, e As RoutedEventArgs) Handles BtnCoeffClear.Click
-        Dim Row, Col, N As Integer
-        Msg = "Clear coefficients (Cf preserved)?"
-        Beep()
-        If MsgBox(Msg, vbQuestion + vbYesNo, "Clear Coefficients") = vbYes Then
-            ' Rows 2 to 5 map to columns 1 to 4, so column 0 (Cf) is left untouched.
-            For Row = 2 To 5
-                Col = Row - 1
-                For N = 1 To Idf
-                    CoeffTable.Item(Col, N - 1) = "0"
-                Next N
-            Next Row
-            CoeffTable.Select(1, 0, True)
-        End If
-    End Sub
 
     Private Sub Btn2Finish_Click(sender As Object, e As RoutedEventArgs) Handles Btn2Finish.Click
         FinishMe = True
@@ -235,27 +121,6 @@ Partial Public Class WindowIDF
 
 #Region "Cancel"
 
-    ''' <summary>
-    ''' Each option combination maps to a method code from 1 to 5. If no option is checked,
-    ''' IDFDevMethod keeps its previous value.
-    ''' </summary>
-    Sub IDFMethod()
-        If OptionMapData.IsChecked = True Then
-            If OptionHydro35.IsChecked = True Then
-                IDFDevMethod = 1
-            Else
-                IDFDevMethod = 2
-            End If
-        ElseIf OptionExistingPts.IsChecked = True Then
-            IDFDevMethod = 3
-        ElseIf OptionCoeff.IsChecked = True Then
-            If OptionCoeffBDE.IsChecked = True Then
-                IDFDevMethod = 4
-            Else
-                IDFDevMethod = 5
-            End If
-        End If
-    End Sub
 
     ''' <summary>
     ''' Cancel clears FinishMe so a later Apply does not jump to the results tab.
@@ -358,176 +223,6 @@ Partial Public Class WindowIDF
         IDFChart.EndUpdate()
     End Sub
 
-    Sub PlotStorm()
-        Dim T1 As Single
-        Dim S As Integer
-        Dim I, A, X2 As Integer
-        Dim P, IntvDT, DDt As Single
-        Dim X(), Y() As Single
-        Dim YMax As Single
-        Dim StartRP, EndRP As Integer
-
-        StormChart.Reset(True)
-        StormChart.BeginUpdate()
-
-        ' Storms of 2 hrs or less are plotted in minutes (I = 1) and longer ones in hours (I =
-        ' 60). Every X value is P*Dur/I.
-        If StmDur(StormIndex) <= 2 Then
-            I = 1
-        Else
-            I = 60
-        End If
-        ' This gives the number of Dur-minute intervals in the storm. A 24 hr storm with Dur = 6
-        ' gives 240 intervals and an axis end of 240*6/60 = 24 hrs.
-        S = StmDur(StormIndex) * 60 / Dur
-
-        ' FIndex 0 with YearAll checked plots every return period. FIndex 0 without YearAll plots
-        ' only index 0, the percent distribution. Any other FIndex plots that single return
-        ' period.
-        If FIndex = 0 Then
-            If YearAll.IsChecked = True Then
-                StartRP = 1
-                EndRP = Idf
-            Else
-                StartRP = 0
-                EndRP = 0
-            End If
-        Else
-            StartRP = FIndex
-            EndRP = StartRP
-        End If
-
-        StormChart.View.AxisX.AutoMin = False
-        StormChart.View.AxisX.Min = 0
-        StormChart.View.AxisX.AutoMax = False
-        StormChart.View.AxisX.Max = S * Dur / I
-
-        Dim A1RightY As New Axis
-        A1RightY.AxisType = AxisType.Y
-        A1RightY.Position = AxisPosition.Far
-        StormChart.View.Axes.Add(A1RightY)
-
-        ' This runs from the high index down so the series order matches PlotIDF. Index 0 is the
-        ' dimensionless distribution, labelled "%".
-        For X2 = EndRP To StartRP Step -1
-            ReDim X(S), Y(S)
-            YMax = 0
-            If btnCum.IsChecked = True Then ' cumulative
-                For P = 0 To S
-                    ' Despite the names, Y holds the time values and X holds the precipitation
-                    ' values. Y is what gets passed as XValuesSource.
-                    Y(P) = P * Dur / I
-                    X(P) = Pt(StormIndex, P, X2)
-                    If X(P) > YMax Then YMax = X(P)
-                Next P
-            Else
-                For P = 0 To S
-                    Y(P) = P * Dur / I
-                    X(P) = Pr(StormIndex, P, X2)
-                    If X(P) > YMax Then YMax = X(P)
-                Next P
-            End If
-
-            If YMax > 0 Then
-                Dim curve = New XYDataSeries
-                With curve
-                    .XValuesSource = Y
-                    .ValuesSource = X
-
-                    If X2 > 0 Then
-                        .Label = GetReturnPeriod(X2) & "yr"
-                    Else
-                        .Label = "%"
-                    End If
-                    .ConnectionStrokeThickness = 3 ' 3-sizing option
-
-                    ' With YearAll each return period gets its own colour. A single curve always
-                    ' uses IDFColors(7).
-                    If YearAll.IsChecked = True Then
-                        StormChart.Palette = 0 ' Default
-                        curve.ConnectionStroke = IDFColors(X2)
-                    Else
-                        StormChart.Palette = 7
-                        curve.ConnectionStroke = IDFColors(7)
-                    End If
-
-                End With
-                StormChart.Data.Children.Add(curve)
-            End If
-        Next X2
-
-        If StmDur(StormIndex) <= 2 Then
-            StormChart.View.AxisX.MajorUnit = 10
-            StormChart.View.AxisX.MinorUnit = 5
-        Else
-            Dim T3 As Single
-            ' For example, 24 hrs gives a unit of 2 and 6 hrs gives CInt(0.6) = 1. For 3 hrs
-            ' CInt(0.3) is 0, so the fallback of 0.5 hr is used.
-            T3 = CInt(StmDur(StormIndex) / 10)
-            If T3 < 1 Then T3 = 0.5
-            StormChart.View.AxisX.MajorUnit = T3
-            StormChart.View.AxisX.MinorUnit = T3 / 2
-        End If
-
-        StormChart.View.AxisX.MinorGridStroke = New SolidColorBrush(Colors.LightGray)
-        StormChart.View.AxisX.MinorGridStrokeThickness = 0.5
-
-        StormChart.View.AxisX.MajorGridStroke = New SolidColorBrush(Colors.DarkGray)
-        StormChart.View.AxisX.MajorGridStrokeDashes = Nothing
-        StormChart.View.AxisY.MajorGridStroke = New SolidColorBrush(Colors.DarkGray)
-        StormChart.View.AxisY.MajorGridStrokeDashes = Nothing
-        StormChart.View.AxisX.MajorTickHeight = 6
-        StormChart.View.AxisX.MinorTickHeight = 4
-        StormChart.View.AxisY.MajorTickHeight = 6
-        StormChart.View.AxisY.MinorTickHeight = 4
-
-        If StmDur(StormIndex) <= 2 Then
-            StormChart.View.AxisX.Title = "Time (min)"
-        Else
-            StormChart.View.AxisX.Title = "Time (hrs)"
-        End If
-
-        If FIndex = 0 Then ' all curves
-            If YearAll.IsChecked = False Then
-                StormChart.View.AxisY.Title = "% of Total"
-            Else
-                StormChart.View.AxisY.Title = "Precip (" & UnitIn & ")"
-            End If
-        Else
-            StormChart.View.AxisY.Title = "Precip (" & UnitIn & ")"
-        End If
-        A1RightY.Title = StormChart.View.AxisY.Title
-
-        C1.WPF.C1Chart.LineAreaOptions.SetOptimizationRadius(StormChart, 1.0)
-        StormChart.View.AxisY.LogBase = Double.NaN 'Log scale bases
-
-        If btnCum.IsChecked = True Then
-            StormChart.ChartType = ChartType.XYPlot
-        Else
-            ' A step chart is used only for incremental depths with 80 or fewer intervals.
-            ' Anything longer is drawn as a plain line.
-            If S <= 80 Then
-                StormChart.ChartType = ChartType.XYStep
-            Else
-                StormChart.ChartType = ChartType.XYPlot
-            End If
-        End If
-        If YearAll.IsChecked = True Then
-            StormLegend.Visibility = Windows.Visibility.Visible
-        Else
-            StormLegend.Visibility = Windows.Visibility.Collapsed
-        End If
-        StormChart.EndUpdate()
-        ' StormIndex 0 means no design storm has been chosen yet.
-        If StormIndex > 0 Then
-            ChartTitleStorm.Content = DistName(StormIndex) & " - " & StmDur(StormIndex) & " hrs"
-
-        Else
-            ChartTitleStorm.Content = "Please choose a design storm"
-        End If
-
-        StormChart.Visibility = Windows.Visibility.Visible
-    End Sub
 
 #End Region
 
@@ -542,5 +237,26 @@ Partial Public Class WindowIDF
     End Sub
 
 #End Region
+
+#Region "Settings, rain maps and imports from the ribbon and the table menus"
+    Private Sub btnSettings_Click(sender As Object, e As RoutedEventArgs) Handles btnSettings.Click, btnSettingsPrecip.Click, btnSettingsStorm.Click
+        Dim Dlg As New IDFSettings
+        Dlg.Owner = Me
+        Dlg.ShowDialog()
+    End Sub
+
+    Private Sub btnRainMaps_Click(sender As Object, e As RoutedEventArgs) Handles btnRainMaps.Click, BtnRainMapsPrecip.Click
+        System.Diagnostics.Process.Start("https://www.stormdata.example/rainfall/")
+    End Sub
+
+    ''' <summary>An IDF table from a file goes in as existing points, through the wizard's import.</summary>
+    Private Sub MenuImportIdf_Click(sender As Object, e As RoutedEventArgs) Handles MenuImportNOAAIdf.Click, MenuImportBODIdf.Click
+        OptionExistingPts.IsChecked = True
+        SetupExistingTable()
+        MainTab.SelectedIndex = 4
+        Btn4Import_Click(sender, e)
+    End Sub
+#End Region
+
 
 End Class
