@@ -381,11 +381,11 @@ Module MainMod
        Lag
        Kirpich
    End Enum
-   Friend ChannelImage As New Image
-   Friend WeirImage As New Image
-   Friend OrificeImage As New Image
-   Friend InletImage As New Image
-   Friend GroundwaterImage As New Image
+   Friend ChannelImage As Image
+   Friend WeirImage As Image
+   Friend OrificeImage As Image
+   Friend InletImage As Image
+   Friend GroundwaterImage As Image
    '/////////////////////////////////////////////
    Public Structure ReportName
        Friend IDF, Channel, Weir, Orifice, Inlet, Precipitation, Hydrology, Groundwater, Graphic, Numeric As Boolean

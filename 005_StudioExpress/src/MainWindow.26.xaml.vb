@@ -164,7 +164,7 @@ Partial Public Class MainWindow
     Private Sub btnReportCh_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         ' Nothing is reported when ChType(ChNo) is 0.
         If ChType(ChNo) = 0 Then Exit Sub
-        ChannelImage.Source = Nothing
+        ChannelImage = New Image
         ' The canvas is snapshot at its current on-screen size at 96 DPI. The old Source is
         ' cleared first so the image is always the latest render.
         Dim RenderTargetBitmap As New RenderTargetBitmap(CanvasCh.ActualWidth, CanvasCh.ActualHeight, 96, 96, Windows.Media.PixelFormats.Pbgra32)
@@ -182,7 +182,7 @@ Partial Public Class MainWindow
 
     Private Sub btnReportWr_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         If WrType(WrNo) = 0 Then Exit Sub
-        WeirImage.Source = Nothing
+        WeirImage = New Image
         Dim RenderTargetBitmap As New RenderTargetBitmap(CanvasWr.ActualWidth, CanvasWr.ActualHeight, 96, 96, Windows.Media.PixelFormats.Pbgra32)
         RenderTargetBitmap.Render(CanvasWr)
         WeirImage.Height = CanvasWr.ActualHeight

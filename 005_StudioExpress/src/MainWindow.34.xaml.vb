@@ -464,7 +464,7 @@ Partial Public Class MainWindow
 		' OrType 0 means there is no orifice to report, so the report is not opened.
 		If OrType(OrNo) = 0 Then Exit Sub
 		'When this routine is called, an orifice is selected and a plot is available
-		OrificeImage.Source = Nothing 'Clear the Previous OrPlot
+		OrificeImage = New Image 'Clear the Previous OrPlot
 		'https://www.codeproject.com/Tips/478909/WPF-Save-Canvas
 		Dim target As New RenderTargetBitmap(CInt(CanvasOr.ActualWidth), CInt(CanvasOr.ActualHeight), 96, 96, PixelFormats.Pbgra32)
 		target.Render(CanvasOr)

@@ -127,7 +127,7 @@ Partial Public Class MainWindow
         If Inltype(InNo) = 0 Then
             Exit Sub
         End If
-        InletImage.Source = Nothing
+        InletImage = New Image
 
         ' The canvas is captured at 96 DPI and at its current on-screen size. The image is then
         ' sized to match, so the report shows the section at 1:1.

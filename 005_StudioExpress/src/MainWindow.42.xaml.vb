@@ -483,7 +483,7 @@ Partial Public Class MainWindow
 
     Private Sub btnReportGw_Click(sender As Object, e As RoutedEventArgs) Handles btnReportGw.Click
 
-        GroundwaterImage.Source = Nothing
+        GroundwaterImage = New Image
         ' The canvas is drawn into a 96 dpi bitmap, so one pixel equals one device-independent
         ' unit and the image keeps the on-screen size for the report.
         Dim ImageBounds As New RenderTargetBitmap(CInt(CanvasGw.ActualWidth), CInt(CanvasGw.ActualHeight),
