@@ -437,7 +437,7 @@ Partial Public Class MainWindow
         GetHelp()
     End Sub
 
-    Private Sub btnHelpWr_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpWr.Click
+    Private Sub btnHelpWr_Click(sender As Object, e As RoutedEventArgs) Handles WeirHelpButton.Click
         GetHelp()
     End Sub
 
@@ -456,7 +456,7 @@ Partial Public Class MainWindow
 
 #Region "Report"
 
-    Private Sub btnHelpGw_Click(sender As Object, e As RoutedEventArgs) Handles btnHelpGw.Click
+    Private Sub btnHelpGw_Click(sender As Object, e As RoutedEventArgs) Handles GroundwaterHelpButton.Click
         GetHelp()
     End Sub
 
@@ -483,7 +483,7 @@ Partial Public Class MainWindow
 
     Private Sub btnReportGw_Click(sender As Object, e As RoutedEventArgs) Handles btnReportGw.Click
 
-        GroundwaterImage.Source = Nothing
+        GroundwaterImage = New Image
         ' The canvas is drawn into a 96 dpi bitmap, so one pixel equals one device-independent
         ' unit and the image keeps the on-screen size for the report.
         Dim ImageBounds As New RenderTargetBitmap(CInt(CanvasGw.ActualWidth), CInt(CanvasGw.ActualHeight),
