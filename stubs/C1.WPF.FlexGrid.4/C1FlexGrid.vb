@@ -324,12 +324,12 @@ Namespace C1.WPF.FlexGrid
             Dim rowList = ShownRows(Rows), colList = ShownColumns(Columns)
             For Each c In headerCols
                 Dim col = RowHeaders.Columns(c)
-                Dim w = If(Double.IsNaN(RowHeaderWidth) OrElse col.Width.IsAbsolute, col.Width, New GridLength(RowHeaderWidth))
+                Dim w = If(Double.IsNaN(RowHeaderWidth) OrElse col.WidthLength.IsAbsolute, col.WidthLength, New GridLength(RowHeaderWidth))
                 _table.ColumnDefinitions.Add(New ColumnDefinition With {.Width = w, .MinWidth = col.MinWidth, .MaxWidth = col.MaxWidth})
             Next
             For Each c In colList
                 Dim col = Columns(c)
-                _table.ColumnDefinitions.Add(New ColumnDefinition With {.Width = col.Width, .MinWidth = col.MinWidth, .MaxWidth = col.MaxWidth})
+                _table.ColumnDefinitions.Add(New ColumnDefinition With {.Width = col.WidthLength, .MinWidth = col.MinWidth, .MaxWidth = col.MaxWidth})
             Next
             For Each r In headerRows
                 _table.RowDefinitions.Add(New RowDefinition With {.Height = RowHeightOf(ColumnHeaders.Rows(r), ColumnHeaderHeight)})

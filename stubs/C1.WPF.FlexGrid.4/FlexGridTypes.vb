@@ -344,13 +344,22 @@ Namespace C1.WPF.FlexGrid
         Private _maxWidth As Double = Double.PositiveInfinity
         Private _header As Object
 
-        Public Property Width As GridLength
+        ''' <summary>A GridLength, or a number of pixels, as some callers set it.</summary>
+        <ComponentModel.TypeConverter(GetType(GridLengthConverter))>
+        Public Property Width As Object
             Get
                 Return _width
             End Get
-            Set(value As GridLength)
-                _width = value : Changed()
+            Set(value As Object)
+                _width = If(TypeOf value Is GridLength, DirectCast(value, GridLength), New GridLength(CDbl(value)))
+                Changed()
             End Set
+        End Property
+
+        Friend ReadOnly Property WidthLength As GridLength
+            Get
+                Return _width
+            End Get
         End Property
 
         Public Property MinWidth As Double
