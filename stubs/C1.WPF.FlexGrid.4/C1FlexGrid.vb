@@ -86,6 +86,9 @@ Namespace C1.WPF.FlexGrid
         Public Property ColumnHeaderHeight As Double = Double.NaN
         Public Property RowHeaderWidth As Double = Double.NaN
         Public Property ShowMarquee As Boolean
+
+        ''' <summary>The context menu of the column header cells.</summary>
+        Public Property ColumnHeaderContextMenu As ContextMenu
         Public ReadOnly Property Marquee As New Shapes.Rectangle With {.Stroke = Brushes.Black, .StrokeThickness = 2, .IsHitTestVisible = False}
 
         Public Property FrozenRows As Integer
@@ -321,12 +324,12 @@ Namespace C1.WPF.FlexGrid
             Dim rowList = ShownRows(Rows), colList = ShownColumns(Columns)
             For Each c In headerCols
                 Dim col = RowHeaders.Columns(c)
-                Dim w = If(Double.IsNaN(RowHeaderWidth) OrElse col.Width.IsAbsolute, col.Width, New GridLength(RowHeaderWidth))
+                Dim w = If(Double.IsNaN(RowHeaderWidth) OrElse col.WidthLength.IsAbsolute, col.WidthLength, New GridLength(RowHeaderWidth))
                 _table.ColumnDefinitions.Add(New ColumnDefinition With {.Width = w, .MinWidth = col.MinWidth, .MaxWidth = col.MaxWidth})
             Next
             For Each c In colList
                 Dim col = Columns(c)
-                _table.ColumnDefinitions.Add(New ColumnDefinition With {.Width = col.Width, .MinWidth = col.MinWidth, .MaxWidth = col.MaxWidth})
+                _table.ColumnDefinitions.Add(New ColumnDefinition With {.Width = col.WidthLength, .MinWidth = col.MinWidth, .MaxWidth = col.MaxWidth})
             Next
             For Each r In headerRows
                 _table.RowDefinitions.Add(New RowDefinition With {.Height = RowHeightOf(ColumnHeaders.Rows(r), ColumnHeaderHeight)})
