@@ -18,6 +18,10 @@ Partial Public Class MainWindow
     Private Sub MainWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
         GoMetric = My.Settings.SettingGoMetric
+        DefCContr = My.Settings.ContrCoeff
+        DefCExp = My.Settings.ExpCoeff
+        CR = My.Settings.ContrRatioCR
+        ER = My.Settings.ExpRatioER
         SetSliders()
         StartUp()
 

@@ -62,12 +62,6 @@ Module ProjectMod
         ControlPtIndex = 0
         ReDim XMLC(7, 0)
 
-        'The coefficients that Project Settings keeps
-        DefCContr = My.Settings.ContrCoeff
-        DefCExp = My.Settings.ExpCoeff
-        CR = My.Settings.ContrRatioCR
-        ER = My.Settings.ExpRatioER
-
         urIndex = 0 : urStored = 0
         INeedSaved = False
     End Sub
