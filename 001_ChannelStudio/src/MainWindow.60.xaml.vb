@@ -17,7 +17,7 @@ Partial Public Class MainWindow
         CSFilePath = ""
         ProjTitle = "New Project"
 
-        If SurfaceON Then ClearTINSurface()
+        ClearTINSurface()
         BackMapOn = False
         Canvas1.Background = Brushes.White
         CanvasPl.Background = Brushes.GhostWhite
@@ -54,7 +54,7 @@ Partial Public Class MainWindow
         RefreshPlan()
         TabModel.IsSelected = True
         TabReaches.IsSelected = True
-        SetWindowTitle()
+        Initialize()
         INeedSaved = False
     End Sub
 
