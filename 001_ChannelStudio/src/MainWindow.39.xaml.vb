@@ -456,8 +456,8 @@ Partial Public Class MainWindow
                     pbe1.Frames.Add(BitmapFrame.Create(xrtb))
                     pbe1.Save(fs1)
                     fs1.Close()
-                Case "Profile"
-                    Dim con As Canvas = CanvasPr
+                Case "Profile", "3D View"
+                    Dim con As Canvas = If(Chartname = "Profile", CanvasPr, Canvas3D)
                     Dim xrtb As New RenderTargetBitmap(CInt(con.ActualWidth), CInt(con.ActualHeight), 96, 96, PixelFormats.Pbgra32)
                     xrtb.Render(con)
                     Dim fs1 As New FileStream(sfd.FileName, FileMode.Create)
