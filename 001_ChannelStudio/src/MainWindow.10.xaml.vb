@@ -293,6 +293,21 @@ Partial Public Class MainWindow
                     ChInputGrid(23, 0) = ScourPierShape
                     ChInputGrid.Rows(23).IsReadOnly = True
 
+                    ' Abutment shape for abutment scour, in ScourAbutShp order.
+                    ChInputGrid.Rows.Add(New Row)      '    Abutment Shape
+                    ChInputGrid.RowHeaders(24, 0) = "Abutment Shape "
+                    ScourAbutShape = New ComboBox
+                    ScourAbutShape.Margin = New Thickness(-2, 1.5, -2, 1.5)
+                    ScourAbutShape.Padding = New Thickness(5, 2, 0, 0)
+                    ScourAbutShape.IsTabStop = False
+                    ScourAbutShape.Background = ChInputGrid.Background
+                    ScourAbutShape.Items.Add("Vertical Wall")
+                    ScourAbutShape.Items.Add("Vertical Wall with Wing Walls")
+                    ScourAbutShape.Items.Add("Spill-through")
+                    ScourAbutShape.SelectedIndex = 0
+                    ChInputGrid(24, 0) = ScourAbutShape
+                    ChInputGrid.Rows(24).IsReadOnly = True
+
                     ChInputGrid.Columns(ChInputGrid.Columns.Count - 1).MinWidth = 1
                     ChInputGrid.Columns(ChInputGrid.Columns.Count - 1).Width = New GridLength(1, GridUnitType.Star)
 

@@ -264,6 +264,7 @@ Partial Public Class MainWindow
 
         ChInputGrid(22, 0) = Format(ScourD50(SecNo), "0.####")
         ScourPierShape.SelectedIndex = ScourPierShp(SecNo)
+        ScourAbutShape.SelectedIndex = ScourAbutShp(SecNo)
 
         StatusbarReachDistance()
         StatusbarSection()

@@ -514,6 +514,14 @@ Partial Public Class MainWindow
         If TabPlan.IsSelected Then PlotPlanNew()
     End Sub
 
+    Private Sub ScourAbutShape_DropDownClosed(sender As Object, e As EventArgs) Handles ScourAbutShape.DropDownClosed
+        If SecNo < 1 Then Exit Sub
+        If Not StillGridEditing Then SetUndoRedo("Edit " & SectionType(SecNo) & " Section", True) : StillGridEditing = True
+        ScourAbutShp(SecNo) = ScourAbutShape.SelectedIndex
+        ResultsAreCurrent = False
+        UpdateBridgeInputGrid()
+    End Sub
+
     Private Sub MenuSave3DPlot_Click(sender As Object, e As RoutedEventArgs) Handles MenuSave3DPlot.Click
         SaveChart("3D View")
     End Sub
