@@ -21,8 +21,10 @@ Partial Public Class MainWindow
     Public Sub RefreshPlan()
         If xMax = xMin Or yMax = yMin Then DrawingExtents()
 
+        ' The snap circle, the new section line and a label being typed stay.
         For I As Integer = Canvas1.Children.Count - 1 To 0 Step -1
-            If Not (Canvas1.Children(I) Is SnapCir Or Canvas1.Children(I) Is NewChSec) Then Canvas1.Children.RemoveAt(I)
+            Dim C As UIElement = Canvas1.Children(I)
+            If Not (C Is SnapCir Or C Is NewChSec Or TypeOf C Is TextBox) Then Canvas1.Children.RemoveAt(I)
         Next
 
         ' Backgrounds go first, so the model is drawn over them.
@@ -35,8 +37,6 @@ Partial Public Class MainWindow
         DrawXYAxis()
 
         ' Reaches
-        Dim sMain As String = ""
-        Dim Chained As Boolean = True
         For R As Integer = 1 To TotRch
             Dim Pn As New Path
             Pn.Name = "Reach" & Format(R, "000")
@@ -50,17 +50,8 @@ Partial Public Class MainWindow
                 Pn.Cursor = Cursors.Hand
                 Pn.ToolTip = "Reach " & R.ToString & If(ReachId(R) <> "", " (" & ReachId(R) & ")", "") & ", L = " & Format(ChRlc(R), "0.#") & " " & UnitFeet
             End If
-            Dim sR As String = ReachPathData(R)
-            Pn.Data = Geometry.Parse(" M " & XCanvas(XcrdRD(R)) & "," & YCanvas(YcrdRD(R)) & sR)
+            Pn.Data = Geometry.Parse(" M " & XCanvas(XcrdRD(R)) & "," & YCanvas(YcrdRD(R)) & ReachPathData(R))
             Canvas1.Children.Add(Pn)
-            ' The main chain runs from reach 1 upstream while each reach drains into the one before.
-            ' Stations are measured along it (SetSectionAutomatically, GetRiverStation).
-            If Chained And DnsRn(R) = R - 1 Then
-                If R = 1 Then sMain = " M " & XCanvas(XcrdRD(R)) & "," & YCanvas(YcrdRD(R))
-                sMain &= sR
-            Else
-                Chained = False
-            End If
             If MenuReachNumbers.IsChecked Then
                 Dim tbr As New TextBlock
                 tbr.Name = "RchLab" & Format(R, "000")
@@ -73,11 +64,7 @@ Partial Public Class MainWindow
                 Canvas1.Children.Add(tbr)
             End If
         Next
-        If sMain <> "" Then
-            RGeometry = PathGeometry.CreateFromGeometry(Geometry.Parse(sMain))
-        Else
-            RGeometry = New PathGeometry
-        End If
+        BuildReachGeometry()
         For R As Integer = 1 To TotRch
             AddReachJunctions(R)
         Next
@@ -138,6 +125,25 @@ Partial Public Class MainWindow
         End If
 
         If BackMapOn Then DrawControlPts()
+    End Sub
+
+    ''' <summary>
+    ''' RGeometry, in canvas units: the main reach chain, from reach 1 upstream while each reach
+    ''' drains into the one before. River stations are measured along it (SetSectionAutomatically,
+    ''' GetRiverStation, the section editing on the model view).
+    ''' </summary>
+    Private Sub BuildReachGeometry()
+        Dim sMain As String = ""
+        For R As Integer = 1 To TotRch
+            If DnsRn(R) <> R - 1 Then Exit For
+            If R = 1 Then sMain = " M " & XCanvas(XcrdRD(R)) & "," & YCanvas(YcrdRD(R))
+            sMain &= ReachPathData(R)
+        Next
+        If sMain <> "" Then
+            RGeometry = PathGeometry.CreateFromGeometry(Geometry.Parse(sMain))
+        Else
+            RGeometry = New PathGeometry
+        End If
     End Sub
 
     ''' <summary>

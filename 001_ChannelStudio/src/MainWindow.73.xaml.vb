@@ -91,8 +91,9 @@ Partial Public Class MainWindow
                 End If
             Next
         ElseIf ImAddingSections And TotRch > 0 Then
+            BuildReachGeometry()
             Dim F As Double = NearestReachFraction(0, 1)
-            SecSta = CSng(Math.Round(F * MainBranchLength(), 1))
+            SecSta = CSng(Math.Round(SecRiverSta(CSng(F)), 1))
             Dim Pt As Point = SectionLineAt(F, SecType)
             XcrdSCL(0) = XWorld(Pt.X) : YcrdSCL(0) = YWorld(Pt.Y)
             NewChSec.X1 = X1 : NewChSec.Y1 = Y1
@@ -105,7 +106,7 @@ Partial Public Class MainWindow
             ' on MouseDown); its reach lengths are measured again.
             Dim F As Double = NearestReachFraction(BeginSta, EndSta)
             RlCh(SecNo) = 0
-            SetSectionAutomatically(CSng(Math.Round(F * MainBranchLength(), 1)))
+            SetSectionAutomatically(CSng(Math.Round(SecRiverSta(CSng(F)), 1)))
             StatusbarSection()
             StatusbarReachDistance()
         ElseIf ImAddingTextBox And IsDragging Then
