@@ -47,6 +47,8 @@ Module CulvertDraw
 
         ' Barrels, side by side about the culvert centre line, each with its wall.
         If PRise(SNo) <= 0 Then Return Shapes
+        SetCulvWallThickness(SNo)
+        GetCulvWallColor(SNo)
         Dim Rise As Single = PRise(SNo)
         Dim Span As Single = If(CuShape(SNo) = CulvertShape.Circle Or PSpan(SNo) <= 0, Rise, PSpan(SNo))
         Dim Wall As Single = Rise * (PWT - 1) * 0.5
@@ -76,7 +78,7 @@ Module CulvertDraw
                 Pb.Stroke = Brushes.DarkSlateGray
                 Pb.StrokeThickness = 1
                 If Layer = 0 Then
-                    Pb.Fill = If(CulvWallColor, CType(Brushes.Gray, Brush))
+                    Pb.Fill = CulvWallColor
                 Else
                     Pb.Fill = Brushes.WhiteSmoke
                 End If
