@@ -76,7 +76,11 @@ Partial Public Class MainWindow
             ComputeChannelReachLengths()
             RefreshPlan()
         ElseIf ImAddingReach And Not IsDragging And TotRch > 0 Then
-            ' A new reach starts on the upstream end of a reach, which it then drains into.
+            ' A new reach starts on the upstream end of a reach, which it then drains into. The
+            ' tangent guide of the reach added before goes.
+            For Each P As Path In Canvas1.Children.OfType(Of Path)().Where(Function(T) T.Name = "Tangent").ToList()
+                Canvas1.Children.Remove(P)
+            Next
             SnapToLine = New Point(0, 0)
             SnapCir.Visibility = Visibility.Hidden
             For R As Integer = 1 To TotRch
