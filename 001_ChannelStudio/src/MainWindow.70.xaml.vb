@@ -19,6 +19,8 @@ Partial Public Class MainWindow
     ''' line stay on the canvas. RGeometry is rebuilt here from the main reach chain.
     ''' </summary>
     Public Sub RefreshPlan()
+        ' Nothing can be placed before the window has sized the canvas (MainWindow_Loaded).
+        If Not (Canvas1.Width > 0 And Canvas1.Height > 0) Then Exit Sub
         If xMax = xMin Or yMax = yMin Then DrawingExtents()
 
         ' The snap circle, the new section line and a label being typed stay.
@@ -186,7 +188,7 @@ Partial Public Class MainWindow
     ''' coordinate labels about every 100 pixels. They take no mouse input.
     ''' </summary>
     Private Sub DrawXYAxis()
-        If Canvas1.Width <= 0 Or Double.IsNaN(Canvas1.Width) Or xMax <= xMin Or yMax <= yMin Then Exit Sub
+        If Not (Canvas1.Width > 0 And Canvas1.Height > 0) Or xMax <= xMin Or yMax <= yMin Then Exit Sub
         Dim Axis As New Path
         Axis.Name = "Axis"
         Axis.Stroke = Brushes.Gray
