@@ -106,6 +106,32 @@ Partial Public Class MainWindow
             End If
         Next
 
+        ' Overbanks: lines through the left and right bank stations of the sections, each placed
+        ' on its section line from the centre line (CLSta) along the ST to SB direction.
+        If MenuOverbanks.IsChecked Then
+            Dim sL As String = "", sR As String = ""
+            For S As Integer = 1 To TotSec
+                Dim Ux As Double = XcrdSB(S) - XcrdST(S), Uy As Double = YcrdSB(S) - YcrdST(S)
+                Dim Ul As Double = Math.Sqrt(Ux * Ux + Uy * Uy)
+                If Ul = 0 Or BStaR(S) <= BStaL(S) Then Continue For
+                Ux /= Ul : Uy /= Ul
+                XcrdSLOB(S) = XcrdSCL(S) + (BStaL(S) - CLSta(S)) * Ux : YcrdSLOB(S) = YcrdSCL(S) + (BStaL(S) - CLSta(S)) * Uy
+                XcrdSROB(S) = XcrdSCL(S) + (BStaR(S) - CLSta(S)) * Ux : YcrdSROB(S) = YcrdSCL(S) + (BStaR(S) - CLSta(S)) * Uy
+                sL &= If(sL = "", " M ", " L ") & XCanvas(XcrdSLOB(S)) & "," & YCanvas(YcrdSLOB(S))
+                sR &= If(sR = "", " M ", " L ") & XCanvas(XcrdSROB(S)) & "," & YCanvas(YcrdSROB(S))
+            Next
+            If sL <> "" Then
+                Dim Ob As New Path
+                Ob.Name = "Overbanks"
+                Ob.Stroke = Brushes.DarkGreen
+                Ob.StrokeThickness = 1.5
+                Ob.StrokeDashArray = LineDashArray
+                Ob.IsHitTestVisible = False
+                Ob.Data = Geometry.Parse(sL & sR)
+                Canvas1.Children.Add(Ob)
+            End If
+        End If
+
         ' User labels
         If MenuUserDefinedLables.IsChecked Then
             For L As Integer = 1 To LbIndex
