@@ -329,7 +329,8 @@ Partial Public Class PondReportWindow
         ElevationAxis.IsDependent = True
         ' The right-hand axis depends on the primary Y axis. Its labels come from
         ' GetElevFromStorage, so it adds no series.
-        ElevationAxis.DependentAxisConverter = New AxisConverter(AddressOf MainPondCalcs.GetElevFromStorage)
+        ElevPond = PNo
+        ElevationAxis.DependentAxisConverter = New AxisConverter(AddressOf GetElevFromStorage)
         ElevationAxis.Position = AxisPosition.Far
         ' Ind and Pts still hold what the stacking loop left. Ind is ElevationIndex(3), and Pts is
         ' the count from the last component that passed the StorageType test. Equality means no
