@@ -111,25 +111,6 @@ Module MainMod
     Friend SIPrecipFactor As Single '--- Conversion of in to mm
     Friend InchesPerFt As Single    '--- no. of inches per foot
 
-    '--- These are the pond cross section objects
-    Friend RiserBrush As New LinearGradientBrush
-    Friend PipeBrush As New LinearGradientBrush
-    Friend BarBrush As New LinearGradientBrush
-    Friend BarBrushV As New LinearGradientBrush
-    Friend DarkColorGS1 As New GradientStop
-    Friend LightColorGS1 As New GradientStop
-    Friend LightColorGS2 As New GradientStop
-    Friend DarkColorGS2 As New GradientStop
-    Friend MetalDarkColor1 As New GradientStop
-    Friend MetalLightColor1 As New GradientStop
-    Friend MetalLightColor2 As New GradientStop
-    Friend MetalDarkColor2 As New GradientStop
-    Friend InDarkColorGS1 As New GradientStop
-    Friend InLightColorGS1 As New GradientStop
-    Friend InLightColorGS2 As New GradientStop
-    Friend InDarkColorGS2 As New GradientStop
-    Friend ChamberColor As New SolidColorBrush
-
     '*--- Strings that display unit abbreviations, etc............................................
     Friend UnitIn As String
     Friend UnitFeet As String
@@ -369,7 +350,6 @@ Module MainMod
     Friend SelectedFontSize As Double = DefaultFontSize
     Friend SelectedFontName As String = "Arial"
     Friend SelectedFontColor As String = "Black"
-    Friend BasinModelImage As System.Windows.Controls.Image = New System.Windows.Controls.Image
     Friend BGImageOn As Boolean = False
     Friend MyLabel() As PlanLabel
 
@@ -3394,4 +3374,30 @@ Module MainMod
                 GetChartTitle = ""
         End Select
     End Function
+End Module
+
+''' <summary>
+''' MainMod's WPF objects (pond cross-section brushes, the basin model image), held apart so that
+''' they are created when first used, not whenever MainMod's other values first load.
+''' </summary>
+Module MainModDrawing
+    '--- These are the pond cross section objects
+    Friend RiserBrush As New LinearGradientBrush
+    Friend PipeBrush As New LinearGradientBrush
+    Friend BarBrush As New LinearGradientBrush
+    Friend BarBrushV As New LinearGradientBrush
+    Friend DarkColorGS1 As New GradientStop
+    Friend LightColorGS1 As New GradientStop
+    Friend LightColorGS2 As New GradientStop
+    Friend DarkColorGS2 As New GradientStop
+    Friend MetalDarkColor1 As New GradientStop
+    Friend MetalLightColor1 As New GradientStop
+    Friend MetalLightColor2 As New GradientStop
+    Friend MetalDarkColor2 As New GradientStop
+    Friend InDarkColorGS1 As New GradientStop
+    Friend InLightColorGS1 As New GradientStop
+    Friend InLightColorGS2 As New GradientStop
+    Friend InDarkColorGS2 As New GradientStop
+    Friend ChamberColor As New SolidColorBrush
+    Friend BasinModelImage As System.Windows.Controls.Image = New System.Windows.Controls.Image
 End Module
