@@ -425,6 +425,20 @@ Partial Public Class MainWindow
                     HysFilename = System.IO.Path.GetFileName(u.LocalPath)
                 End If
                 If HysFilename.EndsWith(".hys") Then
+                    ' Opened as the recent-projects list opens a project.
+                    OpenProjectFile()
+                    BuildStormArrays()
+                    SetupQuickResultsGrid()
+                    RefreshBasinModel(True)
+                    SetUpTableGrid()
+                    GetNextHydrograph()
+                    GridTable.Select(HNo - 1, 0, True)
+                    ChooseInputTab()
+                    SetupChartList()
+                    SetupYearRadButs()
+                    RefreshDesStormCombo()
+                    Initialize()
+                    INeedSaved.ProjectFile = False
                 End If
 
             Catch ex As Exception

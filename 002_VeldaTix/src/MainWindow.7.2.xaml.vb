@@ -501,6 +501,9 @@ Partial Public Class MainWindow
             ' The plot canvas takes the chart area minus the width of the side panel.
             CanvasPlPr.Width = ChartsGrid.ActualWidth - StackPanelCh.ActualWidth
 
+            ' A project file that started the program is opened once the window is set up.
+            OpenFromFileAssoc()
+
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
