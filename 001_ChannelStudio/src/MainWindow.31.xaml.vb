@@ -173,7 +173,12 @@ Partial Public Class MainWindow
         ' Only a registered copy is offered a save of the current project before another is
         ' opened.
         If My.Settings.IsReg Then
+            LetsCancel = False
             SaveProjectDialog()
+            If LetsCancel Then
+                LetsCancel = False
+                Exit Sub
+            End If
         End If
         OpenCSDialog()
     End Sub

@@ -488,7 +488,7 @@ Partial Public Class MainWindow
         Dim dlg As New OpenFileDialog
         If ImportType = "RASGIS" Then
             dlg.DefaultExt = ".sdf"
-            dlg.Filter = "RAS GIS file (.sdf)|*.sdf|All files (*.*)|*.*"
+            dlg.Filter = "RAS GIS Export File (.sdf)|*.sdf|All files (*.*)|*.*"
         Else
             dlg.DefaultExt = ".csv"
             dlg.Filter = "Comma delimited file (.csv, .txt)|*.csv;*.txt|All files (*.*)|*.*"
