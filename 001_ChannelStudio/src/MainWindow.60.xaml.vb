@@ -35,6 +35,10 @@ Partial Public Class MainWindow
         Canvas1.Cursor = Cursors.Arrow
         ButUndo.IsEnabled = False
         ButRedo.IsEnabled = False
+        'the options a project file keeps, as the window starts them
+        RadACEq.IsChecked = True
+        CheckSuperCrit.IsChecked = False
+        CheckIneff.IsChecked = True
         CheckAutoOverbank.IsChecked = False
 
         SetupReachInputGrid()
