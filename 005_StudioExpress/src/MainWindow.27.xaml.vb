@@ -363,7 +363,7 @@ Public Sub UpdateWrOutputGrid()
             ' A point with no discharge and no tailwater leaves its row blank.
             If (WrQ(WrNo, SharedIndex) > 0) Or (WrTw(WrNo) > 0) Then
                 If WrMethod(WrNo) = 3 Then
-                    WrOutputGrid.Item(RowNumMinusOne, 0) = WrUserQsID(SharedIndex, ChNo)
+                    WrOutputGrid.Item(RowNumMinusOne, 0) = WrUserQsID(SharedIndex, WrNo)
                 End If
                 If WrQ(WrNo, SharedIndex) > 0 Then
                     WrOutputGrid.Item(RowNumMinusOne, 1) = Format(WrQ(WrNo, SharedIndex), UnitFormat)
