@@ -77,7 +77,7 @@ Partial Public Class MainWindow
 
     Private Sub Gwfcmb_DropDownClosed(sender As Object, e As EventArgs) Handles Gwfcmb.DropDownClosed
         ' The item index is the fillable porosity times 10; "Please choose..." gives 0.
-        If Gwfcmb.SelectedIndex < 0 Or Gwf(GwNo) = Gwfcmb.SelectedIndex / 10 Then Exit Sub
+        If Gwfcmb.SelectedIndex < 0 Or Gwf(GwNo) = CSng(Gwfcmb.SelectedIndex / 10) Then Exit Sub
         Gwf(GwNo) = CSng(Gwfcmb.SelectedIndex / 10)
         GwInputsChanged()
     End Sub
