@@ -1,10 +1,8 @@
 Imports Xunit
 Imports StudioExpress
 
-' MainMod creates WPF Images when it loads, so every calculation that reads its globals (the
-' Compute* routines, the hydrographs and storms) cannot run here. These tests reach what loads
-' without it: the type numbering that the pages, files and reports rest on, and the groundwater
-' length-to-width rule.
+' The rules the jobs rest on: the type numbering that the pages, files and reports use, and the
+' groundwater length-to-width rule.
 Public Class NamingTests
 
     <Fact>
