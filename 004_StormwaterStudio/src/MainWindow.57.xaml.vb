@@ -59,7 +59,8 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Splits the selected line at its middle: the line keeps its downstream half and a new
     ''' manhole at the split, and a new line takes the upstream half with the line's junction and
-    ''' the lines that drained into it. The network is then renumbered.
+    ''' the lines that drained into it. The new line takes the next number and the later lines
+    ''' move up one, so every line keeps a higher number than the line it drains into.
     ''' </summary>
     Private Sub ButInsertJunct_Click(sender As Object, e As RoutedEventArgs) Handles ButInsertJunct.Click
         If LineNo <= 0 Or LType(LineNo) = 3 Then Exit Sub
@@ -74,12 +75,21 @@ Partial Public Class MainWindow
         ButUndo.ToolTip = "Undo Insert Junction" : ButRedo.ToolTip = "Redo Insert Junction"
         undoToolTip(urIndex) = ButUndo.ToolTip : redoToolTip(urIndex) = ButRedo.ToolTip
         Dim L As Integer = LineNo
-        Dim N As Integer = LastLineNo + 1
+        Dim N As Integer = L + 1
         ' The new line starts as a copy of the whole line.
-        LastLineNo = N
+        LastLineNo += 1
+        For CursorX = LastLineNo To N + 1 Step -1
+            CopyLine(CursorX - 1, CursorX)
+        Next
         CopyLine(L, N)
-        For CursorX = 1 To N - 1
-            If DnsLn(CursorX) = L And CursorX <> N Then DnsLn(CursorX) = N
+        For CursorX = 1 To LastLineNo
+            If DnsLn(CursorX) > L Then DnsLn(CursorX) += 1
+            If DnInl(CursorX) > L Then DnInl(CursorX) += 1
+            If QOutLineNo(CursorX) > L Then QOutLineNo(CursorX) += 1
+            If DivMateLine(CursorX) > L Then DivMateLine(CursorX) += 1
+            If CursorX <> N And DnsLn(CursorX) = L Then DnsLn(CursorX) = N
+            If CursorX <> N And DnInl(CursorX) = L Then DnInl(CursorX) = N
+            If CursorX <> N And QOutLineNo(CursorX) = L Then QOutLineNo(CursorX) = N
         Next
         DnsLn(N) = L
         Dim MidX As Double = (ReachStartXs(L) + ReachEndXs(L)) * 0.5
@@ -102,7 +112,9 @@ Partial Public Class MainWindow
         SetInletDefaults(L)
         Inltype(L) = 0
         LineNo = N
-        RenumbLogical()
+        ' The numbers above L have moved, so the selection is the new line alone.
+        Array.Clear(SelSet, 0, MaxSelections + 1)
+        SelSet(1) = N
         ResultsAreCurrent = False
         INeedSaved.ProjectFile = True
         RefreshPlan()
@@ -111,10 +123,11 @@ Partial Public Class MainWindow
     End Sub
 
     ' Copies line L's entry of every per-line array of MainMod (those sized like DnsLn) into line N.
+    ' The selection lists are sized by MaxSelections, which can equal Max, and are no per-line arrays.
     Private Sub CopyLine(L As Integer, N As Integer)
         For Each F As System.Reflection.FieldInfo In GetType(MainMod).GetFields()
             Dim A As Array = TryCast(F.GetValue(Nothing), Array)
-            If A Is Nothing OrElse A.GetLength(0) <> DnsLn.Length Then Continue For
+            If A Is Nothing OrElse A Is SelSet OrElse A Is LineSelections OrElse A.GetLength(0) <> DnsLn.Length Then Continue For
             If A.Rank = 1 Then
                 A.SetValue(A.GetValue(L), N)
             ElseIf A.Rank = 2 Then
