@@ -187,6 +187,7 @@ Partial Public Class MainWindow
                 StmFilename = System.IO.Path.GetFileName(OFD.FileName)
                 StmFilePath = OFD.FileName
                 OpenSTMFile()
+                ShowInletDesignSettings() ' an old .stm file brings its minimum Tc
 
             Else
                 SwsFilename = Path.GetFileName(OFD.FileName)
