@@ -719,7 +719,8 @@ Module Hydraulics
             For I As Integer = 1 To xs.Length - 1
                 Dim xa As Double = xs(I - 1), xb As Double = xs(I)
                 If side = 0 Then xb = Math.Min(xb, sta) Else xa = Math.Max(xa, sta)
-                If xb > xa Then AddWetStrip(blk, 1, xa, GroundAt(xs, zs, xa), xb, GroundAt(xs, zs, xb), HgUp(X))
+                Dim sl As Double = If(xs(I) > xs(I - 1), (zs(I) - zs(I - 1)) / (xs(I) - xs(I - 1)), 0)
+                If xb > xa Then AddWetStrip(blk, 1, xa, zs(I - 1) + sl * (xa - xs(I - 1)), xb, zs(I - 1) + sl * (xb - xs(I - 1)), HgUp(X))
             Next
             If blk.A(1) <= 0 Or blk.T(1) <= 0 Or full.At <= 0 Then Continue For
             Dim ya As Double = blk.A(1) / blk.T(1)
