@@ -39,21 +39,46 @@ Public Class ProfileTests
         Next
     End Sub
 
-    ' A bridge on a flat 20 m channel (n 0.03, Q 30, 2 m deep downstream): abutments at 5 and
-    ' 15 and a 1 m pier leave 9 m. Expansion loss 0.3 below it, contraction 0.1 above, friction
-    ' over the reaches (20 m) and the deck (10 m) by average conveyance.
-    <Fact> Public Sub Bridge_EnergyBalanceThroughTheOpening()
-        Model.NewModel("Known Elevation", 102)
-        Model.Rect(1, "Channel", 30, 0, 0.03, 100, 20)
-        Model.Rect(2, "Bridge", 30, 20, 0.03, 100, 20)
-        Model.Rect(3, "Channel", 30, 20, 0.03, 100, 20)
-        MainMod.BrWid(2) = 10 : MainMod.LCrdEl(2) = 103 : MainMod.HCrdEl(2) = 104
-        MainMod.StaAbL(2) = 5 : MainMod.StaAbR(2) = 15 : MainMod.PierStaWid(1, 0, 2) = 10 : MainMod.PierStaWid(1, 1, 2) = 1
+    ' A flat 20 m channel (n 0.03) with a bridge at section 2: abutments at 5 and 15, the deck
+    ' 10 m wide, reaches of 20 m, and downstream the known level tw.
+    Private Shared Sub BridgeModel(q As Single, tw As Single, lowChord As Single, road As Single)
+        Model.NewModel("Known Elevation", tw)
+        Model.Rect(1, "Channel", q, 0, 0.03, 100, 20)
+        Model.Rect(2, "Bridge", q, 20, 0.03, 100, 20)
+        Model.Rect(3, "Channel", q, 20, 0.03, 100, 20)
+        MainMod.BrWid(2) = 10 : MainMod.LCrdEl(2) = lowChord : MainMod.HCrdEl(2) = road
+        MainMod.StaAbL(2) = 5 : MainMod.StaAbR(2) = 15
+    End Sub
+
+    ' Q 30, 2 m deep downstream, a 1 m pier: 9 m open. Expansion loss 0.3 below the bridge,
+    ' contraction 0.1 above, friction over the reaches and the deck by average conveyance.
+    ' Scour (D50 2 mm, round pier, vertical-wall abutments) by the HEC-18 equations.
+    <Fact> Public Sub Bridge_EnergyBalanceThroughTheOpening_AndScour()
+        BridgeModel(30, 102, 103, 104)
+        MainMod.PierStaWid(1, 0, 2) = 10 : MainMod.PierStaWid(1, 1, 2) = 1 : MainMod.ScourD50(2) = 2
         Hydraulics.ComputeProfile(1, False)
         Assert.Equal(101.925, MainMod.HgDn(2), 0.002)  'y+(30/9y)^2/2g = E1 102.0287 + 20((60/(K1+K))^2) + 0.3(hv-0.0287), K=(9y)^(5/3)/(9+4y)^(2/3)/0.03 -> y=1.925
         Assert.Equal(101.955, MainMod.HgUp(2), 0.002)  'y+hv = 102.0778 + 10((60/(Kdn+K))^2) + 0.1(hvdn-hv) -> y=1.955
         Assert.Equal(102.1, MainMod.ChHGL(3), 0.002)   'y+(30/20y)^2/2g = 102.1034 + 20((60/(Kup+K))^2) + 0.1(hvup-hv) -> y=2.100
         Assert.Equal(0.0, MainMod.QOT(2))
+        Assert.Equal(1.244, MainMod.ScourDepthBedCh(2), 0.005)   'V1=0.714 < Vc=6.19*2.1^(1/6)*0.002^(1/3)=0.883: clear water (0.025*30^2/(0.0025^(2/3)*9^2))^(3/7)=3.199, less 1.955
+        Assert.Equal(1.854, MainMod.ScourDepthPiers(1, 2), 0.005) '2*1.0*1.1*1^0.65*1.955^0.35*Fr^0.43, Fr=(30/(9*1.955))/(9.81*1.955)^0.5=0.389
+        Assert.Equal(4.252, MainMod.ScourDepthAbutL(2), 0.01)     '1.955(2.27(5/1.955)^0.43 Fr^0.61 + 1), Fr=(30/(20*1.955))/(9.81*1.955)^0.5=0.175
+    End Sub
+
+    ' Q 35 through the 10 m opening under a low chord at 101 (1 m high), tailwater 100.8: the
+    ' opening chokes and flows as a sluice gate; with the road at 102.5 part of the flow goes over it.
+    <Fact> Public Sub Bridge_PressureFlowUnderTheLowChord_AndOverTheRoad()
+        BridgeModel(35, 100.8, 101, 110)
+        Hydraulics.ComputeProfile(1, False)
+        Assert.Equal(102.997, MainMod.EgU(2), 0.002)   'Q=0.5*Ao*(2g(E-zb-hb/2))^0.5: E=100.5+(35/(0.5*10))^2/19.62
+        Assert.Equal(102.98, MainMod.HgUp(2), 0.002)   'y+(35/20y)^2/19.62 = 2.997 -> y=2.980
+        Assert.Equal(100.8, MainMod.HgDn(2), 0.001)
+        MainMod.HCrdEl(2) = 102.5
+        Hydraulics.ComputeProfile(1, False)
+        Assert.Equal(102.669, MainMod.EgU(2), 0.002)   '35 = 0.5*10*(19.62(E-100.5))^0.5 + 1.7048*20*(E-102.5)^1.5 -> E=102.669
+        Assert.Equal(2.379, MainMod.QOT(2), 0.01)      '1.7048*20*0.1695^1.5
+        Assert.Equal(32.621, MainMod.QBrCu(2), 0.01)
     End Sub
 
     ' A broad-crested weir (crest 100.5, 3 m wide, 10 m long) with the tailwater under the
