@@ -189,7 +189,7 @@ Module Hydraulics
             Next
             For Each xw As Double In walls
                 Dim jw As Integer = If(xw < bl, 0, If(xw > br, 2, 1))
-                h.P(jw) += Math.Max(0, w - GroundAt(xs, zs, xw))
+                h.P(jw) += Math.Max(0, w - Math.Max(GroundAt(xs, zs, xw), GroundAt(xs, zs, xw + 0.000001)))
             Next
         End If
         If wse > lid Then
