@@ -82,7 +82,7 @@ Public Class ProfileTests
     End Sub
 
     ' A broad-crested weir (crest 100.5, 3 m wide, 10 m long) with the tailwater under the
-    ' crest: Q = C L H^1.5 with C = 0.5443 g^0.5.
+    ' crest: Q = C L H^1.5 with C = 0.5443 g^0.5; then drowned by the tailwater.
     <Fact> Public Sub Weir_HeadFromTheWeirEquation()
         Model.NewModel("Known Elevation", 100)
         Model.Rect(1, "Channel", 14, 0, 0.02, 99, 10)
@@ -92,6 +92,9 @@ Public Class ProfileTests
         Assert.Equal(10.0, MainMod.CrestLen(2), 0.001)        'the section's width under the crest
         Assert.Equal(101.377, MainMod.ChEGL(2), 0.001)         'H=(14/(1.7048*10))^(2/3)=0.877 over 100.5
         Assert.Equal(101.32, MainMod.ChHGL(2), 0.002)          'y+(1.4/y)^2/19.62 = 1.377 -> y=1.320
+        MainMod.KnownEl(1) = 101 : MainMod.KnownElev = 101   'a tailwater 0.5 over the crest drowns it (Villemonte)
+        Hydraulics.ComputeProfile(1, False)
+        Assert.Equal(101.4842, MainMod.ChEGL(2), 0.001)        '14 = 1.7048*10*H^1.5*(1-(0.5/H)^1.5)^0.385 -> H=0.9842
     End Sub
 
 End Class

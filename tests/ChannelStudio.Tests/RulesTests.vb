@@ -51,6 +51,20 @@ Public Class RulesTests
         Assert.Equal(101.1093, MainMod.ChHGL(3), 0.001)   'y+(1/y)^2/19.62 = 101.1251 + 0.1(0.2981 - (1/y)^2/19.62) -> y=1.109
     End Sub
 
+    ' The bridge opening in a 10 m rectangle: abutments standing at its walls add no second
+    ' wall; a 1 m pier takes its width and adds its faces; above the low chord the area stops
+    ' and the chord's width adds to the perimeter.
+    <Fact> Public Sub Opening_AbutmentsPiersAndLowChord()
+        Model.NewModel("Known Elevation", 101)
+        Model.Rect(1, "Bridge", 10, 0, 0.03, 100, 10)
+        MainMod.StaAbL(1) = 0 : MainMod.StaAbR(1) = 10 : MainMod.LCrdEl(1) = 102
+        Assert.Equal(12.0, Hydraulics.SectionProps(1, 101, True).P(1), 0.001)    '10 bottom + 2 walls of 1 m
+        MainMod.PierStaWid(1, 0, 1) = 5 : MainMod.PierStaWid(1, 1, 1) = 1
+        Dim h As Hydraulics.SecHyd = Hydraulics.SectionProps(1, 102.5, True)
+        Assert.Equal(18.0, h.A(1), 0.001)                                      '9 m open, 2 m to the chord
+        Assert.Equal(26.0, h.P(1), 0.001)                                      '9 bottom + 2*2 walls + 2*2 pier faces + 9 chord
+    End Sub
+
     ' Average conveyance, average friction slope and geometric mean (RadACEq/AFSEq/GMEq).
     <Fact> Public Sub FrictionSlope_ByTheChosenMethod()
         MainMod.FrSlMethod = 0
