@@ -14,26 +14,33 @@ Friend Module Model
         MainMod.StartHG = start : MainMod.KnownEl(1) = known : MainMod.KnownElev = known
     End Sub
 
-    ''' <summary>
-    ''' Section X of type typ with flow q in profile 1, one n value, reach length rl in all three
-    ''' subsections, coefficients 0.1/0.3 and station-elevation points (pairs); the banks are the end stations.
-    ''' </summary>
-    Sub Sec(X As Integer, typ As String, q As Single, rl As Single, n As Single, ParamArray pts() As Single)
-        MainMod.TotSec = Math.Max(MainMod.TotSec, X)
-        MainMod.SectionType(X) = typ : MainMod.ChType(X) = 1 : MainMod.ChFlow(1, X) = q
+    ''' <summary>Section X of type typ: flow q in profile 1, one n value, reach length rl in all three subsections, coefficients 0.1/0.3.</summary>
+    Private Sub Common(X As Integer, typ As String, q As Single, rl As Single, n As Single)
+        MainMod.TotSec = Math.Max(MainMod.TotSec, X) : MainMod.SecNo = X
+        MainMod.SectionType(X) = typ : MainMod.ChFlow(1, X) = q
         MainMod.NvLOB(X) = n : MainMod.NvCh(X) = n : MainMod.NvROB(X) = n
         MainMod.RlLOB(X) = rl : MainMod.RlCh(X) = rl : MainMod.RlROB(X) = rl
         MainMod.CContr(X) = 0.1 : MainMod.CExp(X) = 0.3
+    End Sub
+
+    ''' <summary>A station-elevation section (pairs of pts), its banks at the end stations.</summary>
+    Sub Sec(X As Integer, typ As String, q As Single, rl As Single, n As Single, ParamArray pts() As Single)
+        Common(X, typ, q, rl, n)
+        MainMod.ChType(X) = 1
         For I As Integer = 0 To pts.Length \ 2 - 1
             MainMod.StaEl(I + 1, 0, X) = pts(2 * I) : MainMod.StaEl(I + 1, 1, X) = pts(2 * I + 1)
         Next
         MainMod.BStaL(X) = pts(0) : MainMod.BStaR(X) = pts(pts.Length - 2)
-        MainMod.SecNo = X : Hydraulics.ComputeChCoords()
+        Hydraulics.ComputeChCoords()
     End Sub
 
-    ''' <summary>A rectangular section b wide with its invert at inv and walls 3 high.</summary>
-    Sub Rect(X As Integer, typ As String, q As Single, rl As Single, n As Single, inv As Single, b As Single)
-        Sec(X, typ, q, rl, n, 0, inv + 3, 0, inv, b, inv, b, inv + 3)
+    ''' <summary>A trapezoid 3 deep (bottom width b, side slopes z, invert inv) as the channel input builds it, all of it channel.</summary>
+    Sub Trap(X As Integer, typ As String, q As Single, rl As Single, n As Single, inv As Single, b As Single, Optional z As Single = 0)
+        Common(X, typ, q, rl, n)
+        MainMod.ChType(X) = 0 : MainMod.ChBWidth(X) = b : MainMod.SideSlopeL(X) = z : MainMod.SideSlopeR(X) = z
+        MainMod.ChDepth(X) = 3 : MainMod.ChInvEl(X) = inv
+        Hydraulics.ComputeChCoords()
+        MainMod.BStaL(X) = 0 : MainMod.BStaR(X) = b + 6 * z
     End Sub
 
 End Module

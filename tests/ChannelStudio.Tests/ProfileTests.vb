@@ -5,28 +5,28 @@ Imports ChannelStudio
 ' against levels worked out by hand (metric, g = 9.81, Manning K = A R^(2/3) / n).
 Public Class ProfileTests
 
-    ' A rectangular channel 10 m wide, n 0.02, bed slope 0.001, started at normal depth: the
-    ' depth stays normal upstream.
+    ' A trapezoidal channel, bottom 10 m, side slopes 2:1, n 0.02, bed slope 0.001, started at
+    ' normal depth: the depth stays normal upstream.
     <Fact> Public Sub PrismaticChannel_StaysAtNormalDepth()
         Model.NewModel("Normal Depth")
         For X As Integer = 1 To 3
-            Model.Rect(X, "Channel", 14, 100, 0.02, 100 + 0.1! * (X - 1), 10)
+            Model.Trap(X, "Channel", 16.75, 100, 0.02, 100 + 0.1! * (X - 1), 10, 2)
         Next
         Hydraulics.ComputeProfile(1, False)
         For X As Integer = 1 To 3
-            Assert.Equal(1.0, MainMod.ChHGL(X) - MainMod.ChInvEl(X), 0.001)  'y=1: A=10, R=10/12, Q=10/0.02*(10/12)^(2/3)*0.001^0.5 = 14.002
-            Assert.Equal(0.0999, MainMod.ChEGL(X) - MainMod.ChHGL(X), 0.001) 'V=14/10=1.4, hv=1.4^2/19.62
-            Assert.Equal(1.4, MainMod.VelCh(X), 0.001)
-            Assert.Equal(10.0, MainMod.TopWid(X), 0.001)
+            Assert.Equal(1.0, MainMod.ChHGL(X) - MainMod.ChInvEl(X), 0.001)  'y=1: A=12, P=10+2*5^0.5, Q=12/0.02*(12/14.472)^(2/3)*0.001^0.5 = 16.746
+            Assert.Equal(0.0993, MainMod.ChEGL(X) - MainMod.ChHGL(X), 0.001) 'V=16.75/12=1.396, hv=V^2/19.62
+            Assert.Equal(1.396, MainMod.VelCh(X), 0.002)
+            Assert.Equal(14.0, MainMod.TopWid(X), 0.002)                     '10+2*2*1
         Next
     End Sub
 
-    ' The same channel at slope 0.02 is steep: a subcritical run has no subcritical answer and
+    ' A rectangular channel 10 m wide, n 0.02, at slope 0.02 is steep: a subcritical run has no subcritical answer and
     ' takes critical depth; a supercritical run from upstream holds normal depth.
     <Fact> Public Sub SteepChannel_MeetsCriticalDepth_SupercriticalKeepsNormalDepth()
         Model.NewModel("Normal Depth")
         For X As Integer = 1 To 3
-            Model.Rect(X, "Channel", 14.6, 100, 0.02, 100 + 2 * (X - 1), 10)
+            Model.Trap(X, "Channel", 14.6, 100, 0.02, 100 + 2 * (X - 1), 10)
         Next
         Hydraulics.ComputeProfile(1, False)
         For X As Integer = 1 To 3
@@ -43,9 +43,9 @@ Public Class ProfileTests
     ' 10 m wide, reaches of 20 m, and downstream the known level tw.
     Private Shared Sub BridgeModel(q As Single, tw As Single, lowChord As Single, road As Single)
         Model.NewModel("Known Elevation", tw)
-        Model.Rect(1, "Channel", q, 0, 0.03, 100, 20)
-        Model.Rect(2, "Bridge", q, 20, 0.03, 100, 20)
-        Model.Rect(3, "Channel", q, 20, 0.03, 100, 20)
+        Model.Trap(1, "Channel", q, 0, 0.03, 100, 20)
+        Model.Trap(2, "Bridge", q, 20, 0.03, 100, 20)
+        Model.Trap(3, "Channel", q, 20, 0.03, 100, 20)
         MainMod.BrWid(2) = 10 : MainMod.LCrdEl(2) = lowChord : MainMod.HCrdEl(2) = road
         MainMod.StaAbL(2) = 5 : MainMod.StaAbR(2) = 15
     End Sub
@@ -85,8 +85,8 @@ Public Class ProfileTests
     ' crest: Q = C L H^1.5 with C = 0.5443 g^0.5; then drowned by the tailwater.
     <Fact> Public Sub Weir_HeadFromTheWeirEquation()
         Model.NewModel("Known Elevation", 100)
-        Model.Rect(1, "Channel", 14, 0, 0.02, 99, 10)
-        Model.Rect(2, "Weir", 14, 20, 0.02, 100, 10)
+        Model.Trap(1, "Channel", 14, 0, 0.02, 99, 10)
+        Model.Trap(2, "Weir", 14, 20, 0.02, 100, 10)
         MainMod.BrWid(2) = 3 : MainMod.HCrdEl(2) = 100.5
         Hydraulics.ComputeProfile(1, False)
         Assert.Equal(10.0, MainMod.CrestLen(2), 0.001)        'the section's width under the crest

@@ -43,9 +43,9 @@ Public Class RulesTests
     ' flow slows into section 1 (expansion 0.3) and speeds up out of section 3 (contraction 0.1).
     <Fact> Public Sub Losses_ExpansionWhereTheFlowSlows_ContractionWhereItSpeedsUp()
         Model.NewModel("Known Elevation", 101)
-        Model.Rect(1, "Channel", 20, 0, 0.03, 100, 20)
-        Model.Rect(2, "Channel", 20, 0, 0.03, 100, 10)
-        Model.Rect(3, "Channel", 20, 0, 0.03, 100, 20)
+        Model.Trap(1, "Channel", 20, 0, 0.03, 100, 20)
+        Model.Trap(2, "Channel", 20, 0, 0.03, 100, 10)
+        Model.Trap(3, "Channel", 20, 0, 0.03, 100, 20)
         Hydraulics.ComputeProfile(1, False)
         Assert.Equal(100.827, MainMod.ChHGL(2), 0.001)    'y+(2/y)^2/19.62 = 101.051 + 0.3((2/y)^2/19.62 - 0.051) -> y=0.827
         Assert.Equal(101.1093, MainMod.ChHGL(3), 0.001)   'y+(1/y)^2/19.62 = 101.1251 + 0.1(0.2981 - (1/y)^2/19.62) -> y=1.109
@@ -56,7 +56,7 @@ Public Class RulesTests
     ' and the chord's width adds to the perimeter.
     <Fact> Public Sub Opening_AbutmentsPiersAndLowChord()
         Model.NewModel("Known Elevation", 101)
-        Model.Rect(1, "Bridge", 10, 0, 0.03, 100, 10)
+        Model.Trap(1, "Bridge", 10, 0, 0.03, 100, 10)
         MainMod.StaAbL(1) = 0 : MainMod.StaAbR(1) = 10 : MainMod.LCrdEl(1) = 102
         Assert.Equal(12.0, Hydraulics.SectionProps(1, 101, True).P(1), 0.001)    '10 bottom + 2 walls of 1 m
         MainMod.PierStaWid(1, 0, 1) = 5 : MainMod.PierStaWid(1, 1, 1) = 1
@@ -101,7 +101,7 @@ Public Class RulesTests
     ' slope 0.5/50, to the routines' steps.
     <Fact> Public Sub Culvert_BarrelNormalDepth()
         Model.NewModel("Known Elevation", 101)
-        Model.Rect(1, "Culvert", 0, 20, 0.013, 100, 10)
+        Model.Trap(1, "Culvert", 0, 20, 0.013, 100, 10)
         MainMod.InvD(1) = 100 : MainMod.InvU(1) = 100.5 : MainMod.BrWid(1) = 50
         MainMod.PRise(1) = 1.5 : MainMod.PSpan(1) = 2 : MainMod.QCh(1) = 3.69
         CulvertMod.NormalDepthBox(1)
