@@ -41,4 +41,12 @@ Module Globals
         Next
         Qpk(h, 1) = q : Tpk(h, 1) = 10 : Vol(h, 1) = q * 15 * 60
     End Sub
+
+    ''' <summary>Pond 1 with rows 0 to n, 0.1 ft apart from elevation 100, under a level plan of 1000 sq ft (100 cu ft a row).</summary>
+    Sub Pond(n As Integer)
+        PondPts = n : Rno = 1
+        For i As Integer = 0 To n
+            Ele(i, 1) = 100 + i / 10 : Stag(i, 1) = i / 10 : Acst(i, 1) = 100 * i : Cta(i, 1) = 1000
+        Next
+    End Sub
 End Module
