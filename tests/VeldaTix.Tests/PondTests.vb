@@ -113,6 +113,18 @@ Public Class PondTests
     End Sub
 
     <Fact>
+    Public Sub ExfiltrationTakenFromAnEventsOutflow()
+        AllocateArrays() : Pond(20)
+        For i As Integer = 0 To 20 : Dis(i, 1) = i : QExfil(i, 1) = 0.01 * i : Next
+        HNo = 2 : Rn(2) = 1 : ExtractExfilOutflow(1) = True
+        Hyd(3, 2, 1) = 2.5
+        RemoveExfil(1)
+        ' 2.5 cfs stands at stage 0.25 ft, where exfiltration is 0.025 cfs; it comes off the outflow.
+        Assert.Equal(0.025, HExfil(3, 1), 0.0001)
+        Assert.Equal(2.475, Hyd(3, 2, 1), 0.0001)
+    End Sub
+
+    <Fact>
     Public Sub DrainTime()
         AllocateArrays() : Pond(4)
         Dim q() As Single = {0, 0, 0.1, 0.1, 0.3}
