@@ -460,22 +460,4 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-
-    ' Moved from PondDesignWindow.6.xaml.vb, which stays out of the build with its poorer copies.
-    Private Sub EDClearBut_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles EDClearBut.Click
-        FSpVol(1, Rno) = 0
-        FSpVol(2, Rno) = 0
-        ' Clearing leaves both descriptions empty. The defaults are applied only by
-        ' EDApplyBut_Click.
-        FSpDescr(1, Rno) = ""
-        FSpDescr(2, Rno) = ""
-        EDGrid(0, 0) = ""
-        EDGrid(0, 1) = ""
-        EDGrid(1, 0) = ""
-        EDGrid(1, 1) = ""
-        ' The grid is rebuilt after its cells are emptied so it reflects the cleared arrays.
-        SetupEDGrid()
-        EDGrid.Select(-1, -1, False)
-    End Sub
-
 End Class

@@ -311,28 +311,4 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-
-    ' Moved from Page_Ponds.xaml.vb, which stays out of the build with its poorer copies.
-    Private Sub DTChart_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles DTChart.MouseDoubleClick
-        DTChart.BeginUpdate()
-        ' Scale 1 shows the full axis range, and Value 0.5 centres it, which undoes any zoom
-        ' or pan.
-        DTChart.View.AxisX.Scale = 1
-        DTChart.View.AxisX.Value = 0.5
-        DTChart.View.AxisY.Scale = 1
-        DTChart.View.AxisY.Value = 0.5
-        UpdateDTScrollbars()
-        DTChart.EndUpdate()
-    End Sub
-
-
-    Private Sub DTChart_ActionEnter(sender As Object, e As EventArgs) Handles DTChart.ActionEnter
-        DTChart.Cursor = Cursors.Hand
-    End Sub
-    Private Sub DTChart_ActionLeave(sender As Object, e As EventArgs) Handles DTChart.ActionLeave
-        DTChart.Cursor = Cursors.Arrow
-        ' Zoom and pan change Scale, so the scrollbar is refreshed when an action ends.
-        UpdateDTScrollbars()
-    End Sub
-
 End Class

@@ -10,53 +10,7 @@ Partial Public Class PondDesignWindow
 
     Private RnoCopy As Integer
 
-    Friend WithEvents MainGrid As System.Windows.Controls.Grid
 
-    Public Sub SaveChart(Chartname As String)
-        Dim dlg As New SaveFileDialog()
-        dlg.Filter = "Jpeg files (*.jpg)|*.jpg|Bmp files (*.bmp)|*.bmp|Png files (*.png)|*.png"
-        If dlg.ShowDialog() = True Then
-            Select Case Chartname
-                Case "Schematic"
-                    ' 96 DPI makes one bitmap pixel per device-independent unit. The Double sizes
-                    ' are rounded to whole pixels, so the image matches the canvas's current
-                    ' on-screen size.
-                    Dim bmp As New RenderTargetBitmap(SchematicDiagram.ActualWidth, SchematicDiagram.ActualHeight, 96, 96, PixelFormats.Pbgra32)
-                    bmp.Render(SchematicDiagram)
-                    Dim fs As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim enc As New BmpBitmapEncoder
-                    enc.Frames.Add(BitmapFrame.Create(bmp))
-                    enc.Save(fs)
-                    fs.Close()
-
-                Case "ChambersChart"
-                    Dim bmp As New RenderTargetBitmap(CanvasUGL.ActualWidth, CanvasUGL.ActualHeight, 96, 96, PixelFormats.Pbgra32)
-                    bmp.Render(CanvasUGL)
-                    Dim fs As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim enc As New BmpBitmapEncoder
-                    enc.Frames.Add(BitmapFrame.Create(bmp))
-                    enc.Save(fs)
-                    fs.Close()
-
-                Case Else
-                    ' Chartname must be the x:Name of a C1Chart inside MainGrid's name scope.
-                    ' DirectCast fails if the named element is another type.
-                    Dim chart As C1.WPF.C1Chart.C1Chart = DirectCast(MainGrid.FindName(Chartname), C1.WPF.C1Chart.C1Chart)
-                    Using stream = dlg.OpenFile()
-                        ' EndsWith is case-sensitive. A name that does not end exactly in ".jpg"
-                        ' or ".bmp" is saved as PNG.
-                        If dlg.SafeFileName.EndsWith(".jpg") Then
-                            C1.WPF.C1Chart.Extended.Export.SaveImage(chart, stream, C1.WPF.C1Chart.Extended.ImageFormat.Jpg)
-                        ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
-                            C1.WPF.C1Chart.Extended.Export.SaveImage(chart, stream, C1.WPF.C1Chart.Extended.ImageFormat.Bmp)
-                        Else
-                            C1.WPF.C1Chart.Extended.Export.SaveImage(chart, stream, C1.WPF.C1Chart.Extended.ImageFormat.Png)
-                        End If
-                    End Using
-            End Select
-
-        End If
-    End Sub
     Public Sub ExportGrid(Gridname As String)
         ' Gridname must be the x:Name of a C1FlexGrid inside MainGrid's name scope.
         Dim grid As C1.WPF.FlexGrid.C1FlexGrid = DirectCast(MainGrid.FindName(Gridname), C1.WPF.FlexGrid.C1FlexGrid)
@@ -78,13 +32,7 @@ Partial Public Class PondDesignWindow
         End If
     End Sub
 
-    Private Sub MenuExportStgVQGrid_Click(sender As Object, e As RoutedEventArgs) Handles MenuExportStgVQGrid.Click
-        ExportGrid("OutletsOutputGrid")
-    End Sub
 
-    Private Sub MenuExportPondGrid_Click(sender As Object, e As RoutedEventArgs) Handles MenuExportPondGrid.Click
-        ExportGrid("PondContoursGrid")
-    End Sub
     Private Sub EstStorGrid_SelectionChanged(sender As Object, e As C1.WPF.FlexGrid.CellRangeEventArgs) Handles EstStorGrid.SelectionChanged
         Dim C As Integer
         Dim R As Integer
@@ -146,14 +94,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Private Sub PondWindow_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
-        ' The canvases are sized to their hosts so a saved image covers the full visible area.
-        SchematicDiagram.Height = SchematicHost.ActualHeight
-        SchematicDiagram.Width = SchematicHost.ActualWidth
-
-        CanvasUGL.Height = UGLGrid.ActualHeight
-        CanvasUGL.Width = UGLGrid.ActualWidth
-    End Sub
     Private Sub PondGrid_CellEditEnded(sender As Object, e As C1.WPF.FlexGrid.CellEditEventArgs) Handles PondGrid.CellEditEnded
         ' Any edit makes the next step unavailable until the pond is set up again.
         NextStep3But.IsEnabled = False
@@ -181,9 +121,6 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Private Sub PondName_TextChanged(sender As Object, e As TextChangedEventArgs) Handles PondName.TextChanged
-        NextStep3But.IsEnabled = False
-    End Sub
 
     Private Sub PondCopyBut_Click(sender As Object, e As RoutedEventArgs) Handles PondCopyBut.Click
         ' Only the source pond's index is kept. Its data is read at paste time, so edits made to
@@ -192,149 +129,4 @@ Partial Public Class PondDesignWindow
 
     End Sub
 
-    Private Sub PondPasteBut_Click(sender As Object, e As RoutedEventArgs) Handles PondPasteBut.Click
-        ' RnoCopy = Nothing is the same as RnoCopy = 0 for an Integer. Pond 0 therefore can never
-        ' act as a copy source, and pasting a pond onto itself is ignored.
-        If Rno = RnoCopy Or RnoCopy = Nothing Then
-            Exit Sub
-        End If
-        ' The pond combo is reloaded right after the rename so the new name shows. This happens
-        ' before the remaining data is copied.
-        Rv(Rno) = Rv(RnoCopy) & " Copy"
-        ReloadPondCombo()
-
-        For X = 1 To Idf
-            StageTarget(X, Rno) = StageTarget(X, RnoCopy)
-            ReqStor(X, Rno) = ReqStor(X, RnoCopy)
-            QTarget(X, Rno) = QTarget(X, RnoCopy)
-        Next
-        EstStorInflow(Rno) = EstStorInflow(RnoCopy)
-        EstStorTarget(Rno) = EstStorTarget(RnoCopy)
-        For X = 0 To 3
-            StorageType(X, Rno) = StorageType(X, RnoCopy)
-            Elev(X, 0, Rno) = Elev(X, 0, RnoCopy)
-        Next
-        CBtmElev(Rno) = CBtmElev(RnoCopy)
-        CVoids(Rno) = CVoids(RnoCopy)
-        BtmBtmElev(Rno) = BtmBtmElev(RnoCopy)
-        BtmLength(Rno) = BtmLength(RnoCopy)
-        BtmWidth(Rno) = BtmWidth(RnoCopy)
-        BtmSS(Rno) = BtmSS(RnoCopy)
-        BtmDepth(Rno) = BtmDepth(RnoCopy)
-        BtmVoids(Rno) = BtmVoids(RnoCopy)
-        UGInv(Rno) = UGInv(RnoCopy)
-        UGRise(Rno) = UGRise(RnoCopy)
-        UGSpan(Rno) = UGSpan(RnoCopy)
-        UGLength(Rno) = UGLength(RnoCopy)
-        Nb(Rno) = Nb(RnoCopy)
-        UGSlope(Rno) = UGSlope(RnoCopy)
-        Header(Rno) = Header(RnoCopy)
-        UGEncasement(Rno) = UGEncasement(RnoCopy)
-        UGEncElev(Rno) = UGEncElev(RnoCopy)
-        UGEncWidth(Rno) = UGEncWidth(RnoCopy)
-        UGEncHt(Rno) = UGEncHt(RnoCopy)
-
-        UGVoids(Rno) = UGVoids(RnoCopy)
-        UGRows(Rno) = UGRows(RnoCopy)
-        UGModel(Rno) = UGModel(RnoCopy)
-        UGSpacing(Rno) = UGSpacing(RnoCopy)
-        UGAbove(Rno) = UGAbove(RnoCopy)
-        UGBelow(Rno) = UGBelow(RnoCopy)
-        UGSides(Rno) = UGSides(RnoCopy)
-        UGEnds(Rno) = UGEnds(RnoCopy)
-        UGChStor(Rno) = UGChStor(RnoCopy)
-        UGByManuf(Rno) = UGByManuf(RnoCopy)
-        ' Chamber specs are reloaded only after UGModel has been copied, because they are looked
-        ' up by that model.
-        If UGByManuf(Rno) Then
-            GetChamberSpecs(UGModel(Rno))
-        End If
-
-        MBtmElev(Rno) = MBtmElev(RnoCopy)
-
-        For X = 0 To Grows
-            For Y = 0 To 3
-                Stg(Y, X, Rno) = Stg(Y, X, RnoCopy)
-                Elev(Y, X, Rno) = Elev(Y, X, RnoCopy)
-                Cnt(Y, X, Rno) = Cnt(Y, X, RnoCopy)
-                Ins(Y, X, Rno) = Ins(Y, X, RnoCopy)
-                Ts(Y, X, Rno) = Ts(Y, X, RnoCopy)
-            Next
-        Next
-        For X = 0 To PondPts
-            Stag(X, Rno) = Stag(X, RnoCopy)
-            Ele(X, Rno) = Ele(X, RnoCopy)
-            Cta(X, Rno) = Cta(X, RnoCopy)
-            Inst(X, Rno) = Inst(X, RnoCopy)
-            Acst(X, Rno) = Acst(X, RnoCopy)
-        Next
-        CurrentTopOfPond(Rno) = CurrentTopOfPond(RnoCopy)
-        For X = 1 To MaxOutlets
-            CSR(X, Rno) = CSR(X, RnoCopy)
-            CSS(X, Rno) = CSS(X, RnoCopy)
-            CSN(X, Rno) = CSN(X, RnoCopy)
-            CSI(X, Rno) = CSI(X, RnoCopy)
-            CSRP(X, Rno) = CSRP(X, RnoCopy)
-            RL(X, Rno) = RL(X, RnoCopy)
-            SINV(X, Rno) = SINV(X, RnoCopy)
-            NV(X, Rno) = NV(X, RnoCopy)
-            CSC(X, Rno) = CSC(X, RnoCopy)
-            ActiveCulv(X, Rno) = ActiveCulv(X, RnoCopy)
-            CSM(X, Rno) = CSM(X, RnoCopy)
-            CulvType(X, Rno) = CulvType(X, RnoCopy)
-            WType(X, Rno) = WType(X, RnoCopy)
-            RiserShape(Rno) = RiserShape(RnoCopy)
-            WSEL(X, Rno) = WSEL(X, RnoCopy)
-            WSEX(X, Rno) = WSEX(X, RnoCopy)
-            WSELUp(X, Rno) = WSELUp(X, RnoCopy)
-            WSL(X, Rno) = WSL(X, RnoCopy)
-            WSC(X, Rno) = WSC(X, RnoCopy)
-            WSM(X, Rno) = WSM(X, RnoCopy)
-            ActiveWeir(X, Rno) = ActiveWeir(X, RnoCopy)
-            WType(X, Rno) = WType(X, RnoCopy)
-        Next
-        ExfilRate(Rno) = ExfilRate(RnoCopy)
-        ExtractExfilOutflow(Rno) = ExtractExfilOutflow(RnoCopy)
-        For X = 0 To PondPts
-            KnownQ(X, Rno) = KnownQ(X, RnoCopy)
-            Dis(X, Rno) = Dis(X, RnoCopy)
-        Next
-
-        StorageIndex = -1
-        ' The first selected storage type wins, checked in the order contours, trapezoid,
-        ' chambers, manual.
-        For X = 0 To 3
-
-            If StorageType(X, Rno) Then
-                StorageIndex = X
-                Select Case X
-                    Case 0
-                        PondContoursBut.IsChecked = True
-                    Case 1
-                        PondTrapezoidBut.IsChecked = True
-                    Case 2
-                        PondChambersBut.IsChecked = True
-                    Case 3
-                        PondManualBut.IsChecked = True
-                End Select
-                Exit For
-            End If
-        Next
-        ' With no storage type selected, the pond falls back to contours and its top of pond is
-        ' cleared.
-        If StorageIndex = -1 Then
-            StorageIndex = 0
-            CurrentTopOfPond(Rno) = 0
-            PondChambersBut.IsChecked = False
-            PondManualBut.IsChecked = False : PondTrapezoidBut.IsChecked = False : PondContoursBut.IsChecked = True
-            StorageIndex = 0
-        End If
-        SetupPondTab()
-
-        ' Marks the project as changed so the pasted pond is saved.
-        INeedSaved.ProjectFile = True
-        ' Clearing the source means each Copy allows a single Paste.
-        RnoCopy = 0
-
-    End Sub
 End Class

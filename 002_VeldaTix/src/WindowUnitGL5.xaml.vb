@@ -383,17 +383,4 @@ Partial Public Class PondDesignWindow
         CanvasUGL.Children.Add(tb)
 
     End Sub
-
-    ' Moved from frmUGLayout.xaml.vb, which stays out of the build with its poorer copies.
-#Region "Variables"
-
-    Private SectionView As Boolean
-
-    Private xMaxC As Double
-    Private xMinC As Double
-    Private yMaxC As Double
-    Private yMinC As Double
-
-#End Region
-
 End Class
