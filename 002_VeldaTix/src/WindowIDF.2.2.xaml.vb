@@ -307,19 +307,4 @@ Partial Public Class WindowIDF
 
 #End Region
 
-
-    ' Moved from WindowIDF.xaml.vb, which stays out of the build with its poorer copies.
-#Region "Initialization"
-    Private FinishMe As Boolean = False
-
-
-#End Region
-
-    Private StormChartStyle As Integer = 0
-
-
-#Region "Controls"
-    Private WithEvents StateRegionBox As New ComboBox
-#End Region
-
 End Class
