@@ -31,7 +31,7 @@ Public Class ProfileTests
         Hydraulics.ComputeProfile(1, False)
         For X As Integer = 1 To 3
             Assert.Equal(0.601, MainMod.ChHGL(X) - MainMod.ChInvEl(X), 0.002) 'yc=(Q^2/(b^2 g))^(1/3)=(14.6^2/(100*9.81))^(1/3)
-            Assert.Equal(0.601, MainMod.Cd(X), 0.002)
+            Assert.Equal(0.601, MainMod.Cd(X), 0.002)                        'the same yc
         Next
         Hydraulics.ComputeProfile(1, True)
         For X As Integer = 1 To 3
@@ -60,7 +60,7 @@ Public Class ProfileTests
         Assert.Equal(101.925, MainMod.HgDn(2), 0.002)  'y+(30/9y)^2/2g = E1 102.0287 + 20((60/(K1+K))^2) + 0.3(hv-0.0287), K=(9y)^(5/3)/(9+4y)^(2/3)/0.03 -> y=1.925
         Assert.Equal(101.955, MainMod.HgUp(2), 0.002)  'y+hv = 102.0778 + 10((60/(Kdn+K))^2) + 0.1(hvdn-hv) -> y=1.955
         Assert.Equal(102.1, MainMod.ChHGL(3), 0.002)   'y+(30/20y)^2/2g = 102.1034 + 20((60/(Kup+K))^2) + 0.1(hvup-hv) -> y=2.100
-        Assert.Equal(0.0, MainMod.QOT(2))
+        Assert.Equal(0.0, MainMod.QOT(2))              'upstream 101.955 stays under the low chord 103
         Assert.Equal(1.244, MainMod.ScourDepthBedCh(2), 0.005)   'V1=0.714 < Vc=6.19*2.1^(1/6)*0.002^(1/3)=0.883: clear water (0.025*30^2/(0.0025^(2/3)*9^2))^(3/7)=3.199, less 1.955
         Assert.Equal(1.854, MainMod.ScourDepthPiers(1, 2), 0.005) '2*1.0*1.1*1^0.65*1.955^0.35*Fr^0.43, Fr=(30/(9*1.955))/(9.81*1.955)^0.5=0.389
         Assert.Equal(4.252, MainMod.ScourDepthAbutL(2), 0.01)     '1.955(2.27(5/1.955)^0.43 Fr^0.61 + 1), Fr=(30/(20*1.955))/(9.81*1.955)^0.5=0.175
@@ -73,12 +73,12 @@ Public Class ProfileTests
         Hydraulics.ComputeProfile(1, False)
         Assert.Equal(102.997, MainMod.EgU(2), 0.002)   'Q=0.5*Ao*(2g(E-zb-hb/2))^0.5: E=100.5+(35/(0.5*10))^2/19.62
         Assert.Equal(102.98, MainMod.HgUp(2), 0.002)   'y+(35/20y)^2/19.62 = 2.997 -> y=2.980
-        Assert.Equal(100.8, MainMod.HgDn(2), 0.001)
+        Assert.Equal(100.8, MainMod.HgDn(2), 0.001)    'the tailwater under the chord
         MainMod.HCrdEl(2) = 102.5
         Hydraulics.ComputeProfile(1, False)
         Assert.Equal(102.669, MainMod.EgU(2), 0.002)   '35 = 0.5*10*(19.62(E-100.5))^0.5 + 1.7048*20*(E-102.5)^1.5 -> E=102.669
         Assert.Equal(2.379, MainMod.QOT(2), 0.01)      '1.7048*20*0.1695^1.5
-        Assert.Equal(32.621, MainMod.QBrCu(2), 0.01)
+        Assert.Equal(32.621, MainMod.QBrCu(2), 0.01)   '35 - 2.379
     End Sub
 
     ' A broad-crested weir (crest 100.5, 3 m wide, 10 m long) with the tailwater under the

@@ -17,15 +17,15 @@ Public Class RulesTests
         Hydraulics.ComputeProfile(1, False)
         Assert.Equal(11.311, MainMod.QLOB(1), 0.002)      'K=20(20/21)^(2/3)/0.05=387.2 of Kt=387.2+937.1+387.2, times 50
         Assert.Equal(27.377, MainMod.QCh(1), 0.002)       'K=20(20/12)^(2/3)/0.03=937.1 (the bank steps are channel wall)
-        Assert.Equal(11.311, MainMod.QROB(1), 0.002)
+        Assert.Equal(11.311, MainMod.QROB(1), 0.002)      'as the LOB
         Assert.Equal(1.686, MainMod.Alpha(1), 0.002)      'sum(K^3/A^2)/(Kt^3/At^2)
         Assert.Equal(0.0597, MainMod.ChEGL(1) - MainMod.ChHGL(1), 0.0002) 'alpha (50/60)^2/19.62
         Hydraulics.ComputeCentroids(MainMod.ChHGL(1), 1)
         Assert.Equal(10.0, MainMod.CentroidLOBX(1), 0.001) 'middle of the 1 m deep strip 0-20
-        Assert.Equal(0.5, MainMod.CentroidLOBY(1), 0.001)
-        Assert.Equal(25.0, MainMod.CentroidX(1), 0.001)
+        Assert.Equal(0.5, MainMod.CentroidLOBY(1), 0.001)  'half of 1 m
+        Assert.Equal(25.0, MainMod.CentroidX(1), 0.001)    'middle of 20-30
         Assert.Equal(1.0, MainMod.CentroidY(1), 0.001)     'half of 2 m
-        Assert.Equal(40.0, MainMod.CentroidROBX(1), 0.001)
+        Assert.Equal(40.0, MainMod.CentroidROBX(1), 0.001) 'middle of 30-50
     End Sub
 
     ' Friction loss L Sf over the reach: L weighted by the subsection flows of both ends over
@@ -86,8 +86,8 @@ Public Class RulesTests
         MainMod.StaAbL(2) = 15 : MainMod.StaAbR(2) = 35 : MainMod.HCrdEl(2) = 103 : MainMod.LCrdEl(2) = 102.5
         Hydraulics.ComputeIneffAreas()
         For Each S As Integer In {1, 3}
-            Assert.Equal(15.0!, MainMod.StaInEffL(0, S)) : Assert.Equal(103.0!, MainMod.StaInEffL(1, S))
-            Assert.Equal(35.0!, MainMod.StaInEffR(0, S)) : Assert.Equal(103.0!, MainMod.StaInEffR(1, S))
+            Assert.Equal(15.0!, MainMod.StaInEffL(0, S)) : Assert.Equal(103.0!, MainMod.StaInEffL(1, S)) 'left abutment, road
+            Assert.Equal(35.0!, MainMod.StaInEffR(0, S)) : Assert.Equal(103.0!, MainMod.StaInEffR(1, S)) 'right abutment, road
         Next
         Assert.Equal(5.0, Hydraulics.SectionProps(1, 102).A(0), 0.001)    '15-20 at 1 m
         Assert.Equal(5.0, Hydraulics.SectionProps(1, 102).A(2), 0.001)    '30-35 at 1 m
