@@ -860,22 +860,30 @@ Module Hydraulics
         If xa.Length < 2 Or xb.Length < 2 Then Exit Sub
         Dim wa As Double = xa.Last() - xa(0), wb As Double = xb.Last() - xb(0)
         If wa <= 0 Or wb <= 0 Then Exit Sub
-        Dim ts As New List(Of Double)
-        For Each x As Double In xa : ts.Add((x - xa(0)) / wa) : Next
-        For Each x As Double In xb : ts.Add((x - xb(0)) / wb) : Next
-        ts = ts.Distinct().OrderBy(Function(v) v).ToList()
-        While ts.Count > MaxSecPts
-            ts.RemoveAt(ts.Count \ 2)
-        End While
         Dim w As Double = (1 - f) * wa + f * wb
         For I As Integer = 1 To MaxSecPts
             StaEl(I, 0, S) = 0 : StaEl(I, 1, S) = 0
         Next
-        For I As Integer = 0 To ts.Count - 1
-            Dim t As Double = ts(I)
-            StaEl(I + 1, 0, S) = CSng(t * w)
-            StaEl(I + 1, 1, S) = CSng((1 - f) * GroundAt(xa, za, xa(0) + t * wa) + f * GroundAt(xb, zb, xb(0) + t * wb))
-        Next
+        If xa.Length = xb.Length Then
+            ' As many points on both sides (one shape): point by point, which keeps walls and steps.
+            For I As Integer = 0 To xa.Length - 1
+                StaEl(I + 1, 0, S) = CSng((1 - f) * (xa(I) - xa(0)) + f * (xb(I) - xb(0)))
+                StaEl(I + 1, 1, S) = CSng((1 - f) * za(I) + f * zb(I))
+            Next
+        Else
+            Dim ts As New List(Of Double)
+            For Each x As Double In xa : ts.Add((x - xa(0)) / wa) : Next
+            For Each x As Double In xb : ts.Add((x - xb(0)) / wb) : Next
+            ts = ts.Distinct().OrderBy(Function(v) v).ToList()
+            While ts.Count > MaxSecPts
+                ts.RemoveAt(ts.Count \ 2)
+            End While
+            For I As Integer = 0 To ts.Count - 1
+                Dim t As Double = ts(I)
+                StaEl(I + 1, 0, S) = CSng(t * w)
+                StaEl(I + 1, 1, S) = CSng((1 - f) * GroundAt(xa, za, xa(0) + t * wa) + f * GroundAt(xb, zb, xb(0) + t * wb))
+            Next
+        End If
         Dim Lerp = Function(va As Single, vb As Single) CSng((1 - f) * va + f * vb)
         BStaL(S) = CSng(((1 - f) * (BStaL(a) - xa(0)) / wa + f * (BStaL(b) - xb(0)) / wb) * w)
         BStaR(S) = CSng(((1 - f) * (BStaR(a) - xa(0)) / wa + f * (BStaR(b) - xb(0)) / wb) * w)

@@ -111,4 +111,16 @@ Public Class RulesTests
         Assert.Equal(0.5, MainMod.Ndepth(1), 0.005)        'half full D=1: A=pi/8, R=1/4, Q=1/0.013*0.3927*0.25^(2/3)*0.1 = 1.199
     End Sub
 
+    ' A section interpolated between two rectangles keeps their walls; stations and ground go by the river station.
+    <Fact> Public Sub Interpolate_KeepsTheWallsOfTwoRectangles()
+        NewModel("Known")
+        Sec(1, "Channel", 10, 100, 0.03, 0, 104, 0, 100, 10, 100, 10, 104)
+        Sec(3, "Channel", 10, 100, 0.03, 0, 102, 0, 98, 20, 98, 20, 102)
+        MainMod.RiverSta(1) = 0 : MainMod.RiverSta(2) = 25 : MainMod.RiverSta(3) = 100 : MainMod.SecNo = 2
+        Hydraulics.Interpolate()
+        Dim pts = Enumerable.Range(1, 4).Select(Function(I) (MainMod.StaEl(I, 0, 2), MainMod.StaEl(I, 1, 2))).ToArray()
+        Assert.Equal({(0!, 103.5!), (0!, 99.5!), (12.5!, 99.5!), (12.5!, 103.5!)}, pts)   'f=1/4: width 10+0.25*10, bed 100-0.25*2, top 104-0.25*2
+        Assert.Equal(0!, MainMod.StaEl(5, 1, 2))
+    End Sub
+
 End Class
