@@ -92,7 +92,7 @@ Partial Public Class MainWindow
 
         ' ReDim clears these arrays, so every section's entries start at zero before the
         ' reach-length pass fills them.
-        ReDim LOBCent(MaxSec), ROBCent(MaxSec), AutoRlROB(MaxSec), AutoRlLOB(MaxSec)
+        ReDim LOBCent(MaxSec), ChCent(MaxSec), ROBCent(MaxSec), AutoRlROB(MaxSec), AutoRlLOB(MaxSec)
 
         For I As Integer = 1 To TotSec
             Call ComputeOverBankReachLengths(I)
