@@ -30,11 +30,12 @@ Module Hydraulics
 
 #Region " Section geometry "
 
-    ''' <summary>Largest station of section Z among its present points (elevation above 0).</summary>
+    ''' <summary>Largest station of section Z among its present points (elevation above 0); sets MaxElevRt, the elevation there.</summary>
     Public Function FindMaxSta(Z As Integer) As Single
         Dim RT As Single = 0
+        MaxElevRt = 0
         For I As Integer = 1 To MaxSecPts
-            If StaEl(I, 1, Z) > 0 And StaEl(I, 0, Z) > RT Then RT = StaEl(I, 0, Z)
+            If StaEl(I, 1, Z) > 0 And StaEl(I, 0, Z) > RT Then RT = StaEl(I, 0, Z) : MaxElevRt = StaEl(I, 1, Z)
         Next
         Return RT
     End Function

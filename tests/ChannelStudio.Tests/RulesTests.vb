@@ -123,4 +123,12 @@ Public Class RulesTests
         Assert.Equal(0!, MainMod.StaEl(5, 1, 2))
     End Sub
 
+    ' The right end of a section: its station, and the elevation there that caps a right ineffective area.
+    <Fact> Public Sub FindMaxSta_GivesTheRightEndAndItsElevation()
+        NewModel("Known")
+        Sec(1, "Channel", 10, 100, 0.03, 0, 104, 2, 100, 12, 100, 15, 106)
+        Assert.Equal(15!, Hydraulics.FindMaxSta(1))
+        Assert.Equal(106!, MainMod.MaxElevRt)
+    End Sub
+
 End Class
