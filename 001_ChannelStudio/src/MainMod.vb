@@ -25,7 +25,7 @@ Module MainMod
 
 #Region " Program and project "
     Friend AppVersion As String
-    Friend ProdName As String = "Channel Studio"
+    Friend ProdName As String = Reflection.Assembly.GetExecutingAssembly().GetName().Name
     Friend ProjTitle As String = "New Project"
     Friend CSFilename, CSFilePath As String
     Friend INeedSaved As Boolean

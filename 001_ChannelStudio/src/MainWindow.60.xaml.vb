@@ -84,7 +84,7 @@ Partial Public Class MainWindow
             Msg = "Do you want to save this project?"
         End If
 
-        Select Case MessageBox.Show(Msg, "Channel Studio", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
+        Select Case MessageBox.Show(Msg, "Save Project", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
             Case MessageBoxResult.Cancel
                 LetsCancel = True
             Case MessageBoxResult.Yes

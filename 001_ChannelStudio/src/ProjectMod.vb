@@ -194,10 +194,10 @@ Module ProjectMod
             Select Case action
                 Case "Activation"
                     My.Settings.IsReg = True
-                    MessageBox.Show("Your Product is now activated." & vbCr & "Thank you for choosing Channel Studio.", "Activation Succeeded", MessageBoxButton.OK)
+                    MessageBox.Show("Your Product is now activated.", "Activation Succeeded", MessageBoxButton.OK)
                 Case "Deactivation"
                     My.Settings.IsReg = False
-                    MessageBox.Show("Your Product is now in Trial Mode." & vbCr & "Thank you for choosing Channel Studio.", "Deactivation Succeeded", MessageBoxButton.OK)
+                    MessageBox.Show("Your Product is now in Trial Mode.", "Deactivation Succeeded", MessageBoxButton.OK)
             End Select
             My.Settings.SerialNumber = LicKey
             My.Settings.Save()
