@@ -133,7 +133,7 @@ Partial Public Class WindowIDF
             PrecipTable.Columns.Add(New C1.WPF.FlexGrid.Column)
         Next X
 
-        ' Row positions come only from this sequence: 101 rows in all (indices 0 to 100), 14 of
+        ' Row positions come only from this sequence: 103 rows in all (indices 0 to 102), 14 of
         ' them GroupRow, the first GroupRow at index 1. Adding, removing or reordering a line here
         ' shifts the index of every later row, so anything that addresses PrecipTable rows by
         ' position has to change with it.
@@ -206,6 +206,8 @@ Partial Public Class WindowIDF
         PrecipTable.Rows.Add(New C1.WPF.FlexGrid.GroupRow)
         PrecipTable.Rows.Add(New C1.WPF.FlexGrid.Row)
         PrecipTable.Rows.Add(New C1.WPF.FlexGrid.GroupRow)
+        PrecipTable.Rows.Add(New C1.WPF.FlexGrid.Row)
+        PrecipTable.Rows.Add(New C1.WPF.FlexGrid.Row)
         PrecipTable.Rows.Add(New C1.WPF.FlexGrid.Row)
         PrecipTable.Rows.Add(New C1.WPF.FlexGrid.Row)
         PrecipTable.Rows.Add(New C1.WPF.FlexGrid.Row)
