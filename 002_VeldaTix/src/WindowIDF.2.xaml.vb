@@ -86,10 +86,9 @@ Partial Public Class WindowIDF
         NOAATable(3, 0) = Format(HrElev, GetFormat(HrElev))
         NOAATable(3, 1) = Format(HrElev, GetFormat(HrElev))
         NOAATable.Rows(3).AllowMerging = True
-        ' The last character of HrState is read as the list index, so "Colorado-3" selects item 3.
-        ' A non-digit last character gives Val 0, which selects "Please choose...". Only one digit
-        ' is read.
-        StateRegionBox.SelectedIndex = CInt(Val(Right(HrState, 1)))
+        ' HrState is looked up in the list, so "Wyoming-1" selects item 5. A blank or unlisted
+        ' HrState gives -1, which selects "Please choose...".
+        StateRegionBox.SelectedIndex = Math.Max(0, StateRegionBox.Items.IndexOf(HrState))
         NOAALabel3.Content = "Note: Enter rainfall amounts in whole " & UnitIn & "."
     End Sub
 
