@@ -243,6 +243,7 @@ Partial Public Class WindowIDF
         Dim Dlg As New IDFSettings
         Dlg.Owner = Me
         Dlg.ShowDialog()
+        RibbonRain_MouseUp(sender, Nothing) 'the page's tables take the new return periods
     End Sub
 
     Private Sub btnRainMaps_Click(sender As Object, e As RoutedEventArgs) Handles btnRainMaps.Click, BtnRainMapsPrecip.Click
