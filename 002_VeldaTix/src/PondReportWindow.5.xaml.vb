@@ -185,9 +185,9 @@ Partial Public Class PondReportWindow
                             XYTemp = New XYDataSeries
                             XYTemp.XValuesSource = Eledum
                             XYTemp.ValuesSource = Qdum
-                            ' The "Perf " text must match CulvType exactly, trailing space
-                            ' included.
-                            If WSM(1, PNo) And ActiveWeir(1, PNo) And WSL(1, PNo) > 0 And CulvType(j, PNo) = "Perf " Then
+                            ' A perforated outlet under an active riser weir is an orifice plate,
+                            ' as in the report's outlet table.
+                            If WSM(1, PNo) And ActiveWeir(1, PNo) And WSL(1, PNo) > 0 And CulvType(j, PNo) = "Perf" Then
                                 XYTemp.Label = "Orifice Plate "
                             Else
                                 XYTemp.Label = CulvType(j, PNo) & " "
