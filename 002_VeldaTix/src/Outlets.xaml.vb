@@ -275,7 +275,7 @@ Partial Public Class PondDesignWindow
         For z = 1 To MaxOutlets
             If ActiveCulv(z, Rno) And CSR(z, Rno) > 0 And CSN(z, Rno) > 0 Then
                 Rise = CSR(z, Rno) / InchesPerFt
-                Span = If(CSS(z, Rno) > 0 And CulvShape(z, Rno) <> 1, CSS(z, Rno), CSR(z, Rno)) / InchesPerFt
+                Span = If(CSS(z, Rno) > 0 And CulvShape(z, Rno) <> 0, CSS(z, Rno), CSR(z, Rno)) / InchesPerFt
                 Inv = CSI(z, Rno)
                 If Inv <= 0 Then Inv = Ele(0, Rno)
                 If CulvType(z, Rno) = "Perf" Then
@@ -301,7 +301,7 @@ Partial Public Class PondDesignWindow
                         p.Data = Geometry.Parse(" M " & X1 & "," & YCanvas(Inv + Rise) & " L " & X2 & "," & YCanvas(Inv + Rise) & " L " & X2 & "," & YCanvas(Inv) & " L " & X1 & "," & YCanvas(Inv) & " Z")
                     Else
                         Left = -0.5 * (CSN(z, Rno) * 1.5 - 0.5) * Span + (r - 1) * 1.5 * Span
-                        If CulvShape(z, Rno) = 0 Then
+                        If CulvShape(z, Rno) = 1 Then
                             p.Data = Geometry.Parse(" M " & XCanvas(Left) & "," & YCanvas(Inv + Rise) & " L " & XCanvas(Left + Span) & "," & YCanvas(Inv + Rise) & " L " & XCanvas(Left + Span) & "," & YCanvas(Inv) & " L " & XCanvas(Left) & "," & YCanvas(Inv) & " Z")
                         Else
                             p.Data = New EllipseGeometry(New Point((XCanvas(Left) + XCanvas(Left + Span)) * 0.5, (YCanvas(Inv) + YCanvas(Inv + Rise)) * 0.5), (XCanvas(Left + Span) - XCanvas(Left)) * 0.5, (YCanvas(Inv) - YCanvas(Inv + Rise)) * 0.5)
