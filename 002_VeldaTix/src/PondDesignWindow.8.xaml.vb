@@ -258,7 +258,7 @@ Partial Public Class PondDesignWindow
                     ComputeIntermediate()
                 Else
 
-                    UGShape(Rno) = ShapeCombo.SelectedItem
+                    UGShape(Rno) = cmbShape.SelectedItem
 
                     ' A header needs more than one barrel. With one or fewer it is switched off
                     ' whatever the grid's header cell holds.
@@ -548,7 +548,7 @@ Partial Public Class PondDesignWindow
                     CalcUGStorManuf()
                     ComputeIntermediate()
                 Else
-                    UGShape(Rno) = ShapeCombo.SelectedItem
+                    UGShape(Rno) = cmbShape.SelectedItem
                     If Nb(Rno) <= 1.0! Then
                         Header(Rno) = False
                     Else
