@@ -196,12 +196,13 @@ Namespace C1.WPF.FlexGrid
             If IsReadOnly OrElse Not AllowEditing OrElse Rows(r).IsReadOnly OrElse Columns(c).IsReadOnly OrElse TypeOf Me(r, c) Is UIElement Then Return False
             Dim e As New CellEditEventArgs(Cells, New CellRange(r, c))
             RaiseEvent BeginningEdit(Me, e)
-            If e.Cancel Then Return False
+            ' A check box flips; Cancel keeps only the text editor shut (the programs cancel it for every Boolean cell).
             If TypeOf Me(r, c) Is Boolean Then
                 Me(r, c) = Not CBool(Me(r, c))
                 RaiseEvent CellEditEnded(Me, e)
                 Return True
             End If
+            If e.Cancel Then Return False
             UpdateLayout()
             Dim bdr = _table.Children.OfType(Of Border).FirstOrDefault(
                 Function(b) TypeOf b.Tag Is CellTag AndAlso CType(b.Tag, CellTag).Is(CellType.Cell, r, c))
