@@ -210,7 +210,7 @@ Namespace C1.WPF.FlexGrid
             _editRange = e.CellRange
             _editor = New TextBox With {.Text = CellText(Me(r, c), Columns(c)), .BorderThickness = New Thickness(0)}
             AddHandler _editor.KeyDown, AddressOf EditorKeyDown
-            AddHandler _editor.LostKeyboardFocus, Sub() FinishEditing(True)
+            AddHandler _editor.LostKeyboardFocus, Sub(s, a) If s Is _editor Then FinishEditing(True) ' an old editor losing focus late leaves the open one be
             bdr.Child = _editor
             _editor.Focus()
             If fullEdit Then _editor.SelectAll() Else _editor.CaretIndex = _editor.Text.Length
@@ -221,9 +221,8 @@ Namespace C1.WPF.FlexGrid
             Select Case e.Key
                 Case Key.Enter, Key.Tab
                     FinishEditing(True)
-                    [Select](Math.Min(_selection.Row + If(e.Key = Key.Enter, 1, 0), Rows.Count - 1),
-                             Math.Min(_selection.Column + If(e.Key = Key.Tab, 1, 0), Columns.Count - 1))
-                    Focus()
+                    MoveSelection(If(e.Key = Key.Enter, 1, 0), If(e.Key = Key.Tab, 1, 0))
+                    If _editor Is Nothing Then Focus()
                     e.Handled = True
                 Case Key.Escape
                     FinishEditing(False)
@@ -429,6 +428,8 @@ Namespace C1.WPF.FlexGrid
             Else
                 [Select](tag.Range.Row, tag.Range.Column, False)
             End If
+            ' A SelectionChanged handler may have opened the editor on the new cell: leave it the focus.
+            If _editor IsNot Nothing Then e.Handled = True : Return
             Dim value = Me(tag.Range.Row, tag.Range.Column)
             If TypeOf value Is UIElement Then Return
             Focus()
@@ -451,12 +452,12 @@ Namespace C1.WPF.FlexGrid
         Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
             MyBase.OnKeyDown(e)
             If e.Handled OrElse _editor IsNot Nothing OrElse Not _selection.IsValid Then Return
-            Dim r = _selection.Row, c = _selection.Column
+            Dim dr = 0, dc = 0
             Select Case e.Key
-                Case Key.Up : r -= 1
-                Case Key.Down, Key.Enter : r += 1
-                Case Key.Left : c -= 1
-                Case Key.Right, Key.Tab : c += 1
+                Case Key.Up : dr = -1
+                Case Key.Down, Key.Enter : dr = 1
+                Case Key.Left : dc = -1
+                Case Key.Right, Key.Tab : dc = 1
                 Case Key.F2 : StartEditing(False) : e.Handled = True : Return
                 Case Key.C
                     If Keyboard.Modifiers = ModifierKeys.Control Then Copy() : e.Handled = True
@@ -466,8 +467,15 @@ Namespace C1.WPF.FlexGrid
                     Return
                 Case Else : Return
             End Select
-            If r >= 0 AndAlso r < Rows.Count AndAlso c >= 0 AndAlso c < Columns.Count Then [Select](r, c)
+            MoveSelection(dr, dc)
             e.Handled = True
+        End Sub
+
+        ''' <summary>Moves the current cell by rows and columns on screen, over hidden ones and rows under a collapsed group.</summary>
+        Private Sub MoveSelection(dr As Integer, dc As Integer)
+            Dim rowList = ShownRows(Rows), colList = ShownColumns(Columns)
+            Dim ri = rowList.IndexOf(_selection.Row) + dr, ci = colList.IndexOf(_selection.Column) + dc
+            If ri >= 0 AndAlso ri < rowList.Count AndAlso ci >= 0 AndAlso ci < colList.Count Then [Select](rowList(ri), colList(ci))
         End Sub
 
         Protected Overrides Sub OnTextInput(e As TextCompositionEventArgs)
