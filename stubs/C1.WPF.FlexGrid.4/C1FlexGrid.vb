@@ -579,7 +579,8 @@ Namespace C1.WPF.FlexGrid
                     Next
                 Case FileFormat.Text
                     For Each line In lines
-                        sb.AppendLine(String.Join(vbTab, line))
+                        ' A header broken over lines (Chr(13) in the programs' titles) stays on its row.
+                        sb.AppendLine(String.Join(vbTab, line.Select(Function(cell) cell.Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " "))))
                     Next
                 Case FileFormat.Html
                     Dim headerCount = If(HeadersVisibility = HeadersVisibility.All OrElse HeadersVisibility = HeadersVisibility.Column, ShownRows(ColumnHeaders.Rows).Count, 0)
