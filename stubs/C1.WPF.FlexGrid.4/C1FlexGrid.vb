@@ -184,6 +184,8 @@ Namespace C1.WPF.FlexGrid
             If e.Cancel Then Return
             _selection = range
             InvalidateView()
+            If scrollIntoView Then Dispatcher.BeginInvoke(Sub() _table.Children.OfType(Of FrameworkElement)().FirstOrDefault(
+                Function(b) TypeOf b.Tag Is CellTag AndAlso CType(b.Tag, CellTag).Is(CellType.Cell, range.Row, range.Column))?.BringIntoView(), Threading.DispatcherPriority.Loaded)
             RaiseEvent SelectionChanged(Me, e)
         End Sub
 #End Region
