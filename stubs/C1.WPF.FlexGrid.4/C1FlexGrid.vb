@@ -432,6 +432,10 @@ Namespace C1.WPF.FlexGrid
             End If
             ' A SelectionChanged handler may have opened the editor on the new cell: leave it the focus.
             If _editor IsNot Nothing Then e.Handled = True : Return
+            If tag.Range.Row >= Rows.Count OrElse tag.Range.Column >= Columns.Count Then Return ' the handler rebuilt the grid
+            ' A double click on a group row opens or closes it (the programs collapse groups for the user to open).
+            Dim group = TryCast(Rows(tag.Range.Row), GroupRow)
+            If group IsNot Nothing AndAlso e.ClickCount = 2 Then group.IsCollapsed = Not group.IsCollapsed : e.Handled = True : Return
             Dim value = Me(tag.Range.Row, tag.Range.Column)
             If TypeOf value Is UIElement Then Return
             Focus()
