@@ -28,7 +28,7 @@ Namespace C1.WPF.FlexGrid
         Public Event DoubleClick As MouseButtonEventHandler
 
         Public Sub New()
-            Rows = New RowCollection
+            Rows = New RowCollection With {.Owner = Me}
             Columns = New ColumnCollection
             Dim headerRows As New RowCollection From {New Row}
             Dim headerColumns As New ColumnCollection From {New Column With {.MinWidth = 20}}
@@ -425,6 +425,8 @@ Namespace C1.WPF.FlexGrid
                 If tag.Range.Equals(_editRange) Then Return
                 FinishEditing(True)
             End If
+            ' A click picks the rows anew: rows the code marked Selected give way to the ones clicked (004's results grid reads Rows.Selected on Click).
+            If SelectionMode <> SelectionMode.ListBox Then Rows.Selected.Clear()
             If Keyboard.Modifiers = ModifierKeys.Shift AndAlso _selection.IsValid AndAlso SelectionMode = SelectionMode.CellRange Then
                 [Select](New CellRange(_selection.Row, _selection.Column, tag.Range.Row, tag.Range.Column), False)
             Else

@@ -433,8 +433,9 @@ Namespace C1.WPF.FlexGrid
 
     Public Class RowCollection
         Inherits RowColCollection(Of Row)
+        Friend Owner As C1FlexGrid
 
-        ''' <summary>The rows whose Selected flag is set; Clear unsets them.</summary>
+        ''' <summary>The rows whose Selected flag is set or that the grid's selection spans; Clear unsets the flags.</summary>
         Public ReadOnly Property Selected As SelectedRows
             Get
                 Return New SelectedRows(Me)
@@ -463,7 +464,8 @@ Namespace C1.WPF.FlexGrid
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of Row) Implements IEnumerable(Of Row).GetEnumerator
-            Return _rows.Where(Function(x) x.Selected).ToList().GetEnumerator()
+            Dim sel = If(_rows.Owner Is Nothing, New CellRange(-1, -1), _rows.Owner.Selection)
+            Return _rows.Where(Function(x, i) x.Selected OrElse (sel.TopRow >= 0 AndAlso i >= sel.TopRow AndAlso i <= sel.BottomRow)).ToList().GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
