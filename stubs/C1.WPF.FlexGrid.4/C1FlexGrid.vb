@@ -327,7 +327,8 @@ Namespace C1.WPF.FlexGrid
             For Each c In headerCols
                 Dim col = RowHeaders.Columns(c)
                 Dim w = If(Double.IsNaN(RowHeaderWidth) OrElse col.WidthLength.IsAbsolute, col.WidthLength, New GridLength(RowHeaderWidth))
-                _table.ColumnDefinitions.Add(New ColumnDefinition With {.Width = w, .MinWidth = col.MinWidth, .MaxWidth = col.MaxWidth})
+                ' The 20-pixel floor is for an unsized header column; a width the code sets (0 or 1 hides it) stands.
+                _table.ColumnDefinitions.Add(New ColumnDefinition With {.Width = w, .MinWidth = If(w.IsAbsolute, 0, col.MinWidth), .MaxWidth = col.MaxWidth})
             Next
             For Each c In colList
                 Dim col = Columns(c)
