@@ -23,11 +23,11 @@ Public Class StormTests
         AllocateArrays() : Dur = 15
         LoadUpStormNames() : LoadDefaultPrecipData()
         LoadHuffData() : LoadIndyHuffData() : LoadMSE1Data() : LoadMSE2Data() : LoadMSE5Data()
-        ' Tables whose published values the code lacks stay zero, at the lengths their storms read.
-        ReDim MSE3Data(240), MSE4Data(240), MSE6Data(240), NOAA_AData(240), NOAA_BData(240), NOAA_CData(240), NOAA_DData(240)
-        ReDim NRCC_AData(240), NRCC_BData(240), NRCC_CData(240), NRCC_DData(240), CA1Data(240), CA2Data(240), CA3Data(240)
-        ReDim CA4Data(240), CA5Data(240), CA6Data(240), FLDOT1Data(10), FLDOT2Data(20), FLDOT4Data(40), FLDOT8Data(80)
-        ReDim FLDOT24Data(240), FLDOT72Data(144), SFWMD72Data(720), AustinZ1Data(1440), AustinZ2Data(1440)
+        ' The loaders StartUp calls; those whose published tables are not here leave zeros (StormTablesStandIn.vb).
+        LoadMSE3Data() : LoadMSE4Data() : LoadMSE6Data() : LoadNOAA_AData() : LoadNOAA_BData() : LoadNOAA_CData() : LoadNOAA_DData()
+        LoadNRCC_AData() : LoadNRCC_BData() : LoadNRCC_CData() : LoadNRCC_DData() : LoadCA1Data() : LoadCA2Data() : LoadCA3Data()
+        LoadCA4Data() : LoadCA5Data() : LoadCA6Data() : LoadFLDOT1Data() : LoadFLDOT2Data() : LoadFLDOT4Data() : LoadFLDOT8Data()
+        LoadFLDOT24Data() : LoadFLDOT72Data() : LoadSFWMD72Data() : LoadAustin24Data(1) : LoadAustin24Data(2)
         IdfType = "FHA" : CoeffB(1) = 60 : CoeffD(1) = 10 : CoeffE(1) = 1   ' i = 60 / (t + 10)
         BuildStormArrays()
         ' Column 0 is the unit storm. NRCS Type II: 0.663 at 12 h, 1 at 24 h.
