@@ -59,6 +59,9 @@ Partial Public Class MainWindow
                 filename = ofd.FileName
                 GpwFilename = System.IO.Path.GetFileName(ofd.FileName)
                 GPWFilePath = ofd.FileName
+                ' The imported model has no project file yet, so Save asks for one instead of
+                ' writing over the project opened before.
+                HysFilePath = ""
                 Call MainMod.StartUp()
                 labelContent = "Label"
                 ShowPlanLabels = True ' necessary in order for map to load
