@@ -438,6 +438,7 @@ Partial Public Class MainWindow
                     SetupYearRadButs()
                     RefreshDesStormCombo()
                     Initialize()
+                    StatusBarBGImageName.Text = BGImageFilename
                     INeedSaved.ProjectFile = False
                 End If
 
