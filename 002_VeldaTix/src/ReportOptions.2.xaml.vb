@@ -54,8 +54,8 @@ Public Class ReportOptionsWindow
         Report.StartPgNo = Val(BeginPage.Text)
         Report.Prefix = Prefix.Text
         Report.TableOfContents = ChkContents.IsChecked
-        ' Slots 1 to 8 follow the checkbox order. The labels for slots 6 and 8 are set at
-        ' activation from IDFIndex6 and IDFIndex8.
+        ' Slots 1 to 8 follow the checkbox order. The labels for slots 6 to 8 are set at
+        ' activation from IDFIndex6 to IDFIndex8.
         Report.Frequencies(1) = Freq1yr.IsChecked
         Report.Frequencies(2) = Freq2yr.IsChecked
         Report.Frequencies(3) = Freq3yr.IsChecked
@@ -112,6 +112,7 @@ Public Class ReportOptionsWindow
         Title = "Report Options"
         If ProjTitle <> "" Then Title = Title & " - " & ProjTitle
         Freq25yr.Content = IDFIndex6.ToString & " Yr"
+        Freq50yr.Content = IDFIndex7.ToString & " Yr"
         Freq100yr.Content = IDFIndex8.ToString & " Yr"
         Freq1yr.IsEnabled = ActiveP(1)
         Freq2yr.IsEnabled = ActiveP(2)
