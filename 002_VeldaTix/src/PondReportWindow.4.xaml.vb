@@ -284,7 +284,7 @@ Partial Public Class PondReportWindow
 
             ' Rno is switched to this pond to compute its discharge and drawdown, then restored
             ' and recomputed, so the previously current pond's results are left in place.
-            ' PlotDrainTime runs after the restore and reads pond-indexed arrays by PNo.
+            ' PlotDrainTime runs before the restore: its Max Q labels read Dis through Rno.
             Dim TRNo As Integer = Rno
 
             Rno = PNo
@@ -296,14 +296,14 @@ Partial Public Class PondReportWindow
                 ComputeDischarge(Rno, Tail(Rno))
             End If
 
+            PlotDrainTime(PNo)
+
             Rno = TRNo
             ComputeDischarge(Rno, 0)
             ComputeDrawDown(Rno)
             If MyOrigin = "PondWindow" And Tail(Rno) > 0 Then
                 ComputeDischarge(Rno, Tail(Rno))
             End If
-
-            PlotDrainTime(PNo)
 
             DTchart.Children.Add(DTlegend)
 
