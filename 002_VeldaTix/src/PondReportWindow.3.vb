@@ -1061,7 +1061,7 @@ Partial Public Class PondReportWindow
             ' header and tables.
             Dischart.Height = cv.Height - MarginT - MarginB - 24 * _gridScale
             Canvas.SetLeft(Dischart, MarginL + 0.25 * _gridScale)
-            Canvas.SetTop(Dischart, cv.Height - Stagechart.Height - MarginB - 0.5 * _gridScale)
+            Canvas.SetTop(Dischart, cv.Height - Dischart.Height - MarginB - 0.5 * _gridScale)
 
             PlotStageDischarge(PNo)
 
