@@ -12,10 +12,6 @@ Partial Public Class PondReportWindow
         ' Every series and axis change is batched until EndUpdate at the end. Reset(True) clears
         ' series left from the previous call.
         Stagechart.BeginUpdate()
-        ' Static, so it keeps its value between calls on the same window. For a connected pond it
-        ' flips at the end of every call. Successive calls then alternate between the
-        ' InMEL/InMSTOR peaks and the Mel/Mstor peaks. For an unconnected pond it stays 0.
-        Static BaseFlow As Integer = 0
         Dim PipeCrossInvert As Single = 0
         Dim PipeMaxStorage As Single = 0
         Dim Ind As Integer = 0
@@ -39,7 +35,9 @@ Partial Public Class PondReportWindow
             ' Only active frequencies that are selected for the report and have positive peak
             ' storage get a peak line.
             If ActiveP(Ind) And Report.Frequencies(Ind) And Mstor(PHNo, Ind) > 0 Then
-                If PondConnect(PHNo) And BaseFlow = 0 Then
+                ' For interconnected ponds the upper pond, Rn, has the InMEL/InMSTOR peaks and the
+                ' lower pond the Mel/Mstor ones; the report calls this once per storage type.
+                If PondConnect(PHNo) And PNo = Rn(PHNo) Then
                     PipeCrossInvert = InMEL(PHNo, Ind)
                     PipeMaxStorage = InMSTOR(PHNo, Ind)
                 Else
@@ -68,7 +66,6 @@ Partial Public Class PondReportWindow
                 Stagechart.Data.Children.Add(xy)
             End If
         Next
-        If PondConnect(PHNo) And BaseFlow = 0 Then BaseFlow = 1 Else BaseFlow = 0
 
         Dim TotalCapacity As Single = 0
         ' Walks components from lowest to highest first elevation. This order controls how storage
