@@ -2071,9 +2071,9 @@ Module MainMod
                             Hyd(J, HNo, Q) = Hyd(J - 1, HNo, Q) + Slope
                         Next
                         If Y = 1 Then
-                            ' At the first vertex the flat top is filled from ALF × Tc to the
-                            ' storm duration.
-                            For J = CInt(ALF(HNo) * Tc(HNo)) To CInt(StormDur)
+                            ' At the first vertex the flat top is filled from Tc to the storm
+                            ' duration, as in ComputeModRatHyd.
+                            For J = CInt(Tc(HNo)) To CInt(StormDur)
                                 Hyd(J, HNo, Q) = Qpk(HNo, Q)
                             Next
                         End If
