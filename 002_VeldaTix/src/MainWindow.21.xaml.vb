@@ -485,8 +485,8 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub manualButClear_Click(sender As Object, e As RoutedEventArgs) Handles manualButClear.Click
-        ' Hides the shared Pts. Here it spans 1440 / Dur steps, so Dur = 5 zeroes ordinates 0 to
-        ' 288.
+        ' Hides the shared Pts. Here it spans the table's 2880 / Dur steps, so Dur = 5 zeroes
+        ' ordinates 0 to 576.
         Dim Pts As Integer
         Msg = "Clear table for " & GetReturnPeriod(FIndex) & "-yr frequency?"
         Dim response As Object = MessageBox.Show(Msg, "Clear Manual Table", MessageBoxButton.OKCancel, MessageBoxImage.Information)
@@ -496,7 +496,7 @@ Partial Public Class MainWindow
             manualTable(X, 1) = "0"
         Next
 
-        Pts = 1440 / Dur
+        Pts = 2880 / Dur
         For X = 0 To Pts
             Hyd(X, HNo, MIndex) = 0
         Next
