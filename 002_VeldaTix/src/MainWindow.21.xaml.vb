@@ -488,7 +488,7 @@ Partial Public Class MainWindow
         ' Hides the shared Pts. Here it spans the table's 2880 / Dur steps, so Dur = 5 zeroes
         ' ordinates 0 to 576.
         Dim Pts As Integer
-        Msg = "Clear table for " & GetReturnPeriod(FIndex) & "-yr frequency?"
+        Msg = "Clear table for " & GetReturnPeriod(MIndex) & "-yr frequency?"
         Dim response As Object = MessageBox.Show(Msg, "Clear Manual Table", MessageBoxButton.OKCancel, MessageBoxImage.Information)
         If response = MessageBoxResult.Cancel Then Return
 
