@@ -14,7 +14,7 @@ Partial Public Class MainWindow
         Y = X - 1
 
         Select Case HydType(X)
-            Case "Pond Route", "Reach"
+            Case "Pond Route", "Reach", "Diversion1", "Diversion2"
                 ' Example with HNo = 5: an InflowB of 6 becomes 5, an InflowB of 5 is dropped to
                 ' 0, and an InflowB of 3 stays 3.
                 If (PondConnect(X) = True) And (InflowB(X) > 0) Then
@@ -48,9 +48,6 @@ Partial Public Class MainWindow
                 ' After the column shift, a junction never selects its own number.
                 ComboSel(Y, Y) = False
 
-            Case "Diversion1", "Diversion2"
-                ' Diversion inflows drop by one whatever their value.
-                InflowA(Y) = InflowA(X) - 1
             Case Else
                 InflowA(Y) = InflowA(X)
         End Select
@@ -277,7 +274,7 @@ Partial Public Class MainWindow
         ' This has to follow the copies above. HydType(X) now holds the moved type, and the inflow
         ' fields are still read from X-1, which has not changed.
         Select Case HydType(X)
-            Case "Pond Route", "Reach"
+            Case "Pond Route", "Reach", "Diversion1", "Diversion2"
                 If (PondConnect(X - 1) = True) And (InflowB(X - 1) > 0) Then
                     ' Example with HNo = 4: an inflow of 3 stays 3, an inflow of 4 becomes 5, and
                     ' an inflow of 6 becomes 7.
@@ -308,8 +305,6 @@ Partial Public Class MainWindow
                 Next
                 InflowA(X) = 0
 
-            Case "Diversion1", "Diversion2"
-                InflowA(X) = InflowA(X - 1) + 1
             Case Else
                 InflowA(X) = InflowA(X - 1)
                 ' Types other than the ones above carry no InflowB after the move.
