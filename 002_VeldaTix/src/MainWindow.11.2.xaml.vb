@@ -272,6 +272,7 @@ Partial Public Class MainWindow
             CompA(Z, Y) = 0
             CompCN(Z, Y) = 0
         Next
+        UseWeightedVol(Z) = False
         For Y = 1 To 3
             SheetDescr(Z, Y) = ""
             SheetNv(Z, Y) = 0
@@ -289,6 +290,8 @@ Partial Public Class MainWindow
         Next
         ReachX(Z) = 0
         ReachM(Z) = 0
+        ReachMethod(Z) = ""
+        ReachNv(Z) = 0
         Cv(Z) = 0
         ReachType(Z) = ""
         Cl(Z) = 0

@@ -87,6 +87,7 @@ Partial Public Class MainWindow
             CompA(Y, AD) = CompA(X, AD)
             CompCN(Y, AD) = CompCN(X, AD)
         Next
+        UseWeightedVol(Y) = UseWeightedVol(X)
 
         'Rational Input moves with place holding above
 
@@ -110,6 +111,8 @@ Partial Public Class MainWindow
         'Reach Input
         ReachX(Y) = ReachX(X)
         ReachM(Y) = ReachM(X)
+        ReachMethod(Y) = ReachMethod(X)
+        ReachNv(Y) = ReachNv(X)
 
         'Reach Input
         Cv(Y) = Cv(X)
@@ -202,6 +205,7 @@ Partial Public Class MainWindow
             CompA(X, AD) = CompA(X - 1, AD)
             CompCN(X, AD) = CompCN(X - 1, AD)
         Next
+        UseWeightedVol(X) = UseWeightedVol(X - 1)
 
         'Rational Input moves with place holding above
 
@@ -225,6 +229,8 @@ Partial Public Class MainWindow
         'Reach Input
         ReachX(X) = ReachX(X - 1)
         ReachM(X) = ReachM(X - 1)
+        ReachMethod(X) = ReachMethod(X - 1)
+        ReachNv(X) = ReachNv(X - 1)
         Cv(X) = Cv(X - 1)
         ReachType(X) = ReachType(X - 1)
         Cl(X) = Cl(X - 1)
