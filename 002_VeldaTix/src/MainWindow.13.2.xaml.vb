@@ -65,6 +65,7 @@ Partial Public Class MainWindow
                         CompA(HNo, Pt) = CompA(CopyHyd, Pt)
                         CompCN(HNo, Pt) = CompCN(CopyHyd, Pt)
                     Next
+                    UseWeightedVol(HNo) = UseWeightedVol(CopyHyd)
 
                     For Pt = 1 To 3
                         SheetDescr(HNo, Pt) = SheetDescr(CopyHyd, Pt)
