@@ -1804,8 +1804,9 @@ Module MainMod
                     R = Qpk(HNo, I)
                     Dt = (Q - 0.2 * T) ^ 2
                     Dt = Dt / (Q + 0.8 * T)        '--- Q is different because we are using precip instead of excess
-                    ' In English units: runoff inches / 12 × acres × 43,560 = cubic feet.
-                    Dt = Dt / 12 * AR(HNo) * Convert
+                    ' Runoff inches / 12 × acres × 43,560 = cubic feet; in metric, millimetres /
+                    ' 1000 × hectares × 10,000 = cubic metres.
+                    Dt = Dt / InchesPerFt * AR(HNo) * Convert
                     ' Uq, the time to peak in seconds, is volume / (1.39 × Qpk). Example: 100,000
                     ' cu ft at 50 cfs gives 1,439 s. A zero peak makes the division infinite, CInt
                     ' then throws, and the Catch below reports it.
