@@ -1294,7 +1294,7 @@ Module MainMod
         Select Case TcMethod(HNo)
             Case "Lag"
                 If GoMetric Then
-                    Lag(HNo) = (Hyl(HNo) ^ 0.8 * (S / 2.54 + 1) ^ 0.7) / (735 * BS(HNo) ^ 0.5)
+                    Lag(HNo) = (Hyl(HNo) ^ 0.8 * (S / 25.4 + 1) ^ 0.7) / (735 * BS(HNo) ^ 0.5)
                 Else
                     Lag(HNo) = (Hyl(HNo) ^ 0.8 * (S + 1) ^ 0.7) / (1900 * BS(HNo) ^ 0.5)
                 End If
@@ -1505,7 +1505,7 @@ Module MainMod
         Select Case TcMethod(HNo)
             Case "Lag"
                 If GoMetric Then
-                    Lag(HNo) = (Hyl(HNo) ^ 0.8 * (T / 2.54 + 1) ^ 0.7) / (735 * BS(HNo) ^ 0.5)
+                    Lag(HNo) = (Hyl(HNo) ^ 0.8 * (T / 25.4 + 1) ^ 0.7) / (735 * BS(HNo) ^ 0.5)
                 Else
                     Lag(HNo) = (Hyl(HNo) ^ 0.8 * (T + 1) ^ 0.7) / (1900 * BS(HNo) ^ 0.5)
                 End If
