@@ -1781,21 +1781,21 @@ Module MainMod
                     T = ((1000 / MalcomCN(HNo)) - 10)
                     T = T * SIPrecipFactor
 
-                    ' For StormIndex 9 to 14, the depth is the IDF intensity at 60, 120, 180, 360,
-                    ' 720 or 1440 minutes times that many hours. Every other storm uses its
-                    ' tabulated Precip depth.
+                    ' For StormIndex 7 to 12, the IDF-based synthetic storms, the depth is the IDF
+                    ' intensity at 60, 120, 180, 360, 720 or 1440 minutes times that many hours.
+                    ' Every other storm uses its tabulated Precip depth.
                     Select Case StormIndex
-                        Case 9
+                        Case 7
                             Q = (Intensity(I, 60) * 1.0!)
-                        Case 10
+                        Case 8
                             Q = (Intensity(I, 120) * 2.0!)
-                        Case 11
+                        Case 9
                             Q = (Intensity(I, 180) * 3.0!)
-                        Case 12
+                        Case 10
                             Q = (Intensity(I, 360) * 6.0!)
-                        Case 13
+                        Case 11
                             Q = (Intensity(I, 720) * 12.0!)
-                        Case 14
+                        Case 12
                             Q = (Intensity(I, 1440) * 24.0!)
                         Case Else
                             Q = (Precip(StormIndex, I))
