@@ -1264,14 +1264,14 @@ Partial Public Class MainWindow
                         ' This is an equality test, so the riser is filled only when MElev is the
                         ' stored peak for this period and lies above the crest.
                         If MElev = Mel(HydNo, X) And MElev > WSEL(1, PNo) Then
-                            If RiserShape(Rno) = "Sloped" Then
-                                Dim TotalDepth As Single = WSELUp(1, Rno) - WSEL(1, Rno)
+                            If RiserShape(PNo) = "Sloped" Then
+                                Dim TotalDepth As Single = WSELUp(1, PNo) - WSEL(1, PNo)
                                 Dim NewWidth As Single
                                 If TotalDepth > 0 Then
                                     ' The fill width scales PipeTop by head over the sloped
                                     ' height. For example, a head of 0.5 over 2 with PipeTop 8
                                     ' gives 2. A height of zero or less fills the full width.
-                                    NewWidth = (Mel(HydNo, X) - WSEL(1, Rno)) * PipeTop / TotalDepth
+                                    NewWidth = (Mel(HydNo, X) - WSEL(1, PNo)) * PipeTop / TotalDepth
                                 Else
                                     NewWidth = PipeTop
                                 End If

@@ -858,7 +858,7 @@ Partial Public Class MainWindow
             End If
 
             'Restrictor plate
-            Select Case CSRPType(1, Rno)
+            Select Case CSRPType(1, PNo)
                 Case 1
                     If CSRP(1, PNo) > CSI(1, PNo) And CSRP(1, PNo) < CSI(1, PNo) + CSR(1, PNo) Then
                         Myp = New System.Windows.Shapes.Path
@@ -894,11 +894,11 @@ Partial Public Class MainWindow
                     Myp.ToolTip = "Restrictor Plate"
                     Myp.Name = "Restrictor"
 
-                    Y1 = YCanvasPlPr(CSI(1, Rno) - Ele(0, Rno))
+                    Y1 = YCanvasPlPr(CSI(1, PNo) - Ele(0, PNo))
                     If ExistingOrifice = True Then
-                        Y2 = YCanvasPlPr(CSRP(1, Rno) - Ele(0, Rno) + CSR(1, Rno) / InchesPerFt)
+                        Y2 = YCanvasPlPr(CSRP(1, PNo) - Ele(0, PNo) + CSR(1, PNo) / InchesPerFt)
                     Else
-                        Y2 = YCanvasPlPr(CSng(CSI(1, Rno) - Ele(0, Rno) + 1.25 * CSR(1, Rno) / InchesPerFt))
+                        Y2 = YCanvasPlPr(CSng(CSI(1, PNo) - Ele(0, PNo) + 1.25 * CSR(1, PNo) / InchesPerFt))
                     End If
 
                     X1 = CSng(XCanvasPlPr(SlottedPipes + CenterX) - Myp.StrokeThickness * 0.5)
@@ -917,8 +917,8 @@ Partial Public Class MainWindow
                     Myp.ToolTip = "Restrictor Plate"
                     Myp.Name = "Restrictor"
 
-                    Y1 = YCanvasPlPr(CSRP(1, Rno) - Ele(0, Rno))
-                    Y2 = YCanvasPlPr(CSRP(1, Rno) - Ele(0, Rno) + CSRPDia(1, Rno) / InchesPerFt)
+                    Y1 = YCanvasPlPr(CSRP(1, PNo) - Ele(0, PNo))
+                    Y2 = YCanvasPlPr(CSRP(1, PNo) - Ele(0, PNo) + CSRPDia(1, PNo) / InchesPerFt)
 
                     X1 = CSng(XCanvasPlPr(SlottedPipes + CenterX) - Myp.StrokeThickness * 0.5)
                     X2 = X1
