@@ -1294,7 +1294,7 @@ Module MainMod
         Select Case TcMethod(HNo)
             Case "Lag"
                 If GoMetric Then
-                    Lag(HNo) = (Hyl(HNo) ^ 0.8 * (S / 2.54 + 1) ^ 0.7) / (735 * BS(HNo) ^ 0.5)
+                    Lag(HNo) = (Hyl(HNo) ^ 0.8 * (S / 25.4 + 1) ^ 0.7) / (735 * BS(HNo) ^ 0.5)
                 Else
                     Lag(HNo) = (Hyl(HNo) ^ 0.8 * (S + 1) ^ 0.7) / (1900 * BS(HNo) ^ 0.5)
                 End If
@@ -1505,7 +1505,7 @@ Module MainMod
         Select Case TcMethod(HNo)
             Case "Lag"
                 If GoMetric Then
-                    Lag(HNo) = (Hyl(HNo) ^ 0.8 * (T / 2.54 + 1) ^ 0.7) / (735 * BS(HNo) ^ 0.5)
+                    Lag(HNo) = (Hyl(HNo) ^ 0.8 * (T / 25.4 + 1) ^ 0.7) / (735 * BS(HNo) ^ 0.5)
                 Else
                     Lag(HNo) = (Hyl(HNo) ^ 0.8 * (T + 1) ^ 0.7) / (1900 * BS(HNo) ^ 0.5)
                 End If
@@ -1781,9 +1781,9 @@ Module MainMod
                     T = ((1000 / MalcomCN(HNo)) - 10)
                     T = T * SIPrecipFactor
 
-                    ' For the synthetic storms, StormIndex 7 to 12, the depth is the IDF intensity at
-                    ' 60, 120, 180, 360, 720 or 1440 minutes times that many hours. Every other
-                    ' storm uses its tabulated Precip depth.
+                    ' For StormIndex 7 to 12, the IDF-based synthetic storms, the depth is the IDF
+                    ' intensity at 60, 120, 180, 360, 720 or 1440 minutes times that many hours.
+                    ' Every other storm uses its tabulated Precip depth.
                     Select Case StormIndex
                         Case 7
                             Q = (Intensity(I, 60) * 1.0!)
@@ -1804,8 +1804,9 @@ Module MainMod
                     R = Qpk(HNo, I)
                     Dt = (Q - 0.2 * T) ^ 2
                     Dt = Dt / (Q + 0.8 * T)        '--- Q is different because we are using precip instead of excess
-                    ' In English units: runoff inches / 12 × acres × 43,560 = cubic feet.
-                    Dt = Dt / 12 * AR(HNo) * Convert
+                    ' Runoff inches / 12 × acres × 43,560 = cubic feet; in metric, millimetres /
+                    ' 1000 × hectares × 10,000 = cubic metres.
+                    Dt = Dt / InchesPerFt * AR(HNo) * Convert
                     ' Uq, the time to peak in seconds, is volume / (1.39 × Qpk). Example: 100,000
                     ' cu ft at 50 cfs gives 1,439 s. A zero peak makes the division infinite, CInt
                     ' then throws, and the Catch below reports it.
@@ -2071,9 +2072,9 @@ Module MainMod
                             Hyd(J, HNo, Q) = Hyd(J - 1, HNo, Q) + Slope
                         Next
                         If Y = 1 Then
-                            ' At the first vertex the flat top is filled from ALF × Tc to the
-                            ' storm duration.
-                            For J = CInt(ALF(HNo) * Tc(HNo)) To CInt(StormDur)
+                            ' At the first vertex the flat top is filled from Tc to the storm
+                            ' duration, as in ComputeModRatHyd.
+                            For J = CInt(Tc(HNo)) To CInt(StormDur)
                                 Hyd(J, HNo, Q) = Qpk(HNo, Q)
                             Next
                         End If

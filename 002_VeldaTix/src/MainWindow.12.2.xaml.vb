@@ -14,7 +14,7 @@ Partial Public Class MainWindow
         Y = X - 1
 
         Select Case HydType(X)
-            Case "Pond Route", "Reach"
+            Case "Pond Route", "Reach", "Diversion1", "Diversion2"
                 ' Example with HNo = 5: an InflowB of 6 becomes 5, an InflowB of 5 is dropped to
                 ' 0, and an InflowB of 3 stays 3.
                 If (PondConnect(X) = True) And (InflowB(X) > 0) Then
@@ -48,9 +48,6 @@ Partial Public Class MainWindow
                 ' After the column shift, a junction never selects its own number.
                 ComboSel(Y, Y) = False
 
-            Case "Diversion1", "Diversion2"
-                ' Diversion inflows drop by one whatever their value.
-                InflowA(Y) = InflowA(X) - 1
             Case Else
                 InflowA(Y) = InflowA(X)
         End Select
@@ -90,6 +87,7 @@ Partial Public Class MainWindow
             CompA(Y, AD) = CompA(X, AD)
             CompCN(Y, AD) = CompCN(X, AD)
         Next
+        UseWeightedVol(Y) = UseWeightedVol(X)
 
         'Rational Input moves with place holding above
 
@@ -113,6 +111,8 @@ Partial Public Class MainWindow
         'Reach Input
         ReachX(Y) = ReachX(X)
         ReachM(Y) = ReachM(X)
+        ReachMethod(Y) = ReachMethod(X)
+        ReachNv(Y) = ReachNv(X)
 
         'Reach Input
         Cv(Y) = Cv(X)
@@ -205,6 +205,7 @@ Partial Public Class MainWindow
             CompA(X, AD) = CompA(X - 1, AD)
             CompCN(X, AD) = CompCN(X - 1, AD)
         Next
+        UseWeightedVol(X) = UseWeightedVol(X - 1)
 
         'Rational Input moves with place holding above
 
@@ -228,6 +229,8 @@ Partial Public Class MainWindow
         'Reach Input
         ReachX(X) = ReachX(X - 1)
         ReachM(X) = ReachM(X - 1)
+        ReachMethod(X) = ReachMethod(X - 1)
+        ReachNv(X) = ReachNv(X - 1)
         Cv(X) = Cv(X - 1)
         ReachType(X) = ReachType(X - 1)
         Cl(X) = Cl(X - 1)
@@ -277,7 +280,7 @@ Partial Public Class MainWindow
         ' This has to follow the copies above. HydType(X) now holds the moved type, and the inflow
         ' fields are still read from X-1, which has not changed.
         Select Case HydType(X)
-            Case "Pond Route", "Reach"
+            Case "Pond Route", "Reach", "Diversion1", "Diversion2"
                 If (PondConnect(X - 1) = True) And (InflowB(X - 1) > 0) Then
                     ' Example with HNo = 4: an inflow of 3 stays 3, an inflow of 4 becomes 5, and
                     ' an inflow of 6 becomes 7.
@@ -308,8 +311,6 @@ Partial Public Class MainWindow
                 Next
                 InflowA(X) = 0
 
-            Case "Diversion1", "Diversion2"
-                InflowA(X) = InflowA(X - 1) + 1
             Case Else
                 InflowA(X) = InflowA(X - 1)
                 ' Types other than the ones above carry no InflowB after the move.
