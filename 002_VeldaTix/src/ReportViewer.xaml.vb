@@ -54,7 +54,6 @@ Partial Public Class PondReportWindow
         Report.Precipitation = False
         Report.PageNos = False
         Report.TableOfContents = False
-        ReDim Report.Frequencies(Idf)
 
     End Sub
     Private PageTitle As String()
