@@ -51,14 +51,14 @@ Partial Public Class PondDesignWindow
         Next
 
         For X = 1 To Idf
-            ' Grid row X - 1 holds frequency X, and column 2 is the target outflow. Inactive rows
+            ' Grid row X - 1 holds frequency X, and column 3 is the target outflow. Inactive rows
             ' are still copied into QTarget.
-            If Val(EstStorGrid(X - 1, 2)) >= Qpk(EstStorInflow(Rno), X) And ActiveP(X) = True Then
+            If Val(EstStorGrid(X - 1, 3)) >= Qpk(EstStorInflow(Rno), X) And ActiveP(X) = True Then
                 MessageBox.Show("Target Q must be < Qp In", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
-                EstStorGrid.Select(X - 1, 2, True)
+                EstStorGrid.Select(X - 1, 3, True)
                 Exit Sub
             End If
-            QTarget(X, Rno) = Val(EstStorGrid(X - 1, 2))
+            QTarget(X, Rno) = Val(EstStorGrid(X - 1, 3))
         Next
 
         'Check if QTarget Increases with RP
@@ -69,7 +69,7 @@ Partial Public Class PondDesignWindow
         For X = 1 To Idf
             If Qstor1 >= QTarget(X, Rno) And ActiveP(X) = True Then
                 MessageBox.Show("Target Q must increase with return period", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
-                EstStorGrid.Select(X - 1, 2, True)
+                EstStorGrid.Select(X - 1, 3, True)
                 Exit Sub
             End If
             Qstor1 = QTarget(X, Rno)
@@ -79,7 +79,7 @@ Partial Public Class PondDesignWindow
             If QTarget(i, Rno) <= 0 And ActiveP(i) = True Then
                 ReqStor(i, Rno) = Vol(EstStorInflow(Rno), i)
                 QTarget(i, Rno) = 0
-                EstStorGrid(i, 3) = Format(ReqStor(i, Rno), FormatVol(ReqStor(i, Rno)))
+                EstStorGrid(i, 4) = Format(ReqStor(i, Rno), FormatVol(ReqStor(i, Rno)))
             End If
         Next
 
@@ -261,9 +261,9 @@ Partial Public Class PondDesignWindow
             'Show Rounded ReqStor
             For X = 1 To Idf
                 If ReqStor(X, Rno) > 0 Then
-                    EstStorGrid(X - 1, 3) = Format(ReqStor(X, Rno), FormatVol(ReqStor(X, Rno)))
+                    EstStorGrid(X - 1, 4) = Format(ReqStor(X, Rno), FormatVol(ReqStor(X, Rno)))
                 Else
-                    EstStorGrid(X - 1, 3) = ""
+                    EstStorGrid(X - 1, 4) = ""
                 End If
             Next
 

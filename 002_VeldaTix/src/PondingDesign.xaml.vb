@@ -39,11 +39,11 @@ Partial Public Class PondDesignWindow
 
         C = EstStorGrid.Selection.Column
         R = EstStorGrid.Selection.TopRow
-        ' Only column 2 of EstStorGrid can take the selection. A click in column 0, 1 or 3 moves
-        ' it to column 2 of the same top row. The re-selection raises this event again, but it
-        ' then stops because the column is 2.
-        If C = 0 Or C = 1 Or C = 3 Then
-            C = 2
+        ' Only column 3 of EstStorGrid can take the selection. A click in column 0, 1, 2 or 4 moves
+        ' it to column 3 of the same top row. The re-selection raises this event again, but it
+        ' then stops because the column is 3.
+        If C = 0 Or C = 1 Or C = 2 Or C = 4 Then
+            C = 3
             EstStorGrid.Select(R, C)
         End If
 
