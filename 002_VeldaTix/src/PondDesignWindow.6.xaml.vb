@@ -10,10 +10,14 @@ Partial Public Class PondDesignWindow
     Private Sub EDClearBut_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles EDClearBut.Click
         FSpVol(1, Rno) = 0
         FSpVol(2, Rno) = 0
-        ' Clearing leaves both descriptions empty. The defaults are applied only by
+        FSpVol(3, Rno) = 0
+        FSpVol(4, Rno) = 0
+        ' Clearing leaves all four descriptions empty. The defaults are applied only by
         ' EDApplyBut_Click.
         FSpDescr(1, Rno) = ""
         FSpDescr(2, Rno) = ""
+        FSpDescr(3, Rno) = ""
+        FSpDescr(4, Rno) = ""
         EDGrid(0, 0) = ""
         EDGrid(0, 1) = ""
         EDGrid(1, 0) = ""
