@@ -38,8 +38,8 @@ Partial Public Class PondDesignWindow
 
         SetupPondTab()
 
-        ' The 3D preview is redrawn only when it is the visible tab.
-        If PondTab.SelectedIndex = 2 Then Plot3DSurface() 'If user is in Preview Tab, plot it up
+        ' The pond plan is redrawn only when it is the visible tab.
+        If PondTab.SelectedIndex = 2 Then PlotPondSchematicPlan() 'If user is in Preview Tab, plot it up
 
         PondName.Focus()
 

@@ -287,8 +287,8 @@ Partial Public Class PondDesignWindow
                 End If
         End Select
 
-        If PondTab.SelectedIndex = 2 And (StorageIndex = 1 Or StorageIndex = 2) Then
-            Plot3DSurface()
+        If PondTab.SelectedIndex = 2 And StorageIndex = 1 Then
+            PlotPondSchematicPlan()
         End If
 
         If StorageIndex = 0 Or StorageIndex = 3 Then
@@ -571,8 +571,8 @@ Partial Public Class PondDesignWindow
 
         End Select
 
-        If PondTab.SelectedIndex = 2 And (StorageIndex = 1 Or StorageIndex = 2) Then
-            Plot3DSurface()
+        If PondTab.SelectedIndex = 2 And StorageIndex = 1 Then
+            PlotPondSchematicPlan()
         End If
 
         If StorageIndex = 0 Or StorageIndex = 3 Then
