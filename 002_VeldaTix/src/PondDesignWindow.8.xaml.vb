@@ -322,7 +322,7 @@ Partial Public Class PondDesignWindow
         ' same value.
         PondGrid.Focus()
         PondGrid.Select(sel, 0)
-        HydraulicGradeLineOn = False
+        HGLOn = False
     End Sub
 
     ''' <summary>
@@ -604,7 +604,7 @@ Partial Public Class PondDesignWindow
 
         PondGrid.Focus()
         PondGrid.Select(sel, 0)
-        HydraulicGradeLineOn = False
+        HGLOn = False
     End Sub
 
 End Class
