@@ -129,6 +129,13 @@ Partial Public Class MainWindow
         RecentProjList.SelectedIndex = -1 'Force Open event 'Adding .Refresh doesn't release control from the items
         'removes items from dropdown... with list,then more, then less items does not add them back.
 
+        OpenHysProject()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the project at HysFilePath, as the recent-projects list and the file association do.
+    ''' </summary>
+    Private Sub OpenHysProject()
         StartUp() 'Initialize Variables   
         labelContent = "Label"
         ShowPlanLabels = True
@@ -425,21 +432,7 @@ Partial Public Class MainWindow
                     HysFilename = System.IO.Path.GetFileName(u.LocalPath)
                 End If
                 If HysFilename.EndsWith(".hys") Then
-                    ' Opened as the recent-projects list opens a project.
-                    OpenProjectFile()
-                    BuildStormArrays()
-                    SetupQuickResultsGrid()
-                    RefreshBasinModel(True)
-                    SetUpTableGrid()
-                    GetNextHydrograph()
-                    GridTable.Select(HNo - 1, 0, True)
-                    ChooseInputTab()
-                    SetupChartList()
-                    SetupYearRadButs()
-                    RefreshDesStormCombo()
-                    Initialize()
-                    StatusBarBGImageName.Text = BGImageFilename
-                    INeedSaved.ProjectFile = False
+                    OpenHysProject()
                 End If
 
             Catch ex As Exception
