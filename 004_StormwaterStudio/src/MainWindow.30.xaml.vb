@@ -326,19 +326,7 @@ Partial Public Class MainWindow
         End If
         SetInputTabs(0)
         SetButLinesPrevNext()
-        GroupFont.Visibility = Visibility.Collapsed
-        Units.Visibility = Visibility.Collapsed
-        PlanViewOptions.Visibility = Visibility.Collapsed
-        PlanViewLayout.Visibility = Visibility.Collapsed
-        PipeColor.Visibility = Visibility.Collapsed
-        TINSurfaceOptions.Visibility = Visibility.Collapsed
-        ZText.Visibility = Visibility.Collapsed
-        TINSurfaceOptionsEx.Visibility = Visibility.Collapsed
-        ZTextEx.Visibility = Visibility.Collapsed
-        CutFill.Visibility = Visibility.Collapsed
-        StatusBarDx.Visibility = Visibility.Collapsed
-        StatusBarDy.Visibility = Visibility.Collapsed
-        DrArea.Visibility = Visibility.Collapsed
+        HidePlanGroups()
         XText.Visibility = Visibility.Visible
         YText.Visibility = Visibility.Visible
         ' The canvas is fitted to the visible viewer. UpdateLayout makes ActualWidth and
