@@ -382,6 +382,8 @@ Partial Public Class MainWindow
                 CrossLine.Cursor = Cursors.None
                 Canvas1.Cursor = CrossLine.Cursor
                 CrossLine.Visibility = Windows.Visibility.Visible
+                ' Only DrawCrossing puts the line on the canvas, once a crossing exists.
+                If Not Canvas1.Children.Contains(CrossLine) Then Canvas1.Children.Add(CrossLine)
                 StartX = MousePoint.X
                 StartY = MousePoint.Y
                 CrossLine.X1 = StartX

@@ -26,7 +26,7 @@ Partial Public Class MainWindow
         undoToolTip(urIndex) = ButUndo.ToolTip : redoToolTip(urIndex) = ButRedo.ToolTip
         ImAddingCrossing = True
         Canvas1.Cursor = Cursors.Cross
-        Canvas1.ToolTip = "Drag the crossing line" & vbCr & "Right-click or [Esc] when done"
+        Canvas1.ToolTip = "Drag the crossing line"
     End Sub
 
     Private Sub CrossShape_DropDownClosed(sender As Object, e As EventArgs) Handles CrossShape.DropDownClosed

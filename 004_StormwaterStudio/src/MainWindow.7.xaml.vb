@@ -426,6 +426,13 @@ Partial Public Class MainWindow
                         SnapCir.Visibility = Visibility.Hidden
                         SetInputTabs(0)
                     Else ' Adding Crossing
+                        If Crossing.Exist Then
+                            ' The crossing is made: the add mode ends as a wheel turn ends it, and
+                            ' the redraw shows the crossing through DrawCrossing.
+                            ImAddingCrossing = False
+                            Canvas1.Cursor = Cursors.Arrow
+                            RefreshPlan()
+                        End If
                         SetInputTabs(1)
                     End If
                 ElseIf IsPanning Then
