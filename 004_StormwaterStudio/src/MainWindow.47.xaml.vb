@@ -593,7 +593,7 @@ Partial Public Class MainWindow
             Try
                 If BackMapOn And Not DXFBackOn And Not XMLBackOn And IO.File.Exists(BGImageFilePath) Then
                     BackMapBrush.ImageSource = New BitmapImage(
-                        New Uri(BGImageFilePath, UriKind.Relative))
+                        New Uri(BGImageFilePath, UriKind.Absolute))
                     BackMapBrush.Stretch = Stretch.UniformToFill
                     BackMapBrush.AlignmentX = AlignmentX.Left
                     BackMapBrush.AlignmentY = AlignmentY.Bottom
