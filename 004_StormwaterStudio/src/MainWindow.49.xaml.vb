@@ -224,13 +224,13 @@ Partial Public Class MainWindow
 
                 EndElevations(CursorX) = CSng(GetStmVal(LineInput(INFile))) '                Add GUTTER EFFICIENCY
                 Inltype(CursorX) = Val(GetStmVal(LineInput(INFile))) '                       INLET TYPE
-                ' Remaps the file's inlet codes: 4 to 6, 5 to 7, 6 to 0, 7 to 4 and 8 to 5. Codes
+                ' Remaps the file's inlet codes: 4 to 6, 5 to 7, 6 to 8, 7 to 4 and 8 to 5. Codes
                 ' 0 to 3 and any value outside 0 to 8 are kept as read.
                 Select Case Inltype(CursorX)
                     Case 0, 1, 2, 3 : '                                                    Leave as they are
                     Case 4 : Inltype(CursorX) = 6
                     Case 5 : Inltype(CursorX) = 7
-                    Case 6 : Inltype(CursorX) = 0
+                    Case 6 : Inltype(CursorX) = 8
                     Case 7 : Inltype(CursorX) = 4
                     Case 8 : Inltype(CursorX) = 5
                 End Select
