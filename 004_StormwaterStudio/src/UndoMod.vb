@@ -909,13 +909,17 @@ NextCheck:
             InTm(CursorX) = rInTm(ColumnIndex)
             InL(CursorX) = rInL(ColumnIndex)
             InTh(CursorX) = rInTh(ColumnIndex)
-            ' QOutLineNo is translated by finding where its old target now sits; when no position
-            ' matches, the current value is kept.
+            ' QOutLineNo and DivMateLine are translated by finding where their old targets now sit;
+            ' when no position matches, the current value is kept.
             For ConnectingScanIndex = 1 To LastLineNo
                 If AvH(ConnectingScanIndex) = rQOutLineNo(ColumnIndex) Then
                     QOutLineNo(CursorX) = ConnectingScanIndex
                     Exit For
                 End If
+            Next ConnectingScanIndex
+            IsDiversion(CursorX) = rIsDiversion(ColumnIndex)
+            For ConnectingScanIndex = 1 To LastLineNo
+                If AvH(ConnectingScanIndex) = rDivMateLine(ColumnIndex) Then DivMateLine(CursorX) = ConnectingScanIndex : Exit For
             Next ConnectingScanIndex
             OutFallType(CursorX) = rOutFallType(ColumnIndex)
             Inltype(CursorX) = rInltype(ColumnIndex)
