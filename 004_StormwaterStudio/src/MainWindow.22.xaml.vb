@@ -80,20 +80,7 @@ Partial Public Class MainWindow
                         Exit Sub
                     End If
 
-                    ' Saved profiles store line selections (SelSetSaved) that renumbering would no
-                    ' longer match, so they are cleared. The prompt appears once, at the first
-                    ' saved profile found.
-                    For L As Integer = 1 To MaxSavedProfiles
-                        If ProfName(L) <> Nothing Then
-                            MSg = "This will clear your Saved Profiles." & vbCr & vbCr & "Click Ok to continue."
-                            Result = System.Windows.MessageBox.Show(MSg, "Move Line(s)", MessageBoxButton.OKCancel, MessageBoxImage.Asterisk, MessageBoxResult.OK)
-                            If Result = 2 Then Exit Sub
-                            SetupProfilesList()
-                            ReDim SelSetSaved(MaxSelections, MaxSavedProfiles)
-                            ReDim ProfName(MaxSavedProfiles)
-                            Exit For
-                        End If
-                    Next
+                    If Not ClearSavedProfiles("Move Line(s)") Then Exit Sub
                     MoveLines(LineNo, ConnectingScanIndex)
 
                 Else
@@ -589,5 +576,23 @@ Partial Public Class MainWindow
         ' Every committed edit marks the project as needing to be saved.
         INeedSaved.ProjectFile = True
     End Sub
+
+    ' Saved profiles store line selections (SelSetSaved) that renumbering would no
+    ' longer match, so they are cleared. The prompt appears once, at the first
+    ' saved profile found. False when the user cancels.
+    Private Function ClearSavedProfiles(Title As String) As Boolean
+        For L As Integer = 1 To MaxSavedProfiles
+            If ProfName(L) <> Nothing Then
+                MSg = "This will clear your Saved Profiles." & vbCr & vbCr & "Click Ok to continue."
+                Dim Result = System.Windows.MessageBox.Show(MSg, Title, MessageBoxButton.OKCancel, MessageBoxImage.Asterisk, MessageBoxResult.OK)
+                If Result = 2 Then Return False
+                SetupProfilesList()
+                ReDim SelSetSaved(MaxSelections, MaxSavedProfiles)
+                ReDim ProfName(MaxSavedProfiles)
+                Exit For
+            End If
+        Next
+        Return True
+    End Function
 
 End Class

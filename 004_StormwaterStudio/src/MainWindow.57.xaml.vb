@@ -69,6 +69,7 @@ Partial Public Class MainWindow
             MessageBox.Show(Msg, "Insert Junction", MessageBoxButton.OK, MessageBoxImage.Information)
             Exit Sub
         End If
+        If Not ClearSavedProfiles("Insert Junction") Then Exit Sub
         SaveUndo()
         ButRedo.IsEnabled = False
         ButUndo.IsEnabled = True
@@ -117,6 +118,9 @@ Partial Public Class MainWindow
         SelSet(1) = N
         ResultsAreCurrent = False
         INeedSaved.ProjectFile = True
+        ' Each half takes the ground profile of its own reach.
+        If SurfaceON Then UpdateTINGround()
+        If SurfaceONEx Then UpdateTINGroundEx()
         RefreshPlan()
         UpdateLinesInputGrid()
         StatusBarNoLines.Text = "Total Lines = " & Format(LastLineNo, "##0")
@@ -139,7 +143,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ButRenum_Click(sender As Object, e As RoutedEventArgs) Handles ButRenum.Click
-        If LastLineNo < 2 Then Exit Sub
+        If LastLineNo < 2 OrElse Not ClearSavedProfiles("Renumber Lines") Then Exit Sub
         ' RenumbLogical takes the undo snapshot itself.
         RenumbLogical()
         ButRedo.IsEnabled = False
@@ -148,6 +152,9 @@ Partial Public Class MainWindow
         undoToolTip(urIndex) = ButUndo.ToolTip : redoToolTip(urIndex) = ButRedo.ToolTip
         ResultsAreCurrent = False
         INeedSaved.ProjectFile = True
+        ' RenumbLogical does not move the ground profiles with the lines.
+        If SurfaceON Then UpdateTINGround()
+        If SurfaceONEx Then UpdateTINGroundEx()
         RefreshPlan()
         UpdateLinesInputGrid()
     End Sub
