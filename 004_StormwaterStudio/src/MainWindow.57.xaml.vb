@@ -207,10 +207,10 @@ Partial Public Class MainWindow
 
     Private Sub BtnResultsCustomEdit_Click(sender As Object, e As RoutedEventArgs) Handles BtnResultsCustomEdit.Click
         ReportNum = If(ReportNumber = 4, 2, 1)
+        CustomCols = If(ReportNum = 2, CustomCols2, CustomCols1)
         Dim Custom As New CustomReport
         Custom.Owner = Me
         Custom.ShowDialog()
-        CustomCols = If(ReportNum = 2, CustomCols2, CustomCols1)
         If CustomCols > 0 Then
             Dim Title As String = "   " & CustomColName(ReportNum, CustomCols + 1, 0) & "   "
             If ReportNum = 2 Then BtnResultsCustom2.Content = Title Else BtnResultsCustom.Content = Title
