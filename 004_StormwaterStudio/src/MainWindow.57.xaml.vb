@@ -26,7 +26,7 @@ Partial Public Class MainWindow
         undoToolTip(urIndex) = ButUndo.ToolTip : redoToolTip(urIndex) = ButRedo.ToolTip
         ImAddingCrossing = True
         Canvas1.Cursor = Cursors.Cross
-        Canvas1.ToolTip = "Drag the crossing line" & vbCr & "Right-click or [Esc] when done"
+        Canvas1.ToolTip = "Drag the crossing line"
     End Sub
 
     Private Sub CrossShape_DropDownClosed(sender As Object, e As EventArgs) Handles CrossShape.DropDownClosed
@@ -69,6 +69,7 @@ Partial Public Class MainWindow
             MessageBox.Show(Msg, "Insert Junction", MessageBoxButton.OK, MessageBoxImage.Information)
             Exit Sub
         End If
+        If Not ClearSavedProfiles("Insert Junction") Then Exit Sub
         SaveUndo()
         ButRedo.IsEnabled = False
         ButUndo.IsEnabled = True
@@ -117,6 +118,9 @@ Partial Public Class MainWindow
         SelSet(1) = N
         ResultsAreCurrent = False
         INeedSaved.ProjectFile = True
+        ' Each half takes the ground profile of its own reach.
+        If SurfaceON Then UpdateTINGround()
+        If SurfaceONEx Then UpdateTINGroundEx()
         RefreshPlan()
         UpdateLinesInputGrid()
         StatusBarNoLines.Text = "Total Lines = " & Format(LastLineNo, "##0")
@@ -139,7 +143,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ButRenum_Click(sender As Object, e As RoutedEventArgs) Handles ButRenum.Click
-        If LastLineNo < 2 Then Exit Sub
+        If LastLineNo < 2 OrElse Not ClearSavedProfiles("Renumber Lines") Then Exit Sub
         ' RenumbLogical takes the undo snapshot itself.
         RenumbLogical()
         ButRedo.IsEnabled = False
@@ -148,6 +152,9 @@ Partial Public Class MainWindow
         undoToolTip(urIndex) = ButUndo.ToolTip : redoToolTip(urIndex) = ButRedo.ToolTip
         ResultsAreCurrent = False
         INeedSaved.ProjectFile = True
+        ' RenumbLogical does not move the ground profiles with the lines.
+        If SurfaceON Then UpdateTINGround()
+        If SurfaceONEx Then UpdateTINGroundEx()
         RefreshPlan()
         UpdateLinesInputGrid()
     End Sub
@@ -200,10 +207,10 @@ Partial Public Class MainWindow
 
     Private Sub BtnResultsCustomEdit_Click(sender As Object, e As RoutedEventArgs) Handles BtnResultsCustomEdit.Click
         ReportNum = If(ReportNumber = 4, 2, 1)
+        CustomCols = If(ReportNum = 2, CustomCols2, CustomCols1)
         Dim Custom As New CustomReport
         Custom.Owner = Me
         Custom.ShowDialog()
-        CustomCols = If(ReportNum = 2, CustomCols2, CustomCols1)
         If CustomCols > 0 Then
             Dim Title As String = "   " & CustomColName(ReportNum, CustomCols + 1, 0) & "   "
             If ReportNum = 2 Then BtnResultsCustom2.Content = Title Else BtnResultsCustom.Content = Title
