@@ -1,8 +1,7 @@
 Imports Xunit
 Imports SelleRel
 
-' ComputeCulv and GetHgDn hold MessageBox calls, so they do not load without WPF: the tests go
-' through the depth, scour and overtopping routines that ComputeCulv and ButCulvOk_Click call.
+' ButCulvOk_Click lives in the window: the tests call the routines it calls, in its order.
 Public Class CulvertTests
     Private Shared Sub RoundPipe(rise As Single, q As Single)
         AllocateArrays()
@@ -11,27 +10,37 @@ Public Class CulvertTests
     End Sub
 
     <Fact>
-    Public Sub RoundPipeNormalDepthCarriesTheFlow()
+    Public Sub RoundPipeUnderOutletThenInletControl()
+        ' A 3 ft concrete pipe, projecting inlet, 50 ft at 1 %, tailwater 104 above the upstream
+        ' crown (103.5), so the barrel runs full: ComputeJunctionLoss once, ComputeCulv per flow.
         RoundPipe(3, 20)
-        NormalDepth()
-        Dim theta = 2 * Math.Acos(1 - 2 * NDepth(1) / 3)
-        Dim area = 9 / 8 * (theta - Math.Sin(theta)), radius = 3 / 4 * (1 - Math.Sin(theta) / theta)
-        Dim manningQ = 1.486 / 0.012 * area * radius ^ (2 / 3) * 0.01 ^ 0.5
-        Assert.InRange(manningQ, 19.6, 20.6)
-        ' A flat or adverse barrel runs full.
-        InvU(1) = 99
-        NormalDepth()
-        Assert.Equal(3, NDepth(1))
+        StartHG(1) = "Known Elevation" : KnownElev(1) = 104
+        ComputeJunctionLoss()
+        ComputeCulv()
+        ' Manning A·R^(2/3) = 20·0.012/(1.486·0.1) gives yn = 1.079 and the minimum specific
+        ' energy yc = 1.435, both found in 0.01 rad steps of the central angle.
+        Assert.Equal(1.079, NDepth(1), 0.01)
+        Assert.Equal(1.435, DischargeCoefficient(1), 0.02)
+        ' 20 cfs, outlet control: A = 0.78525·9 = 7.067, V = 2.830, hv = 0.1245,
+        ' Sf = (20·0.012/(1.486·7.067·0.75^0.667))² = 0.000767, HW = 104 + 50·Sf + 0.5·hv
+        ' (entrance loss 0.5) = 104.10; inlet control, 100.5 + 3·(0.0317·1.634² + 0.69 - 0.005),
+        ' is only 102.81.
+        Assert.False(InlControl(1))
+        Assert.Equal(104.1006, HglJunction(1), 0.005)
+        ' 100 cfs, inlet control: Q/(A·√D) = 100/(7.0686·1.732) = 8.168,
+        ' HW = 100.5 + 3·(0.0317·8.168² + 0.69 - 0.005) = 108.90 over outlet control's 106.51.
+        ChannelFlow(1) = 100
+        ComputeCulv()
+        Assert.True(InlControl(1))
+        Assert.Equal(108.8995, HglJunction(1), 0.005)
     End Sub
 
     <Fact>
-    Public Sub RoundPipeCriticalDepthHasFroudeOne()
+    Public Sub AdverseBarrelNormalDepthIsFull()
         RoundPipe(3, 20)
-        CriticalDepth()
-        Dim dc = DischargeCoefficient(1)
-        Dim theta = 2 * Math.Acos(1 - 2 * dc / 3)
-        Dim area = 9 / 8 * (theta - Math.Sin(theta)), top = 3 * Math.Sin(theta / 2)
-        Assert.InRange(20 ^ 2 * top / (32.16 * area ^ 3), 0.95, 1.05)
+        InvU(1) = 99
+        NormalDepth()
+        Assert.Equal(3, NDepth(1))
     End Sub
 
     <Fact>

@@ -1,7 +1,6 @@
 Imports Xunit
 Imports SelleRel
 
-' OpenIDFFile holds a MessageBox call (units check), so the .idf reading does not load without WPF.
 Public Class IdfTests
     <Fact>
     Public Sub DefaultCurvesGiveTheirTabledIntensities()
