@@ -146,6 +146,7 @@ Partial Public Class MainWindow
             'Set overall drawing dimensions 
             If TotRch > 0 Then
                 RchNo = 0
+                RInc = StaInc / ChRlc.Skip(1).Take(TotRch).Sum()     'the sampling step of GetRiverStation, as ButReachOk sets it
                 DrawingExtents()
                 If OverBThickness > 0 Then
                     'don't refresh plan to adjust to new drawing size --overbanks will be set to zero 

@@ -151,6 +151,7 @@ Partial Public Class MainWindow
 
             If TotRch > 0 Then
                 RchNo = 0
+                RInc = StaInc / ChRlc.Skip(1).Take(TotRch).Sum()     'the sampling step of GetRiverStation, as ButReachOk sets it
                 DrawingExtents()
                 If OverBThickness > 0 Then
                     OverBThickness = 0
