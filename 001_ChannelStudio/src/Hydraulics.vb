@@ -199,6 +199,12 @@ Module Hydraulics
             Next
         End If
 
+        Convey(h, sec)
+        Return h
+    End Function
+
+    ''' <summary>Conveyance of each subsection of h by the n values of section sec, and the totals and alpha.</summary>
+    Private Sub Convey(h As SecHyd, sec As Integer)
         Dim s3 As Double = 0
         For j As Integer = 0 To 2
             If h.A(j) > 0 And h.P(j) > 0 Then
@@ -209,8 +215,7 @@ Module Hydraulics
         Next
         h.Alpha = 1
         If h.Kt > 0 And h.At > 0 Then h.Alpha = s3 / (h.Kt ^ 3 / h.At ^ 2)
-        Return h
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Adds the wet part of one straight ground strip to subsection j: area, perimeter, top
@@ -652,7 +657,8 @@ Module Hydraulics
     ''' (K Q^2 / (Dm^(2/3) W^2))^(3/7) with Dm = 1.25 D50; live bed y2 = y1 (Q2/Q1)^(6/7)
     ''' (W1/W2)^0.69; the scour is y2 less the depth in the opening. Piers: ys = 2 K1 K3 a^0.65
     ''' y^0.35 Fr^0.43. Abutments: ys = ya (2.27 K1 (L'/ya)^0.43 Fr^0.61 + 1), L' the blocked
-    ''' width of the approach flow.
+    ''' width of the approach flow, Fr = Ve / (g ya)^0.5 with Ve = Qe / Ae the velocity of the
+    ''' blocked flow, Qe its share of Q by conveyance.
     ''' </summary>
     Friend Sub ComputeScour(X As Integer, Q As Double)
         If ScourD50(X) <= 0 Or HgUp(X) <= 0 Then Exit Sub
@@ -721,12 +727,14 @@ Module Hydraulics
                 Dim xa As Double = xs(I - 1), xb As Double = xs(I)
                 If side = 0 Then xb = Math.Min(xb, sta) Else xa = Math.Max(xa, sta)
                 Dim sl As Double = If(xs(I) > xs(I - 1), (zs(I) - zs(I - 1)) / (xs(I) - xs(I - 1)), 0)
-                If xb > xa Then AddWetStrip(blk, 1, xa, zs(I - 1) + sl * (xa - xs(I - 1)), xb, zs(I - 1) + sl * (xb - xs(I - 1)), HgUp(X))
+                Dim j As Integer = If(xa + xb < 2 * BStaL(X), 0, If(xa + xb > 2 * BStaR(X) And BStaR(X) > BStaL(X), 2, 1))
+                If xb > xa Then AddWetStrip(blk, j, xa, zs(I - 1) + sl * (xa - xs(I - 1)), xb, zs(I - 1) + sl * (xb - xs(I - 1)), HgUp(X))
             Next
-            If blk.A(1) <= 0 Or blk.T(1) <= 0 Or full.At <= 0 Then Continue For
-            Dim ya As Double = blk.A(1) / blk.T(1)
-            Dim ve As Double = Q / full.At
-            Dim ys As Double = ya * (2.27 * Ka * (blk.T(1) / ya) ^ 0.43 * (ve / Math.Sqrt(g * ya)) ^ 0.61 + 1)
+            Convey(blk, X)
+            If blk.At <= 0 Or blk.Tt <= 0 Or full.Kt <= 0 Then Continue For
+            Dim ya As Double = blk.At / blk.Tt
+            Dim ve As Double = Q * blk.Kt / full.Kt / blk.At
+            Dim ys As Double = ya * (2.27 * Ka * (blk.Tt / ya) ^ 0.43 * (ve / Math.Sqrt(g * ya)) ^ 0.61 + 1)
             Dim xl As Double = sta - ys / 2 - 2 * ys, xr As Double = sta + ys / 2 + 2 * ys
             Dim k As Integer = side + 1
             If side = 0 Then ScourDepthAbutL(X) = CSng(ys) Else ScourDepthAbutR(X) = CSng(ys)

@@ -52,7 +52,7 @@ Public Class ProfileTests
 
     ' Q 30, 2 m deep downstream, a 1 m pier: 9 m open. Expansion loss 0.3 below the bridge,
     ' contraction 0.1 above, friction over the reaches and the deck by average conveyance.
-    ' Scour (D50 2 mm, round pier, vertical-wall abutments) by the HEC-18 equations.
+    ' Contraction and pier scour (D50 2 mm, round pier) by the HEC-18 equations.
     <Fact> Public Sub Bridge_EnergyBalanceThroughTheOpening_AndScour()
         BridgeModel(30, 102, 103, 104)
         MainMod.PierStaWid(1, 0, 2) = 10 : MainMod.PierStaWid(1, 1, 2) = 1 : MainMod.ScourD50(2) = 2
@@ -63,7 +63,6 @@ Public Class ProfileTests
         Assert.Equal(0.0, MainMod.QOT(2))              'upstream 101.955 stays under the low chord 103
         Assert.Equal(1.244, MainMod.ScourDepthBedCh(2), 0.005)   'V1=0.714 < Vc=6.19*2.1^(1/6)*0.002^(1/3)=0.883: clear water (0.025*30^2/(0.0025^(2/3)*9^2))^(3/7)=3.199, less 1.955
         Assert.Equal(1.854, MainMod.ScourDepthPiers(1, 2), 0.005) '2*1.0*1.1*1^0.65*1.955^0.35*Fr^0.43, Fr=(30/(9*1.955))/(9.81*1.955)^0.5=0.389
-        Assert.Equal(4.252, MainMod.ScourDepthAbutL(2), 0.01)     '1.955(2.27(5/1.955)^0.43 Fr^0.61 + 1), Fr=(30/(20*1.955))/(9.81*1.955)^0.5=0.175
     End Sub
 
     ' Q 35 through the 10 m opening under a low chord at 101 (1 m high), tailwater 100.8: the

@@ -65,6 +65,18 @@ Public Class RulesTests
         Assert.Equal(26.0, h.P(1), 0.001)                                      '9 bottom + 2*2 walls + 2*2 pier faces + 9 chord
     End Sub
 
+    ' Abutment scour (Froehlich) takes Ve = Qe / Ae, the velocity of the flow that the embankment blocks,
+    ' Qe its share of Q by conveyance: in a 10 m trapezoid (2:1 sides, n 0.02) 2 m deep, abutments at
+    ' 4 and 18 block triangles 2 m wide and 1 m deep, far slower than the mean flow.
+    <Fact> Public Sub AbutmentScour_TakesTheVelocityOfTheBlockedFlow()
+        Model.NewModel("Known Elevation", 102)
+        Model.Trap(1, "Bridge", 30, 0, 0.02, 100, 10, 2)
+        MainMod.StaAbL(1) = 4 : MainMod.StaAbR(1) = 18 : MainMod.ScourD50(1) = 2 : MainMod.HgUp(1) = 102
+        Hydraulics.ComputeScour(1, 30)
+        Assert.Equal(1.3136, MainMod.ScourDepthAbutL(1), 0.001) 'Ve=30/28*((1/5^0.5)/(28/(10+4*5^0.5)))^(2/3)=0.483, Fr=Ve/(9.81*0.5)^0.5: 0.5(2.27(2/0.5)^0.43 Fr^0.61+1)
+        Assert.Equal(1.3136, MainMod.ScourDepthAbutR(1), 0.001) 'the same triangle on the right; the mean velocity 30/28 gave 1.823
+    End Sub
+
     ' Average conveyance, average friction slope and geometric mean (RadACEq/AFSEq/GMEq).
     <Fact> Public Sub FrictionSlope_ByTheChosenMethod()
         MainMod.FrSlMethod = 0
