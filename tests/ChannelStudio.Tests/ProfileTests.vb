@@ -80,6 +80,25 @@ Public Class ProfileTests
         Assert.Equal(32.621, MainMod.QBrCu(2), 0.01)   '35 - 2.379
     End Sub
 
+    ' A 2 m x 1 m box culvert, 20 m long (inverts 100 and 100.1, n 0.013, square edge), Q 4, under
+    ' a tailwater of 102.5 over its crown: full flow, outlet control (entrance loss 0.5), and the
+    ' HDS-5 inlet-control level lower; upstream a 10 m channel takes the culvert's energy.
+    <Fact> Public Sub Culvert_OutletControlUnderHighTailwater()
+        Model.NewModel("Known Elevation", 102.5)
+        Model.Trap(1, "Channel", 4, 0, 0.013, 100, 10)
+        Model.Trap(2, "Culvert", 4, 0, 0.013, 100, 10)
+        Model.Trap(3, "Channel", 4, 0, 0.013, 100, 10)
+        MainMod.CuShape(2) = 1 : MainMod.Nb(2) = 1 : MainMod.PRise(2) = 1 : MainMod.PSpan(2) = 2
+        MainMod.InvD(2) = 100 : MainMod.InvU(2) = 100.1 : MainMod.BrWid(2) = 20
+        Hydraulics.ComputeProfile(1, False)
+        Assert.Equal(102.5585, MainMod.HgUp(2), 0.001)         '102.5 + 20 Sf, Sf=(4*0.013/(2*(1/3)^0.667))^2=0.002927
+        Assert.Equal(102.6605, MainMod.ChHGL(2), 0.001)        '+ 0.5 hv, hv=2^2/19.62=0.2039
+        Assert.False(MainMod.InlControl(2))
+        Assert.Equal(101.3477, MainMod.InletControl(2), 0.001) '100.1 + max(0.0419*3.622^2+0.64-0.0025, Hc/D+0.0145*3.622^1.75-0.0025), Ku Q/(A D^0.5)=1.811*4/2
+        Assert.Equal(0.674, MainMod.Ndepth(2), 0.01)           '2y(2y/(2+2y))^(2/3)/0.013*0.005^0.5 = 4, in the routine's 0.01 steps
+        Assert.Equal(102.7714, MainMod.ChHGL(3), 0.001)        'y+hv3 = EgJ 102.7624 + 0.1(0.1019 - hv3), hv3=(4/10y)^2/19.62
+    End Sub
+
     ' A broad-crested weir (crest 100.5, 3 m wide, 10 m long) with the tailwater under the
     ' crest: Q = C L H^1.5 with C = 0.5443 g^0.5; then drowned by the tailwater.
     <Fact> Public Sub Weir_HeadFromTheWeirEquation()

@@ -108,16 +108,12 @@ Public Class RulesTests
         Assert.Equal(20.0, Hydraulics.SectionProps(1, 103.5).A(0), 0.001) '0-15 at 0.5 m + 15-20 at 2.5 m
     End Sub
 
-    ' The culvert computation (CulvertMod.ComputeCulv) holds a MessageBox and cannot load without
-    ' WPF; the barrel's normal depths that the profile takes after it can: Manning at n 0.013,
-    ' slope 0.5/50, to the routines' steps.
-    <Fact> Public Sub Culvert_BarrelNormalDepth()
+    ' The barrel's normal depth of a pipe (the profile's culvert test takes a box): Manning at n 0.013,
+    ' slope 0.5/50, to the routine's steps.
+    <Fact> Public Sub Culvert_PipeNormalDepth()
         Model.NewModel("Known Elevation", 101)
         Model.Trap(1, "Culvert", 0, 20, 0.013, 100, 10)
         MainMod.InvD(1) = 100 : MainMod.InvU(1) = 100.5 : MainMod.BrWid(1) = 50
-        MainMod.PRise(1) = 1.5 : MainMod.PSpan(1) = 2 : MainMod.QCh(1) = 3.69
-        CulvertMod.NormalDepthBox(1)
-        Assert.Equal(0.5, MainMod.Ndepth(1), 0.02)         'y=0.5: A=1, R=1/3, Q=1/0.013*(1/3)^(2/3)*0.1 = 3.698
         MainMod.PRise(1) = 1 : MainMod.QCh(1) = 1.199
         CulvertMod.NormalDepth(1)
         Assert.Equal(0.5, MainMod.Ndepth(1), 0.005)        'half full D=1: A=pi/8, R=1/4, Q=1/0.013*0.3927*0.25^(2/3)*0.1 = 1.199
