@@ -52,7 +52,7 @@ Public Class ProfileTests
 
     ' Q 30, 2 m deep downstream, a 1 m pier: 9 m open. Expansion loss 0.3 below the bridge,
     ' contraction 0.1 above, friction over the reaches and the deck by average conveyance.
-    ' Scour (D50 2 mm, round pier, vertical-wall abutments) by the HEC-18 equations.
+    ' Contraction and pier scour (D50 2 mm, round pier) by the HEC-18 equations.
     <Fact> Public Sub Bridge_EnergyBalanceThroughTheOpening_AndScour()
         BridgeModel(30, 102, 103, 104)
         MainMod.PierStaWid(1, 0, 2) = 10 : MainMod.PierStaWid(1, 1, 2) = 1 : MainMod.ScourD50(2) = 2
@@ -63,7 +63,6 @@ Public Class ProfileTests
         Assert.Equal(0.0, MainMod.QOT(2))              'upstream 101.955 stays under the low chord 103
         Assert.Equal(1.244, MainMod.ScourDepthBedCh(2), 0.005)   'V1=0.714 < Vc=6.19*2.1^(1/6)*0.002^(1/3)=0.883: clear water (0.025*30^2/(0.0025^(2/3)*9^2))^(3/7)=3.199, less 1.955
         Assert.Equal(1.854, MainMod.ScourDepthPiers(1, 2), 0.005) '2*1.0*1.1*1^0.65*1.955^0.35*Fr^0.43, Fr=(30/(9*1.955))/(9.81*1.955)^0.5=0.389
-        Assert.Equal(4.252, MainMod.ScourDepthAbutL(2), 0.01)     '1.955(2.27(5/1.955)^0.43 Fr^0.61 + 1), Fr=(30/(20*1.955))/(9.81*1.955)^0.5=0.175
     End Sub
 
     ' Q 35 through the 10 m opening under a low chord at 101 (1 m high), tailwater 100.8: the
@@ -79,6 +78,25 @@ Public Class ProfileTests
         Assert.Equal(102.669, MainMod.EgU(2), 0.002)   '35 = 0.5*10*(19.62(E-100.5))^0.5 + 1.7048*20*(E-102.5)^1.5 -> E=102.669
         Assert.Equal(2.379, MainMod.QOT(2), 0.01)      '1.7048*20*0.1695^1.5
         Assert.Equal(32.621, MainMod.QBrCu(2), 0.01)   '35 - 2.379
+    End Sub
+
+    ' A 2 m x 1 m box culvert, 20 m long (inverts 100 and 100.1, n 0.013, square edge), Q 4, under
+    ' a tailwater of 102.5 over its crown: full flow, outlet control (entrance loss 0.5), and the
+    ' HDS-5 inlet-control level lower; upstream a 10 m channel takes the culvert's energy.
+    <Fact> Public Sub Culvert_OutletControlUnderHighTailwater()
+        Model.NewModel("Known Elevation", 102.5)
+        Model.Trap(1, "Channel", 4, 0, 0.013, 100, 10)
+        Model.Trap(2, "Culvert", 4, 0, 0.013, 100, 10)
+        Model.Trap(3, "Channel", 4, 0, 0.013, 100, 10)
+        MainMod.CuShape(2) = 1 : MainMod.Nb(2) = 1 : MainMod.PRise(2) = 1 : MainMod.PSpan(2) = 2
+        MainMod.InvD(2) = 100 : MainMod.InvU(2) = 100.1 : MainMod.BrWid(2) = 20
+        Hydraulics.ComputeProfile(1, False)
+        Assert.Equal(102.5585, MainMod.HgUp(2), 0.001)         '102.5 + 20 Sf, Sf=(4*0.013/(2*(1/3)^0.667))^2=0.002927
+        Assert.Equal(102.6605, MainMod.ChHGL(2), 0.001)        '+ 0.5 hv, hv=2^2/19.62=0.2039
+        Assert.False(MainMod.InlControl(2))
+        Assert.Equal(101.3477, MainMod.InletControl(2), 0.001) '100.1 + max(0.0419*3.622^2+0.64-0.0025, Hc/D+0.0145*3.622^1.75-0.0025), Ku Q/(A D^0.5)=1.811*4/2
+        Assert.Equal(0.674, MainMod.Ndepth(2), 0.01)           '2y(2y/(2+2y))^(2/3)/0.013*0.005^0.5 = 4, in the routine's 0.01 steps
+        Assert.Equal(102.7714, MainMod.ChHGL(3), 0.001)        'y+hv3 = EgJ 102.7624 + 0.1(0.1019 - hv3), hv3=(4/10y)^2/19.62
     End Sub
 
     ' A broad-crested weir (crest 100.5, 3 m wide, 10 m long) with the tailwater under the

@@ -65,6 +65,18 @@ Public Class RulesTests
         Assert.Equal(26.0, h.P(1), 0.001)                                      '9 bottom + 2*2 walls + 2*2 pier faces + 9 chord
     End Sub
 
+    ' Abutment scour (Froehlich) takes Ve = Qe / Ae, the velocity of the flow that the embankment blocks,
+    ' Qe its share of Q by conveyance: in a 10 m trapezoid (2:1 sides, n 0.02) 2 m deep, abutments at
+    ' 4 and 18 block triangles 2 m wide and 1 m deep, far slower than the mean flow.
+    <Fact> Public Sub AbutmentScour_TakesTheVelocityOfTheBlockedFlow()
+        Model.NewModel("Known Elevation", 102)
+        Model.Trap(1, "Bridge", 30, 0, 0.02, 100, 10, 2)
+        MainMod.StaAbL(1) = 4 : MainMod.StaAbR(1) = 18 : MainMod.ScourD50(1) = 2 : MainMod.HgUp(1) = 102
+        Hydraulics.ComputeScour(1, 30)
+        Assert.Equal(1.3136, MainMod.ScourDepthAbutL(1), 0.001) 'Ve=30/28*((1/5^0.5)/(28/(10+4*5^0.5)))^(2/3)=0.483, Fr=Ve/(9.81*0.5)^0.5: 0.5(2.27(2/0.5)^0.43 Fr^0.61+1)
+        Assert.Equal(1.3136, MainMod.ScourDepthAbutR(1), 0.001) 'the same triangle on the right; the mean velocity 30/28 gave 1.823
+    End Sub
+
     ' Average conveyance, average friction slope and geometric mean (RadACEq/AFSEq/GMEq).
     <Fact> Public Sub FrictionSlope_ByTheChosenMethod()
         MainMod.FrSlMethod = 0
@@ -96,16 +108,12 @@ Public Class RulesTests
         Assert.Equal(20.0, Hydraulics.SectionProps(1, 103.5).A(0), 0.001) '0-15 at 0.5 m + 15-20 at 2.5 m
     End Sub
 
-    ' The culvert computation (CulvertMod.ComputeCulv) holds a MessageBox and cannot load without
-    ' WPF; the barrel's normal depths that the profile takes after it can: Manning at n 0.013,
-    ' slope 0.5/50, to the routines' steps.
-    <Fact> Public Sub Culvert_BarrelNormalDepth()
+    ' The barrel's normal depth of a pipe (the profile's culvert test takes a box): Manning at n 0.013,
+    ' slope 0.5/50, to the routine's steps.
+    <Fact> Public Sub Culvert_PipeNormalDepth()
         Model.NewModel("Known Elevation", 101)
         Model.Trap(1, "Culvert", 0, 20, 0.013, 100, 10)
         MainMod.InvD(1) = 100 : MainMod.InvU(1) = 100.5 : MainMod.BrWid(1) = 50
-        MainMod.PRise(1) = 1.5 : MainMod.PSpan(1) = 2 : MainMod.QCh(1) = 3.69
-        CulvertMod.NormalDepthBox(1)
-        Assert.Equal(0.5, MainMod.Ndepth(1), 0.02)         'y=0.5: A=1, R=1/3, Q=1/0.013*(1/3)^(2/3)*0.1 = 3.698
         MainMod.PRise(1) = 1 : MainMod.QCh(1) = 1.199
         CulvertMod.NormalDepth(1)
         Assert.Equal(0.5, MainMod.Ndepth(1), 0.005)        'half full D=1: A=pi/8, R=1/4, Q=1/0.013*0.3927*0.25^(2/3)*0.1 = 1.199
