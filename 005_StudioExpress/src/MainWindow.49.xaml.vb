@@ -29,6 +29,12 @@ Partial Public Class MainWindow
             MainTab.UpdateLayout()
         Next
         MainWindow_SizeChanged(Me, Nothing)
+        ' The view gives each grid one column-header row. The output grids' Setup routines
+        ' write a units row under the captions, and the groundwater grid a third row below that.
+        For Each OutputGrid As C1FlexGrid In {ChOutputGrid, WrOutputGrid, OrOutputGrid, InOutputGrid, HyOutputGrid, GwOutputGrid}
+            OutputGrid.ColumnHeaders.Rows.Add(New Row())
+        Next
+        GwOutputGrid.ColumnHeaders.Rows.Add(New Row())
         NewProject()
     End Sub
 
@@ -155,7 +161,6 @@ Partial Public Class MainWindow
         Else
             SaveDialog()
         End If
-        MainMod.INeedSaved = False
     End Sub
 
     Private Sub MenuSaveAs_Click(sender As Object, e As RoutedEventArgs) Handles MenuSaveAs.Click
@@ -165,7 +170,6 @@ Partial Public Class MainWindow
             Exit Sub
         End If
         SaveDialog()
-        MainMod.INeedSaved = False
     End Sub
 
     Private Sub MenuLicenseMgr_Click(sender As Object, e As RoutedEventArgs) Handles MenuLicenseMgr.Click
