@@ -1,44 +1,81 @@
 Imports Xunit
 Imports StudioExpress
 
-' Startup cannot run here (it reads My.Settings and makes WPF brushes), and every Compute* routine
-' that can show a MessageBox cannot be compiled without WPF. Each test therefore sizes the arrays
-' its job uses as Startup does, sets US units as InitializeUnits does, and runs the job's
-' calculation steps that touch no WPF.
+' Startup cannot run here (it reads My.Settings and makes WPF brushes), so each test sizes the
+' arrays its job uses as Startup does and sets US units as InitializeUnits does. A job runs through
+' the routine that its page's Compute button calls; the test MessageBoxStandIn records what that
+' routine would have shown.
 Public Class JobTests
 
     Public Sub New()
-        GoMetric = False : Gravity = 32.2 : InchesPerFt = 12 : GutterKc = 0.56 : UnitScaleKu = 1
-        SIIntensity = 1 : SIPrecipFactor = 1 : MinTc = 5 : Dur = 1
+        GoMetric = False : Gravity = 32.16 : InchesPerFt = 12 : GutterKc = 0.56 : UnitScaleKu = 1
+        ManningEquationConstant = 1.486 : UnitWeightWater = 62.4
+        SIIntensity = 1 : SIPrecipFactor = 1 : MinTc = 5 : Dur = 1 : ErrorCalcStop = False
     End Sub
 
     <Fact>
-    Public Sub ChannelTrapezoidSection()
-        ReDim ChType(Max), ChBWidth(Max), SideSlopeL(Max), SideSlopeR(Max), ChArea(Max, MaxPts), ChWp(Max, MaxPts), ChTopWid(Max, MaxPts)
+    Public Sub ChannelDepthForKnownFlow()
+        ReDim ChType(Max), ChBWidth(Max), SideSlopeL(Max), SideSlopeR(Max), ChDepthDia(Max), ChSlinv(Max), ChNvc(Max), ChMethod(Max), CompNV(Max)
+        ReDim ChQ(Max, MaxPts), ChDepth(Max, MaxPts), ChArea(Max, MaxPts), ChVel(Max, MaxPts), ChWp(Max, MaxPts), ChYc(Max, MaxPts)
+        ReDim ChTopWid(Max, MaxPts), ChEGL(Max, MaxPts), Shear(Max, MaxPts), ChCNV(Max, MaxPts)
         ChNo = 1 : ChType(1) = ChannelType.Trapez : ChBWidth(1) = 4 : SideSlopeL(1) = 2 : SideSlopeR(1) = 2
-        Channel.ComputeArea(2)
-        Assert.Equal(16.0F, ChArea(1, 0), 3)
-        Assert.Equal(4 + 4 * Math.Sqrt(5), ChWp(1, 0), 3)
-        Assert.Equal(12.0F, ChTopWid(1, 0), 3)
+        ChDepthDia(1) = 3 : ChSlinv(1) = 0.5 : ChNvc(1) = 0.03 : ChMethod(1) = 1
+        ' Manning at 2 ft deep: A = 16, P = 4 + 4 sqrt(5); a flow just under it is first carried at 2.00 ft.
+        Dim P As Double = 4 + 4 * Math.Sqrt(5)
+        Dim Q As Double = 0.999 * 1.486 / 0.03 * 16 * (16 / P) ^ 0.667 * Math.Sqrt(0.005)
+        ChQ(1, 0) = Q
+        Channel.ComputeChannel(0)
+        Assert.False(ErrorCalcStop)
+        Assert.Equal(2.0, ChDepth(1, 0), 3)
+        Assert.Equal(16.0, ChArea(1, 0), 2)
+        Assert.Equal(P, ChWp(1, 0), 2)
+        Assert.Equal(12.0, ChTopWid(1, 0), 2)
+        Assert.Equal(Q / 16, ChVel(1, 0), 2)
+        Assert.Equal(2 + (Q / 16) ^ 2 / (2 * 32.16), ChEGL(1, 0), 2)
+        Assert.Equal(62.4 * 2 * 0.005, Shear(1, 0), 3)
+        ' Critical depth is the first 0.01 ft step where A^3 / T reaches Q^2 / g.
+        Dim Crit = Function(y As Double) ((4 + 2 * y) * y) ^ 3 / (4 + 4 * y) >= Q ^ 2 / 32.16
+        Assert.True(Crit(ChYc(1, 0)) And Not Crit(ChYc(1, 0) - 0.01))
     End Sub
 
     <Fact>
-    Public Sub WeirTrapezoidFlowArea()
-        ReDim WrType(Max), WrCrestLen(Max), WrSideSlope(Max), WrArea(Max, MaxPts), WrTopWid(Max, MaxPts)
-        WrNo = 2 : WrType(2) = WeirType.Trapez : WrCrestLen(2) = 4 : WrSideSlope(2) = 2
-        Weirs.ComputeAreaWr(1)
-        Assert.Equal(6.0F, WrArea(2, 0), 3)
-        Assert.Equal(8.0F, WrTopWid(2, 0), 3)
+    Public Sub WeirFlowForKnownDepth()
+        ReDim WrType(Max), WrCrestLen(Max), WrSideSlope(Max), WrCoeff(Max), WrCrestEl(Max), WrTw(Max), WrMethod(Max)
+        ReDim WrQ(Max, MaxPts), WrDepth(Max, MaxPts), WrArea(Max, MaxPts), WrVel(Max, MaxPts), WrTopWid(Max, MaxPts), WrEGL(Max, MaxPts), WrYc(Max, MaxPts)
+        WrNo = 2 : WrType(2) = WeirType.Trapez : WrCrestLen(2) = 4 : WrSideSlope(2) = 2 : WrCoeff(2) = 3 : WrCrestEl(2) = 100
+        Weirs.ComputeWeir(1)
+        ' Q = C L H^1.5 + 2 (0.4 C z H^2.5) = 12 + 4.8; the flow area is 4 x 1 + 2 x 1, 8 ft wide at the top.
+        Assert.Equal(16.8, WrQ(2, 0), 3)
+        Assert.Equal(6.0, WrArea(2, 0), 3)
+        Assert.Equal(8.0, WrTopWid(2, 0), 3)
+        Assert.Equal(2.8, WrVel(2, 0), 3)
+        Assert.Equal(1 + 2.8 ^ 2 / (2 * 32.16), WrEGL(2, 0), 3)
     End Sub
 
     <Fact>
-    Public Sub OrificeHeadForFlow()
-        ReDim OrType(Max), OrDia(Max), OrCoeff(Max), OrArea(Max, MaxPts), OrHead(Max, MaxPts)
-        OrNo = 1 : OrType(1) = OrifType.Circular : OrDia(1) = 12 : OrificeCoefficient = 0.6
-        Orifice.ComputeAreaOr()
-        Orifice.ComputeOrH(5)
-        ' H = (Q / (C A))^2 / 2g; a coefficient of 0 takes the program's default.
-        Assert.Equal((5 / (0.6 * Math.PI / 4)) ^ 2 / 64.4, OrHead(1, 0), 3)
+    Public Sub WeirFlowAboveTotalDepthStopsTheRun()
+        ReDim WrType(Max), WrCrestLen(Max), WrDepthDia(Max), WrCoeff(Max), WrCrestEl(Max), WrTw(Max), WrMethod(Max)
+        ReDim WrQ(Max, MaxPts), WrDepth(Max, MaxPts), WrArea(Max, MaxPts), WrVel(Max, MaxPts), WrTopWid(Max, MaxPts), WrEGL(Max, MaxPts), WrYc(Max, MaxPts)
+        WrNo = 1 : WrType(1) = WeirType.RectSharp : WrCrestLen(1) = 4 : WrDepthDia(1) = 1 : WrCoeff(1) = 3.33 : WrMethod(1) = 1
+        ' A 4 ft crest 1 ft deep carries 13.3 cfs, not 100.
+        WrQ(1, 0) = 100
+        System.Windows.MessageBox.Shown.Clear()
+        Weirs.ComputeWeir(0)
+        Assert.Equal({"Total depth exceeded. Try smaller Q or larger depth."}, System.Windows.MessageBox.Shown)
+        Assert.True(ErrorCalcStop)
+        Assert.Equal(0.0F, WrDepth(1, 0))
+    End Sub
+
+    <Fact>
+    Public Sub OrificeHeadForKnownFlow()
+        ReDim OrType(Max), OrDia(Max), OrCoeff(Max), OrMethod(Max), OrMaxHd(Max), OrQ(Max, MaxPts), OrArea(Max, MaxPts), OrHead(Max, MaxPts), OrVel(Max, MaxPts)
+        OrNo = 1 : OrType(1) = OrifType.Circular : OrDia(1) = 12 : OrMethod(1) = 1 : OrMaxHd(1) = 10 : OrificeCoefficient = 0.6
+        OrQ(1, 0) = 5
+        Orifice.ComputeOrifice(0)
+        ' H = (Q / (C A))^2 / 2g with A = pi/4 for a 12 in orifice; a coefficient of 0 takes the program's default.
+        Assert.False(ErrorCalcStop)
+        Assert.Equal((5 / (0.6 * Math.PI / 4)) ^ 2 / (2 * 32.16), OrHead(1, 0), 3)
+        Assert.Equal(5 / (Math.PI / 4), OrVel(1, 0), 3)
         Assert.Equal(0.6F, OrCoeff(1))
     End Sub
 
@@ -85,20 +122,48 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub TypeIIStormReachesItsDepth()
+    Public Sub GroundwaterRecoveryOfAPond()
+        ReDim GwBtmElev(Max), GwSHGWElev(Max), GwImpElev(Max), GwBtmLen(Max), GwBtmWid(Max), GwPondDepth(Max), GwSideSlope(Max), GwPondVoids(Max)
+        ReDim Gwf(Max), GwKvs(Max), GwFS(Max), GwKh(Max), GwTreatVol(Max), GwCurrentCalc(Max), GwTimeTotal(Max), GwTimeUnsat(Max), GwTimeSat(Max)
+        ReDim GwVolSat(Max), GwVolUnSat(Max), GwElevTreat(Max), GwElevUnsat(Max), GwFx(Max), GwFy(Max), GwFx1(Max), GwFx2(Max), GwMaxRad(Max)
+        GwNo = 1 : GwBtmElev(1) = 100 : GwSHGWElev(1) = 96 : GwImpElev(1) = 86 : GwBtmLen(1) = 20 : GwBtmWid(1) = 10
+        GwPondDepth(1) = 2 : GwPondVoids(1) = 100 : Gwf(1) = 0.2 : GwKvs(1) = 3 : GwFS(1) = 2 : GwKh(1) = 5 : GwTreatVol(1) = 259
+        Groundwater.ComputeGroundwater()
+        Assert.False(ErrorCalcStop)
+        ' A 20 x 10 ft pond with upright sides holds 200 cft a foot: 259 cft stand 1.30 ft deep.
+        Assert.Equal(101.3, GwElevTreat(1), 3)
+        ' The 4 ft of soil above the water table take f d A = 0.2 x 4 x 200 = 160 cft, in f d / (2/3 Kvs / FS) = 0.8 days.
+        Assert.Equal(160.0, GwVolUnSat(1), 2)
+        Assert.Equal(0.8, GwTimeUnsat(1), 3)
+        ' The other 99 cft stand 0.50 ft deep and leave through the mound: Fy = 4 / 4.5, and
+        ' t = W^2 / (4 Kh Hin Fx^2) with Hin = 96 - 86 + 4/2.
+        Assert.Equal(99.0, GwVolSat(1), 2)
+        Assert.Equal(100.5, GwElevUnsat(1), 3)
+        Assert.Equal(4 / 4.5, GwFy(1), 3)
+        Assert.True(GwFx(1) > 0)
+        Assert.Equal(100 / (4 * 5 * 12 * GwFx(1) ^ 2), GwTimeSat(1), 3)
+        Assert.Equal(0.8 + GwTimeSat(1), GwTimeTotal(1), 3)
+    End Sub
+
+    <Fact>
+    Public Sub SCSHydrographVolume()
         ReDim ActiveP(Idf), DistName(NoStorms), ActiveStorm(NoStorms), Precip(NoStorms, Idf), StmDur(NoStorms), StmTI(NoStorms)
-        ReDim Pt(NoStorms, Pts), Pr(NoStorms, Pts), RtnPd(Max), SCSP(Idf), SCS6(Idf), HuffP(4, Idf)
+        ReDim Pt(NoStorms, Pts), Pr(NoStorms, Pts), SCSP(Idf), SCS6(Idf), HuffP(4, Idf)
+        ReDim UseWeightedVol(Max), DArea(Max), RunoffCoefficients(Max), TcMethod(Max), TimeOfConcentration(Max), LagTimes(Max), RtnPd(Max), QT(Max)
+        ReDim HydType(Max), HyCurrentCalc(Max), Qpk(Max), Tpk(Max), Vol(Max), HydrographFlows(Pts, Max)
         StormMod.LoadUpStormNames()
         StormMod.LoadDefaultPrecipData()
         ActiveStorm(10) = False : ActiveStorm(4) = True
-        HyNo = 1 : RtnPd(1) = RpIndex.Ten
+        Dur = 5 : ShapeFactor = 484
+        HyNo = 1 : HydType(1) = All.NRCS : RtnPd(1) = RpIndex.Ten : DArea(1) = 640 : RunoffCoefficients(1) = 80 : TimeOfConcentration(1) = 30
         StormMod.BuildStormArrays()
-        Assert.Equal(4, StormIndex)
-        ' The 24-hour mass curve ends at the 10-yr depth, and the increments add up to it.
-        Assert.Equal(Precip(4, RpIndex.Ten), Pt(4, 1440), 1)
-        Dim Sum As Single = 0
-        For T = 1 To 1440 : Sum += Pr(4, T) : Next
-        Assert.Equal(Pt(4, 1440), Sum, 2)
+        Hydrology.ComputeSCSHyd()
+        ' S = 1000/80 - 10 = 2.5 in, so the 24-hr Type II depth P runs off Q = (P - 0.5)^2 / (P + 2).
+        Dim P As Double = Precip(4, RpIndex.Ten)
+        Dim Runoff As Double = (P - 0.5) ^ 2 / (P + 2)
+        ' Tp = (Tc + Dur) / 1.7 to whole 5-min steps = 20 min; base 2.67 Tp = 55 min; qp = 484 x 1 sq mi / (20/60 hr).
+        Assert.InRange(Vol(1) / (Runoff * 1452 * 55 * 60 / 2), 0.995, 1.005)
+        Assert.InRange(Tpk(1), 720, 780)
     End Sub
 
 End Class
