@@ -23,7 +23,7 @@ Public Class StormTests
         AllocateArrays() : Dur = 15
         LoadUpStormNames() : LoadDefaultPrecipData()
         LoadHuffData() : LoadIndyHuffData() : LoadMSE1Data() : LoadMSE2Data() : LoadMSE5Data()
-        ' The loaders StartUp calls; those whose published tables are not here leave zeros (StormTablesStandIn.vb).
+        ' The loaders StartUp calls; the FDOT, SFWMD and Austin ones leave zeros (StormTablesStandIn.vb).
         LoadMSE3Data() : LoadMSE4Data() : LoadMSE6Data() : LoadNOAA_AData() : LoadNOAA_BData() : LoadNOAA_CData() : LoadNOAA_DData()
         LoadNRCC_AData() : LoadNRCC_BData() : LoadNRCC_CData() : LoadNRCC_DData() : LoadCA1Data() : LoadCA2Data() : LoadCA3Data()
         LoadCA4Data() : LoadCA5Data() : LoadCA6Data() : LoadFLDOT1Data() : LoadFLDOT2Data() : LoadFLDOT4Data() : LoadFLDOT8Data()
@@ -47,6 +47,20 @@ Public Class StormTests
         Assert.Equal((45 / 55.0 - 0.75) / (60 / 70.0), Pt(7, 1, 0), 0.0001)
         ' The first active storm (slot 10 in the sample) is selected.
         Assert.Equal(10, StormIndex)
+    End Sub
+
+    <Fact>
+    Public Sub NrcsTableStorm()
+        AllocateArrays() : Dur = 6 : Pts = 240
+        ReDim Pt(79, Pts, Idf), Pr(79, Pts, Idf)
+        StmDur(66) = 24 : Precip(66, 1) = 5
+        LoadNOAA_AData()
+        NewNRCS(66)
+        ' NOAA-A, 5 in over 24 h at 6-minute steps: the full depth at 24 h, and the largest step from
+        ' 12.0 to 12.1 h (0.46660 to 0.62180 of the depth).
+        Assert.Equal(5, Pt(66, 240, 1), 0.0001)
+        Assert.Equal(121, Enumerable.Range(1, 240).OrderByDescending(Function(x) Pr(66, x, 1)).First())
+        Assert.Equal(5 * (0.6218 - 0.4666), Pr(66, 121, 1), 0.0001)
     End Sub
 
     <Fact>
