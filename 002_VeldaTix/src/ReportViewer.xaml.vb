@@ -85,6 +85,7 @@ Partial Public Class PondReportWindow
 
         Dim RI, FI, p, HyNo As Integer
         Dim prevstormcrvcnt As Boolean
+        Dim StormFIndex As Integer = FIndex ' the year that the rainfall window chose for its storm print
 
         Me.Title = "VeldaTix Report Viewer"
 
@@ -258,6 +259,7 @@ Partial Public Class PondReportWindow
         End If
 
         If MyOrigin = "WindowIDF" And Report.CustomStorm Then
+            FIndex = StormFIndex
             BuildCustomStormReport()
         End If
 
