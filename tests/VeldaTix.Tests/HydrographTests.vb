@@ -1,10 +1,42 @@
 Imports Xunit
 Imports VeldaTix
 
-' ComputeSCSHyd, ComputeModRatHyd, ComputeMalcomHyd, PreModRat, PreReach and PreReachMC hold
-' MessageBox calls, so they do not load without WPF: the tests set the routing coefficients that
-' PreReach and PreReachMC leave and go through the routines that the OK buttons and Run all call.
+' The message boxes of ComputeSCSHyd go to the test stand-in, which records their texts. The reach
+' tests set the routing coefficients that PreReach and PreReachMC leave and go through the routines
+' that the OK buttons and Run all call.
 Public Class HydrographTests
+    <Fact>
+    Public Sub ScsUnitHydrograph()
+        AllocateArrays()
+        CN(1) = 80 : AR(1) = 64 : TcMethod(1) = "User" : Tc(1) = 10
+        StormIndex = 4 : Pt(4, 1, 1) = 0.5
+        For x = 2 To 99 : Pt(4, x, 1) = 3 : Next
+        ComputeSCSHyd()
+        ' S = 1000 / 80 - 10 = 2.5 in: the first 0.5 in (0.2 S) gives no runoff, the rest of the 3 in
+        ' gives (3 - 0.5)² / (3 + 0.8 S) = 1.25 in, all in minute 2. Tp = (Tc + 1) / 1.7 = 6.5, taken
+        ' as 6 min, base 8/3 Tp = 16 min; qp = 484 × (64/640 sq mi) / (6/60 h) = 484 cfs an inch.
+        Assert.Equal(1.25 * 484, Qpk(1, 1), 2)
+        Assert.Equal(7, Tpk(1, 1))
+        Assert.Equal(1.25 * 484 / 2, Hyd(4, 1, 1), 2)   ' rising: minute 3 of the unit hydrograph
+        Assert.Equal(1.25 * 484 / 2, Hyd(12, 1, 1), 2)  ' falling: 5 of its 10 minutes
+        Assert.Equal(0, Hyd(18, 1, 1))
+        ' 1.25 in over 64 ac.
+        Assert.Equal(1.25 / 12 * 64 * 43560, Vol(1, 1), 1.0)
+    End Sub
+
+    <Fact>
+    Public Sub ScsTimeStepOverHalfTheTimeToPeakStopsTheRun()
+        AllocateArrays()
+        CN(1) = 80 : AR(1) = 64 : TcMethod(1) = "User" : Tc(1) = 1
+        System.Windows.MessageBox.Shown.Clear()
+        BatchRun = True : Qpk(1, 1) = 7
+        ComputeSCSHyd()
+        ' Tp = (1 + 1) / 1.7, taken as 1 min: the 1-minute step is over half of it.
+        Assert.Contains("is > 50% of the Time to Peak", Assert.Single(System.Windows.MessageBox.Shown))
+        Assert.False(BatchRun)
+        Assert.Equal(7, Qpk(1, 1))
+    End Sub
+
     <Fact>
     Public Sub RationalTriangle()
         AllocateArrays()

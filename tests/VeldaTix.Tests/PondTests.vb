@@ -1,9 +1,9 @@
 Imports Xunit
 Imports VeldaTix
 
-' ComputePondRoute, InterConnect and ComputeConnectedRoute hold MessageBox calls, so they do not
-' load without WPF and the level-pool routing itself cannot be reached: these tests go through the
-' stage-discharge table, the stage and drain-time lookups and the storage estimate that it uses.
+' PondRoute goes through the level-pool routing that Run all calls (its message boxes go to the
+' test stand-in); the other tests through the stage-discharge table, the stage and drain-time
+' lookups and the storage estimate.
 ' Expected flows come from Q = C A sqrt(2 g h) and Q = C L H^1.5 with g = 32.2 ft/s².
 Public Class PondTests
     ''' <summary>Culvert d of pond 1: invert 100, C 0.6, one barrel; span and rise in inches, length in feet.</summary>
@@ -149,17 +149,25 @@ Public Class PondTests
     End Sub
 
     <Fact>
-    Public Sub StageOverTimeFromMassBalance()
+    Public Sub PondRoute()
         AllocateArrays() : Pond(40)
-        Rn(2) = 1 : InflowA(2) = 1
-        For i As Integer = 0 To 19
-            Hyd(i, 1, 1) = If(i < 10, 1, 0) : Hyd(i, 2, 1) = 0.5
-        Next
-        ComputeElvTime(2, 1)
-        ' 60 cu ft a minute in for 10 minutes, 30 out for 20: 300 cu ft (0.3 ft) at minute 9, none at 19.
-        Assert.Equal(100.3, EvT(9, 2, 1), 3)
-        Assert.Equal(100.3, Mel(2, 1), 3)
-        Assert.Equal(100, EvT(19, 2, 1), 3)
+        For i As Integer = 10 To 40 Step 10 : KnownQ(i, 1) = i : Next   ' 1 cfs a row: O = S / 100
+        Triangle(1, 10)
+        HNo = 2 : InflowA(2) = 1 : Rn(2) = 1
+        ComputePondRoute(False)
+        ' Storage indication: 2S/dt + O = 13 O / 3 down the table, so each step O = 3/13 (I1 + I2 +
+        ' 2S/dt - O of the step before).
+        Assert.Equal(3 / 13.0, Hyd(1, 2, 1), 0.0001)
+        Assert.Equal(3 / 13.0 * (1 + 2 + 7 / 13.0), Hyd(2, 2, 1), 0.0001)
+        ' The peak is where the outflow meets the falling inflow (9.5 cfs at minute 11, 9 at 12); the
+        ' pond then holds 100 Qpk cu ft, and all 9000 cu ft have left by minute 100.
+        Assert.Equal(12, Tpk(2, 1))
+        Assert.InRange(Qpk(2, 1), 9, 9.5)
+        Assert.Equal(100 * Qpk(2, 1), Mstor(2, 1), 0.01)
+        Assert.Equal(9000, Vol(2, 1), 1.0)
+        ' Stage over time from the running mass balance on 1000 sq ft; Mel is its highest point.
+        Assert.Equal(100 + (1 - 3 / 13.0) * 60 / 1000, EvT(1, 2, 1), 0.0001)
+        Assert.Equal(Enumerable.Range(0, 100).Max(Function(i) EvT(i, 2, 1)), Mel(2, 1))
     End Sub
 
     <Fact>

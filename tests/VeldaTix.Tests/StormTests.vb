@@ -1,8 +1,6 @@
 Imports Xunit
 Imports VeldaTix
 
-' OpenIDFFile, OpenPrecipFile and OpenCustomStormFile hold MessageBox calls, so the .idf, .pcp and
-' .cds readers do not load without WPF.
 Public Class StormTests
     <Fact>
     Public Sub IdfIntensity()
