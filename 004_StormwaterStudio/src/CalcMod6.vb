@@ -576,8 +576,8 @@ Partial Module CalcMod
         PlungeK = 0
         ' DepthRatio is the junction energy rise above EgU, measured in rises. Ratios above 2.5
         ' and below 1 use fixed coefficients; ratios in between use a straight line in (DepthRatio
-        ' − 1). Depressed and Flat are constant in every range, and an unlisted Benching value
-        ' leaves 0.
+        ' − 1) that runs from the below-1 value at 1 to the above-2.5 value at 2.5. Depressed and
+        ' Flat are constant in every range, and an unlisted Benching value leaves 0.
         DepthRatio = (EgJ(J) - EgU(J)) / PRise(J)
 
         ' Benching coefficient from the relative depth in the manhole
@@ -615,11 +615,11 @@ Partial Module CalcMod
                     Case "Flat"
                         BenchK = -0.05
                     Case "Half Benched"
-                        BenchK = -0.05 + -0.5333333333333333 * (DepthRatio - 1)
+                        BenchK = -0.85 + 0.5333333333333333 * (DepthRatio - 1)
                     Case "Full Benched"
-                        BenchK = -0.25 + -0.45333333333333337 * (DepthRatio - 1)
+                        BenchK = -0.93 + 0.45333333333333337 * (DepthRatio - 1)
                     Case "Improved"
-                        BenchK = -0.6 + -0.25333333333333335 * (DepthRatio - 1)
+                        BenchK = -0.98 + 0.25333333333333335 * (DepthRatio - 1)
                 End Select
         End Select
 
