@@ -231,6 +231,7 @@ Partial Public Class ReportViewer
                 ' The bottom stays flat across the pier width, from face to face.
                 X2 = PierStaWid(Z, 0, SecNo) + PierStaWid(Z, 1, SecNo) * 0.5
                 sData = sData & " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                Dim HoleY As Single = Y2
 
 
                 If ScourPierStaElR(Z, 0, SecNo) < BStaL(SecNo) Then
@@ -246,7 +247,7 @@ Partial Public Class ReportViewer
 
                 x4 = X2
                 x3 = PierStaWid(Z, 0, SecNo) + PierStaWid(Z, 1, SecNo) * 0.5
-                y3 = WelD - ScourDepthPiers(Z, SecNo) - ScourD
+                y3 = HoleY
                 y4 = Y2
 
                 sData = sData & " C " & XCanvasCh(x4 + Scx) & "," & YCanvasCh(y3) & "," & XCanvasCh(x3 + Scx) & "," & YCanvasCh(y4) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
