@@ -2,6 +2,7 @@ Imports System.Math
 Imports Microsoft.Win32
 Imports System
 Imports System.IO
+Imports System.Globalization
 Imports C1.WPF.FlexGrid
 Imports System.Windows
 Imports System.Windows.Media
@@ -46,7 +47,7 @@ Partial Public Class ReportViewer
                     Case 1 To 4.5 : Scx = 0.25
                     Case 4.5 To 10 : Scx = 0.5
                     Case 10 To 15 : Scx = 1
-                    Case 20 To 25 : Scx = 2
+                    Case 15 To 25 : Scx = 2
                     Case 25 To 50 : Scx = 5
                     Case 50 To 150 : Scx = 10
                     Case 150 To 300 : Scx = 20
@@ -70,6 +71,9 @@ Partial Public Class ReportViewer
         ' Subtracts from Height because canvas y grows downward. With 0..10 on a 200-high canvas,
         ' Y = 10 maps to 0 and Y = 0 maps to 200.
         YCanvasCh = CanvasCh.Height - (Y - yMinS) * CanvasCh.Height / (yMaxS - yMinS)
+    End Function
+    Private Function PtCh(ByVal X As Single, ByVal Y As Single) As String
+        Return Convert.ToString(XCanvasCh(X), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y), CultureInfo.InvariantCulture)
     End Function
 
     Private Sub DrawIneffectFlow(ByVal SNo As Integer)
@@ -108,7 +112,7 @@ Partial Public Class ReportViewer
                 End If
             Next
             X1 = xM + Scx : Y1 = yM
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & PtCh(X1, Y1)
             ' Keeps the left start x, offset by Scx, so the right-side search skips points left of
             ' it. Stays 0 when no left zone is drawn.
             zmaxFE1 = X1
@@ -121,7 +125,7 @@ Partial Public Class ReportViewer
                         yM = StaEl(X, 1, SNo)
                         xM = StaEl(X, 0, SNo)
                         X2 = xM + Scx : Y2 = yM
-                        sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                        sData = sData & " L " & PtCh(X2, Y2)
                     End If
                 End If
             Next
@@ -145,13 +149,13 @@ Partial Public Class ReportViewer
                                 xM = StaInEffL(0, SNo)
                                 X2 = xM + Scx : Y2 = yM
                             End If
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & PtCh(X2, Y2)
                             Exit For
                         Else
                             yM = StaEl(X, 1, SNo)
                             xM = StaInEffL(0, SNo)
                             X2 = xM + Scx : Y2 = yM
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & PtCh(X2, Y2)
                             Exit For
                         End If
 
@@ -160,8 +164,8 @@ Partial Public Class ReportViewer
             Next
             ' Closes the polygon along the zM level back to the first vertex.
             X3 = X2 : Y3 = Y1
-            sData = sData & " L " & XCanvasCh(X3) & "," & YCanvasCh(Y3)
-            sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = sData & " L " & PtCh(X3, Y3)
+            sData = sData & " L " & PtCh(X1, Y1)
             WFP.Data = System.Windows.Media.Geometry.Parse(CStr(sData))
             CanvasCh.Children.Add(WFP)
         End If
@@ -190,14 +194,14 @@ Partial Public Class ReportViewer
                             Else
                                 xM = StaInEffR(0, SNo)
                                 X1 = xM + Scx : Y1 = yM
-                                sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                                sData = " M " & PtCh(X1, Y1)
                                 Exit For
                             End If
                         Else
                             yM = StaEl(X, 1, SNo)
                             xM = StaInEffR(0, SNo)
                             X1 = xM + Scx : Y1 = yM
-                            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                            sData = " M " & PtCh(X1, Y1)
                             Exit For
                         End If
 
@@ -213,7 +217,7 @@ Partial Public Class ReportViewer
                             yM = StaEl(X, 1, SNo)
                             xM = StaEl(X, 0, SNo)
                             X2 = xM + Scx : Y2 = yM
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & PtCh(X2, Y2)
                             ' Remembers the last point below zM, so the crossing search starts
                             ' from there.
                             Z = X
@@ -243,10 +247,10 @@ Partial Public Class ReportViewer
             X2 = xM + Scx : Y2 = yM
             If sData = "" Then
             Else
-                sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                sData = sData & " L " & PtCh(X2, Y2)
                 X3 = StaInEffR(0, SNo) + Scx : Y3 = zM
-                sData = sData & " L " & XCanvasCh(X3) & "," & YCanvasCh(Y3)
-                sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                sData = sData & " L " & PtCh(X3, Y3)
+                sData = sData & " L " & PtCh(X1, Y1)
                 WFP.Data = System.Windows.Media.Geometry.Parse(CStr(sData))
                 CanvasCh.Children.Add(WFP)
                 IneffFlow = True
