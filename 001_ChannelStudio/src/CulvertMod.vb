@@ -236,10 +236,12 @@ Module CulvertMod
             If SLInv(SNo) > 0 Then
                 ' Open-bottom arches use a composite n that changes with the wetted height r.
                 Check = QCh(SNo) * GetCompNv(SNo, r) / (ManEq * SLInv(SNo) ^ 0.5)
+                HrDn = ar / WpArch(SNo, r)
             Else
                 Check = pdp
+                HrDn = 1
             End If
-            If ar >= Check Then Exit Sub
+            If ar * HrDn ^ 0.667 >= Check Then Exit Sub
 
         Next
     End Sub
@@ -258,8 +260,8 @@ Module CulvertMod
         T = Math.PI + 0.01
 
         While T <= 6.283
-            dh = PSpan(SNo) * 0.5 * (1 - Math.Cos(T * 0.5))
-            dh -= PSpan(SNo) * 0.5
+            dh = h * 0.5 * (1 - Math.Cos(T * 0.5))
+            dh -= h * 0.5
             hgc = Ho
             ArDn(SNo) = PSpan(SNo) * h * 0.125 * (T - Math.Sin(T))
             ArDn(SNo) -= HalfArea
@@ -720,8 +722,13 @@ TestAngle:
                 ' A barrel level at critical depth within 0.01*SIFt marks a possible supercritical
                 ' barrel. Only circular and box shapes are analysed.
                 If Math.Abs(HgUp(SNo) - (InvU(SNo) + Cd(SNo))) < 0.01 * SIFt Then
-                    ' Recomputes Cd and the angle Tcr passed on. This also overwrites ArDn and Cd.
-                    If CuShape(SNo) = 0 Then CriticalDepth(SNo)
+                    ' Recomputes Cd and the angle Tcr passed on. This also overwrites Cd; the
+                    ' outlet ArDn is kept.
+                    If CuShape(SNo) = 0 Then
+                        Ar = ArDn(SNo)
+                        CriticalDepth(SNo)
+                        ArDn(SNo) = Ar
+                    End If
                     SuperCritCulv(SNo, Tcr)
                 End If
             End If
@@ -1155,7 +1162,7 @@ TestAngle:
             Else
                 Cent = GetCentroid(DepDn(I) / PRise(X))
                 Cent *= PRise(X)
-                If Cent >= 1 Then Cent = HgUpSta - InvUpSta
+                If HgUpSta - InvUpSta > DepDn(I) Then Cent = HgUpSta - InvUpSta
             End If
             ' Momentum function M = Q^2/(g*A) + centroid depth * A. It uses the area of the
             ' accepted trial at this station.
@@ -1330,12 +1337,13 @@ TestAngle:
             End If
         Next
 
-        If HgDn(X) = Cd(X) Then
+        If HgDn(X) = InvD(X) + Cd(X) Then
             HgDn(X) = HgDnSta
             VDn(X) = VelDn
             DepD(X) = HgDnSta - InvD(X)
             ArDn(X) = AreaDn
             HvDn(X) = VelDn * VelDn / (2 * g)
+            EgD(X) = HgDn(X) + HvDn(X)
         Else
             For I = 1 To NSteps - 1
                 If Math.Abs(DepDn(I) - Cd(X)) <= 0.01 * SIFt Then
@@ -1347,8 +1355,8 @@ TestAngle:
                     If JmpLen(X) < 0 Then JmpLen(X) = 0
                     HgJ2(X) = InvD(X) + SLInv(X) * JmpLoc(X) + DepDn(I)
                     HvJ2(X) = HvDnSta(I)
-                    HgJ1(X) = InvD(X) + SLInv(X) * (JmpLoc(X) + JmpLen(X)) + DepUp(I)
-                    HvJ1(X) = HvUpSta(I)
+                    HgJ1(X) = InvD(X) + SLInv(X) * (JmpLoc(X) + JmpLen(X)) + DepUp(NSteps - I)
+                    HvJ1(X) = HvUpSta(NSteps - I)
                     Jump(X) = True
                     Exit For
                 End If
