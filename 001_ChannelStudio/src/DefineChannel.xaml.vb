@@ -195,6 +195,7 @@ Public Class DefineChannel
 		Dim id1, id2 As String
 		'
 		Z = SelRow
+		If Z + 1 >= StaElGrid.Rows.Count Then Exit Sub
 		' The row count is fixed, so shifting down discards the bottom row's values.
 		For X = StaElGrid.Rows.Count - 1 To Z + 1 Step -1
 			id1 = StaElGrid(X - 1, 0)
@@ -242,7 +243,7 @@ Public Class DefineChannel
         '
         '   Paste rectangulare region of cells
         StaElGrid.Paste()
-		Call UpdateStaElGrid()
+		StaElGrid(0, 0) = Format(Val(StaElGrid(0, 0)), UnitFormat)
 		IveBeenEdited = True
 		ButTIN.IsEnabled = IveBeenEdited
 	End Sub
@@ -250,6 +251,10 @@ Public Class DefineChannel
 	Private Sub ButTIN_Click(sender As Object, e As RoutedEventArgs) Handles ButTIN.Click
 		If IveBeenEdited Then
 			Call GetGroundProfPts(SecNo, False)
+			For X = 0 To StaElGrid.Rows.Count - 1
+				StaElGrid(X, 0) = ""
+				StaElGrid(X, 1) = ""
+			Next X
 			Call UpdateStaElGrid()
 			IveBeenEdited = False
 			ButTIN.IsEnabled = IveBeenEdited
