@@ -56,11 +56,11 @@ Public Class ImportLandXML
                     Exit For
                 End If
             Next
-            ' Fallback for a LandXML element one level below the document root. Each pass
-            ' overwrites EL1, so only the last child's result is kept.
+            ' Fallback for a LandXML element one level below the document root. The first child
+            ' holding one is kept.
             If EL1 Is Nothing Then
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
-                    EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 Is Nothing Then EL1 = anyNode.SelectSingleNode("LandXML")
                 Next
             End If
             If EL1 Is Nothing Then
@@ -70,11 +70,11 @@ Public Class ImportLandXML
                 LandXMLFilePath = ""
                 Exit Sub
             End If
-            For Each EL2 In EL1.ChildNodes
+            For Each EL2 In EL1.ChildNodes.OfType(Of XmlElement)()
                 Select Case EL2.Name
                     Case "Project"
                     Case "Units"
-                        For Each el3 In EL2.ChildNodes
+                        For Each el3 In EL2.ChildNodes.OfType(Of XmlElement)()
                             Select Case el3.Name
                                 Case "Imperial"
                                     If GoMetric Then
@@ -166,7 +166,7 @@ Public Class ImportLandXML
             Next
             If EL1 Is Nothing Then
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
-                    EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 Is Nothing Then EL1 = anyNode.SelectSingleNode("LandXML")
                 Next
             End If
             If EL1 Is Nothing Then
@@ -176,11 +176,11 @@ Public Class ImportLandXML
                 LandXMLFilePath = ""
                 Exit Sub
             End If
-            For Each EL2 In EL1.ChildNodes
+            For Each EL2 In EL1.ChildNodes.OfType(Of XmlElement)()
                 Select Case EL2.Name
                     Case "Project"
                     Case "Units"
-                        For Each el3 In EL2.ChildNodes
+                        For Each el3 In EL2.ChildNodes.OfType(Of XmlElement)()
                             Select Case el3.Name
                                 Case "Imperial"
                                     If GoMetric Then
@@ -203,19 +203,19 @@ Public Class ImportLandXML
                     Case "Alignments", "Parcels", "PlanFeatures"
                         If (EL2.Name = "Alignments" And AlignCheck.IsChecked) Or (EL2.Name = "Parcels" And ParcelCheck.IsChecked) Or (EL2.Name = "PlanFeatures" And PlanFeatureCheck.IsChecked) Then
                             XMLBackOn = True
-                            For Each EL3 In EL2.ChildNodes
-                                For Each EL4 In EL3.ChildNodes
+                            For Each EL3 In EL2.ChildNodes.OfType(Of XmlElement)()
+                                For Each EL4 In EL3.ChildNodes.OfType(Of XmlElement)()
                                     ' CoordGeom is only looked for two levels below the section,
                                     ' as in section, item, CoordGeom.
                                     If EL4.Name = "CoordGeom" Then
-                                        For Each EL5 In EL4.ChildNodes
+                                        For Each EL5 In EL4.ChildNodes.OfType(Of XmlElement)()
                                             ' Only Line and Curve are read; any other element
                                             ' under CoordGeom is skipped.
                                             Select Case EL5.Name
                                                 Case "Line"
                                                     tmpI += 1
                                                     ReDim Preserve XMLL(2, tmpI)
-                                                    For Each EL6 In EL5.ChildNodes
+                                                    For Each EL6 In EL5.ChildNodes.OfType(Of XmlElement)()
                                                         Select Case EL6.Name
                                                             Case "Start"
                                                                 tmpStr = EL6.InnerText
@@ -246,7 +246,7 @@ Public Class ImportLandXML
                                                     ' return Nothing, so this throws and the whole
                                                     ' import is abandoned.
                                                     tmpA = EL5.Attributes.GetNamedItem("rot").Value
-                                                    For Each EL6 In EL5.ChildNodes
+                                                    For Each EL6 In EL5.ChildNodes.OfType(Of XmlElement)()
                                                         Select Case EL6.Name
                                                             Case "Start"
                                                                 tmpStr = EL6.InnerText
@@ -314,6 +314,8 @@ Public Class ImportLandXML
                                                                 ang1 = (Math.PI) - ang1
                                                             Else
                                                             End If
+                                                        Case 0
+                                                            If dY < 0 Then ang1 = Math.PI
                                                     End Select
                                                     ' Same angle for the end point.
                                                     dX = A - G
@@ -336,6 +338,8 @@ Public Class ImportLandXML
                                                                 ang2 = (Math.PI) - ang2
                                                             Else
                                                             End If
+                                                        Case 0
+                                                            If dY < 0 Then ang2 = Math.PI
                                                     End Select
                                                     ' For cw the two angles are swapped, so the sweep is
                                                     ' always measured counterclockwise from ang1.
@@ -345,9 +349,9 @@ Public Class ImportLandXML
                                                         ang2 = dY
                                                     End If
                                                     ' Example: cw from due north (90°) to due east (0°)
-                                                    ' swaps to 0° and 90°, giving 90. No wrap is
-                                                    ' applied, so a sweep crossing east comes out
-                                                    ' negative.
+                                                    ' swaps to 0° and 90°, giving 90. A sweep crossing
+                                                    ' east is wrapped by a full turn to stay positive.
+                                                    If ang2 < ang1 Then ang2 = ang2 + (Math.PI * 2)
                                                     XMLC(6, tmpJ) = (ang2 - ang1) * 180 / Math.PI
                                                     If tmpA = "cw" Then
                                                         XMLC(7, tmpJ) = 1
