@@ -50,6 +50,7 @@ Public Class ImportTINCh
             If EL1 Is Nothing Then
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
                     EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 IsNot Nothing Then Exit For
                 Next
             End If
 
@@ -61,13 +62,13 @@ Public Class ImportTINCh
                 Exit Sub '*********************************************************
             End If
 
-            For Each EL2 In EL1.ChildNodes
+            For Each EL2 In EL1.SelectNodes("*")
                 Select Case EL2.Name
                     Case "Project"
 
 
                     Case "Units"
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             Select Case EL3.Name
                                 Case "Imperial"
                                     If GoMetric Then
@@ -88,11 +89,11 @@ Public Class ImportTINCh
                             End Select
                         Next
                     Case "Surfaces"
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             If EL3.Name = "Surface" Then
                                 SurfName = EL3.Attributes.GetNamedItem("name").Value
 
-                                For Each EL4 In EL3.ChildNodes
+                                For Each EL4 In EL3.SelectNodes("*")
                                     Select Case EL4.Name
                                         Case "Definition"
                                             If EL4.Attributes.GetNamedItem("surfType").Value = "TIN" Then
@@ -168,6 +169,7 @@ Public Class ImportTINCh
             If EL1 Is Nothing Then
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
                     EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 IsNot Nothing Then Exit For
                 Next
             End If
 
@@ -180,13 +182,13 @@ Public Class ImportTINCh
                 Exit Sub '*********************************************************
             End If
 
-            For Each EL2 In EL1.ChildNodes
+            For Each EL2 In EL1.SelectNodes("*")
                 Select Case EL2.Name
                     Case "Project"
 
 
                     Case "Units"
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             Select Case EL3.Name
                                 Case "Imperial"
                                     If GoMetric Then
@@ -209,11 +211,11 @@ Public Class ImportTINCh
                             End Select
                         Next
                     Case "Surfaces"
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             If EL3.Name = "Surface" Then
                                 If EL3.Attributes.GetNamedItem("name").Value = SurfName Then
 
-                                    For Each EL4 In EL3.ChildNodes
+                                    For Each EL4 In EL3.SelectNodes("*")
                                         Select Case EL4.Name
                                             Case "Definition"
                                                 If EL4.Attributes.GetNamedItem("surfType").Value = "TIN" Then
@@ -224,20 +226,21 @@ Public Class ImportTINCh
                                                     yMax3DS = xMax3DS
                                                     yMin3DS = xMin3DS
                                                     points = 0
-                                                    For Each EL5 In EL4.ChildNodes
+                                                    Erase TINary3d
+                                                    For Each EL5 In EL4.SelectNodes("*")
                                                         Select Case EL5.Name
 
                                                             Case "Pnts"
-                                                                For Each EL6 In EL5.ChildNodes
+                                                                For Each EL6 In EL5.SelectNodes("*")
 
                                                                     If EL6.Name = "P" Then
                                                                         points = points + 1
                                                                         r = EL6.Attributes.GetNamedItem("id").Value
                                                                         X = Val(r)
-                                                                        ReDim Preserve TINary3d(X)
+                                                                        If TINary3d Is Nothing OrElse X > UBound(TINary3d) Then ReDim Preserve TINary3d(X)
                                                                         s = EL6.InnerText
                                                                         Dim Prt() As String
-                                                                        Prt = s.Split(" ")
+                                                                        Prt = s.Split(New Char() {}, StringSplitOptions.RemoveEmptyEntries)
                                                                         Dim y As Double = Val(Prt(0))
                                                                         Dim x1 As Double = Val(Prt(1))
                                                                         Dim z As Double = Val(Prt(2))
@@ -254,13 +257,13 @@ Public Class ImportTINCh
                                                                     End If
                                                                 Next
                                                             Case "Faces"
-                                                                For Each EL6 In EL5.ChildNodes
+                                                                For Each EL6 In EL5.SelectNodes("*")
                                                                     If EL6.Name = "F" Then
                                                                         faces = faces + 1
                                                                         ReDim Preserve TINOrder(faces)
                                                                         s = EL6.InnerText
                                                                         Dim TF() As String
-                                                                        TF = s.Split(" ")
+                                                                        TF = s.Split(New Char() {}, StringSplitOptions.RemoveEmptyEntries)
                                                                         TINOrder(faces).X = Val(TF(0))
                                                                         TINOrder(faces).Y = Val(TF(1))
                                                                         TINOrder(faces).Z = Val(TF(2))
@@ -293,6 +296,8 @@ SurfaceFound:
         Catch ex As Exception
             SurfaceON = False
             Me.Cursor = Cursors.Arrow
+            Msg = "XML file could not be imported successfully" & vbCrLf & ex.Message
+            MessageBox.Show(Msg, "LandXML Surface TIN Import", MessageBoxButton.OK, MessageBoxImage.Error)
             Close()
         End Try
     End Sub
