@@ -1135,7 +1135,7 @@ Partial Public Class ReportViewer
         For X = 1 To MaxSecPts
             X2 = CSng(StaEl(X, 0, SNo)) + Scx
             Y2 = CSng(StaEl(X, 1, SNo))
-            If X2 > 0! Or Y2 > 0! Then
+            If CSng(StaEl(X, 0, SNo)) > 0! Or Y2 > 0! Then
                 PathXY = New Windows.Shapes.Ellipse
                 PathXY = New Windows.Shapes.Ellipse
                 PathXY.Stroke = Windows.Media.Brushes.DarkRed
