@@ -449,7 +449,7 @@ Partial Public Class MainWindow
                     ChInputGrid.Select(5, 0, False)
                     Return
                 End If
-                If InvU(SecNo) <= 0 Then
+                If InvU(SecNo) <= 0 Or InvU(SecNo) < ChInvEl(SecNo) Then
                     Msg = "Invert Elev Up must be >= " & Format(ChInvEl(SecNo), UnitFormat)
                     MessageBox.Show(Msg, "Data Error", MessageBoxButton.OK)
                     Exit Sub
