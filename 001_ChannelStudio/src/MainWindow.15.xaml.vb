@@ -79,6 +79,8 @@ Partial Public Class MainWindow
             ' With current scour results, the bottom is lowered by the largest bed or abutment
             ' scour plus the largest pier scour, so scour below the invert stays in view.
             If CheckScourSec.IsChecked And ScourD50(Z) > 0.0 And ResultsAreCurrent Then
+                ScourED = 0.0
+                MaxPierScourED = 0.0
                 If ScourDepthAbutL(Z) > ScourED Then ScourED = ScourDepthAbutL(Z)
                 If ScourDepthBedLOB(Z) > ScourED Then ScourED = ScourDepthBedLOB(Z)
                 If ScourDepthBedCh(Z) > ScourED Then ScourED = ScourDepthBedCh(Z)
@@ -88,7 +90,7 @@ Partial Public Class MainWindow
                     If ScourDepthPiers(X, Z) > MaxPierScourED Then MaxPierScourED = ScourDepthPiers(X, Z)
                 Next
                 ScourED = ScourED + MaxPierScourED
-                YMinS = YMinS - ScourED
+                If ChInvEl(Z) - ScourED < YMinS Then YMinS = ChInvEl(Z) - ScourED
             End If
             For X = 1 To MaxSecPts
                 ' Only points with a positive elevation count toward the extents. Empty slots are
