@@ -455,13 +455,13 @@ overabut:
                     End If
                 Next X
                 ' The far edge is taken from the largest station with positive elevation in
-                ' section SecNo - 1, so that section must exist.
+                ' section SecNo.
                 If BDeck > DeckHigh Then
                     xPt = 0.0
                     For Z = 1 To MaxSecPts
-                        If StaEl(Z, 1, SecNo - 1) > 0 Then
-                            If StaEl(Z, 0, SecNo - 1) > xPt Then
-                                xPt = StaEl(Z, 0, SecNo - 1)
+                        If StaEl(Z, 1, SecNo) > 0 Then
+                            If StaEl(Z, 0, SecNo) > xPt Then
+                                xPt = StaEl(Z, 0, SecNo)
                             End If
                         End If
                     Next
