@@ -13,6 +13,7 @@ Imports System.Windows.Media.Media3D
 
 Imports Microsoft.Win32
 Imports System.Windows.Automation
+Imports System.Globalization
 
 
 
@@ -102,8 +103,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(41)
         X2 = XCanvasCh(74)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & X1.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Y1.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sData = sData & " L " & X2.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Y2.ToString(System.Globalization.CultureInfo.InvariantCulture)
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
 
@@ -133,14 +134,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(40)
         X2 = XCanvasCh(55)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(47)
         Y1 = YCanvasCh(39)
         X2 = XCanvasCh(53)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
 
@@ -156,18 +157,18 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(50)
         X2 = XCanvasCh(20)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(40)
         Y2 = YCanvasCh(20)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(60)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(80)
         Y2 = YCanvasCh(50)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(90)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
 
@@ -184,8 +185,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(20)
         X2 = XCanvasCh(38)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X2, X1, Y2, Y1)
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
@@ -219,8 +220,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(20)
         X2 = XCanvasCh(90)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ' Runs from 21 to 49, one unit inside the invert at 20 and the bank top at 50, so the
         ' arrow heads meet both levels.
@@ -228,8 +229,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(21)
         X2 = X1
         Y2 = YCanvasCh(49)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ' DrawLineArrow takes both X values, then both Y values. It is called once in each
         ' direction to put heads at both ends.
         DrawLineArrow(X1, X2, Y1, Y2)
@@ -268,22 +269,22 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(15)
         X2 = X1
         Y2 = YCanvasCh(19)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         X1 = XCanvasCh(60)
         Y1 = YCanvasCh(15)
         X2 = X1
         Y2 = YCanvasCh(19)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         X1 = XCanvasCh(41)
         Y1 = YCanvasCh(16)
         X2 = XCanvasCh(59)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         DrawLineArrow(X2, X1, Y2, Y1)
 
@@ -316,21 +317,21 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(36)
         X2 = X1
         Y2 = YCanvasCh(30)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(32)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         'draw right diagonal dimension
         X1 = XCanvasCh(68)
         Y1 = YCanvasCh(30)
         X2 = XCanvasCh(72)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(72)
         Y2 = YCanvasCh(36)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
 
