@@ -118,6 +118,7 @@ Partial Public Class MainWindow
         LCrdEl(SecNo) = 0
         StaAbL(SecNo) = 0
         StaAbR(SecNo) = 0
+        AbutSl(SecNo) = 0
         For X = 1 To MaxPiers
             PierStaWid(X, 0, SecNo) = 0
             PierStaWid(X, 1, SecNo) = 0
@@ -330,7 +331,7 @@ Partial Public Class MainWindow
             CulvMat(X) = CulvMat(X - 1)
             InlEdge(X) = InlEdge(X - 1)
             CLStaCulv(X) = CLStaCulv(X - 1)
-            For Y = 1 To MaxSecPts
+            For Y = 0 To MaxSecPts
                 StaEl(Y, 0, X) = StaEl(Y, 0, X - 1)
                 StaEl(Y, 1, X) = StaEl(Y, 1, X - 1)
             Next
@@ -387,7 +388,7 @@ Partial Public Class MainWindow
         CulvMat(Z) = 0
         InlEdge(Z) = 0
         CLStaCulv(Z) = 0
-        For Y = 1 To MaxSecPts
+        For Y = 0 To MaxSecPts
             StaEl(Y, 0, Z) = 0
             StaEl(Y, 1, Z) = 0
         Next
