@@ -117,7 +117,7 @@ Partial Public Class MainWindow
             PlotChSec()
 
         ElseIf IsDragging = True Then
-            CLSta(SecNo) = XWorldCh(MousePoint.X) - Scx
+            CLSta(SecNo) = XWorldCh(Mouse.GetPosition(CanvasCh).X) - Scx
             If CLSta(SecNo) < 0 Then CLSta(SecNo) = 0
             If CLSta(SecNo) > TotalX Then CLSta(SecNo) = TotalX
             PlotChSec()
