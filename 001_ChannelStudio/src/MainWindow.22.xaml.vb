@@ -190,6 +190,7 @@ Partial Public Class MainWindow
         sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
         sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
         aPath.Data = Geometry.Parse(sData)
+        CanvasCh.Children.Add(aPath)
 
         ' left termination of culvert
         aPath = New System.Windows.Shapes.Path
