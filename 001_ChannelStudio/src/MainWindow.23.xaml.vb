@@ -278,7 +278,7 @@ Partial Public Class MainWindow
         For Z = 1 To MaxSecPts
             If StaEl(Z, 1, SecNo) > 0 Then
                 If StaEl(Z, 0, SecNo) = BStaR(SecNo) Then
-                    If Z < MaxSecPts Then
+                    If Z < MaxSecPts AndAlso StaEl(Z + 1, 1, SecNo) > 0 Then
                         BStaR(SecNo) = StaEl(Z + 1, 0, SecNo)
 
                         Exit For
