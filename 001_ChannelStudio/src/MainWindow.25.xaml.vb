@@ -96,7 +96,8 @@ Partial Public Class MainWindow
         sData = " M " & XCanvasCh(30) & "," & YCanvasCh(31)
         ' In path arc syntax the pair after A is the radius pair, then rotation 20, small-arc flag
         ' 0 and sweep flag 1. The arc ends at the chart point (31.2,39) set just above.
-        sData = sData & " A " & X1 & "," & Y1 & ",20,0,1," & X2 & "," & Y2
+        Dim rArc As Double = Math.Sqrt((XCanvasCh(30) - X1) ^ 2 + (YCanvasCh(31) - Y1) ^ 2)
+        sData = sData & " A " & rArc & "," & rArc & ",20,0,1," & X2 & "," & Y2
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
 
