@@ -1,6 +1,7 @@
 Imports System.Math
 Imports System.Random
 Imports System.Data.SqlClient
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
@@ -42,8 +43,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(53)
         X2 = X1
         Y2 = YCanvasCh(9)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
         ' Arguments are ordered X1, X2, Y1, Y2, not point by point.
         DrawLineArrow(X1, X2, Y1, Y2)
 
@@ -52,8 +53,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(10)
         X2 = XCanvasCh(90)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
         ' Endpoints are passed in the opposite order to the y axis call above.
         DrawLineArrow(X2, X1, Y2, Y1)
 
@@ -133,11 +134,11 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(41)
         X2 = XCanvasCh(30)
         Y2 = Y1
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(20.25)
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
 
@@ -150,14 +151,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(41)
         X2 = XCanvasCh(77)
         Y2 = Y1
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(20.25)
         ' Mirrors the left abutment: the vertical face is at x = 70, on the channel side, not at x
         ' = 77.
         X2 = X1
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
 
@@ -172,13 +173,13 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(20)
         X2 = X1
         Y2 = YCanvasCh(41)
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(41)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
 
@@ -192,13 +193,13 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(20)
         X2 = X1
         Y2 = YCanvasCh(41)
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(61)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
 
@@ -213,14 +214,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(47)
         X2 = XCanvasCh(79)
         Y2 = Y1
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(77)
         Y2 = YCanvasCh(41)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(23)
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
 
@@ -234,18 +235,18 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(50)
         X2 = XCanvasCh(20)
         Y2 = Y1
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(30)
         Y2 = YCanvasCh(20)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(70)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(80)
         Y2 = YCanvasCh(50)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(90)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
 
@@ -259,8 +260,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(47)
         X2 = XCanvasCh(17)
         Y2 = Y1
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
@@ -288,8 +289,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(41)
         X2 = XCanvasCh(82)
         Y2 = Y1
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
@@ -319,14 +320,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(19)
         X2 = X1
         Y2 = YCanvasCh(16)
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(29)
         Y1 = YCanvasCh(17)
         X2 = XCanvasCh(25)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
@@ -354,14 +355,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(19)
         X2 = X1
         Y2 = YCanvasCh(16)
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(71)
         Y1 = YCanvasCh(17)
         X2 = XCanvasCh(75)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
@@ -388,14 +389,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(19)
         X2 = X1
         Y2 = YCanvasCh(16)
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(41)
         Y1 = YCanvasCh(17)
         X2 = XCanvasCh(45)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
@@ -423,15 +424,15 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(35)
         X2 = XCanvasCh(63)
         Y2 = Y1
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         X1 = XCanvasCh(58.75)
         Y1 = YCanvasCh(35)
         X2 = XCanvasCh(57)
         Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         newpath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(newpath)
