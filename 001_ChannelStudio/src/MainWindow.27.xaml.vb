@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
@@ -39,8 +40,8 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(33.0!)
         MainMod.X2 = XCanvasCh(22.0!)
         MainMod.Y2 = YCanvasCh(33.0!)
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -69,14 +70,14 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(32.0!)
         MainMod.X2 = XCanvasCh(20.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         MainMod.X1 = XCanvasCh(16.0!)
         MainMod.Y1 = YCanvasCh(31.0!)
         MainMod.X2 = XCanvasCh(19.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -89,8 +90,8 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(40.0!)
         MainMod.X2 = XCanvasCh(86.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -117,14 +118,14 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(39.0!)
         MainMod.X2 = XCanvasCh(85.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         MainMod.X1 = XCanvasCh(79.0!)
         MainMod.Y1 = YCanvasCh(38.0!)
         MainMod.X2 = XCanvasCh(84.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -139,14 +140,14 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(20.0!)
         MainMod.X2 = XCanvasCh(35.0!)
         MainMod.Y2 = YCanvasCh(50.0!)
-        sData = " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         MainMod.X2 = XCanvasCh(65.0!)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         MainMod.Y2 = YCanvasCh(22.0!)
         MainMod.X2 = XCanvasCh(88.0!)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
-        sData = sData & " L " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -157,8 +158,8 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(22.0!)
         MainMod.X2 = MainMod.X1
         MainMod.Y2 = YCanvasCh(56.0!)
-        sData = " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -198,8 +199,8 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(49.0!)
         MainMod.X2 = MainMod.X1
         MainMod.Y2 = YCanvasCh(56.0!)
-        sData = " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -231,8 +232,8 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(24.0!)
         MainMod.X2 = MainMod.X1
         MainMod.Y2 = YCanvasCh(56.0!)
-        sData = " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -266,13 +267,13 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(48.0!)
         MainMod.X2 = XCanvasCh(65.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         MainMod.Y2 = YCanvasCh(43.0!)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         MainMod.X2 = MainMod.X1
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
-        sData = sData & " L " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -284,20 +285,20 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(42.0!)
         MainMod.X2 = MainMod.X1
         MainMod.Y2 = YCanvasCh(37.0!)
-        sData = " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         ' Only X changes here. The second extension line reuses Y1 = 42 and Y2 = 37 from the
         ' first.
         MainMod.X1 = XCanvasCh(65.0!)
         MainMod.X2 = MainMod.X1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         MainMod.X1 = XCanvasCh(36.0!)
         MainMod.Y1 = YCanvasCh(38.0!)
         MainMod.X2 = XCanvasCh(64.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         ' The two calls pass the same dimension segment in opposite directions.
         DrawLineArrow(MainMod.X1, MainMod.X2, MainMod.Y1, MainMod.Y2)
         DrawLineArrow(MainMod.X2, MainMod.X1, MainMod.Y2, MainMod.Y1)
@@ -349,8 +350,8 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(48.0!)
         MainMod.X2 = XCanvasCh(32.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         DrawLineArrow(MainMod.X1, MainMod.X2, MainMod.Y1, MainMod.Y2)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
@@ -378,8 +379,8 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(22.0!)
         MainMod.X2 = XCanvasCh(91.0!)
         MainMod.Y2 = MainMod.Y1
-        sData = sData & " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = sData & " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         DrawLineArrow(MainMod.X1, MainMod.X2, MainMod.Y1, MainMod.Y2)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
@@ -409,8 +410,8 @@ Partial Public Class MainWindow
         MainMod.Y1 = YCanvasCh(38.0!)
         MainMod.X2 = XCanvasCh(12.75!)
         MainMod.Y2 = MainMod.Y1
-        sData = " M " & CStr(MainMod.X1) & "," & CStr(MainMod.Y1)
-        sData = sData & " L " & CStr(MainMod.X2) & "," & CStr(MainMod.Y2)
+        sData = " M " & MainMod.X1.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y1.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & MainMod.X2.ToString(CultureInfo.InvariantCulture) & "," & MainMod.Y2.ToString(CultureInfo.InvariantCulture)
         DrawLineArrow(MainMod.X1, MainMod.X2, MainMod.Y1, MainMod.Y2)
         DrawLineArrow(MainMod.X2, MainMod.X1, MainMod.Y2, MainMod.Y1)
         p.Data = Geometry.Parse(sData)
