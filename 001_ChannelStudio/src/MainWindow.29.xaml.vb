@@ -100,7 +100,7 @@ Partial Public Class MainWindow
         If IsPanning = True Then
             IsPanning = False
             CanvasPl.Cursor = Cursors.Arrow
-            If BackMapOn = True And DXFBackOn = False Then
+            If BackMapOn = True And DXFBackOn = False And XMLBackOn = False Then
                 TotMoveXp += Dx / scalep.ScaleX
                 TotMoveYp += Dy / scalep.ScaleY
             End If
