@@ -868,7 +868,6 @@ Partial Public Class MainWindow
                     End If
 
                     SecPath.Cursor = Cursors.Hand
-                    SecPath.Fill = Brushes.White
                     SecPath.StrokeStartLineCap = PenLineCap.Triangle
                     SecPath.StrokeEndLineCap = PenLineCap.Triangle
 
