@@ -3,6 +3,7 @@ Option Explicit On
 
 Imports System
 Imports System.Deployment.Application
+Imports System.Globalization
 Imports System.IO
 Imports System.Math
 Imports System.Windows
@@ -250,8 +251,8 @@ Partial Public Class MainWindow
                 LScy = LScy + 1 / LargerScy
                 Y1 = YCanvasPr(BottomY + LScy * Scy)
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
         Next
         ' Each layer is one Path parsed from a single mini-language string built with M (move) and
@@ -277,8 +278,8 @@ Partial Public Class MainWindow
             Y1 = YCanvasPr(BottomY) + 0.01 * CanvasPr.Height
             X2 = X1
             Y2 = YCanvasPr(TopY)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Text = New Controls.Label
             Text.IsHitTestVisible = False
@@ -335,8 +336,8 @@ Partial Public Class MainWindow
             X2 = XCanvasPr(BeginX + XTicks * Scx) + 0.01 * CanvasPr.Width
             Y1 = YCanvasPr(BottomY + Tick * Scy)
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Text = New Controls.Label
             ' Truncates to two decimals before formatting: 96.456 becomes 96.45.
@@ -409,14 +410,14 @@ Partial Public Class MainWindow
                             Y1 = YCanvasPr(StaEl(Y, 1, StartSecProf))
                             ' Only a Channel or Bridge start section writes the opening M command
                             ' that the later L segments build on.
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Case "Bridge"
                             X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
                             Y1 = YCanvasPr(StaEl(Y, 1, StartSecProf))
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             X2 = XCanvasPr(CSng(RiverSta(StartSecProf) + 0.5 * BrWid(StartSecProf)))
                             Y2 = Y1
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Case "Culvert"
                         Case "Weir"
                     End Select
@@ -431,15 +432,15 @@ Partial Public Class MainWindow
                                 X2 = XCanvasPr(CSng(RiverSta(Z)))
                                 Y2 = YCanvasPr(StaEl(Y, 1, Z))
                                 If SectionType(Z - 1) = "Culvert" Then
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Else
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 End If
                             Case "Bridge"
                                 ' A bridge vertex sits on the plus face, RiverSta + BrWid / 2.
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                 Y2 = YCanvasPr(StaEl(Y, 1, Z))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Case "Culvert"
                             Case "Weir"
                         End Select
@@ -462,14 +463,14 @@ Partial Public Class MainWindow
                         Case "Channel"
                             X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
                             Y1 = YCanvasPr(StaEl(Y, 1, StartSecProf))
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Case "Bridge"
                             X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
                             Y1 = YCanvasPr(StaEl(Y, 1, StartSecProf))
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             X2 = XCanvasPr(CSng(RiverSta(StartSecProf) + 0.5 * BrWid(StartSecProf)))
                             Y2 = Y1
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Case "Culvert"
                         Case "Weir"
                     End Select
@@ -484,14 +485,14 @@ Partial Public Class MainWindow
                                 X2 = XCanvasPr(CSng(RiverSta(Z)))
                                 Y2 = YCanvasPr(StaEl(Y, 1, Z))
                                 If SectionType(Z - 1) = "Culvert" Then
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Else
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 End If
                             Case "Bridge"
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                 Y2 = YCanvasPr(StaEl(Y, 1, Z))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Case "Culvert"
                             Case "Weir"
                         End Select
@@ -524,7 +525,7 @@ Partial Public Class MainWindow
             If SectionType(StartSecProf) = "Culvert" Then
                 X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
                 Y1 = YCanvasPr(CSng(InvD(StartSecProf) + 0.5 * BrWid(StartSecProf) * SLInv(StartSecProf)))
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 NN = NN + 1
                 ' ReDim Preserve grows the arrays one slot per vertex and keeps the vertices
                 ' already stored.
@@ -534,7 +535,7 @@ Partial Public Class MainWindow
                 VY(NN) = Y1
                 X2 = XCanvasPr(CSng(RiverSta(StartSecProf) + 0.5 * BrWid(StartSecProf)))
                 Y2 = YCanvasPr(InvU(StartSecProf))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 NN = NN + 1
                 ReDim Preserve VX(NN)
                 ReDim Preserve VY(NN)
@@ -543,7 +544,7 @@ Partial Public Class MainWindow
             Else
                 X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
                 Y1 = YCanvasPr(ChInvEl(StartSecProf))
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 NN = NN + 1
                 ReDim Preserve VX(NN)
                 ReDim Preserve VY(NN)
@@ -551,7 +552,7 @@ Partial Public Class MainWindow
                 VY(NN) = Y1
                 X2 = XCanvasPr(CSng(RiverSta(StartSecProf) + 0.5 * BrWid(StartSecProf)))
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 NN = NN + 1
                 ReDim Preserve VX(NN)
                 ReDim Preserve VY(NN)
@@ -562,7 +563,7 @@ Partial Public Class MainWindow
         Else
             X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
             Y1 = YCanvasPr(ChInvEl(StartSecProf))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             NN = NN + 1
             ReDim Preserve VX(NN)
             ReDim Preserve VY(NN)
@@ -581,7 +582,7 @@ Partial Public Class MainWindow
                         X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                     End If
                     Y2 = YCanvasPr(ChInvEl(Z))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     NN = NN + 1
                     ReDim Preserve VX(NN)
                     ReDim Preserve VY(NN)
@@ -594,7 +595,7 @@ Partial Public Class MainWindow
                     ' mid-barrel invert at RiverSta.
                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                     Y2 = YCanvasPr(InvD(Z))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     NN = NN + 1
                     ReDim Preserve VX(NN)
                     ReDim Preserve VY(NN)
@@ -607,7 +608,7 @@ Partial Public Class MainWindow
                         X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                         Y2 = YCanvasPr(InvU(Z))
                     End If
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     NN = NN + 1
                     ReDim Preserve VX(NN)
                     ReDim Preserve VY(NN)
@@ -617,7 +618,7 @@ Partial Public Class MainWindow
                 Case Else
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                     Y2 = YCanvasPr(ChInvEl(Z))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     NN = NN + 1
                     ReDim Preserve VX(NN)
                     ReDim Preserve VY(NN)
@@ -630,9 +631,9 @@ Partial Public Class MainWindow
         ' downward). The bed is therefore a band of fixed 12 px thickness at any zoom, not a band
         ' of fixed elevation.
         For Z = NN To 1 Step -1
-            sData = sData & " L " & VX(Z) & "," & VY(Z) + 12
+            sData = sData & " L " & Convert.ToString(VX(Z), CultureInfo.InvariantCulture) & "," & Convert.ToString(VY(Z) + 12, CultureInfo.InvariantCulture)
         Next
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         GridPath14.Data = Geometry.Parse(sData)
         CanvasPr.Children.Add(GridPath14)
 
@@ -664,7 +665,7 @@ Partial Public Class MainWindow
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                     Y1 = YCanvasPr(CSng(InvD(Z) + PRise(Z)))
                 End If
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                     Y2 = YCanvasPr(CSng(InvD(Z) + SLInv(Z) * BrWid(Z) * 0.5 + PRise(Z)))
@@ -672,7 +673,7 @@ Partial Public Class MainWindow
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                     Y2 = YCanvasPr(InvU(Z) + PRise(Z))
                 End If
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                     Y2 = YCanvasPr(CSng(InvD(Z) + SLInv(Z) * BrWid(Z) * 0.5))
@@ -680,7 +681,7 @@ Partial Public Class MainWindow
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                     Y2 = YCanvasPr(InvU(Z))
                 End If
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = StartSecProf Then
                     X2 = X1
                     Y2 = YCanvasPr(CSng(InvD(Z) + SLInv(Z) * BrWid(Z) * 0.5))
@@ -688,8 +689,8 @@ Partial Public Class MainWindow
                     X2 = X1
                     Y2 = YCanvasPr(InvD(Z))
                 End If
-                sData = sData & " L " & X2 & "," & Y2
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 CulvBorderPath.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(CulvBorderPath)
             End If
@@ -724,7 +725,7 @@ Partial Public Class MainWindow
             Dim SLeft As Single
             X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
             Y1 = YCanvasPr(ChHGL(StartSecProf))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For Z = StartSecProf + 1 To EndSecProf
                 'Jump
                 If Jump(Z) And SectionType(Z) = "Channel" Then
@@ -732,7 +733,7 @@ Partial Public Class MainWindow
                     ' each overbank and channel flow is averaged with entry 0. Example: lengths
                     ' 100, 80 and 120 with flows 10, 80 and 10 give (1000 + 6400 + 1200) / 100 =
                     ' 86.
-                    p1 = RiverSta(Z - 1) + JmpLoc(Z)
+                    p1 = RiverSta(Z - 1)
                     Q1 = (QLOB(Z) + QLOB(0)) * 0.5
                     Q2 = (QCh(Z) + QCh(0)) * 0.5
                     Q3 = (QROB(Z) + QROB(0)) * 0.5
@@ -754,7 +755,7 @@ Partial Public Class MainWindow
                     X4 = X3
 
                     Bth = XCanvasPr(p1 + JmpLoc(Z) + JmpLen(Z))
-                    sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & Bth & "," & Y2
+                    sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Bth, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
 
                 Select Case SectionType(Z)
@@ -784,7 +785,7 @@ Partial Public Class MainWindow
                             X4 = X3
                             X2 = XCanvasPr(CSng(RiverSta(Z)))
                             Y2 = Wid2
-                            sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                            sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Else
                             ' Longer reaches, and reaches that contain a jump, get a straight
                             ' segment instead.
@@ -795,11 +796,11 @@ Partial Public Class MainWindow
                                 X4 = XCanvasPr(CSng(RiverSta(Z - 1) + (RiverSta(Z) - RiverSta(Z - 1)) * 0.5))
                                 Y2 = Wid2
                                 X2 = XCanvasPr(CSng(RiverSta(Z)))
-                                sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                                sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Else
                                 X2 = XCanvasPr(CSng(RiverSta(Z)))
                                 Y2 = YCanvasPr(ChHGL(Z))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             End If
                         End If
                     ' A bridge first eases from the previous surface down to HgDn on the minus
@@ -811,7 +812,7 @@ Partial Public Class MainWindow
                         X4 = X3
                         X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                         Y2 = Wid2
-                        sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ' Branch order is significant. By the last ElseIf, HgUp is above HCrdEl
                         ' and HgDn lies between the chords.
                         If (HgDn(Z) < LCrdEl(Z)) And HgUp(Z) >= LCrdEl(Z) Then
@@ -819,25 +820,25 @@ Partial Public Class MainWindow
                             X3 = XCanvasPr(CSng(RiverSta(Z) + 0.25 * BrWid(Z)))
                             Y2 = YCanvasPr(LCrdEl(Z))
                             X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                            sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                            sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             If (HgUp(Z) > HCrdEl(Z)) Then
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                 Y2 = YCanvasPr(HCrdEl(Z))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 ' The step back along the deck grows with the depth over HCrdEl,
                                 ' scaled by the canvas width-to-height ratio, before the S-curve
                                 ' comes down to HgUp at 0.35 of the width.
                                 X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) - (HgUp(Z) - HCrdEl(Z)) * CanvasPr.ActualWidth / CanvasPr.ActualHeight))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Y3 = YCanvasPr(HgUp(Z))
                                 X3 = X2
                                 X2 = XCanvasPr(CSng(RiverSta(Z) - 0.35 * BrWid(Z)))
                                 Y2 = YCanvasPr(HgUp(Z))
-                                sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                                sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             End If
                             X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                             Y2 = YCanvasPr(HgUp(Z))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ElseIf HgUp(Z) <= HCrdEl(Z) Then
                             Y3 = YCanvasPr(HgDn(Z))
                             X3 = XCanvasPr(CSng(RiverSta(Z)))
@@ -845,7 +846,7 @@ Partial Public Class MainWindow
                             X4 = X3
                             Y2 = YCanvasPr(HgUp(Z))
                             X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                            sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                            sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ElseIf HgDn(Z) > HCrdEl(Z) And HgUp(Z) > HCrdEl(Z) Then
                             Y3 = YCanvasPr(HgDn(Z))
                             X3 = XCanvasPr(CSng(RiverSta(Z)))
@@ -853,26 +854,26 @@ Partial Public Class MainWindow
                             X4 = X3
                             Y2 = YCanvasPr(HgUp(Z))
                             X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                            sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                            sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ElseIf HgDn(Z) >= LCrdEl(Z) And HgDn(Z) <= HCrdEl(Z) And HgUp(Z) >= LCrdEl(Z) Then
                             Y2 = YCanvasPr(HgDn(Z))
                             X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             If HgUp(Z) > HCrdEl(Z) Then
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                 Y2 = YCanvasPr(HCrdEl(Z))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) - (HgUp(Z) - HCrdEl(Z)) * CanvasPr.ActualWidth / CanvasPr.ActualHeight))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Y3 = YCanvasPr(HgUp(Z))
                                 X3 = X2
                                 X2 = XCanvasPr(CSng(RiverSta(Z) - 0.35 * BrWid(Z)))
                                 Y2 = YCanvasPr(HgUp(Z))
-                                sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                                sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             End If
                             X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                             Y2 = YCanvasPr(HgUp(Z))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Case "Culvert"
                         Y3 = YCanvasPr(ChHGL(Z - 1))
@@ -881,7 +882,7 @@ Partial Public Class MainWindow
                         X4 = X3
                         X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                         Y2 = Wid2
-                        sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ' Without inlet control, a jump inside the barrel runs as a line to HgJ2
                         ' at the jump start, a curve to HgJ1 at the jump end, then a line to HgUp
                         ' on the plus face.
@@ -889,41 +890,41 @@ Partial Public Class MainWindow
                             If Jump(Z) Then
                                 X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) + JmpLoc(Z)))
                                 Y2 = YCanvasPr(HgJ2(Z))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Wid2 = YCanvasPr(CSng(HgJ1(Z) - SLInv(Z) * JmpLen(Z) * 0.5))
                                 Y2 = YCanvasPr(HgJ1(Z))
                                 X3 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) + JmpLoc(Z) + JmpLen(Z) * 0.5))
                                 Y3 = YCanvasPr(HgJ2(Z))
                                 X4 = X3
                                 X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) + JmpLoc(Z) + JmpLen(Z)))
-                                sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                                sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Y2 = YCanvasPr(HgUp(Z))
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z) - CSng(0.0#) * PRise(Z)))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             ElseIf DepD(Z) < PRise(Z) And HgUp(Z) >= InvU(Z) + PRise(Z) Then
                                 Y3 = YCanvasPr(HgDn(Z))
                                 X3 = XCanvasPr(CSng(RiverSta(Z) + 0.25 * BrWid(Z)))
                                 Y2 = YCanvasPr(InvU(Z) + PRise(Z))
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                                sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                                sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 If (HgJ(Z) > HCrdEl(Z)) And QOT(Z) > 0 Then
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HCrdEl(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) - (HgJ(Z) - HCrdEl(Z)) * CanvasPr.ActualWidth / CanvasPr.ActualHeight))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     Y3 = YCanvasPr(HgJ(Z))
                                     X3 = X2
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.35 * BrWid(Z)))
                                     Y2 = Y3
-                                    sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                                    sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HgJ(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Else
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z) - PRise(Z) * 1.0#))
                                     Y2 = YCanvasPr(HgUp(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 End If
                             ElseIf HgDn(Z) > HCrdEl(Z) And HgUp(Z) > HCrdEl(Z) Then ' Both headwater and tailwater are above the roadway
                                 Y3 = YCanvasPr(HgDn(Z))
@@ -932,26 +933,26 @@ Partial Public Class MainWindow
                                 X4 = X3
                                 Y2 = Wid2
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                                sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                                sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Else
                                 If HgJ(Z) > HCrdEl(Z) And QOT(Z) > 0 Then
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HCrdEl(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) - (HgJ(Z) - HCrdEl(Z)) * CanvasPr.ActualWidth / CanvasPr.ActualHeight))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     Y3 = YCanvasPr(HgJ(Z))
                                     X3 = X2
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.35 * BrWid(Z)))
                                     Y2 = Y3
-                                    sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                                    sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HgJ(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Else
                                     Y2 = YCanvasPr(HgUp(Z))
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z) - PRise(Z) * 0.0#))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 End If
                             End If
                         Else
@@ -959,14 +960,14 @@ Partial Public Class MainWindow
                                 If (Jump(Z)) Then
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) + JmpLoc(Z)))
                                     Y2 = YCanvasPr(HgJ2(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     Wid2 = YCanvasPr(CSng(HgJ1(Z) - SLInv(Z) * JmpLen(Z) * 0.5))
                                     Y2 = YCanvasPr(HgJ1(Z))
                                     X3 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) + JmpLoc(Z) + JmpLen(Z) * 0.5))
                                     Y3 = YCanvasPr(HgJ2(Z))
                                     X4 = X3
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) + JmpLoc(Z) + JmpLen(Z)))
-                                    sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                                    sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 End If
 
                                 ' When HgJ reaches the crown, the line stops Bth below it. Bth is
@@ -990,25 +991,25 @@ Partial Public Class MainWindow
                                 X3 = XCanvasPr(CSng(RiverSta(Z) + 0.25 * BrWid(Z)))
                                 Y3 = YCanvasPr(HgDn(Z))
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                                sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                                sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 If (HgJ(Z) > HCrdEl(Z)) Then
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HCrdEl(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) - (HgJ(Z) - HCrdEl(Z)) * CanvasPr.ActualWidth / CanvasPr.ActualHeight))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     Y3 = YCanvasPr(HgJ(Z))
                                     X3 = X2
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.35 * BrWid(Z)))
                                     Y2 = YCanvasPr(HgJ(Z))
-                                    sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                                    sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HgJ(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Else
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HgJ(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 End If
                             ElseIf HgDn(Z) > HCrdEl(Z) And HgUp(Z) > HCrdEl(Z) Then ' Both headwater and tailwater are above the roadway
                                 Y3 = YCanvasPr(HgDn(Z))
@@ -1017,26 +1018,26 @@ Partial Public Class MainWindow
                                 X4 = X3
                                 Y2 = Wid2
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                                sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                                sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Else
                                 If HgJ(Z) > HCrdEl(Z) Then
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HCrdEl(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) - (HgJ(Z) - HCrdEl(Z)) * CanvasPr.ActualWidth / CanvasPr.ActualHeight))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     Y3 = YCanvasPr(HgJ(Z))
                                     X3 = X2
                                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.35 * BrWid(Z)))
                                     Y2 = YCanvasPr(HgJ(Z))
-                                    sData = sData & " S " & X3 & "," & Y3 & "," & X2 & "," & Y2
+                                    sData = sData & " S " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HgJ(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Else
                                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                                     Y2 = YCanvasPr(HgJ(Z))
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 End If
                             End If
                         End If
@@ -1049,7 +1050,7 @@ Partial Public Class MainWindow
                             crv = Scx
                             X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) - crv))
                             Y2 = YCanvasPr(ChHGL(Z - 1))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             crv = crv * 0.5
                         End If
                         Y3 = YCanvasPr(ChHGL(Z - 1))
@@ -1058,10 +1059,10 @@ Partial Public Class MainWindow
                         X4 = X3
                         Y2 = Wid2
                         X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
-                        sData = sData & " C " & X3 & "," & Y3 & "," & X4 & "," & Wid2 & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                         Y2 = YCanvasPr(ChHGL(Z))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End Select
 
             Next Z
@@ -1072,10 +1073,10 @@ Partial Public Class MainWindow
                 ' without the 12 px offset, so the fill reaches exactly down to the bed line. This
                 ' only works because the channel-bottom block above has already filled VX, VY and
                 ' NN, so that block must stay ahead of this one.
-                sData = sData & " L " & VX(Z) & "," & VY(Z)
+                sData = sData & " L " & Convert.ToString(VX(Z), CultureInfo.InvariantCulture) & "," & Convert.ToString(VY(Z), CultureInfo.InvariantCulture)
             Next
 
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             GridPath10.Data = Geometry.Parse(sData)
             CanvasPr.Children.Add(GridPath10)
 
@@ -1093,30 +1094,30 @@ Partial Public Class MainWindow
             GridPath11.StrokeDashArray = LineDashArray
             X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
             Y1 = YCanvasPr(Cd(StartSecProf) + ChInvEl(StartSecProf))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For Z = StartSecProf + 1 To EndSecProf
                 Select Case SectionType(Z)
                     Case "Bridge"
                         X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                         Y2 = YCanvasPr(Cd(Z) + ChInvEl(Z))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                         Y2 = YCanvasPr(Cd(Z) + ChInvEl(Z))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Case "Culvert"
                         If Nb(Z) > 0 And PRise(Z) > 0 And PSpan(Z) > 0 Then
                             X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                             Y2 = YCanvasPr(Cd(Z) + InvD(Z))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                             Y2 = YCanvasPr(Cd(Z) + InvU(Z))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Case "Weir"
                     Case Else
                         X2 = XCanvasPr(CSng(RiverSta(Z)))
                         Y2 = YCanvasPr(Cd(Z) + ChInvEl(Z))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End Select
             Next
             GridPath11.Data = Geometry.Parse(sData)
@@ -1141,19 +1142,19 @@ Partial Public Class MainWindow
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                 End If
                 Y1 = YCanvasPr(HCrdEl(Z))
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                 End If
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Y2 = YCanvasPr(LCrdEl(Z))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = X1
-                sData = sData & " L " & X2 & "," & Y2
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 BridgeDeck.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(BridgeDeck)
 
@@ -1171,14 +1172,14 @@ Partial Public Class MainWindow
                 Y1 = YCanvasPr(HCrdEl(Z))
                 ' The pavement stripe is 10 px wide, moved 4 px down into the deck, and covers 90%
                 ' of the deck length (0.45 each side).
-                sData = " M " & X1 & "," & Y1 + 4
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1 + 4, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.45 * BrWid(Z)))
                 End If
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2 + 4
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 + 4, CultureInfo.InvariantCulture)
                 GridPath6.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(GridPath6)
             End If
@@ -1205,14 +1206,14 @@ Partial Public Class MainWindow
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                 End If
                 Y1 = YCanvasPr(HCrdEl(Z))
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                 End If
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                     Y2 = YCanvasPr(CSng(InvU(Z) - 0.5 * BrWid(Z) * SLInv(Z) + PRise(Z)))
@@ -1222,7 +1223,7 @@ Partial Public Class MainWindow
                 End If
                 ' The crown corners are pulled in by half the stroke and down by a full stroke, so
                 ' the border does not cover the barrel top.
-                sData = sData & " L " & X2 - BridgeDeck.StrokeThickness * 0.5 & "," & Y2 + BridgeDeck.StrokeThickness
+                sData = sData & " L " & Convert.ToString(X2 - BridgeDeck.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 + BridgeDeck.StrokeThickness, CultureInfo.InvariantCulture)
                 If Z = StartSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                     Y2 = YCanvasPr(CSng(InvD(Z) + SLInv(Z) * BrWid(Z) * 0.5 + PRise(Z)))
@@ -1230,8 +1231,8 @@ Partial Public Class MainWindow
                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                     Y2 = YCanvasPr(InvD(Z) + PRise(Z))
                 End If
-                sData = sData & " L " & X2 + BridgeDeck.StrokeThickness * 0.5 & "," & Y2 + BridgeDeck.StrokeThickness
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X2 + BridgeDeck.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 + BridgeDeck.StrokeThickness, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 BridgeDeck.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(BridgeDeck)
 
@@ -1246,14 +1247,14 @@ Partial Public Class MainWindow
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.4 * BrWid(Z)))
                 End If
                 Y1 = YCanvasPr(HCrdEl(Z))
-                sData = " M " & X1 & "," & Y1 + 4
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1 + 4, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.4 * BrWid(Z)))
                 End If
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2 + 4
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 + 4, CultureInfo.InvariantCulture)
                 GridPath7.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(GridPath7)
             End If
@@ -1287,16 +1288,16 @@ Partial Public Class MainWindow
                 'Upper Culv Wall
                 X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                 Y1 = YCanvasPr(CSng(InvD(Z) + PRise(Z) - Thk))
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 X2 = X1
                 Y2 = YCanvasPr(CSng(InvD(Z) + PRise(Z)))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                 Y2 = YCanvasPr(InvU(Z) + PRise(Z))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Y2 = YCanvasPr(CSng(InvU(Z) + PRise(Z) - Thk))
-                sData = sData & " L " & X2 & "," & Y2
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 GridPath13A.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(GridPath13A)
@@ -1308,16 +1309,16 @@ Partial Public Class MainWindow
                 'Lower Culv Wall
                 X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                 Y1 = YCanvasPr(CSng(InvD(Z) - Thk))
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 X2 = X1
                 Y2 = YCanvasPr(CSng(InvD(Z)))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                 Y2 = YCanvasPr(InvU(Z))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Y2 = YCanvasPr(CSng(InvU(Z) - Thk))
-                sData = sData & " L " & X2 & "," & Y2
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 GridPath13B.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(GridPath13B)
@@ -1346,14 +1347,14 @@ Partial Public Class MainWindow
                     X1 = XCanvasPr(CSng(RiverSta(Z) - WeirWid * 0.5))
                 End If
                 Y1 = YCanvasPr(HCrdEl(Z))
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + WeirWid * 0.5))
                 End If
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                     Y2 = YCanvasPr(ChInvEl(Z))
@@ -1361,7 +1362,7 @@ Partial Public Class MainWindow
                     X2 = XCanvasPr(CSng(RiverSta(Z) + WeirWid * 0.5))
                     Y2 = YCanvasPr(ChInvEl(Z))
                 End If
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = StartSecProf Then
                     X2 = XCanvasPr(CSng(RiverSta(Z)))
                     Y2 = YCanvasPr(ChInvEl(Z))
@@ -1369,8 +1370,8 @@ Partial Public Class MainWindow
                     X2 = XCanvasPr(CSng(RiverSta(Z) - WeirWid * 0.5))
                     Y2 = YCanvasPr(ChInvEl(Z))
                 End If
-                sData = sData & " L " & X2 & "," & Y2
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 GridPath15.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(GridPath15)
 
@@ -1404,10 +1405,10 @@ Partial Public Class MainWindow
             GridPath12.StrokeDashArray = LineDashArray
             X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
             Y1 = YCanvasPr(ChEGL(StartSecProf))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For Z = StartSecProf + 1 To EndSecProf
                 If Jump(Z) And SectionType(Z) = "Channel" Then
-                    p1 = RiverSta(Z - 1) + JmpLoc(Z)
+                    p1 = RiverSta(Z - 1)
                     Q1 = (QLOB(Z) + QLOB(0)) * 0.5
                     Q2 = (QCh(Z) + QCh(0)) * 0.5
                     Q3 = (QROB(Z) + QROB(0)) * 0.5
@@ -1429,7 +1430,7 @@ Partial Public Class MainWindow
                     Wid2 = YCanvasPr(ChEGL(Z - 1))
                     X4 = X3
                     Bth = XCanvasPr(p1 + JmpLoc(Z) + JmpLen(Z))
-                    sData = sData & " C " & X3 & "," & Wid2 & "," & X4 & "," & Y3 & "," & Bth & "," & Y2
+                    sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Bth, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 End If
                 Dim SLeft As Single
@@ -1447,7 +1448,7 @@ Partial Public Class MainWindow
                             X4 = X3
                             X2 = XCanvasPr(CSng(RiverSta(Z)))
                             Y2 = Y3
-                            sData = sData & " C " & X3 & "," & Wid2 & "," & X4 & "," & Y3 & "," & X2 & "," & Y2
+                            sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Else
                             If Not Jump(Z) And RiverSta(Z) - RiverSta(Z - 1) < 1 * Scx Then 'Draw curve using control points for short reaches
                                 X3 = XCanvasPr(CSng(RiverSta(Z - 1) + (RiverSta(Z) - RiverSta(Z - 1)) * 0.5))
@@ -1456,11 +1457,11 @@ Partial Public Class MainWindow
                                 X4 = XCanvasPr(CSng(RiverSta(Z - 1) + (RiverSta(Z) - RiverSta(Z - 1)) * 0.5))
                                 Y2 = Y3
                                 X2 = XCanvasPr(CSng(RiverSta(Z)))
-                                sData = sData & " C " & X3 & "," & Wid2 & "," & X4 & "," & Y3 & "," & X2 & "," & Y2
+                                sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Else
                                 X2 = XCanvasPr(CSng(RiverSta(Z)))
                                 Y2 = YCanvasPr(ChEGL(Z))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             End If
                         End If
                     Case "Bridge"
@@ -1470,7 +1471,7 @@ Partial Public Class MainWindow
                         X4 = X3
                         X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                         Y2 = Y3
-                        sData = sData & " C " & X3 & "," & Wid2 & "," & X4 & "," & Y3 & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         Wid2 = YCanvasPr(EgD(Z))
                         X3 = XCanvasPr(CSng(RiverSta(Z)))
@@ -1478,7 +1479,7 @@ Partial Public Class MainWindow
                         X4 = X3
                         Y2 = YCanvasPr(EgU(Z))
                         X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
-                        sData = sData & " C " & X3 & "," & Wid2 & "," & X4 & "," & Y3 & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     Case "Culvert"
                         Wid2 = YCanvasPr(ChEGL(Z - 1))
@@ -1487,29 +1488,29 @@ Partial Public Class MainWindow
                         X4 = X3
                         X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                         Y2 = Y3
-                        sData = sData & " C " & X3 & "," & Wid2 & "," & X4 & "," & Y3 & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         If Not InlControl(Z) Then
                             If Jump(Z) Then
                                 X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) + JmpLoc(Z)))
                                 Y2 = YCanvasPr(HgJ2(Z) + HvJ2(Z))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 Y2 = YCanvasPr(HgJ1(Z) + HvJ1(Z))
                                 X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) + JmpLoc(Z) + JmpLen(Z)))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Y2 = YCanvasPr(EgU(Z))
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z) - CSng(0.0#) * PRise(Z)))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Else
                                 Y2 = YCanvasPr(EgU(Z))
                                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z) - CSng(0.0#) * PRise(Z)))
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             End If
                         Else
                             ' Under inlet control the line goes straight to EgJ on the plus face.
                             X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                             Y2 = YCanvasPr(EgJ(Z))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Case "Weir"
                         crv = RlCh(Z) * CSng(0.5)
@@ -1517,7 +1518,7 @@ Partial Public Class MainWindow
                             crv = Scx
                             X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z) - crv))
                             Y2 = YCanvasPr(ChEGL(Z - 1))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             crv = crv * CSng(0.5)
                         End If
                         Wid2 = YCanvasPr(ChEGL(Z - 1))
@@ -1526,10 +1527,10 @@ Partial Public Class MainWindow
                         X4 = X3
                         Y2 = Y3
                         X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
-                        sData = sData & " C " & X3 & "," & Wid2 & "," & X4 & "," & Y3 & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                         Y2 = YCanvasPr(ChEGL(Z))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 End Select
             Next Z
@@ -1572,8 +1573,8 @@ Partial Public Class MainWindow
                 Y1 = YCanvasPr(BottomY) - 5
                 X2 = X1
                 Y2 = YCanvasPr(TopY) - 5
-                sData = " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 Dim Ht As Single = 15.0
                 X2 = X1 + Ht
@@ -1581,8 +1582,8 @@ Partial Public Class MainWindow
                 ' An arc whose two ends coincide is not drawn, so the arc starts 0.01 above its
                 ' end point to get a near-full 15 px circle. The number is centered at X1, 15 px
                 ' left of the arc's start point.
-                sData = sData & " M " & X2 & "," & Y2 - 0.01
-                sData = sData & " A " & Ht & "," & Ht & ",0,1,0," & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 - 0.01, CultureInfo.InvariantCulture)
+                sData = sData & " A " & Convert.ToString(Ht, CultureInfo.InvariantCulture) & "," & Convert.ToString(Ht, CultureInfo.InvariantCulture) & ",0,1,0," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 GridPath13.Data = Geometry.Parse(sData)
                 CanvasPr.Children.Add(GridPath13)
 
@@ -1630,9 +1631,9 @@ Partial Public Class MainWindow
             ' long. Only the layers being drawn get an entry.
             X1 = X1 + Center.Width
             X2 = X1 + 0.04 * CanvasPr.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             LegLinePath.Data = Geometry.Parse(sData)
             CanvasPr.Children.Add(LegLinePath)
 
@@ -1654,9 +1655,9 @@ Partial Public Class MainWindow
             LegLinePath.StrokeThickness = 3
             X1 = X1 + Center.Width
             X2 = X1 + 0.04 * CanvasPr.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             LegLinePath.Data = Geometry.Parse(sData)
             CanvasPr.Children.Add(LegLinePath)
 
@@ -1679,9 +1680,9 @@ Partial Public Class MainWindow
             LegLinePath.StrokeThickness = 5
             X1 = X1 + Center.Width
             X2 = X1 + 0.04 * CanvasPr.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             LegLinePath.Data = Geometry.Parse(sData)
             CanvasPr.Children.Add(LegLinePath)
             X1 = X2
@@ -1704,9 +1705,9 @@ Partial Public Class MainWindow
             LegLinePath.StrokeDashArray = LineDashArray
             X1 = X1 + Center.Width
             X2 = X1 + 0.04 * CanvasPr.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             LegLinePath.Data = Geometry.Parse(sData)
             CanvasPr.Children.Add(LegLinePath)
             X1 = X2
@@ -1729,9 +1730,9 @@ Partial Public Class MainWindow
             LegLinePath.StrokeDashArray = LineDashArray
             X1 = X1 + Center.Width
             X2 = X1 + 0.04 * CanvasPr.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             LegLinePath.Data = Geometry.Parse(sData)
             CanvasPr.Children.Add(LegLinePath)
             X1 = X2
