@@ -250,6 +250,11 @@ Partial Public Class MainWindow
                         X2kR = 0.0
                         Y2kR = 0.0
                     End If
+                Else
+                    X1kR = 0.0
+                    Y1kR = 0.0
+                    X2kR = 0.0
+                    Y2kR = 0.0
                 End If
             Else
                 'We go to the next section ; that is not blcoked obstruction
