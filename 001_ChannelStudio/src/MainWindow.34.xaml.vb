@@ -139,6 +139,10 @@ Partial Public Class MainWindow
             StaKM = CInt(Fix(LngSta / 100))
             Dim StaM As Single
             StaM = LngSta - (StaKM * 100)
+            If StaM >= 99.5! Then
+                StaKM = StaKM + 1
+                StaM = 0!
+            End If
             ResultsGrid(J, 1) = Format(StaKM, "0") + "+" + Format(StaM, "00")
 
             ResultsGrid(J, 2) = SecId(X)
