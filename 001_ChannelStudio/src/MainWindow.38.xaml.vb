@@ -40,7 +40,7 @@ Partial Public Class MainWindow
             Call ComputeIneffAreas()
         End If
 
-        If RadProf1.IsChecked = True Then
+        If Pno = 1 Then
             ProfileName = ProfName(1)
             If ProfileName = "" Then ProfileName = RadProf1.Label.Trim
             ' A zero flow at any section stops the run before anything is computed, so earlier
@@ -53,7 +53,7 @@ Partial Public Class MainWindow
                 End If
             Next X
             KnownElev = KnownEl(1)
-        ElseIf RadProf2.IsChecked = True Then
+        ElseIf Pno = 2 Then
             ProfileName = ProfName(2)
             If ProfileName = "" Then ProfileName = RadProf2.Label.Trim
             For X = 1 To TotSec
