@@ -17,6 +17,7 @@ Partial Public Class MainWindow
         Dim SecXY() As String
         Dim IMetric As Boolean = GoMetric
         Dim RasterMapExists As Boolean
+        Dim LoadFailed As Boolean = False
 
         Try
 
@@ -418,6 +419,8 @@ Partial Public Class MainWindow
             ' After a read error, the code below still runs, so whatever was read before the error
             ' is shown and the view is reset.
             MsgBox(ex.Message)
+            LoadFailed = True
+            CSFilename = ""
 
         Finally
 
@@ -425,8 +428,8 @@ Partial Public Class MainWindow
 
         End Try
 
-        ' The model just loaded matches the file on disk.
-        INeedSaved = False
+        ' The model just loaded matches the file on disk unless the read failed part way.
+        INeedSaved = LoadFailed
         Mouse.OverrideCursor = Nothing
 
         If TotRch > 0 Then
