@@ -97,10 +97,11 @@ Partial Public Class MainWindow
                 If LastR <= 1 Then SecRiverSta = FindLn : Exit Function
 
 
-                ' Otherwise the lengths of all reaches before the found reach are taken off. Then
+                ' Otherwise the lengths of all reaches before the start of the found reach's chain
+                ' are taken off. Then
                 ' the lengths from the next break after it to the last reach are taken off too,
                 ' leaving a station measured along that reach's own chain.
-                For Z = i - 1 To 1 Step -1
+                For Z = LastR - 1 To 1 Step -1
                     FindLn = FindLn - ChRlc(Z)
                 Next Z
 
@@ -336,7 +337,7 @@ Partial Public Class MainWindow
                 objWriter.WriteLine(strItem)
 
                 strItem = "<Project name=" & degrees &
-                          ProjTitle & degrees &
+                          System.Security.SecurityElement.Escape(ProjTitle) & degrees &
                           " desc=" & degrees & "Channel Studio" & degrees & "/>"
                 objWriter.WriteLine(strItem)
 
@@ -435,7 +436,7 @@ Partial Public Class MainWindow
                 'Surface 2 - Water Surface
                 If ResultsAreCurrent = True Then
 
-                    strItem = "<Surface name=" & degrees & "Water Surface - " & ProfileName & degrees & ">"
+                    strItem = "<Surface name=" & degrees & "Water Surface - " & System.Security.SecurityElement.Escape(ProfileName) & degrees & ">"
                     objWriter.WriteLine(strItem)
 
                     'surfType = 'TIN"
