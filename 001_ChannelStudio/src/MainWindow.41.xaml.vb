@@ -91,6 +91,8 @@ Partial Public Class MainWindow
                     MessageBox.Show(Msg, "Import Error", MessageBoxButton.OK)
                     Exit Sub
                 End If
+                If DirCount > MaxSec Then DirCount = MaxSec
+                If Not My.Settings.IsReg And DirCount > 6 Then DirCount = 6
             End If
 
             SecCount = 0
