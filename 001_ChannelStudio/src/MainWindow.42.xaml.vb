@@ -174,6 +174,7 @@ Partial Public Class MainWindow
                 Msg = "There was a problem importing the Reaches."
                 MessageBox.Show(Msg, "Import Not Successfull", MessageBoxButton.OK)
                 ImportType = ""
+                Exit Sub
             End If
 
         Catch ex As Exception
@@ -182,6 +183,7 @@ Partial Public Class MainWindow
             Msg = "There was a problem importing the Reaches."
             MessageBox.Show(Msg, "Import Not Successfull", MessageBoxButton.OK)
             ImportType = ""
+            Exit Sub
         Finally
             FileClose(FFile)
         End Try
@@ -189,6 +191,7 @@ Partial Public Class MainWindow
         ' parse file header lines at only at start of file
 
         Try
+            Dim RchSecs As Integer = Min(CountReachSections(filename, ReachNm), MaxSec)
             'open import file to load channels and coordinates to class arrays
             FFile = FreeFile()
             FileOpen(FFile, filename, OpenMode.Input)
@@ -259,12 +262,11 @@ nextline:
                                         If Delimiter(1).TrimStart = ReachNm Then
                                             StnSec += 1
                                             TotSec = StnSec
-                                            ' Sections are numbered from the end. With a header
-                                            ' count of 10, the first matching section in the file
-                                            ' goes to slot 10, the second to slot 9, and so on. A
-                                            ' reach with more sections than the header count
-                                            ' drives SecNo to zero or below and ends in the Catch.
-                                            SecNo = (NumSec + 1 - StnSec)
+                                            ' Sections are numbered from the end. With 10
+                                            ' sections in the reach, the first matching section in
+                                            ' the file goes to slot 10, the second to slot 9, and
+                                            ' so on.
+                                            SecNo = (RchSecs + 1 - StnSec)
                                             'set some defaults
                                             ChType(SecNo) = 0
                                             SectionType(SecNo) = "Channel"
@@ -522,11 +524,11 @@ blkpos:
                                         ' starts at 0 when the section's REACH ID is read.
                                         ChType(SecNo) = 1
                                         If BStaR(SecNo) = 0 Then
-                                            ' With no right bank read, FindMaxSta for this section
-                                            ' is used instead.
-                                            BStaR(SecNo) = FindMaxSta(SecNo)
-                                            Exit Do
+                                            ' With no right bank read, the fraction 1, the largest
+                                            ' station of this section, is used instead.
+                                            BStaR(SecNo) = 1
                                         End If
+                                        Exit Do
                                     Case Else
                                         'just move on to the next item to be processed
                                 End Select
@@ -616,5 +618,23 @@ blkpos:
         End Try
 
     End Sub
+
+    Private Function CountReachSections(ByVal filename As String, ByVal reachName As String) As Integer
+        Dim Count As Integer = 0
+        Dim InSecs As Boolean = False
+        For Each Ln As String In File.ReadAllLines(filename, System.Text.Encoding.Default)   'the encoding LineInput reads with
+            If Ln.Contains("BEGIN CROSS-SECTIONS:") Then
+                InSecs = True
+            ElseIf InSecs And Ln.TrimStart = "END CROSS-SECTIONS:" Then
+                Exit For
+            ElseIf InSecs Then
+                Dim Parts() As String = Ln.Split(":")
+                If Parts(0).TrimStart = "REACH ID" AndAlso Parts.Length > 1 AndAlso Parts(1).TrimStart = reachName Then
+                    Count += 1
+                End If
+            End If
+        Next
+        Return Count
+    End Function
 
 End Class
