@@ -268,9 +268,10 @@ Partial Public Class MainWindow
 
         Dim Ang1 As Double
         ' Deflection between this reach's chord and the PT bearing of its downstream reach, in
-        ' radians. Because the absolute difference is taken, bearings of 350 and 10 give 340
-        ' degrees, which the cap below reduces to 45.
+        ' radians. The difference is folded into 0 to 180 degrees, so bearings of 350 and 10 give
+        ' 20 degrees.
         Ang1 = Math.Abs(BearingR(RchNo) - BearingRPt(DnsRn(RchNo))) * Math.PI / 180
+        If Ang1 > Math.PI Then Ang1 = 2 * Math.PI - Ang1
         ' Reach 1 and reaches with no deflection stay straight with no PI. This also keeps Sin(0)
         ' out of the divisor below.
         If Ang1 = 0 Or RchNo = 1 Then
@@ -452,21 +453,29 @@ Partial Public Class MainWindow
 
             Dim Ang1 As Double
             Ang1 = Math.Abs(BearingR(RchNo) - BearingRPt(DnsRn(RchNo))) * Math.PI / 180 'radians
-            If Ang1 > Math.PI / 4 Then
-                Ang1 = Math.PI / 4
+            If Ang1 > Math.PI Then Ang1 = 2 * Math.PI - Ang1
+            If Ang1 = 0 Then
+                BearingRPt(RchNo) = BearingR(RchNo)
+                AngRPt(RchNo) = 0
+                XCrdRPI(RchNo) = 0
+                YCrdRPI(RchNo) = 0
+            Else
+                If Ang1 > Math.PI / 4 Then
+                    Ang1 = Math.PI / 4
+                End If
+
+                Dim Rad As Double
+                Rad = Math.Abs(Rlc(RchNo) / (2 * Math.Sin(Ang1)))
+                Dim Dis As Double
+                Dis = Math.Abs(Rad * Math.Tan(Ang1))
+                Dim Bear As Double
+
+                Bear = BearingRPt(DnsRn(RchNo))
+
+                XCrdRPI(RchNo) = XcrdRD(RchNo) + (Dis * Math.Cos(Bear * Math.PI / 180))
+                YCrdRPI(RchNo) = YcrdRD(RchNo) + (Dis * Math.Sin(Bear * Math.PI / 180) * -1)
+                ComputePTBearingAngle(RchNo)
             End If
-
-            Dim Rad As Double
-            Rad = Math.Abs(Rlc(RchNo) / (2 * Math.Sin(Ang1)))
-            Dim Dis As Double
-            Dis = Math.Abs(Rad * Math.Tan(Ang1))
-            Dim Bear As Double
-
-            Bear = BearingRPt(DnsRn(RchNo))
-
-            XCrdRPI(RchNo) = XcrdRD(RchNo) + (Dis * Math.Cos(Bear * Math.PI / 180))
-            YCrdRPI(RchNo) = YcrdRD(RchNo) + (Dis * Math.Sin(Bear * Math.PI / 180) * -1)
-            ComputePTBearingAngle(RchNo)
 
             ComputeChannelReachLengths()
             UpdateReachInputGrid()
