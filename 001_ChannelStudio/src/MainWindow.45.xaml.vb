@@ -71,6 +71,10 @@ Partial Public Class MainWindow
                 EndSec3D = TotSec
                 Label3DSecUp.Content = EndSec3D.ToString
             End If
+            If StartSec3D >= TotSec Then
+                StartSec3D = TotSec - 1
+                Label3DSecDn.Content = StartSec3D.ToString
+            End If
             If EndSec3D <= StartSec3D Then
                 EndSec3D = StartSec3D + 1
                 Label3DSecUp.Content = EndSec3D.ToString
@@ -294,12 +298,12 @@ JumpRight:
                     If Check3DWS.IsChecked <> True Or ResultsAreCurrent <> True Then
                         If InEffLB(X) = True Or InEffRB(X) = True Then
                             PlotIneffArea3D(X, False)
-                            ' The start section has no band, so its ineffective areas are drawn
-                            ' with the band above it.
-                            If X = StartSec3D + 1 Then
-                                If InEffLB(StartSec3D) = True Or InEffRB(StartSec3D) = True Then
-                                    PlotIneffArea3D(StartSec3D, False)
-                                End If
+                        End If
+                        ' The start section has no band, so its ineffective areas are drawn
+                        ' with the band above it.
+                        If X = StartSec3D + 1 Then
+                            If InEffLB(StartSec3D) = True Or InEffRB(StartSec3D) = True Then
+                                PlotIneffArea3D(StartSec3D, False)
                             End If
                         End If
                     End If
@@ -645,7 +649,7 @@ JumpRight:
                                 End If
                             Next
 
-                            JmpPt3D(K, MainMod.X).X = CDbl(WSSta + CLR - CLSta(MainMod.X))
+                            JmpPt3D(K, MainMod.X).X = CDbl(WSSta + CLR - CLSta(XDn))
                             JmpPt3D(K, MainMod.X).Y = CDbl(WSEl)
                             JmpPt3D(K, MainMod.X).Z = CDbl(JmpSta)
                         Next
@@ -679,7 +683,7 @@ JumpRight:
                                 End If
                             Next
 
-                            JmpPt3D(K, MainMod.X).X = CDbl(WSSta + CLR - CLSta(MainMod.X))
+                            JmpPt3D(K, MainMod.X).X = CDbl(WSSta + CLR - CLSta(XDn))
                             JmpPt3D(K, MainMod.X).Y = CDbl(WSEl)
                             JmpPt3D(K, MainMod.X).Z = CDbl(JmpSta)
                         Next
@@ -1028,6 +1032,7 @@ JumpRight:
 
                         Case "Bridge"
                             PlotBridgeSec3D(SecDn)
+                            If HgDn(SecDn) < LCrdEl(SecDn) Or HgDn(SecDn) > HCrdEl(SecDn) Or QOT(SecDn) > 0 Then NumBrPts = 8 Else NumBrPts = 4
 
                             If StaAbL(SecDn) > 0 Then
                                 Y = 1
