@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Math
 Imports System.IO
+Imports System.Globalization
 Imports C1.WPF.FlexGrid
 Imports System.Windows.Threading
 Imports Microsoft.Win32
@@ -24,6 +25,8 @@ Partial Public Class MainWindow
         ' An interpolated elevation above this section maximum is not taken as the abutment
         ' elevation.
         Dim o As Single = LCrdEl(SNo)  'Max Elevation
+        ' Y2 is reset so that a section with no point past the left abutment records 0.
+        Y2 = 0.0R
 
         For i = 1 To MaxSecPts
             ' A point whose station and elevation are both zero is treated as an empty slot and
@@ -42,7 +45,7 @@ Partial Public Class MainWindow
                         Elev = StaEl(i, 0, SNo) - StaAbL(SNo)
                         Elev = CType(Elev * Dy / Dx, Single)
                         Y = StaEl(i, 1, SNo) + Elev
-                        If Y > o Then Y2 = Y1 Else Y2 = Y
+                        If Y > o Then Y2 = 0.0R Else Y2 = Y
                         Exit For
                     Else
                         ' Reached when the point before this one lies past the abutment, which
@@ -126,9 +129,9 @@ Partial Public Class MainWindow
             X1 = X1 + cSize.Width
             ' The sample line is 4.5% of the canvas width, so 36 px on an 800 px canvas.
             X2 = X1 + (CanvasPl.Width * 0.045)
-            sData = " M " & X1 & "," & Y1
+            sData = String.Format(CultureInfo.InvariantCulture, " M {0},{1}", X1, Y1)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & String.Format(CultureInfo.InvariantCulture, " L {0},{1}", X2, Y2)
             aPath.Data = Geometry.Parse(sData)
             CanvasPl.Children.Add(aPath)
             ' Advance so that the next entry starts after this sample line.
@@ -151,9 +154,9 @@ Partial Public Class MainWindow
             aPath.StrokeThickness = 4
             X1 = X1 + cSize.Width
             X2 = X1 + CanvasPl.Width * 0.045
-            sData = " M " & X1 & "," & Y1
+            sData = String.Format(CultureInfo.InvariantCulture, " M {0},{1}", X1, Y1)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & String.Format(CultureInfo.InvariantCulture, " L {0},{1}", X2, Y2)
             aPath.Data = Geometry.Parse(sData)
             CanvasPl.Children.Add(aPath)
             X1 = X2
@@ -182,9 +185,9 @@ Partial Public Class MainWindow
                 aPath.StrokeThickness = 5
                 X1 = X1 + cSize.Width
                 X2 = X1 + CanvasPl.Width * 0.045
-                sData = " M " & X1 & "," & Y1
+                sData = String.Format(CultureInfo.InvariantCulture, " M {0},{1}", X1, Y1)
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & String.Format(CultureInfo.InvariantCulture, " L {0},{1}", X2, Y2)
                 aPath.Data = Geometry.Parse(sData)
                 CanvasPl.Children.Add(aPath)
                 X1 = X2
@@ -213,9 +216,9 @@ Partial Public Class MainWindow
             aPath.Opacity = 0.7
             X1 = X1 + cSize.Width
             X2 = X1 + CanvasPl.Width * 0.045
-            sData = " M " & X1 & "," & Y1
+            sData = String.Format(CultureInfo.InvariantCulture, " M {0},{1}", X1, Y1)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & String.Format(CultureInfo.InvariantCulture, " L {0},{1}", X2, Y2)
             aPath.Data = Geometry.Parse(sData)
             CanvasPl.Children.Add(aPath)
             X1 = X2
@@ -273,9 +276,9 @@ Partial Public Class MainWindow
             aPath.StrokeDashArray = LineDashArray
             X1 = X1 + cSize.Width
             X2 = X1 + (Canvas3D.Width * 0.045)
-            sData = " M " & X1 & "," & Y1
+            sData = String.Format(CultureInfo.InvariantCulture, " M {0},{1}", X1, Y1)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & String.Format(CultureInfo.InvariantCulture, " L {0},{1}", X2, Y2)
             aPath.Data = Geometry.Parse(sData)
             Canvas3D.Children.Add(aPath)
             X1 = X2
@@ -302,9 +305,9 @@ Partial Public Class MainWindow
                 aPath.StrokeThickness = 5
                 X1 = X1 + cSize.Width
                 X2 = X1 + Canvas3D.Width * 0.045
-                sData = " M " & X1 & "," & Y1
+                sData = String.Format(CultureInfo.InvariantCulture, " M {0},{1}", X1, Y1)
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & String.Format(CultureInfo.InvariantCulture, " L {0},{1}", X2, Y2)
                 aPath.Data = Geometry.Parse(sData)
                 Canvas3D.Children.Add(aPath)
                 X1 = X2
@@ -333,9 +336,9 @@ Partial Public Class MainWindow
             aPath.Opacity = 0.7
             X1 = X1 + cSize.Width
             X2 = X1 + Canvas3D.Width * 0.045
-            sData = " M " & X1 & "," & Y1
+            sData = String.Format(CultureInfo.InvariantCulture, " M {0},{1}", X1, Y1)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & String.Format(CultureInfo.InvariantCulture, " L {0},{1}", X2, Y2)
             aPath.Data = Geometry.Parse(sData)
             Canvas3D.Children.Add(aPath)
             X1 = X2
