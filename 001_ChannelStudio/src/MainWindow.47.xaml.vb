@@ -1,4 +1,5 @@
 Imports System.Data.OleDb
+Imports System.Globalization
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Windows
@@ -259,13 +260,13 @@ Partial Public Class MainWindow
                     sData = ""
                     X1 = XCanvas3D(CSng(P(1).X))
                     Y1 = YCanvas3D(CSng(P(1).Y))
-                    sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     For X = 2 To PC
                         X2 = XCanvas3D(CSng(P(X).X))
                         Y2 = YCanvas3D(CSng(P(X).Y))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Next
-                    sData = sData & " L " & CStr(X1) & "," & CStr(Y1)
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     APath.Data = Geometry.Parse(sData)
                     Canvas3D.Children.Add(APath)
                 End If
@@ -282,17 +283,17 @@ Partial Public Class MainWindow
                         sData = ""
                         X1 = XCanvas3D(CSng(P(PC - 1).X))
                         Y1 = YCanvas3D(CSng(P(PC - 1).Y))
-                        sData = " M " & CStr(X1) & "," & CStr(Y1)
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         X2 = XCanvas3D(CSng(PX(2).X))
                         Y2 = YCanvas3D(CSng(PX(2).Y))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         X2 = XCanvas3D(CSng(PX(3).X))
                         Y2 = YCanvas3D(CSng(PX(3).Y))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         X2 = XCanvas3D(CSng(P(PC).X))
                         Y2 = YCanvas3D(CSng(P(PC).Y))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
-                        sData = sData & " L " & CStr(X1) & "," & CStr(Y1)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         APath.Data = Geometry.Parse(sData)
                         Canvas3D.Children.Add(APath)
                     End If
@@ -305,17 +306,17 @@ Partial Public Class MainWindow
                     sData = ""
                     X1 = XCanvas3D(CSng(P(1).X))
                     Y1 = YCanvas3D(CSng(P(1).Y))
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     X2 = XCanvas3D(CSng(PX(1).X))
                     Y2 = YCanvas3D(CSng(PX(1).Y))
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = XCanvas3D(CSng(PX(3).X))
                     Y2 = YCanvas3D(CSng(PX(3).Y))
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = XCanvas3D(CSng(P(PC).X))
                     Y2 = YCanvas3D(CSng(P(PC).Y))
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
-                    sData = sData & " L " & CStr(X1) & "," & CStr(Y1)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     APath.Data = Geometry.Parse(sData)
                     Canvas3D.Children.Add(APath)
                 End If
@@ -551,13 +552,13 @@ Partial Public Class MainWindow
                 If TopOnly = False Then
                     X1 = XCanvas3D(CSng(P(1).X))
                     Y1 = YCanvas3D(CSng(P(1).Y))
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     For X = 2 To PC
                         X2 = XCanvas3D(CSng(P(X).X))
                         Y2 = YCanvas3D(CSng(P(X).Y))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Next
-                    sData = sData & " L " & CStr(X1) & "," & CStr(Y1)
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     APath.Data = Geometry.Parse(sData)
                     Canvas3D.Children.Add(APath)
                 End If
@@ -573,17 +574,17 @@ Partial Public Class MainWindow
                         sData = ""
                         X1 = XCanvas3D(CSng(P(1).X))
                         Y1 = YCanvas3D(CSng(P(1).Y))
-                        sData = " M " & CStr(X1) & "," & CStr(Y1)
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         X2 = XCanvas3D(CSng(PX(1).X))
                         Y2 = YCanvas3D(CSng(PX(1).Y))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         X2 = XCanvas3D(CSng(PX(3).X))
                         Y2 = YCanvas3D(CSng(PX(3).Y))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         X2 = XCanvas3D(CSng(P(PC).X))
                         Y2 = YCanvas3D(CSng(P(PC).Y))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
-                        sData = sData & " L " & CStr(X1) & "," & CStr(Y1)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         APath.Data = Geometry.Parse(sData)
                         Canvas3D.Children.Add(APath)
                     End If
@@ -596,17 +597,17 @@ Partial Public Class MainWindow
                     sData = ""
                     X1 = XCanvas3D(CSng(P(PC).X))
                     Y1 = YCanvas3D(CSng(P(PC).Y))
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     X2 = XCanvas3D(CSng(PX(3).X))
                     Y2 = YCanvas3D(CSng(PX(3).Y))
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = XCanvas3D(CSng(PX(2).X))
                     Y2 = YCanvas3D(CSng(PX(2).Y))
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = XCanvas3D(CSng(P(PC - 1).X))
                     Y2 = YCanvas3D(CSng(P(PC - 1).Y))
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
-                    sData = sData & " L " & CStr(X1) & "," & CStr(Y1)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     APath.Data = Geometry.Parse(sData)
                     Canvas3D.Children.Add(APath)
                 End If
