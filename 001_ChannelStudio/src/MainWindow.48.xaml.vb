@@ -266,8 +266,8 @@ Partial Public Class MainWindow
                 If hcrdE1 > topripEL Then
                     Dim xLeft As Single = 0
                     For Z = 1 To MaxSecPts
-                        If StaEl(Z, 1, SNo - 1) > 0 Then
-                            If StaEl(Z, 0, SNo - 1) > xLeft Then xLeft = StaEl(Z, 0, SNo - 1)
+                        If StaEl(Z, 1, SNo) > 0 Then
+                            If StaEl(Z, 0, SNo) > xLeft Then xLeft = StaEl(Z, 0, SNo)
                         End If
                     Next
                     X2 = xLeft
