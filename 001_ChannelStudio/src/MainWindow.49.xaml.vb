@@ -106,8 +106,7 @@ Partial Public Class MainWindow
                     If xb1 > 0 Or yb1 > 0 Then
                         'Draw Top width
                         If TopFound = True Then
-                            ' X1 and Y1 keep the top crossing, and Y1 is reused to close the
-                            ' outline.
+                            ' X1 and Y1 keep the top crossing.
                             X1 = xb1
                             Y1 = yb1
                             i = i + 1
@@ -134,11 +133,11 @@ Partial Public Class MainWindow
                 End If
             Next X
             ' If there is no rising crossing, close with a point above the last stored one at the
-            ' top-crossing elevation Y1. This gives the outline a vertical end.
+            ' road elevation ytop. This gives the outline a vertical end.
             If BotFound = False And i > 0 Then
                 i = i + 1
                 P(i, 1).X = X2
-                P(i, 1).Y = Y1
+                P(i, 1).Y = ytop
             End If
 
             ' Shift stations so this section's culvert centreline CLSta(SNo) lines up with that of
@@ -891,10 +890,10 @@ Partial Public Class MainWindow
             PPt(1, 3).Z = RiverSta(SNo) + BrWid(SNo) * 0.4
             PPt(2, 3).X = P(1, 1).X
             PPt(2, 3).Y = P(1, 1).Y
-            PPt(2, 3).Z = RiverSta(SNo) + BrWid(SNo) * 0.4 + dLW * 0.5
+            PPt(2, 3).Z = RiverSta(SNo) + BrWid(SNo) * 0.4 + dLW
             PPt(3, 3).X = P(i, 1).X
             PPt(3, 3).Y = P(i, 1).Y
-            PPt(3, 3).Z = RiverSta(SNo) + BrWid(SNo) * 0.4 + dLW * 0.5
+            PPt(3, 3).Z = RiverSta(SNo) + BrWid(SNo) * 0.4 + dLW
             PPt(4, 3).X = P(i, 1).X
             PPt(4, 3).Y = P(i, 1).Y
             PPt(4, 3).Z = RiverSta(SNo) + BrWid(SNo) * 0.4
