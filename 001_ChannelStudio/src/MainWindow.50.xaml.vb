@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -131,12 +132,12 @@ Partial Public Class MainWindow
             ' When no point reached the crest, k stays 0, and reading element 1 here throws. The
             ' empty Catch then leaves the weir undrawn.
             Y = 2 : X1 = XCanvas3D(AbutCoord(1, Y).X) : Y1 = YCanvas3D(AbutCoord(1, Y).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
             For X = 2 To k
                 X2 = XCanvas3D(AbutCoord(X, Y).X) : Y2 = YCanvas3D(AbutCoord(X, Y).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             Next
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
             AbutPath.Data = Geometry.Parse(sData)
             Canvas3D.Children.Add(AbutPath)
             ' Later children of the canvas paint over earlier ones, so face 1 is drawn over face
@@ -144,12 +145,12 @@ Partial Public Class MainWindow
             Y = 1 : AbutPath = New Path
             AbutPath.Stroke = Brushes.Gray : AbutPath.StrokeThickness = 1 : AbutPath.Fill = AbutBrush
             X1 = XCanvas3D(AbutCoord(1, Y).X) : Y1 = YCanvas3D(AbutCoord(1, Y).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
             For X = 2 To k
                 X2 = XCanvas3D(AbutCoord(X, Y).X) : Y2 = YCanvas3D(AbutCoord(X, Y).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             Next
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
             AbutPath.Data = Geometry.Parse(sData)
             Canvas3D.Children.Add(AbutPath)
 
@@ -157,14 +158,14 @@ Partial Public Class MainWindow
             ' top between them.
             AbutPath = New Path : AbutPath.Stroke = Brushes.Gray : AbutPath.StrokeThickness = 1 : AbutPath.Fill = AbutBrush
             X1 = XCanvas3D(AbutCoord(1, 1).X) : Y1 = YCanvas3D(AbutCoord(1, 1).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
             X2 = XCanvas3D(AbutCoord(1, 2).X) : Y2 = YCanvas3D(AbutCoord(1, 2).Y)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             X2 = XCanvas3D(AbutCoord(k, 2).X) : Y2 = YCanvas3D(AbutCoord(k, 2).Y)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             X2 = XCanvas3D(AbutCoord(k, 1).X) : Y2 = YCanvas3D(AbutCoord(k, 1).Y)
-            sData = sData & " L " & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
             AbutPath.Data = Geometry.Parse(sData)
             Canvas3D.Children.Add(AbutPath)
         Catch ex As Exception
