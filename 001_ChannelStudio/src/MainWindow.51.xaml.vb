@@ -46,7 +46,7 @@ Partial Public Class MainWindow
                             ' and 1000 give 0.01.
                             Grade = CSng(ChInvEl(s + 1) - ChInvEl(s))
                             Grade = CSng(Grade / (RiverSta(s + 1) - RiverSta(s)))
-                            NewHGL = CSng(ChInvEl(s) + Grade * JmpLen(s + 1))
+                            NewHGL = CSng(ChInvEl(s) + Grade * (JmpLoc(s + 1) + JmpLen(s + 1)))
                             ' Takes the point midway between the bed at the jump end and HgJ1. A
                             ' bed of 100.2 and an HgJ1 of 102.2 give 101.2.
                             NewHGL = CSng((NewHGL) + (HgJ1(s + 1) - (NewHGL)) * 0.5)   'Half of the hyd jump
@@ -71,9 +71,8 @@ Partial Public Class MainWindow
                             Y2 = YCanvasPr(EndHGL)
                             Ch4 = Ch4 + " L " + CStr(X2) + "," + CStr(Y2)
                         End If
-                    Case "Bridge"
-                    Case "Culvert"
-                    Case "Weir"
+                    Case "Bridge", "Culvert", "Weir"
+                        Continue For
                 End Select
 
                 Dim myPath As New System.Windows.Shapes.Path
