@@ -409,6 +409,9 @@ Partial Public Class MainWindow
                     Y2 = 0
                 End If
 
+                If X1 > (CanvasPl.ActualWidth - Shift) - ClipWidth Then X1 = (CanvasPl.ActualWidth - Shift) - ClipWidth
+                If Y2 > (CanvasPl.ActualHeight - 32) - ClipHeight Then Y2 = (CanvasPl.ActualHeight - 32) - ClipHeight
+
                 Dim ClipRect As New Int32Rect(X1, Y2, ClipWidth, ClipHeight)
                 Dim CropImage As New CroppedBitmap(RenBit, ClipRect)
 
