@@ -172,7 +172,7 @@ Partial Public Class MainWindow
                 ' On the downstream side, structures subtract half their own width and other
                 ' sections subtract half the next section's width.
                 If SectionType(SecNo) = "Bridge" Or SectionType(SecNo) = "Culvert" Or SectionType(SecNo) = "Weir" Then
-                    If Dist > (RiverSta(SecNo + 1) - BrWid(SecNo) * 0.5) And EndSta = 1.0F And SecNo > 1 Then
+                    If SecNo < TotSec AndAlso Dist > (RiverSta(SecNo + 1) - BrWid(SecNo) * 0.5) And EndSta = 1.0F Then
                         'This checks to make sure the mouse pointer is before the DS section
                         EndSta = I
                         Exit For
