@@ -201,6 +201,7 @@ Partial Public Class MainWindow
                     Dim x0 As Double = TINary3d(X).X
                     Dim y0 As Double = TINary3d(X).Y
                     Dim z0 As Double = TINary3d(X).Z
+                    If z0 = 0 Then Continue For
                     If x0 > xMax3DS Then xMax3DS = x0
                     If x0 < xMin3DS Then xMin3DS = x0
                     If y0 > yMax3DS Then yMax3DS = y0
@@ -210,11 +211,10 @@ Partial Public Class MainWindow
                 Next
                 SurfaceON = True
                 Dim X1 As Integer
-                X1 = UBound(TINary3d)
+                X1 = TINary3d.Count(Function(p) p.Z <> 0)
                 Dim X2 As Integer
-                X2 = UBound(TINOrder)
-                ' Both counts are array upper bounds, that is the index of the last kept vertex
-                ' and face.
+                X2 = TINOrder.Count(Function(t) t.X > 0)
+                ' Both counts are the numbers of kept vertices and faces.
                 Msg = "We found " & X1.ToString & " Points and " & X2.ToString & " Faces"
                 Msg = Msg & vbCr & vbCr & "Click [Ok] to continue"
                 MessageBox.Show(Msg, "Point Cloud Surface Import Successful!", MessageBoxButton.OK)
