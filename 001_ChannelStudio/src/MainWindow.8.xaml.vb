@@ -155,11 +155,33 @@ Partial Public Class MainWindow
             ' An appended section's length also takes off half the bridge width of the previous
             ' section.
             RlCh(TotSec) = SecSta - RiverSta(TotSec - 1) - BrWid(TotSec - 1) * 0.5
+            If RlCh(TotSec) < MinReachLen Then RlCh(TotSec) = MinReachLen
             RlLOB(TotSec) = RlCh(TotSec)
             RlROB(TotSec) = RlCh(TotSec)
             SectionType(TotSec) = SecType
             If SurfaceON = True Then
                 If SectionType(TotSec) = "Channel" Then GetGroundProfPts(TotSec, False)
+            End If
+            If SectionType(TotSec) = "Bridge" Or SectionType(TotSec) = "Culvert" Or SectionType(TotSec) = "Weir" Then
+                ChType(TotSec) = ChType(TotSec - 1)
+                CLSta(TotSec) = CLSta(TotSec - 1)
+                ChBWidth(TotSec) = ChBWidth(TotSec - 1)
+                SideSlopeL(TotSec) = SideSlopeL(TotSec - 1)
+                SideSlopeR(TotSec) = SideSlopeR(TotSec - 1)
+                ChDepth(TotSec) = ChDepth(TotSec - 1)
+                NvCh(TotSec) = NvCh(TotSec - 1)
+                NvLOB(TotSec) = NvLOB(TotSec - 1)
+                NvROB(TotSec) = NvROB(TotSec - 1)
+                BStaL(TotSec) = BStaL(TotSec - 1)
+                BStaR(TotSec) = BStaR(TotSec - 1)
+                For X = 1 To MaxSecPts
+                    StaEl(X, 0, TotSec) = StaEl(X, 0, TotSec - 1)
+                    StaEl(X, 1, TotSec) = StaEl(X, 1, TotSec - 1)
+                Next
+                ChInvEl(TotSec) = ChInvEl(TotSec - 1)
+                For X = 1 To 3
+                    ChFlow(X, TotSec) = ChFlow(X, TotSec - 1)
+                Next
             End If
             NewChSec.Visibility = Visibility.Hidden
             RefreshPlan()
