@@ -290,6 +290,10 @@ Partial Public Class ReportViewer
                         ' becomes "12+05".
                         xx = Fix(StaX / 100)
                         remainder = StaX - xx * 100
+                        If remainder >= 99.5 Then
+                            xx = xx + 1
+                            remainder = 0
+                        End If
                         StaTemp = Format(xx, "0") & "+" & Format(remainder, "00")
                         Dim Floodplain As Single
                         ' Depth of water above the crest, clamped so that a water surface below
