@@ -222,7 +222,13 @@ Partial Public Class ProjSettings
         Dim result = MessageBox.Show(Msg, "Reset Settings", MessageBoxButton.YesNo, MessageBoxImage.Question)
         ' 7 is the numeric value of MessageBoxResult.No, so only Yes continues.
         If result = 7 Then Exit Sub 'No selected
+        If GoMetric AndAlso TotRch > 0 Then
+            Msg = "Changing system units will automatically start a new project."
+            If MessageBox.Show(Msg, "Change System Units", MessageBoxButton.OKCancel, MessageBoxImage.Exclamation) = MessageBoxResult.Cancel Then Exit Sub
+        End If
         GoMetric = False
+        My.Settings.SettingGoMetric = GoMetric
+        InitializeUnits()
         My.Settings.nvConc = 0.012
         My.Settings.nvCorSteel = 0.024
         My.Settings.nvCorAlum = 0.031
@@ -255,7 +261,7 @@ Partial Public Class ProjSettings
                     ' Select raises this event again, but the target row is not a heading, so it
                     ' stops there.
                     Case Is > LastRow : SettingsGrid.Select(rchrow + 1, 0)
-                    Case Else : SettingsGrid.Select(rchrow - 1, 0)
+                    Case Else : SettingsGrid.Select(rchrow - If(SettingsGrid.Rows(rchrow - 1).Visible, 1, 2), 0)
                 End Select
         End Select
     End Sub
