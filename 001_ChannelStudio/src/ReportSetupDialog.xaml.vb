@@ -289,8 +289,8 @@ Partial Public Class ReportViewer
                         Dim Sta As Single = RiverSta(Z)
                         ' The station prints as hundreds plus remainder. For example, 1250 becomes
                         ' "12+50".
-                        Dim StaHundreds As Integer = CInt(Fix(Sta / 100))
-                        Dim StaRemainder As Single = Sta - StaHundreds * 100
+                        Dim StaHundreds As Integer = CInt(Fix(Math.Round(Sta, MidpointRounding.AwayFromZero) / 100))
+                        Dim StaRemainder As Single = CSng(Math.Round(Sta, MidpointRounding.AwayFromZero)) - StaHundreds * 100
                         StaText = Format(StaHundreds, "0") & "+" & Format(StaRemainder, "00")
                         Dim RowText() As String = {Z.ToString(), StaText, SecName, Format(BrWid(Z), UnitFormat), Format(HCrdEl(Z), UnitFormat), Format(LCrdEl(Z), UnitFormat), Format(QTot(Z), UnitFormat), Format(QBrCu(Z), UnitFormat), Format(QOT(Z), UnitFormat), Format(HgDn(Z), UnitFormat), Format(EgD(Z), UnitFormat), Format(ArDn(Z), UnitFormat), Format(VDn(Z), UnitFormat), Format(TopWDn(Z), UnitFormat), Format(HgUp(Z), UnitFormat), Format(EgU(Z), UnitFormat), Format(ArUp(Z), UnitFormat), Format(VUp(Z), UnitFormat), Format(TopWUp(Z), UnitFormat)}
                         For X = 0 To UBound(bXrowposition)
