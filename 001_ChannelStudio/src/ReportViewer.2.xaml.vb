@@ -106,11 +106,11 @@ Partial Public Class ReportViewer
                 ' header band here is a fixed 54 rather than 2.25 * gs.
                 MainMod.X1 = MarginL : MainMod.Y1 = MarginT + 54 : MainMod.X2 = page.Height - MarginT : MainMod.Y2 = page.Width - MarginL
             End If
-            sData &= " M " & MainMod.X1 & "," & MainMod.Y1 'Top border
+            sData &= " M " & MainMod.X1 & "," & Convert.ToString(MainMod.Y1, Globalization.CultureInfo.InvariantCulture) 'Top border
             sData &= " H " & MainMod.X2
             sData &= " V " & MainMod.Y2
             sData &= " H " & MainMod.X1
-            sData &= " V " & MainMod.Y1
+            sData &= " V " & Convert.ToString(MainMod.Y1, Globalization.CultureInfo.InvariantCulture)
             ' Y2 is unchanged here, so this segment retraces the frame's bottom edge.
             sData &= " M " & MainMod.X1 & "," & MainMod.Y2 'Bottom border
             sData &= " H " & MainMod.X2
@@ -156,16 +156,16 @@ Partial Public Class ReportViewer
             'Plot image
             Dim plt As New Image()
             If MainMod.Report.Portrait = True Then
-                ' The 8 leaves a 4 inset on each side of the image, and the 54 is the header band
+                ' The 8 leaves a 4 inset on each side of the image, and 2.25 * gs is the header band
                 ' above the frame.
                 plt.Width = page.Width - 2 * MarginT - 8
-                plt.Height = page.Height - 2 * MarginL - 8 - 54
+                plt.Height = page.Height - 2 * MarginL - 8 - 2.25 * gs
             Else
                 plt.Width = page.Height - 2 * MarginT - 8
                 plt.Height = page.Width - 2 * MarginL - 54 - 8
             End If
             plt.Source = MainMod.ReportImage.Source
-            Canvas.SetTop(plt, MarginT + 54 + 4) : Canvas.SetLeft(plt, MarginL + 4)
+            Canvas.SetTop(plt, If(MainMod.Report.Portrait = True, MarginT + 2.25 * gs, MarginT + 54) + 4) : Canvas.SetLeft(plt, MarginL + 4)
             surface.Children.Add(plt)
 
             'Watermark
