@@ -407,7 +407,7 @@ Partial Public Class MainWindow
             X1 = XCanvasPl(MainMod.ChCent(MainMod.TotSec).X)
             Y1 = YCanvasPl(MainMod.ChCent(MainMod.TotSec).Y)
 
-            pathStr = " M " & X1 & "," & Y1
+            pathStr = " M " & InvStr(X1) & "," & InvStr(Y1)
             Ndx = IncX + 1
             ' Every segment becomes its own Path with its own arrow, and all arrows share
             ' LoopTime1. On longer segments the arrows therefore move faster.
@@ -422,9 +422,9 @@ Partial Public Class MainWindow
                     Dim y3 As Double = YCanvasPl(CrestEndL(j - 1).Y)
                     Dim x4 As Double = XCanvasPl(CrestEndR(j - 1).X)
                     Dim y4 As Double = YCanvasPl(CrestEndR(j - 1).Y)
-                    pathStr = pathStr & " C " & x3 & "," & y3 & "," & x4 & "," & y4 & "," & X2 & "," & Y2
+                    pathStr = pathStr & " C " & InvStr(x3) & "," & InvStr(y3) & "," & InvStr(x4) & "," & InvStr(y4) & "," & InvStr(X2) & "," & InvStr(Y2)
                 Else
-                    pathStr = pathStr & " L " & X2 & "," & Y2
+                    pathStr = pathStr & " L " & InvStr(X2) & "," & InvStr(Y2)
                 End If
 
                 Dim lineflow As Object = New Path
@@ -437,7 +437,7 @@ Partial Public Class MainWindow
                     CanvasPl.Children.Add(lineflow)
                 End With
                 ' The next segment starts where this one ended.
-                pathStr = " M " & X2 & "," & Y2
+                pathStr = " M " & InvStr(X2) & "," & InvStr(Y2)
                 ' Geometry.Parse returns a StreamGeometry. Wrapping it gives the PathGeometry type
                 ' that MatrixAnimationUsingPath takes.
                 Dim path1 As Object = New PathGeometry
@@ -542,7 +542,7 @@ Partial Public Class MainWindow
             X1 = XCanvasPl(MainMod.LOBCent(MainMod.TotSec).X)
             Y1 = YCanvasPl(MainMod.LOBCent(MainMod.TotSec).Y)
 
-            pathStr = " M " & X1 & "," & Y1
+            pathStr = " M " & InvStr(X1) & "," & InvStr(Y1)
             Ndx = IncX + 1
             For j As Integer = 2 To IncX
                 Ndx = Ndx - 1
@@ -553,9 +553,9 @@ Partial Public Class MainWindow
                     Dim y3 As Double = YCanvasPl(CrestEndL(j - 1).Y)
                     Dim x4 As Double = XCanvasPl(CrestEndR(j - 1).X)
                     Dim y4 As Double = YCanvasPl(CrestEndR(j - 1).Y)
-                    pathStr = pathStr & " C " & x3 & "," & y3 & "," & x4 & "," & y4 & "," & X2 & "," & Y2
+                    pathStr = pathStr & " C " & InvStr(x3) & "," & InvStr(y3) & "," & InvStr(x4) & "," & InvStr(y4) & "," & InvStr(X2) & "," & InvStr(Y2)
                 Else
-                    pathStr = pathStr & " L " & X2 & "," & Y2
+                    pathStr = pathStr & " L " & InvStr(X2) & "," & InvStr(Y2)
                 End If
 
                 Dim lineflow As New Path
@@ -567,7 +567,7 @@ Partial Public Class MainWindow
                     .Data = Geometry.Parse(pathStr)
                     CanvasPl.Children.Add(lineflow)
                 End With
-                pathStr = " M " & X2 & "," & Y2
+                pathStr = " M " & InvStr(X2) & "," & InvStr(Y2)
                 Dim path1 As Object = New PathGeometry
                 path1.AddGeometry(lineflow.Data)
                 path1.Freeze()
@@ -662,7 +662,7 @@ Partial Public Class MainWindow
             X1 = XCanvasPl(MainMod.ROBCent(MainMod.TotSec).X)
             Y1 = YCanvasPl(MainMod.ROBCent(MainMod.TotSec).Y)
 
-            pathStr = " M " & X1 & "," & Y1
+            pathStr = " M " & InvStr(X1) & "," & InvStr(Y1)
             Ndx = IncX + 1
             For j As Integer = 2 To IncX
                 Ndx = Ndx - 1
@@ -673,9 +673,9 @@ Partial Public Class MainWindow
                     Dim y3 As Double = YCanvasPl(CrestEndL(j - 1).Y)
                     Dim x4 As Double = XCanvasPl(CrestEndR(j - 1).X)
                     Dim y4 As Double = YCanvasPl(CrestEndR(j - 1).Y)
-                    pathStr = pathStr & " C " & x3 & "," & y3 & "," & x4 & "," & y4 & "," & X2 & "," & Y2
+                    pathStr = pathStr & " C " & InvStr(x3) & "," & InvStr(y3) & "," & InvStr(x4) & "," & InvStr(y4) & "," & InvStr(X2) & "," & InvStr(Y2)
                 Else
-                    pathStr = pathStr & " L " & X2 & "," & Y2
+                    pathStr = pathStr & " L " & InvStr(X2) & "," & InvStr(Y2)
                 End If
 
                 Dim lineflow As New Path
@@ -687,7 +687,7 @@ Partial Public Class MainWindow
                     .Data = Geometry.Parse(pathStr)
                     CanvasPl.Children.Add(lineflow)
                 End With
-                pathStr = " M " & X2 & "," & Y2
+                pathStr = " M " & InvStr(X2) & "," & InvStr(Y2)
                 Dim path1 As Object = New PathGeometry
                 path1.AddGeometry(lineflow.Data)
                 path1.Freeze()
@@ -710,6 +710,10 @@ Partial Public Class MainWindow
 
         End Try
     End Sub
+
+    Private Function InvStr(ByVal v As Double) As String
+        Return v.ToString(System.Globalization.CultureInfo.InvariantCulture)
+    End Function
 
 
 End Class
