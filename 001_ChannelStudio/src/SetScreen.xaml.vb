@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 
@@ -126,13 +127,13 @@ Public Class SetScreen
         X2 = X1
         Y2 = YCanvas(55)
 
-        pString = pString & " M " & X1 & "," & Y1
-        pString = pString & " L " & X2 & "," & Y2
+        pString = pString & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        pString = pString & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvas(95)
-        pString = pString & " L " & X2 & "," & Y2
+        pString = pString & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = Y1
-        pString = pString & " L " & X2 & "," & Y2
-        pString = pString & " L " & X1 & "," & Y1
+        pString = pString & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        pString = pString & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
         myPath.Data = System.Windows.Media.Geometry.Parse(pString)
         Canvas1.Children.Add(myPath)
