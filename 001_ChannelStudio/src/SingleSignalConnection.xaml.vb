@@ -4,6 +4,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Threading
 Imports System.Windows.Media.Effects
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits System.Windows.Window
@@ -64,9 +65,9 @@ Partial Public Class ReportViewer
         SecnX = DnXcrd - (ArrowAng * (Math.Cos(SecnAng)))
         ' Draws arrowtips
         ' make an arrow head
-        sData = sData & " M " & FirstX & "," & FirstY
-        sData = sData & " L " & DnXcrd & "," & DnYcrd
+        sData = sData & " M " & FirstX.ToString(CultureInfo.InvariantCulture) & "," & FirstY.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & DnXcrd.ToString(CultureInfo.InvariantCulture) & "," & DnYcrd.ToString(CultureInfo.InvariantCulture)
         ' Z closes the outline into a triangle.
-        sData = sData & " L " & SecnX & "," & SecnY & " Z"
+        sData = sData & " L " & SecnX.ToString(CultureInfo.InvariantCulture) & "," & SecnY.ToString(CultureInfo.InvariantCulture) & " Z"
     End Sub
 End Class
