@@ -331,7 +331,7 @@ Partial Public Class ReportViewer
                     Y2 = YT
                     sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
 
-                    For X = 1 To MaxSecPts
+                    For X = MaxSecPts To 1 Step -1
                         If StaEl(X, 0, SNo) > XPierL And StaEl(X, 0, SNo) < XPierR Then
                             YT = StaEl(X, 1, SNo)
                             XAbut = StaEl(X, 0, SNo)
