@@ -300,6 +300,10 @@ Partial Public Class ReportViewer
                         ' The station is shown as hundreds+remainder, so 1234 becomes "12+34".
                         Dim iOne As Integer = Fix(dStation / 100)
                         Dim dTwo As Single = dStation - iOne * 100
+                        If Format(dTwo, "00") = "100" Then
+                            iOne += 1
+                            dTwo = 0
+                        End If
                         sRS = Format(iOne, "0") & "+" & Format(dTwo, "00")
 
                         Dim sRise As String
