@@ -115,8 +115,8 @@ Partial Public Class PondReportWindow
             MyImage.Height = BasinModelImage.Height
             ' Each side is capped on its own, so the height never exceeds the frame and the width
             ' leaves three left margins of page space.
-            If MyImage.Height >= Y2 - Y1 Then
-                MyImage.Height = Y2 - Y1
+            If MyImage.Height >= Y2 - Y1 - 1 * _gridScale Then
+                MyImage.Height = Y2 - Y1 - 1 * _gridScale
             End If
             If MyImage.Width >= MyReport.DocumentPaginator.PageSize.Width - MarginL * 3 Then
                 MyImage.Width = MyReport.DocumentPaginator.PageSize.Width - MarginL * 3
