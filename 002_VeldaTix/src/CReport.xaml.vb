@@ -4,6 +4,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 Imports C1.WPF.C1Chart
 
 Partial Public Class PondReportWindow
@@ -157,8 +158,8 @@ Partial Public Class PondReportWindow
                 Y2 = Y1
                 ' Path data is geometry mini-language text: "M x,y" moves, "H x" draws
                 ' horizontally and "V y" draws vertically.
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -198,8 +199,8 @@ Partial Public Class PondReportWindow
                 X1 = MarginL
                 Y1 = MarginT + 5.5 * _gridScale
                 X2 = X1 + 13 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -212,8 +213,8 @@ Partial Public Class PondReportWindow
                 X1 = MarginL + 13 * _gridScale
                 Y1 = MarginT + 6.75 * _gridScale
                 X2 = X1 + 17 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -228,8 +229,8 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 6 * _gridScale
                 X2 = X1
                 Y2 = Y1 + 16 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -243,8 +244,8 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 6.5 * _gridScale
                 X2 = X1 + 4 * _gridScale
                 Y2 = Y1
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -255,9 +256,9 @@ Partial Public Class PondReportWindow
                 X1 = MarginL
                 X2 = X1 + 9 * _gridScale
                 Y1 = MarginT + 6 * _gridScale
-                Y2 = 22 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                Y2 = MarginT + 22 * _gridScale
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -272,8 +273,8 @@ Partial Public Class PondReportWindow
                 X2 = X1 + 13 * _gridScale
                 For X = 6 To 22
                     Y1 = MarginT + X * _gridScale
-                    sData &= " M " & X1 & "," & Y1
-                    sData &= " H " & X2
+                    sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                    sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                 Next
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
@@ -292,8 +293,8 @@ Partial Public Class PondReportWindow
                     ' + 20.1 = 100.1 below MarginT, and its stripe spans 96.75 to 103.45.
                     Y1 = MarginT + 8 * _gridScale + X * HtDivisions
                     X2 = X1 + 17 * _gridScale
-                    sData &= " M " & X1 & "," & Y1
-                    sData &= " H " & X2
+                    sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                    sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                     gridLines.Data = Geometry.Parse(sData)
                     pageCanvas.Children.Add(gridLines)
                 Next
@@ -307,11 +308,11 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 5 * _gridScale
                 X2 = X1 + 30 * _gridScale
                 Y2 = MarginT + 40 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
-                sData &= " V " & Y2
-                sData &= " H " & X1
-                sData &= " V " & Y1
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y2.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X1.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y1.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -325,8 +326,8 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 22 * _gridScale
                 X2 = X1 + 30 * _gridScale
                 Y2 = Y1
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -340,8 +341,8 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 5 * _gridScale
                 X2 = X1
                 Y2 = MarginT + 22 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -355,12 +356,12 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 6 * _gridScale
                 X2 = MarginL + 30 * _gridScale
                 Y2 = Y1
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                 Y1 = MarginT + 7.5 * _gridScale
                 Y2 = Y1
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " H " & X2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
@@ -375,17 +376,17 @@ Partial Public Class PondReportWindow
                 X1 = MarginL + 15 * _gridScale
                 Y1 = MarginT + 6 * _gridScale
                 Y2 = MarginT + 22 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y2.ToString(CultureInfo.InvariantCulture)
                 X1 = MarginL + 18 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y2.ToString(CultureInfo.InvariantCulture)
                 X1 = MarginL + 22 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y2.ToString(CultureInfo.InvariantCulture)
                 X1 = MarginL + 26 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData &= " V " & Y2.ToString(CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
