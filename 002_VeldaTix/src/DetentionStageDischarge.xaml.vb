@@ -344,6 +344,11 @@ Partial Public Class PondDesignWindow
 				If NumStagePts = 0 Then PtStart = X
 			Next
 
+			If PtStart > 0 Then
+				PtStart = PtStart - 1
+				NumStagePts = NumStagePts + 1
+			End If
+
 			ReDim Stage(NumStagePts)
 			ReDim StageYValue(NumStagePts)
 
