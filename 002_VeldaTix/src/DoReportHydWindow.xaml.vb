@@ -2554,7 +2554,7 @@ Partial Public Class PondReportWindow
 
             ' When the chart is drawn, the summary page is saved at the end of this block. When it
             ' is not drawn, the summary canvas stays open and is saved with the first discharge
-            ' table page, which reuses it.
+            ' table page, which reuses it, or on its own when no table is printed.
             If Report.Graphic Then
                 Dim TmpY As Single = m + 1
                 ''~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
@@ -2678,13 +2678,13 @@ Partial Public Class PondReportWindow
                 ' Holds the printed count at no more than Pts - 2 points.
                 If PrintPts >= Pts - 2 Then PrintPts = Pts - 2
                 Dim iz As Integer = 0
-                ' Page count. The first page shares the summary when m > 0 and is sized as (39 -
+                ' Page count. The first page shares the summary when m > 0 and is sized as (37 -
                 ' m) rows by 5 columns. Each later page holds 36 rows by 5 columns, or 180 points.
-                ' Example: m = 14 and PrintPts = 400 give iz = 400 - 125 = 275, so iMax = 1 +
-                ' Fix(275 / 180) + 1 = 3. With m = 0, after the chart page, the same 400 points
+                ' Example: m = 14 and PrintPts = 400 give iz = 400 - 115 = 285, so iMax = 1 +
+                ' Fix(285 / 180) + 1 = 3. With m = 0, after the chart page, the same 400 points
                 ' give Fix(400 / 180) + 1 = 3.
                 If m > 0 Then
-                    iz = PrintPts - (39 - m) * 5
+                    iz = PrintPts - (37 - m) * 5
                     If iz <= 0 Then
                         iMax = 1
                     Else
@@ -2985,6 +2985,27 @@ Partial Public Class PondReportWindow
                     savedpagecontent(pagecounter) = pastecontent
                     PageNo += 1
                 Next i
+            ElseIf Not Report.Graphic Then
+                If Report.PageNos Then
+                    lbl = New Label
+                    With lbl
+                        .FontFamily = New FontFamily("Arial Bold")
+                        .FontSize = 12
+                        .Content = Report.Prefix & Format(PageNo, "##0")
+                        .Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
+                        Dim size As Size = lbl.DesiredSize
+                        Canvas.SetTop(lbl, MarginT + 40.5 * _gridScale - size.Height * 0.5)
+                        Canvas.SetLeft(lbl, MarginL + 15 * _gridScale - size.Width * 0.5)
+                    End With
+                    myCanvas.Children.Add(lbl)
+                End If
+                If My.Settings.IsReg = False Then AddWatermark(myCanvas)
+                Dim pastecontent = New PageContent
+                DirectCast(pastecontent, IAddChild).AddChild(Page)
+                pagecounter += 1
+                ReDim Preserve savedpagecontent(pagecounter)
+                savedpagecontent(pagecounter) = pastecontent
+                PageNo += 1
             End If
 
         Catch ex As Exception
