@@ -76,7 +76,8 @@ Public Class LagTc
             Case "Lag"
                 ' Lag comes out in hours. BS(HNo) must be above zero because its square root is
                 ' the divisor.
-                Lag = (Hyl(HNo) ^ 0.8 * (S1 + 1) ^ 0.7) / (1900 * BS(HNo) ^ 0.5)
+                ' The formula takes the hydraulic length in feet, so metres are converted first.
+                Lag = (If(GoMetric = Metric, Hyl(HNo) / 0.3048, Hyl(HNo)) ^ 0.8 * (S1 + 1) ^ 0.7) / (1900 * BS(HNo) ^ 0.5)
                 Tc(HNo) = 1.67 * Lag 'Lagtime = 0.6Tc so Tc=1.67*Lag
                 Tc(HNo) = Tc(HNo) * 60 'Convert hrs to min
                 ' Fix truncates rather than rounds, so 12.37 becomes 12.3.
