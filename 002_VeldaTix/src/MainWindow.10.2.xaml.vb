@@ -279,7 +279,7 @@ Partial Public Class MainWindow
     Private Sub btnReach_Click(sender As Object, e As RoutedEventArgs) Handles btnReach.Click
         ' The single selection must be the current hydrograph and must already exist. The reach
         ' takes a higher number, so it is laid out after its inflow.
-        If HydSelections(1) = HNo And HydType(HNo) <> Nothing Then
+        If HydSelections(1) = HNo And HydSelections(2) = 0 And HydType(HNo) <> Nothing Then
             For X = HNo + 1 To MaxHyd
                 If HydType(X) = Nothing Then
                     HNo = X
@@ -304,7 +304,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub btnRoute_Click(sender As Object, e As RoutedEventArgs) Handles btnRoute.Click
-        If HydSelections(1) = HNo And HydType(HNo) <> Nothing Then
+        If HydSelections(1) = HNo And HydSelections(2) = 0 And HydType(HNo) <> Nothing Then
             For X = HNo + 1 To MaxHyd
                 If HydType(X) = Nothing Then
                     HNo = X
@@ -329,7 +329,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub btnDivert_Click(sender As Object, e As RoutedEventArgs) Handles btnDivert.Click
-        If HydSelections(1) = HNo And HNo < (MaxHyd - 1) And HydType(HNo) <> Nothing Then
+        If HydSelections(1) = HNo And HydSelections(2) = 0 And HNo < (MaxHyd - 1) And HydType(HNo) <> Nothing Then
             For X = HNo + 1 To MaxHyd - 1
                 ' A diversion needs two consecutive free numbers; stopping the loop at MaxHyd - 1
                 ' keeps X + 1 in range.
@@ -352,6 +352,7 @@ Partial Public Class MainWindow
                     Exit For
                 End If
             Next
+            If X > MaxHyd - 1 Then MessageBox.Show("Not enough remaining hydrographs. " & MaxHyd.ToString & " is the maximum.", "Basin Model Error", MessageBoxButton.OK, MessageBoxImage.Error)
         ElseIf HydSelections(1) = HNo And (HNo + 2) >= MaxHyd Then
             MessageBox.Show("Not enough remaining hydrographs. " & MaxHyd.ToString & " is the maximum.", "Basin Model Error", MessageBoxButton.OK, MessageBoxImage.Error)
         ElseIf HydSelections(2) > 0 Then
@@ -388,9 +389,10 @@ Partial Public Class MainWindow
                         System.Media.SystemSounds.Beep.Play()
                         Exit Sub
                     End If
-                    ' A shift-click fills the first empty slot from 2 on, since slot 1 is set by a
-                    ' plain click. A hydrograph already in the list only beeps.
-                    For X = 2 To MaxSelections
+                    ' A shift-click fills the first empty slot; slot 1 is normally set by a plain
+                    ' click and is only empty when nothing is selected. A hydrograph already in the
+                    ' list only beeps.
+                    For X = 1 To MaxSelections
                         If HydSelections(X) = 0 Then
                             For Y = 1 To MaxSelections
                                 If HydSelections(Y) = HNo Then
@@ -400,6 +402,9 @@ Partial Public Class MainWindow
                             Next
                             HydSelections(X) = HNo
                             Select Case X
+                                Case 1
+                                    SelRect1.SetValue(Canvas.LeftProperty, (MousePoint.X - OffsetX) - RectOffsetX)
+                                    SelRect1.SetValue(Canvas.TopProperty, (MousePoint.Y - OffsetY) - RectOffsetY)
                                 Case 2
                                     SelRect2.SetValue(Canvas.LeftProperty, (MousePoint.X - OffsetX) - RectOffsetX)
                                     SelRect2.SetValue(Canvas.TopProperty, (MousePoint.Y - OffsetY) - RectOffsetY)
