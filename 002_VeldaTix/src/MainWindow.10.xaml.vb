@@ -226,7 +226,7 @@ Partial Public Class MainWindow
                 End Select
                 ' When this holds, the flow column shows InH (inflow) instead of Hyd, and the peak
                 ' scan below is skipped.
-                If HydType(h) = "Pond Route" And PondConnect(h) = True And ColIndex > SeriesCnt Then
+                If HydType(h) = "Pond Route" And PondConnect(h) = True And j > 1 And h = SeriesSel(1) Then
                     ChartGrid(n, ColIndex + 1) = Format(InH(n, h, IdfIndex), UnitFormat)
                 Else
                     ChartGrid(n, ColIndex + 1) = Format(Hyd(n, h, IdfIndex), UnitFormat)
@@ -248,7 +248,7 @@ Partial Public Class MainWindow
             ' Rows 0 to rows-1 are scanned for an exact match with Qpk. The matching time and flow
             ' cells are replaced with bold labels.
             For X = 1 To rows
-                If HydType(h) = "Pond Route" And PondConnect(h) = True And ColIndex > SeriesCnt Then Exit For
+                If HydType(h) = "Pond Route" And PondConnect(h) = True And j > 1 And h = SeriesSel(1) Then Exit For
                 k = X - 1
                 If Hyd(k, h, IdfIndex) = Qpk(h, IdfIndex) Then
 
@@ -268,9 +268,9 @@ Partial Public Class MainWindow
                     ChartGrid(k, ColIndex) = GridLableTime
                     GridLableFlow.Content = Format(Hyd(k, h, IdfIndex), UnitFormat)
                     ChartGrid(k, ColIndex + 1) = GridLableFlow
-                    ' Stops at the first peak row unless HydType(HNo) is "Mod Rational", where
+                    ' Stops at the first peak row unless HydType(h) is "Mod Rational", where
                     ' every row equal to the peak is marked.
-                    If HydType(HNo) <> "Mod Rational" Then Exit For
+                    If HydType(h) <> "Mod Rational" Then Exit For
                 End If
             Next X
 
