@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Input
 Imports System.Windows.Media
@@ -54,8 +55,8 @@ Partial Public Class MainWindow
                         DnX = XCoord(InflowA(N)) - DnX * Ratio
                         DnY = YCoord(InflowA(N)) - YCoord(N)
                         DnY = YCoord(InflowA(N)) - DnY * Ratio
-                        sData = sData & " M " & CStr(DnX) & "," & CStr(DnY)
-                        sData = sData & " L " & CStr(UpX) & "," & CStr(UpY)
+                        sData = sData & " M " & DnX.ToString(CultureInfo.InvariantCulture) & "," & DnY.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " L " & UpX.ToString(CultureInfo.InvariantCulture) & "," & UpY.ToString(CultureInfo.InvariantCulture)
                         If Ratio > 0.5 Then DrawLineArrow(DnX, UpX, DnY, UpY)
                     End If
                     ' A second inflow is drawn only when it comes from a lower-numbered hydrograph
@@ -75,8 +76,8 @@ Partial Public Class MainWindow
                         DnX = XCoord(InflowB(N)) - DnX * Ratio
                         DnY = YCoord(InflowB(N)) - YCoord(N)
                         DnY = YCoord(InflowB(N)) - DnY * Ratio
-                        sData = sData & " M " & CStr(DnX) & "," & CStr(DnY)
-                        sData = sData & " L " & CStr(UpX) & "," & CStr(UpY)
+                        sData = sData & " M " & DnX.ToString(CultureInfo.InvariantCulture) & "," & DnY.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " L " & UpX.ToString(CultureInfo.InvariantCulture) & "," & UpY.ToString(CultureInfo.InvariantCulture)
                         If Ratio > 0.5 Then DrawLineArrow(DnX, UpX, DnY, UpY)
                     End If
                 Case "Junction"
@@ -98,8 +99,8 @@ Partial Public Class MainWindow
                             DnX = XCoord(Y) - DnX * Ratio
                             DnY = YCoord(Y) - YCoord(N)
                             DnY = YCoord(Y) - DnY * Ratio
-                            sData = sData & " M " & CStr(DnX) & "," & CStr(DnY)
-                            sData = sData & " L " & CStr(UpX) & "," & CStr(UpY)
+                            sData = sData & " M " & DnX.ToString(CultureInfo.InvariantCulture) & "," & DnY.ToString(CultureInfo.InvariantCulture)
+                            sData = sData & " L " & UpX.ToString(CultureInfo.InvariantCulture) & "," & UpY.ToString(CultureInfo.InvariantCulture)
                             If Ratio > 0.5 Then DrawLineArrow(DnX, UpX, DnY, UpY)
                         End If
                     Next
@@ -138,9 +139,9 @@ Partial Public Class MainWindow
             Y2 = DnYcrd - ArrowLen * Math.Sin(Angle2)
             X1 = DnXcrd - ArrowLen * Math.Cos(Angle1)
             X2 = DnXcrd - ArrowLen * Math.Cos(Angle2)
-            sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-            sData = sData & " L " & CStr(DnXcrd) & "," & CStr(DnYcrd)
-            sData = sData & " L " & CStr(X2) & "," & CStr(Y2) & " Z"
+            sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " L " & DnXcrd.ToString(CultureInfo.InvariantCulture) & "," & DnYcrd.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture) & " Z"
         End If
     End Sub
 
