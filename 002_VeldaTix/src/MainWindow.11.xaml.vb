@@ -351,7 +351,7 @@ Partial Public Class MainWindow
 
         ' note frequency index is stored in FIndex
 
-        Msg = "Clear table for " + GetReturnPeriod(FIndex) + "-yr frequency?"
+        Msg = "Clear table for " + GetReturnPeriod(MIndex) + "-yr frequency?"
         Dim Reply = MessageBox.Show(Msg, "Clear Manual Table", MessageBoxButton.OKCancel, MessageBoxImage.Information)
         If Reply = MessageBoxResult.Cancel Then Exit Sub
         Dim Rows As Integer = manualTable.Rows.Count - 1
@@ -359,10 +359,9 @@ Partial Public Class MainWindow
             manualTable(X, 1) = "0"
         Next
 
-        ' This local Pts covers 24 hours and hides the class-level Pts. Points past 1440 / Dur
-        ' keep their values, and SetupManualInput reloads the grid from Hyd, replacing the zeros
-        ' written above. Example: Dur = 5 zeroes points 0 to 288.
-        Dim Pts As Integer = 1440 / Dur
+        ' This local Pts covers every point of Hyd and hides the class-level Pts, so the reload
+        ' of the grid from Hyd in SetupManualInput keeps the zeros written above.
+        Dim Pts As Integer = Hyd.GetUpperBound(0)
         For X = 0 To Pts
             Hyd(X, HNo, MIndex) = 0
         Next
@@ -414,7 +413,9 @@ Partial Public Class MainWindow
                 FileClose(ff)
 
                 ' load the hydrograph into C array
+                Dim Prev(Pts) As Double
                 For X = 0 To Pts
+                    Prev(X) = Hyd(X, HNo, MIndex)
                     Hyd(X, HNo, MIndex) = H(X)
                 Next
 
@@ -425,6 +426,9 @@ Partial Public Class MainWindow
                     If Reply4 = MessageBoxResult.Yes Then
                         ConvertHydTimeInterval(DT, MIndex)
                     ElseIf Reply4 = MessageBoxResult.Cancel Then
+                        For X = 0 To Pts
+                            Hyd(X, HNo, MIndex) = Prev(X)
+                        Next
                         ' Exit Sub inside Try still runs Finally, which closes the file.
                         Exit Sub
                     End If
