@@ -446,14 +446,15 @@ Partial Public Class MainWindow
         Catch ex As Exception
             Mouse.OverrideCursor = Nothing 'leaves the update routine set for Wait otherwise
             MsgBox(ex.Message)
+            Exit Sub
         Finally
             ' Finally always runs, so the wait cursor is cleared on both success and error.
             Mouse.OverrideCursor = Nothing 'leaves the update routine set for Wait otherwise
         End Try
         Mouse.OverrideCursor = Nothing 'leaves the update routine set for Wait otherwise
 
-        ' Reached after a caught write error as well as after success, so the flag and title are
-        ' reset in both cases.
+        ' Reached only after success, so the flag and title are reset only when the file was
+        ' written.
         INeedSaved.ProjectFile = False
         Me.Title = HysFilename & " - VeldaTix 2017 " & AppVersion
 
