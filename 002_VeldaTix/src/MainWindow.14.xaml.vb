@@ -577,9 +577,10 @@ Partial Public Class MainWindow
                     Dim ib As New ImageBrush
                     ' The image is loaded only when it is enabled, both names are non-empty and
                     ' the file exists. Otherwise the canvas falls back to white.
-                    ib.ImageSource = New BitmapImage(New Uri(BGImageFilePath, UriKind.Relative))
+                    ib.ImageSource = New BitmapImage(New Uri(System.IO.Path.GetFullPath(BGImageFilePath), UriKind.Absolute))
                     ib.Stretch = Stretch.Uniform
                     Canvas1.Background = ib
+                    StatusBarBGImageName.Text = BGImageFilename
                 Else
                     BGImageOn = False
                     BGImageFilename = Nothing
