@@ -291,7 +291,6 @@ Partial Public Class MainWindow
                         Else
                             SaveDialog()
                         End If
-                        INeedSaved.ProjectFile = False
                     End If
             End Select
         End If
