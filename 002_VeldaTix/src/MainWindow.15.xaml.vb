@@ -564,12 +564,12 @@ Partial Public Class MainWindow
 
         If dialog.ShowDialog.GetValueOrDefault Then
             ' The stream is closed by Using once the grid has been written.
-            Using stream As Object = dialog.OpenFile
+            Using stream As Stream = dialog.OpenFile
                 ' The format follows the chosen file name's extension. Anything that does not end
                 ' in .csv or .txt is saved as HTML.
-                If dialog.SafeFileName.EndsWith(".csv") Then
+                If dialog.SafeFileName.EndsWith(".csv", System.StringComparison.OrdinalIgnoreCase) Then
                     ExpGrid.Save(stream, FileFormat.Csv)
-                ElseIf dialog.SafeFileName.EndsWith(".txt") Then
+                ElseIf dialog.SafeFileName.EndsWith(".txt", System.StringComparison.OrdinalIgnoreCase) Then
                     ExpGrid.Save(stream, FileFormat.Text)
                 Else
                     ExpGrid.Save(stream, FileFormat.Html)
