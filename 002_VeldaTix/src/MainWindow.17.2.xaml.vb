@@ -231,8 +231,8 @@ Partial Public Class MainWindow
                                             Exit For
                                         End If
                                     Next g
-                                    ' This reuses g. Later code in this pass, and the time-axis
-                                    ' length below, read g as the last inflow processed left it.
+                                    ' This reuses g. Later code in this pass reads g as the last
+                                    ' inflow processed left it.
                                     If g > Pts Then g = Pts - 1
                                     Dim qUp(g) As Single, tUp(g) As Single     'Assign arrays to show hydro data
                                     For i = 1 To g       'Assign graphing array values to Q and tdat()series
@@ -477,7 +477,7 @@ Partial Public Class MainWindow
                                         ' so the last bar sits at d1, where the target line meets
                                         ' MRQT.
                                         vr0 = d1 / vc * vg / Dur
-                                        dt(vg) = j2 / d1 * vr0 * Dur / j
+                                        dt(vg) = j2 / d1 * vr0 * Dur
                                         vr(vg) = vr0 * Dur / j
 
                                         'Check for different dur situations
@@ -800,9 +800,8 @@ Partial Public Class MainWindow
         HydroChart.View.AxisX.AutoMin = False
         HydroChart.View.AxisX.Min = 0
         HydroChart.View.AxisX.AutoMax = True
-        ' g is whatever the last loop left, so c is the last processed series' length in minutes,
-        ' not k's.
-        c = g * Dur
+        ' k is the longest plotted end point, so c is the longest series' length in minutes.
+        c = k * Dur
         ' Up to 180 minutes in minute units, with c of 30 or more, ticks fall every 2 and 10 and
         ' the maximum rounds up to the next 10 (47 gives 50). Beyond 1560 minutes no units are set
         ' here.
