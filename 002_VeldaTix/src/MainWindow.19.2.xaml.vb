@@ -278,7 +278,7 @@ Partial Public Class MainWindow
                         ChartGrid(i, iCol + 1) = Format(Hyd(i, Y, IdfIndex), FormatQ(Hyd(i, Y, IdfIndex)))
                     End If
                 Else
-                    If HydType(Y) = "Pond Route" And PondConnect(Y) And iCol > SelectionCount Then
+                    If HydType(Y) = "Pond Route" And PondConnect(Y) And j > 1 And Y = SelectionArray(1) Then
                         ChartGrid(i, iCol + 1) = Format(InH(i, Y, IdfIndex), FormatQ(InH(i, Y, IdfIndex)))
                     Else
                         ChartGrid(i, iCol + 1) = Format(Hyd(i, Y, IdfIndex), FormatQ(Hyd(i, Y, IdfIndex)))
@@ -329,7 +329,7 @@ Partial Public Class MainWindow
             'Show the peak rows in bold
             For X = 1 To rows
                 ' The same test skips peak bolding for the repeated pond block.
-                If HydType(Y) = "Pond Route" And PondConnect(Y) And iCol > SelectionCount Then Exit For
+                If HydType(Y) = "Pond Route" And PondConnect(Y) And j > 1 And Y = SelectionArray(1) Then Exit For
                 ' The scan covers rows 0 to rows - 1.
                 i = X - 1
 
