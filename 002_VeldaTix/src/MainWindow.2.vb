@@ -190,7 +190,7 @@ Partial Public Class MainWindow
 
         yMin = YBase
         yMax = YTop
-        MajorGridIncrement = CInt(Grid)
+        MajorGridIncrement = Math.Max(1, CInt(Grid))
         MajorGridNoY = CInt((YTop - YBase) / MajorGridIncrement)
         If YBase + MajorGridIncrement * MajorGridNoY < YTop Then
             MajorGridNoY = MajorGridNoY + 1
