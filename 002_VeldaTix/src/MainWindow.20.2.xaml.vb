@@ -425,8 +425,8 @@ Partial Public Class MainWindow
                 ReachX(HNo) = 1.49 / ReachNv(HNo) * ((BS(HNo) / 100) ^ 0.5 / Hyl(HNo) ^ 0.667)
                 ' K is the full-depth shape factor: wetted-perimeter growth from depth over width,
                 ' scaled by the side-slope length sqrt(1 + z²).
-                KTg = 1 + ((2 * AR(HNo)) / Hyl(HNo))
-                KTg = KTg * (1 + (Cv(HNo) ^ 2)) ^ 0.5
+                KTg = ((2 * AR(HNo)) / Hyl(HNo))
+                KTg = 1 + KTg * (1 + (Cv(HNo) ^ 2)) ^ 0.5
                 KTg = (1 / KTg) ^ 0.667
                 A = (Hyl(HNo) * AR(HNo)) + (Cv(HNo) * (AR(HNo) ^ 2))
                 ' The exponent m comes from fitting Q = x·A^m at full depth, so m =
