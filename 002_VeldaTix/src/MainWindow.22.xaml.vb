@@ -45,21 +45,23 @@ Partial Public Class MainWindow
                 Loop
                 FileClose(FileNum)
 
+                'Check for time interval conflict
+                Dim tdres As MessageBoxResult = MessageBoxResult.No
+                If xdur <> Dur Then
+                    Msg = "Imported hydrograph time interval of " & xdur.ToString & " min does not match the project time interval." & vbCr & "Ok to convert?"
+                    tdres = MessageBox.Show(Msg, "Import Manual Hydrograph", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
+                    If tdres = MessageBoxResult.Cancel Then
+                        Return
+                    End If
+                End If
+
                 ' All Pts+1 slots are copied, so the previous manual hydrograph is replaced
                 ' completely, including its tail.
                 For X = 0 To Pts
                     Hyd(X, HNo, MIndex) = xtemp(X)
                 Next X
-
-                'Check for time interval conflict
-                If xdur <> Dur Then
-                    Msg = "Imported hydrograph time interval of " & xdur.ToString & " min does not match the project time interval." & vbCr & "Ok to convert?"
-                    Dim tdres = MessageBox.Show(Msg, "Import Manual Hydrograph", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
-                    If tdres = MessageBoxResult.Yes Then
-                        Call ConvertHydTimeInterval(xdur, MIndex)
-                    ElseIf tdres = MessageBoxResult.Cancel Then
-                        Return
-                    End If
+                If tdres = MessageBoxResult.Yes Then
+                    Call ConvertHydTimeInterval(xdur, MIndex)
                 End If
 
                 SetupManualTable()
