@@ -40,9 +40,9 @@ Partial Public Class MainWindow
                 Dim BmpEnc As BitmapEncoder
                 ' The encoder is picked from the file-name ending; anything not ending in .jpg or
                 ' .png is written as BMP.
-                If dlg.SafeFileName.EndsWith(".jpg") Then
+                If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                     BmpEnc = New JpegBitmapEncoder
-                ElseIf dlg.SafeFileName.EndsWith(".png") Then
+                ElseIf dlg.SafeFileName.EndsWith(".png", StringComparison.OrdinalIgnoreCase) Then
                     BmpEnc = New PngBitmapEncoder
                 Else
                     BmpEnc = New BmpBitmapEncoder
@@ -62,9 +62,9 @@ Partial Public Class MainWindow
             If dlg.ShowDialog() = True Then
                 Using stream = dlg.OpenFile()
                     ' Here the fallback is PNG, not BMP as in the canvas branch.
-                    If dlg.SafeFileName.EndsWith(".jpg") Then
+                    If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                         Export.SaveImage(HydroChart, stream, ImageFormat.Jpg)
-                    ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                    ElseIf dlg.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                         Export.SaveImage(HydroChart, stream, ImageFormat.Bmp)
                     Else
                         Export.SaveImage(HydroChart, stream, ImageFormat.Png)
