@@ -551,13 +551,14 @@ Partial Public Class MainWindow
         Catch eX As Exception
             Mouse.OverrideCursor = Nothing
             MsgBox(eX.Message)
+            Exit Sub
         Finally
             ' Finally clears the wait cursor whether or not the write failed.
             Mouse.OverrideCursor = Nothing
         End Try
 
-        ' These lines run after the Try even when the save failed, because the exception is caught
-        ' and shown above, so the project is marked saved and the title updated on both paths.
+        ' These lines run only when the save succeeded. A failed save returns from the Catch above,
+        ' so the project stays marked unsaved and the title is left as it was.
         Mouse.OverrideCursor = Nothing
         INeedSaved.ProjectFile = False
         Title = HysFilename & " - VeldaTix 2025 " & AppVersion
