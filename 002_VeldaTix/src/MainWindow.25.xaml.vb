@@ -53,9 +53,9 @@ Partial Public Class MainWindow
 
             ' Open document
             Dim filename As String
-            ' Only a name ending in lowercase ".gpw" takes the legacy branch; anything else is
+            ' Only a name ending in ".gpw" (any case) takes the legacy branch; anything else is
             ' opened as a project file.
-            If ofd.FileName.EndsWith(".gpw") Then
+            If ofd.FileName.EndsWith(".gpw", StringComparison.OrdinalIgnoreCase) Then
                 filename = ofd.FileName
                 GpwFilename = System.IO.Path.GetFileName(ofd.FileName)
                 GPWFilePath = ofd.FileName
