@@ -386,7 +386,7 @@ Partial Public Class MainWindow
                                 Case "Synthetic"
                                     ' The Synthetic duration is banded by its upper bound. For
                                     ' example, 2.5 is above 2.0 and not above 3.0, so it sets
-                                    ' index 9. Values above 24 set index 10.
+                                    ' index 9. Values above 24 set index 12.
                                     Select Case Val(ch(3))
                                         Case Is <= 1.0
                                             ActiveStorm(7) = True
@@ -401,7 +401,7 @@ Partial Public Class MainWindow
                                         Case Is <= 24.0
                                             ActiveStorm(12) = True
                                         Case Else
-                                            ActiveStorm(10) = True
+                                            ActiveStorm(12) = True
                                     End Select
                                 Case "Huff-1st"
                                     ' Huff-1st is banded the same way. For example, 4.0 sets
