@@ -659,6 +659,9 @@ Partial Public Class MainWindow
         Catch ex As Exception
             Mouse.OverrideCursor = Nothing
             MsgBox(ex.Message)
+            ProjTitle = ""
+            HysFilename = ""
+            Exit Sub
 
         Finally
             ' Close file.
