@@ -82,7 +82,6 @@ Partial Public Class MainWindow
         StatusBarPrecipName.Text = PrecipFilename
         StatusBarIDFName.Text = IdfFilename
         StatusBarCustomName.Text = CustomStormFilename
-        StatusBarBGImageName.Text = ""
         TIntText.Text = "Time Interval = " & Dur.ToString() & " min"
         ' The first activation happens before the window is loaded, so the storm label waits until
         ' IsLoaded is true.
@@ -524,10 +523,14 @@ Partial Public Class MainWindow
             ' height use the absolute distance from the anchor.
             If w < 0 Then
                 SelRectDrag.SetValue(Controls.Canvas.LeftProperty, MousePoint.X)
+            Else
+                SelRectDrag.SetValue(Controls.Canvas.LeftProperty, MouseX)
             End If
             Dim h As Double = MousePoint.Y - MouseY
             If h < 0 Then
                 SelRectDrag.SetValue(Controls.Canvas.TopProperty, MousePoint.Y)
+            Else
+                SelRectDrag.SetValue(Controls.Canvas.TopProperty, MouseY)
             End If
             SelRectDrag.Width = Math.Abs(MousePoint.X - MouseX)
             SelRectDrag.Height = Math.Abs(MousePoint.Y - MouseY)
