@@ -141,7 +141,7 @@ Partial Public Class MainWindow
         yLow = 0
         ' When the culvert invert is below the pond bottom, the axis drops to one whole unit past
         ' it. Example: 2.4 below gives -3.
-        If CSR(1, PNo) > 0 And ActiveCulv(1, PNo) = True And CSI(1, PNo) < Ele(0, PNo) And CSI(1, PNo) < Ele(0, PNo) Then
+        If CSR(1, PNo) > 0 And ActiveCulv(1, PNo) = True And CSI(1, PNo) < Ele(0, PNo) And CSI(1, PNo) > 0 Then
             yLow = Fix(CSI(1, PNo) - Ele(0, PNo)) - 1
         End If
 
@@ -860,7 +860,7 @@ Partial Public Class MainWindow
             'Restrictor plate
             Select Case CSRPType(1, PNo)
                 Case 1
-                    If CSRP(1, PNo) > CSI(1, PNo) And CSRP(1, PNo) < CSI(1, PNo) + CSR(1, PNo) Then
+                    If CSRP(1, PNo) > CSI(1, PNo) And CSRP(1, PNo) < CSI(1, PNo) + CSR(1, PNo) / InchesPerFt Then
                         Myp = New System.Windows.Shapes.Path
                         Myp.StrokeThickness = 6
                         Myp.Stroke = Brushes.SlateGray
