@@ -400,6 +400,11 @@ Partial Public Class MainWindow
             Case True
                 ' Slots 21 to 30 hold custom storms. They are cleared first so that slots missing
                 ' from the new file do not keep data from an earlier load.
+                Dim OldPt As Object = Pt.Clone()
+                Dim OldPr As Object = Pr.Clone()
+                Dim OldDistName As Object = DistName.Clone()
+                Dim OldStmDur As Object = StmDur.Clone()
+                Dim OldStmTI As Object = StmTI.Clone()
                 For I As Integer = 21 To 30
                     Y = 0
                     For X = 0 To Pts
@@ -414,6 +419,11 @@ Partial Public Class MainWindow
                 OpenCustomStormFile(dlg.FileName)
                 If NoSolution = True Then
                     NoSolution = False
+                    Pt = OldPt
+                    Pr = OldPr
+                    DistName = OldDistName
+                    StmDur = OldStmDur
+                    StmTI = OldStmTI
                     Exit Sub
                 End If
                 CustomStormFilename = IO.Path.GetFileName(dlg.FileName)
@@ -455,6 +465,7 @@ Partial Public Class MainWindow
     Private Sub btnMalcom_Click(sender As Object, e As RoutedEventArgs) Handles btnMalcom.Click
         ' A Malcom hydrograph is only created in an empty slot. An empty string also equals
         ' Nothing here, and HNo of 0 or less is moved up to slot 1.
+        If HNo <= 0 Then HNo = 1
         If HNo <= MaxHyd And HydType(HNo) = Nothing Then
             If HNo <= 0 Then HNo = 1
             HydType(HNo) = "Malcom"
