@@ -91,6 +91,7 @@ Partial Public Class MainWindow
     End Sub
 
     Sub GetNextHydrograph()
+        Dim X As Integer
         For X = 1 To MaxHyd
             ' Stops at the first free slot; when every slot is used, HNo and the label keep their
             ' previous values.
