@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Globalization
 Imports System
 Imports System.Windows
 Imports System.Windows.Controls
@@ -15,7 +16,7 @@ Partial Public Class MainWindow
     Private Sub btnReach_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnReach.Click
         ' A single hydrograph must be selected, it must be the current one, and it must exist. The
         ' new one takes the first empty number above it.
-        If (HydSelections(1) = HNo And HydType(HNo) <> Nothing) Then
+        If (HydSelections(1) = HNo And HydSelections(2) = 0 And HydType(HNo) <> Nothing) Then
             For X = (HNo + 1) To MaxHyd
                 If (HydType(X) = Nothing) Then
                     HNo = X
@@ -45,7 +46,7 @@ Partial Public Class MainWindow
         End If
     End Sub
     Private Sub btnRoute_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnRoute.Click
-        If (HydSelections(1) = HNo And HydType(HNo) <> Nothing) Then
+        If (HydSelections(1) = HNo And HydSelections(2) = 0 And HydType(HNo) <> Nothing) Then
             For X = (HNo + 1) To MaxHyd
                 If (HydType(X) = Nothing) Then
                     HNo = X
@@ -73,7 +74,7 @@ Partial Public Class MainWindow
     Private Sub btnDivert_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnDivert.Click
         ' A diversion needs two adjacent empty numbers above HNo. The loop stops at MaxHyd - 1 so
         ' that X + 1 stays in range.
-        If (HydSelections(1) = HNo And HNo < MaxHyd - 1 And HydType(HNo) <> Nothing) Then
+        If (HydSelections(1) = HNo And HydSelections(2) = 0 And HNo < MaxHyd - 1 And HydType(HNo) <> Nothing) Then
             For X = (HNo + 1) To MaxHyd - 1
                 If (HydType(X) = Nothing And HydType(X + 1) = Nothing) Then
                     HNo = X
@@ -94,6 +95,7 @@ Partial Public Class MainWindow
                     Exit For
                 End If
             Next X
+            If (X > MaxHyd - 1) Then MessageBox.Show("Not enough remaining hydrographs. " & CStr(MaxHyd) & " is the maximum.", "Model Error", MessageBoxButton.OK, MessageBoxImage.Warning)
         ElseIf (HydSelections(1) = HNo And HNo + 2 >= MaxHyd) Then
             MessageBox.Show("Not enough remaining hydrographs. " & CStr(MaxHyd) & " is the maximum.", "Model Error", MessageBoxButton.OK, MessageBoxImage.Warning)
         ElseIf HydSelections(2) > 0 Then
@@ -105,8 +107,8 @@ Partial Public Class MainWindow
     Private Sub btnManual_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnManual.Click
         ' A manual hydrograph goes only into the current number, and only when that slot is empty.
         ' HNo 0 or below starts at 1.
+        If HNo <= 0 Then HNo = 1
         If (HNo <= MaxHyd And HydType(HNo) = Nothing) Then
-            If HNo <= 0 Then HNo = 1
             HydType(HNo) = "Manual"
             Call AddNewHydrograph()
             Call SetUpTableGrid()
@@ -302,8 +304,8 @@ Partial Public Class MainWindow
                         UpYcrd = YCoord(InflowA(i)) - YCoord(i)
                         UpYcrd = YCoord(InflowA(i)) - (UpYcrd * scale)
 
-                        sData = sData & " M " & UpXcrd & "," & UpYcrd
-                        sData = sData & " L " & DnXcrd & "," & DnYcrd
+                        sData = sData & " M " & UpXcrd.ToString(CultureInfo.InvariantCulture) & "," & UpYcrd.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " L " & DnXcrd.ToString(CultureInfo.InvariantCulture) & "," & DnYcrd.ToString(CultureInfo.InvariantCulture)
 
                         ' A clamped scale of 0.5 puts both ends at the midpoint, so no arrow is
                         ' drawn for icons that touch or overlap.
@@ -330,8 +332,8 @@ Partial Public Class MainWindow
                         UpYcrd = YCoord(InflowB(i)) - YCoord(i)
                         UpYcrd = YCoord(InflowB(i)) - (UpYcrd * scale)
 
-                        sData = sData & " M " & UpXcrd & "," & UpYcrd
-                        sData = sData & " L " & DnXcrd & "," & DnYcrd
+                        sData = sData & " M " & UpXcrd.ToString(CultureInfo.InvariantCulture) & "," & UpYcrd.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " L " & DnXcrd.ToString(CultureInfo.InvariantCulture) & "," & DnYcrd.ToString(CultureInfo.InvariantCulture)
 
                         If scale > 0.5 Then DrawLineArrow(UpXcrd, DnXcrd, UpYcrd, DnYcrd)
                     End If
@@ -357,8 +359,8 @@ Partial Public Class MainWindow
                             UpXcrd = XCoord(Y) - (UpXcrd * scale)
                             UpYcrd = YCoord(Y) - YCoord(i)
                             UpYcrd = YCoord(Y) - (UpYcrd * scale)
-                            sData = sData & " M " & UpXcrd & "," & UpYcrd
-                            sData = sData & " L " & DnXcrd & "," & DnYcrd
+                            sData = sData & " M " & UpXcrd.ToString(CultureInfo.InvariantCulture) & "," & UpYcrd.ToString(CultureInfo.InvariantCulture)
+                            sData = sData & " L " & DnXcrd.ToString(CultureInfo.InvariantCulture) & "," & DnYcrd.ToString(CultureInfo.InvariantCulture)
 
                             If scale > 0.5 Then DrawLineArrow(UpXcrd, DnXcrd, UpYcrd, DnYcrd)
                         End If
@@ -411,10 +413,10 @@ Partial Public Class MainWindow
             Y4 = CSng(DnYcrd - (ArrowWid * Math.Sin(CrossAngleB)))
             X3 = CSng(DnXcrd - (ArrowWid * Math.Cos(CrossAngleA)))
             X4 = CSng(DnXcrd - (ArrowWid * Math.Cos(CrossAngleB)))
-            sData = sData & " M " & X3 & "," & Y3
-            sData = sData & " L " & DnXcrd & "," & DnYcrd
+            sData = sData & " M " & X3.ToString(CultureInfo.InvariantCulture) & "," & Y3.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " L " & DnXcrd.ToString(CultureInfo.InvariantCulture) & "," & DnYcrd.ToString(CultureInfo.InvariantCulture)
             ' Z closes each head into a triangle, which IconPath.Fill then fills.
-            sData = sData & " L " & X4 & "," & Y4 & " Z"
+            sData = sData & " L " & X4.ToString(CultureInfo.InvariantCulture) & "," & Y4.ToString(CultureInfo.InvariantCulture) & " Z"
         End If
     End Sub
 
