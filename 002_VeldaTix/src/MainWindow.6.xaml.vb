@@ -127,8 +127,12 @@ Partial Public Class MainWindow
                 ComboSel(Y, Y) = False
 
             Case "Diversion1", "Diversion2" 'InflowA
-                ' A diversion's InflowA always drops by one, without comparing it to HNo.
-                InflowA(Y) = InflowA(X) - 1
+                ' A diversion's InflowA at or above HNo drops by one; one below HNo keeps its number.
+                If InflowA(X) < HNo Then
+                    InflowA(Y) = InflowA(X)
+                Else
+                    InflowA(Y) = InflowA(X) - 1
+                End If
             Case Else 'if x is not routed and x-1 is not
                 InflowA(Y) = InflowA(X)
         End Select
@@ -296,8 +300,12 @@ Partial Public Class MainWindow
                 Next Z
                 InflowA(X) = 0 'was ComboSel(x,y) but that doesnt work since combosel(hno,...) clears these rules
             Case "Diversion1", "Diversion2" 'InflowA
-                ' A diversion's InflowA always gains one, without comparing it to HNo.
-                InflowA(X) = InflowA(X - 1) + 1
+                ' A diversion's InflowA at or above HNo gains one; one below HNo keeps its number.
+                If InflowA(X - 1) < HNo Then
+                    InflowA(X) = InflowA(X - 1)
+                Else
+                    InflowA(X) = InflowA(X - 1) + 1
+                End If
             Case Else 'if x is not routed and x-1 is not
                 ' A hydrograph that is not routed keeps its InflowA and never keeps an InflowB.
                 InflowA(X) = InflowA(X - 1)
