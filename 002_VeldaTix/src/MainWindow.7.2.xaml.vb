@@ -30,7 +30,6 @@ Partial Public Class MainWindow
         StatusBarIDFName.ToolTip = IDFFilePath
         StatusBarCustomName.Text = CustomStormFilename
         StatusBarCustomName.ToolTip = CustomStormFilePath
-        StatusBarBGImageName.Text = ""
         TIntText.Text = "Time Interval = " & Dur.ToString & " min"
         ' Skipped when called before the window has loaded.
         If IsLoaded Then StatusBarActiveStorm.Text = GetRainfallName()
