@@ -386,8 +386,8 @@ Partial Public Class MainWindow
 
                 ' When dragging left or up, the rectangle's corner follows the mouse so Width and
                 ' Height stay positive while the anchor remains the opposite corner.
-                If dX < 0 Then SelRectDrag.SetValue(Canvas.LeftProperty, MousePoint.X)
-                If dY < 0 Then SelRectDrag.SetValue(Canvas.TopProperty, MousePoint.Y)
+                SelRectDrag.SetValue(Canvas.LeftProperty, If(dX < 0, MousePoint.X, MouseX))
+                SelRectDrag.SetValue(Canvas.TopProperty, If(dY < 0, MousePoint.Y, MouseY))
                 SelRectDrag.Width = System.Math.Abs(MousePoint.X - MouseX)
                 SelRectDrag.Height = System.Math.Abs(MousePoint.Y - MouseY)
                 SelRectDrag.Visibility = System.Windows.Visibility.Visible
