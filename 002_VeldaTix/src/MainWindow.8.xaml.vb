@@ -39,10 +39,6 @@ Partial Public Class MainWindow
                         Else
                             SaveDialog()
                         End If
-
-                        ' The flag is cleared after either save path returns.
-                        INeedSaved.ProjectFile = False
-
                     End If
                 Case Else
 
