@@ -118,11 +118,11 @@ Partial Public Class MainWindow
                     Select Case HydType(Y)
                         Case "Junction"
                             'add all upstream hydrographs combined at the junction
+                            Dim SavePts As Integer = Pts
                             For L As Integer = 1 To Y - 1
                                 If ComboSel(Y, L) And Qpk(L, IdfIndex) > 0 Then
-                                    ' This loop reuses Pts, so later steps for this selection, and
-                                    ' the x-axis length, see the count of the last upstream
-                                    ' hydrograph added.
+                                    ' This loop reuses Pts; the count for this selection is
+                                    ' restored after all upstream hydrographs are added.
                                     For Pts = 1 To MainMod.Pts
                                         If Pts * Dur > Tpk(L, IdfIndex) And
                                         (Hyd(Pts, L, IdfIndex) < 0.005 * Qpk(L, IdfIndex) Or Hyd(Pts, L, IdfIndex) < 0.01 * SIQFactor) Then Exit For
@@ -143,6 +143,7 @@ Partial Public Class MainWindow
                                     HydroChart.Data.Children.Add(DatUp)
                                 End If
                             Next
+                            Pts = SavePts
                         Case "Reach", "Diversion1", "Diversion2"
                             'now plot hydrograph with inflowing hydrograph
                             Dim InOut(Pts) As Single
@@ -320,7 +321,7 @@ Partial Public Class MainWindow
                                     ' This is a straight line from zero up to the target release,
                                     ' the rising side of the storage area. With Scl = 1, RT = 30,
                                     ' Dur = 5 and RM = 10, step 6 gives 10 / 30 * 30 = 10.
-                                    RDQt(s) = RM / RT * i * Dur
+                                    RDQt(s) = RM / RT * i * Dur / Scl
                                     RDStor(s) = i * Dur / Scl 'time
                                     RDQt(s + 1) = Hyd(i, Y, IdfIndex)
                                     RDStor(s + 1) = i * Dur / Scl
@@ -502,8 +503,8 @@ Partial Public Class MainWindow
 
         HydroChart.View.AxisX.AutoMax = True
 
-        ' Pts is whatever the last processed selection left, not the longest count held in Last.
-        LastMin = Pts * Dur
+        ' Last holds the longest point count among the plotted series.
+        LastMin = Last * Dur
         With HydroChart
             Select Case LastMin
                 Case Is <= Decimals
