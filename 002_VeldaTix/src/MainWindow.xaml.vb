@@ -39,6 +39,9 @@ Partial Public Class PondDesignWindow
         Dim WselTable(MaxOutlets, 7) As Single
         Dim C1 As System.Windows.Shapes.Path
         Dim pData As String
+        Dim SavedCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.InvariantCulture
+        Try
         ' RiserWid, TotalX and TotalY live outside this method and the sizing passes only ever
         ' raise them, so they must start at zero on every call.
         RiserWid = 0
@@ -124,7 +127,7 @@ Partial Public Class PondDesignWindow
                         ' This weir widens the horizontal extent only when WSM is false.
                         If WSL(Outlet, Rno) + Surcharge * 2 > TotalX And Not WSM(Outlet, Rno) Then TotalX = WSL(Outlet, Rno) + Surcharge * 2
                         DwnStat = WSL(Outlet, Rno) * -0.5 - Surcharge
-                        UpStat = DwnStat + Surcharge + WSL(Outlet, Rno)
+                        UpStat = DwnStat + Surcharge * 2 + WSL(Outlet, Rno)
 
                     Case "Compound"
                         Dim WaterElev As Single
@@ -2018,6 +2021,9 @@ Partial Public Class PondDesignWindow
         Canvas.SetTop(SchematicLabel, Y1)
         SchematicDiagram.Children.Add(SchematicLabel)
 
+        Finally
+            System.Threading.Thread.CurrentThread.CurrentCulture = SavedCulture
+        End Try
     End Sub
 
 End Class
