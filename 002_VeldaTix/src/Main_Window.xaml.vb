@@ -173,6 +173,13 @@ Partial Public Class MainWindow
                     Exit Sub
                 End If
 
+                If Val(reachcm.Text) <= 0.0 Then
+                    MessageBox.Show("Exponent m must be > 0", "Input Error",
+                        MessageBoxButton.OK, MessageBoxImage.Error)
+                    reachcm.Focus()
+                    Exit Sub
+                End If
+
             Case Else
 
         End Select
@@ -203,9 +210,8 @@ Partial Public Class MainWindow
                 Dim J As Single
                 ' m comes from the flow area and the width-to-perimeter ratio at max depth: J =
                 ' (B/P)^0.667 with P/B = 1 + 2·d/B·√(1+z²), T = B·d + z·d², m =
-                ' ln(T^1.667·J)/ln(T). Example: B 10, d 2, z 2 gives J ≈ 0.467, T = 28, m ≈ 1.44.
-                J = 1 + 2 * AR(HNo) / Hyl(HNo)
-                J = J * (1.0 + Cv(HNo) ^ 2) ^ 0.5
+                ' ln(T^1.667·J)/ln(T). Example: B 10, d 2, z 2 gives J ≈ 0.653, T = 28, m ≈ 1.54.
+                J = 1 + 2 * AR(HNo) / Hyl(HNo) * (1.0 + Cv(HNo) ^ 2) ^ 0.5
                 J = (1 / J) ^ 0.667
                 Dim T As Single
                 T = Hyl(HNo) * AR(HNo) + Cv(HNo) * AR(HNo) ^ 2
