@@ -179,6 +179,7 @@ Partial Public Class PondDesignWindow
                 Me.OutletsOutputGrid.Rows.Add(New c1.WPF.FlexGrid.Row)
                 R += 1
                 Me.OutletsOutputGrid.Rows(R - 1).Height = 28
+                Me.OutletsOutputGrid.Rows(R).Height = 28
             End If
         Next X
         Dim WeirIndex As Integer
