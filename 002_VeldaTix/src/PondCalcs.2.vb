@@ -482,7 +482,7 @@ Module PondCalcs
                             AP = WSL(D, Rno) * Dw
                         Case "Cipoletti"
                             'Trapezoidal extra area with 1/4 to 1 sides assumed:
-                            AP = WSL(D, Rno) * Dw + (0.25 * Dw)
+                            AP = WSL(D, Rno) * Dw + (0.25 * Dw ^ 2)
                         Case "Broad Crested"
                             AP = WSL(D, Rno) * Dw + WSEX(D, Rno) * Dw
                         Case Else
@@ -1457,13 +1457,15 @@ Module PondCalcs
 
 
     ''' <summary>
-    ''' InterS1 is Static and keeps its value between calls, across time steps and events alike.
+    ''' InterS1 is Static and keeps its value between calls across time steps; it starts at zero on
+    ''' the first time step of each event.
     ''' Reads module X, HNo and FIndex.
     ''' </summary>
     Public Sub InterConnect()
         'Routes the upper pond outflow through the lower pond at time step X and
         'recomputes the upper pond discharge under the lower pond tailwater.
         Static InterS1 As Single 'Lower pond storage term carried to the next time step.
+        If X = 1 Then InterS1 = 0 'First time step of an event starts the lower pond empty.
 
         Dim RouteFun1Int As Single = 0
         Dim RouteFun2Int As Single = 0
