@@ -273,7 +273,7 @@ Module PondCalcs
                         Case "Rectangular"
                             Const4 = WSL(D, Rno) * HO
                         Case "Cipoletti"
-                            Const4 = WSL(D, Rno) * HO + 0.25 * HO
+                            Const4 = WSL(D, Rno) * HO + 0.25 * HO ^ 2
                         Case "Broad Crested"
                             Const4 = WSL(D, Rno) * HO + WSEX(D, Rno) * HO
                         Case Else
@@ -737,6 +737,7 @@ NextStage:
                 ' ReDim clears S2 and i for each return period.
                 ReDim S2(Pts)
                 ReDim i(Pts)
+                Backcheck = 0
                 SD = 0 : SSQ = 0 : ShA = 0 : SID = 0 : SDXV = 0 : R = 0 : DXV = 0 : DS2 = 0 : QOut = 0 : DEle = 0
                 Hyd(0, HNo, FIndex) = 0
                 Hyd(0, InflowA(HNo), FIndex) = 0
