@@ -15,10 +15,10 @@ Partial Public Class PondDesignWindow
         Dim g, Dir As Integer
         Dim VarName As String
         g = OutletsOutputGrid.Selection.Column
-        VarName = OutletsOutputGrid.ColumnHeaders(0, g)
         ' Columns 0 to 2 are never copied; only a device column past index 2 that lies inside the
         ' grid is accepted.
         If g > 2 And g < OutletsOutputGrid.Columns.Count Then
+            VarName = OutletsOutputGrid.ColumnHeaders(0, g)
             Msg = "Transfer " & OutletsOutputGrid.ColumnHeaders(0, g) & " discharge data to User?"
             Dim result As Object = MessageBox.Show(Msg, "Copy Discharge Data To User", MessageBoxButton.YesNo, MessageBoxImage.Question)
             ' Answering No leaves KnownQ unchanged.
