@@ -48,10 +48,10 @@ Partial Public Class PondDesignWindow
         ' the current target.
         If IsEligible = True Then
             ' When the target is eligible, only the critical window is listed. The row index is
-            ' time times TimeUnits over Dur, rounded to an Integer. For example, CriticalTimeFrom
-            ' 2, TimeUnits 60 and Dur 5 give row 24.
-            iStart = CriticalTimeFrom * TimeUnits / Dur
-            iEnd = CriticalTimeTo * TimeUnits / Dur
+            ' time in hours times 60 over Dur, rounded to an Integer. For example, CriticalTimeFrom
+            ' 2 and Dur 5 give row 24.
+            iStart = CriticalTimeFrom * 60 / Dur
+            iEnd = CriticalTimeTo * 60 / Dur
         End If
 
         ' insert number of rows
