@@ -126,7 +126,7 @@ Partial Public Class PondDesignWindow
                             HyStor(X, X2) = QTarget(X2, Rno) / Qstor * X
                         Next
 
-                        For X = Tpk(EstStorInflow(Rno), X2) To Pts
+                        For X = Tpk(EstStorInflow(Rno), X2) / Dur To Pts
                             If Hyd(X, EstStorInflow(Rno), X2) = 0 Then
                                 Exit For
                             End If
