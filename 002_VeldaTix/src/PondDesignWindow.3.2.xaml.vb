@@ -230,8 +230,8 @@ Partial Public Class PondDesignWindow
                         End If
                     End If
                 ElseIf R = 0 Then
-                    ' Row 0 elevation always takes CBtmElev, whatever was typed.
-                    Elev(StorageIndex, R, Rno) = CBtmElev(Rno)
+                    ' Row 0 elevation always takes the bottom elevation of the storage type, whatever was typed.
+                    Elev(StorageIndex, R, Rno) = If(StorageIndex = 3, MBtmElev(Rno), CBtmElev(Rno))
                 End If
                 PondContoursGrid.Item(R, C) = Format(Elev(StorageIndex, R, Rno), UnitFormat)
             Case 2  'Contours
@@ -304,6 +304,7 @@ Partial Public Class PondDesignWindow
                         If Ts(StorageIndex, R, Rno) <= Ts(StorageIndex, R - 1, Rno) Then
                             MessageBox.Show("Total Storage must increase with Stage", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
                             Ts(StorageIndex, R, Rno) = Ts(StorageIndex, R - 1, Rno)
+                            PondContoursGrid.Item(R, C) = Format(Ts(StorageIndex, R, Rno), FormatVol(Ts(StorageIndex, R, Rno)))
                             PondContoursGrid.Select(R, 3, True)
                             Exit Sub
                         End If
