@@ -87,7 +87,7 @@ Partial Public Class PondDesignWindow
                 ' Puts the cursor on row 1, the first field after the outlet name.
                 OutletsInputGrid.Select(1, 0, True)
             Case "Orifice"
-                For X = 1 To 9
+                For X = 1 To 8
                     OutletsInputGrid.Rows.Add(New Row)
                     OutletsInputGrid.Rows(X - 1).Height = "24"
                 Next
