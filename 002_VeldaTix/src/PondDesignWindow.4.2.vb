@@ -48,6 +48,11 @@ Partial Public Class PondDesignWindow
         TotalX = 0
         TotalY = 0
 
+        ' Stop the repeating arrow animations of the previous drawing before its shapes go.
+        For Each child As UIElement In SchematicDiagram.Children
+            Dim mt As MatrixTransform = TryCast(child.RenderTransform, MatrixTransform)
+            If mt IsNot Nothing Then mt.BeginAnimation(MatrixTransform.MatrixProperty, Nothing)
+        Next
         ' Every call starts from an empty canvas.
         SchematicDiagram.Children.Clear()
 
@@ -127,10 +132,10 @@ Partial Public Class PondDesignWindow
                         Dim WeirDelta As Single = pLBL - WSEL(z, Rno)
                         WeirDelta *= WSEX(z, Rno)
                         If WSL(z, Rno) + (WeirDelta * 2.0F) > TotalX And WSM(z, Rno) = False Then TotalX = WSL(z, Rno) + (WeirDelta * 2.0F)
-                        ' Example: WSL 6 with a widening of 1 gives WzH -4 and WzDep 3, so
-                        ' here the widening lands on the lower side only.
+                        ' Example: WSL 6 with a widening of 1 gives WzH -4 and WzDep 4, so
+                        ' the widening lands on both sides.
                         WzH = (WSL(z, Rno) * -0.5) - WeirDelta
-                        WzDep = WzH + WeirDelta + WSL(z, Rno)
+                        WzDep = WzH + (2.0F * WeirDelta) + WSL(z, Rno)
 
                     Case "Compound"
                         Dim pLBL As Single
@@ -531,7 +536,7 @@ Partial Public Class PondDesignWindow
         Canvas.SetTop(Lbl, Y1 - (1.5 * LblSize.Height))
         SchematicDiagram.Children.Add(Lbl)
 
-        ' Canvas Y of each culvert row, indexed by row number 1 through CSN(1, Rno); index 0
+        ' Canvas Y of each culvert row, indexed by row number from 1, grown as needed; index 0
         ' stays unused. The flow arrows read these back.
         Dim YArr(CSN(1, Rno)) As Double
         Dim TickHeight As Single
@@ -554,6 +559,7 @@ Partial Public Class PondDesignWindow
 
                         ' The highest row number gets the most negative offset, and YArr(r)
                         ' keeps that pairing for the flow arrows.
+                        If CSN(z, Rno) > UBound(YArr) Then ReDim Preserve YArr(CSN(z, Rno))
                         For r = CSN(z, Rno) To 1 Step -1
                             RowOffset += 1
                             si = ""
@@ -1917,7 +1923,7 @@ Partial Public Class PondDesignWindow
 
                                     End If
                                     X = IdfIndex
-                                    If HGLOn And Mel(0, X) > WSEL(1, Rno) And ActiveP(X) Then
+                                    If HGLOn And StructHGCheck.IsChecked And Mel(0, X) > WSEL(1, Rno) And ActiveP(X) Then
                                         Dim UseWeirPath As New Windows.Shapes.Path()
                                         UseWeirPath.ToolTip = GetReturnPeriod(X) & "-yr ws"
                                         UseWeirPath.IsHitTestVisible = True
@@ -2666,12 +2672,12 @@ Partial Public Class PondDesignWindow
 
                         Frac = (-4 / 10.0F)
                         Do
-                            X1 = MidX + (RiserWid * 0.5) + RiserWall
+                            X1 = MidX + (ExtW * 0.5) + RiserWall
                             ' This test does not depend on Frac: all right-side arrows show
                             ' only once the water edge has passed the right inner face.
-                            If MidX + (RiserWid * 0.5) > WaterEdge Then Exit Do
+                            If MidX + (ExtW * 0.5) > WaterEdge Then Exit Do
                             Y1 = YCanvas(CenterY + (RiserWid * Frac))
-                            X2 = XCanvas(MidX + (RiserWid * 0.5)) - 10
+                            X2 = XCanvas(MidX + (ExtW * 0.5)) - 10
                             X1 = XCanvas(X1)
                             Y2 = Y1
                             sData = " M " & X1 & "," & Y1
@@ -2705,9 +2711,9 @@ Partial Public Class PondDesignWindow
                         ' Left-side arrows are always drawn.
                         Frac = (-4 / 10.0F)
                         Do
-                            X1 = XCanvas(MidX - (RiserWid * 0.5) - RiserWall)
+                            X1 = XCanvas(MidX - (ExtW * 0.5) - RiserWall)
                             Y1 = YCanvas(CenterY + (RiserWid * Frac))
-                            X2 = XCanvas(MidX - (RiserWid * 0.5)) + 10
+                            X2 = XCanvas(MidX - (ExtW * 0.5)) + 10
                             Y2 = Y1
                             sData = " M " & X1 & "," & Y1
                             sData += " L " & X2 & "," & Y2
