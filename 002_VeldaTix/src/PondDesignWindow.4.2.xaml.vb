@@ -829,8 +829,8 @@ Partial Public Class PondDesignWindow
             Select Case CSRPType(1, Rno)
                 ' Draw the restrictor plate on the culvert
                 Case Is = 1
-                    ' The plate is drawn only when CSRP lies strictly between CSI and CSI + CSR.
-                    If CSRP(1, Rno) > CSI(1, Rno) And CSRP(1, Rno) < CSI(1, Rno) + CSR(1, Rno) Then
+                    ' The plate is drawn only when CSRP lies strictly between CSI and CSI + CSR / InchesPerFt.
+                    If CSRP(1, Rno) > CSI(1, Rno) And CSRP(1, Rno) < CSI(1, Rno) + CSR(1, Rno) / InchesPerFt Then
                         Dim CulvRestrictor As New Path()
                         CulvRestrictor.StrokeThickness = 6
                         CulvRestrictor.Stroke = Brushes.SlateGray
