@@ -206,6 +206,7 @@ Partial Public Class PondDesignWindow
                 OutletsOutputGrid.Rows.Add(New C1.WPF.FlexGrid.Row())
                 RowPt = RowPt + 1
                 OutletsOutputGrid.Rows(RowPt - 1).Height = "28"
+                OutletsOutputGrid.Rows(RowPt).Height = "28"
             End If
         Next
 
