@@ -25,7 +25,7 @@ Partial Public Class PondDesignWindow
                 Next
                 ' The upper nine entries are cleared only when the point is not the last one in
                 ' the grid.
-                If PT < OutletsInputGrid.Rows.Count - 1 Then
+                If PT < OutletsInputGrid.Rows.Count - 2 Then
                     For Y = X + 1 To X + 9
                         KnownQ(Y, Rno) = 0
                     Next
