@@ -543,7 +543,7 @@ Partial Public Class PondDesignWindow
                 If RL(C, Rno) < NoOfX * XInc * 0.5 - HalfX Then
                     CulvLine.X2 = XCanvasPlPr(CenterX + HalfX + RL(C, Rno))
                 Else
-                    CulvLine.X2 = XCanvasPlPr(XStart + NoOfX * XInc * 0.5)
+                    CulvLine.X2 = XCanvasPlPr(XStart + NoOfX * XInc)
                 End If
                 CulvLine.Y2 = CulvLine.Y1
                 CanvasPlPr.Children.Add(CulvLine)
@@ -2228,7 +2228,7 @@ Partial Public Class PondDesignWindow
                             TEll.Fill = WSBrush
                             WSBrush.Opacity = 0.45
                             If StageTarget(X, Rno) > WSEL(1, Rno) - Ele(0, Rno) Then
-                                Y1 = YCanvasPlPr(CenterY + RiserWid * 0.5 + WallThk)
+                                Y1 = YCanvasPlPr(CenterY + RiserWid * 0.5)
                                 Y2 = YCanvasPlPr(CenterY - RiserWid * 0.5 - WallThk)
                                 X1 = XCanvasPlPr(CenterX + HalfX - RiserLen - WallThk)
                                 X2 = XCanvasPlPr(CenterX + HalfX - WallThk)
