@@ -11,7 +11,7 @@ Partial Public Class PondDesignWindow
     'Estimate stage targets given the required storage
     Public Sub ComputeStageTarget()
         Dim StageDiffFx As Single, AreaDiffFx As Single
-        Dim ZTop As Single
+        Dim ZTop As Single, PondTooSmall As Boolean
 
         'first, set all stages to zero for this reservoir before estimating new stages
 
@@ -55,17 +55,18 @@ Partial Public Class PondDesignWindow
                 StageTarget(Y, Rno) = StageTarget(Y, Rno) - Ele(0, Rno)
                 ShowStageTargets = True
 
-                ' Both labels are overwritten for each qualifying storm, so they end up showing
-                ' the result of the last storm processed.
+                ' Both labels are set for each qualifying storm, but once any storm exceeds the
+                ' pond the 'below' message is kept.
                 If StageTarget(Y, Rno) > CurrentTopOfPond(Rno) Or StageTarget(Y, Rno) = -Ele(0, Rno) Then
+                    PondTooSmall = True
                     StorageWarning.Content = "Below estimated required storage of " & Format(ZTop, "#,##0") & " (" & UnitVol & ")"
                     StorageWarning.Visibility = Windows.Visibility.Visible
                     StorageWarning2.Content = "Below estimated required storage of " & Format(ZTop, "#,##0") & " (" & UnitVol & ")"
                     StorageWarning2.Visibility = Windows.Visibility.Visible
                 Else
                     ' ZTop is the largest ReqStor, so this holds for every storm whose stage fits
-                    ' within the pond.
-                    If ZTop >= ReqStor(Y, Rno) Then
+                    ' within the pond, unless an earlier storm exceeded it.
+                    If ZTop >= ReqStor(Y, Rno) And Not PondTooSmall Then
                         StorageWarning.Content = "Exceeds estimated required storage of " & Format(ZTop, "#,##0") & " (" & UnitVol & ")"
                         StorageWarning.Visibility = Windows.Visibility.Visible
                         StorageWarning2.Content = "Exceeds estimated required storage of " & Format(ZTop, "#,##0") & " (" & UnitVol & ")"
