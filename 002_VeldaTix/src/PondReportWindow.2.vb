@@ -486,6 +486,8 @@ Partial Public Class PondReportWindow
             ' selected inflow's cutoff, not the element's own.
             MaxTime = i * Dur
 
+            ' A minute axis that runs past Tc keeps automatic ticks.
+            If Not (InT = 1 And MaxTime > Tc) Then
             Select Case MaxTime
                 Case Is <= Tc
                     If InT = 1 Then
@@ -519,6 +521,7 @@ Partial Public Class PondReportWindow
                 Case Else
 
             End Select
+            End If
 
             .View.AxisX.MinorGridStroke = New SolidColorBrush(Colors.LightGray)
             .View.AxisX.MinorGridStrokeThickness = 0.5
