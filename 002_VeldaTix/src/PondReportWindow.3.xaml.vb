@@ -22,11 +22,11 @@ Partial Public Class PondReportWindow
         Next
         Array.Sort(Elevations)
         ' Maps each sorted slot back to its component index. When two components share a first
-        ' elevation, both slots take the higher index.
+        ' elevation, each slot takes an index not already taken by an earlier slot.
         Dim ElevationIndex(3) As Integer
         For y = 0 To 3
             For x = 0 To 3
-                If Elev(x, 0, PNo) = Elevations(y) Then
+                If Elev(x, 0, PNo) = Elevations(y) And Array.IndexOf(ElevationIndex, x, 0, y) < 0 Then
                     ElevationIndex(y) = x
                 End If
             Next
