@@ -310,11 +310,11 @@ Partial Public Class PondReportWindow
             For PP = 1 To Idf
                 If ActiveP(PP) And Report.Frequencies(PP) And Qpk(PHNo, PP) > 0 And MyOrigin = "" Then
                     ' And binds tighter than Or, so this reads (connected And ConnectPond = 1) Or
-                    ' (not connected And ConnectPond = 0). Unconnected ponds always get peak
+                    ' (not connected). Unconnected ponds always get peak
                     ' lines; connected ponds get them only on calls where the toggle below has
                     ' left ConnectPond at 1.
                     If PondConnect(PHNo) And ConnectPond = 1 Or _
-                       Not PondConnect(PHNo) And ConnectPond = 0 Then
+                       Not PondConnect(PHNo) Then
                         ' Three points draw an L: from (0, peak elevation) across to (peak Q, peak
                         ' elevation), then down to (peak Q, pond bottom).
                         ReDim Qdum(2)
