@@ -462,12 +462,12 @@ Partial Public Class PondReportWindow
 
             n = 0
             Max = 0
-            span = 60
+            span = 54
             ' Number of time steps in the storm, with Dur in minutes per step as the time column
             ' shows. Example: 24 hrs with Dur 6 gives 240 steps.
             MaxPeak = StmDur(StormIndex) * 60 / Dur
-            ' Storms of up to 60 steps list every step from 1, and n stays 0, so no row is bold.
-            ' Longer storms list a 60-step window around the peak.
+            ' Storms of up to 54 steps list every step from 1, and n stays 0, so no row is bold.
+            ' Longer storms list a 54-step window around the peak.
             If MaxPeak > span Then
                 For X = 1 To MaxPeak
                     If Pr(StormIndex, X, 0) > Max Then
@@ -476,8 +476,8 @@ Partial Public Class PondReportWindow
                 Next
 
                 ' The window centres on the first step that holds the peak of column 0, whatever
-                ' return period is shown. Example: a peak at step 120 gives Start 90 and Finish
-                ' 149. Start is clamped at 0, not 1.
+                ' return period is shown. Example: a peak at step 120 gives Start 93 and Finish
+                ' 146. Start is clamped at 0, not 1, and Finish at the last step.
                 For X = 1 To MaxPeak
                     If Pr(StormIndex, X, 0) = Max Then
                         n = X
@@ -486,6 +486,7 @@ Partial Public Class PondReportWindow
                         If Start < 0 Then Start = 0
 
                         Finish = Start + span - 1
+                        If Finish > MaxPeak Then Finish = MaxPeak
 
                         Exit For
                     End If
