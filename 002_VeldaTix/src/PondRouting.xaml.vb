@@ -178,9 +178,9 @@ Partial Public Class PondDesignWindow
                         Case 3      'dim coeff/depth to vertex/upstream face/total width
                             If OutletTypeCombo.SelectedItem = "V-notch" Then
                                 ' The V-notch angle always steps by 1 degree, whatever Incr or the
-                                ' modifier keys are, and is capped at 180.
+                                ' modifier keys are, and is capped at 179.
                                 WSL(WI, Rno) = WSL(WI, Rno) + 1
-                                If WSL(WI, Rno) >= 180 Then WSL(WI, Rno) = 180
+                                If WSL(WI, Rno) > 179 Then WSL(WI, Rno) = 179
                                 ' The coefficient follows the angle: 90 degrees gives 2.54 *
                                 ' tan(45) = 2.54, and 60 degrees gives 2.54 * tan(30) ≈ 1.47.
                                 WSC(WI, Rno) = 2.54 * Tan(WSL(WI, Rno) / 2 * PI / 180)
@@ -319,7 +319,7 @@ Partial Public Class PondDesignWindow
                 PipeSize = PipeSize * 150
                 PipeSize = PipeSize - 150
             ElseIf PipeSize >= 225 Then
-                PipeSize = PipeSize / 75
+                PipeSize = Int(PipeSize / 75)
                 PipeSize = PipeSize * 75
                 PipeSize = PipeSize - 75
             End If
@@ -362,7 +362,7 @@ Partial Public Class PondDesignWindow
                 PipeSize = PipeSize * 150
                 PipeSize = PipeSize + 150
             ElseIf PipeSize >= 75 Then
-                PipeSize = PipeSize / 75
+                PipeSize = Int(PipeSize / 75)
                 PipeSize = PipeSize * 75
                 PipeSize = PipeSize + 75
             End If
