@@ -197,8 +197,9 @@ Partial Public Class PondDesignWindow
                         End If
                     End If
                 ElseIf r = 0 Then
-                    ' Row 0 elevation ignores the typed value and is taken from CBtmElev.
-                    Elev(StorageIndex, r, Rno) = CBtmElev(Rno)
+                    ' Row 0 elevation ignores the typed value and is taken from CBtmElev, or from
+                    ' MBtmElev in manual mode.
+                    Elev(StorageIndex, r, Rno) = If(StorageIndex = 3, MBtmElev(Rno), CBtmElev(Rno))
                 End If
                 PondContoursGrid(r, c) = Format(Elev(StorageIndex, r, Rno), UnitFormat)
             Case 2 ' contours
@@ -268,6 +269,7 @@ Partial Public Class PondDesignWindow
                         If Ts(StorageIndex, r, Rno) <= Ts(StorageIndex, r - 1, Rno) Then
                             MessageBox.Show("Total Storage must increase with Stage", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
                             Ts(StorageIndex, r, Rno) = Ts(StorageIndex, r - 1, Rno)
+                            PondContoursGrid(r, c) = Format(Ts(StorageIndex, r, Rno), FormatVol(Ts(StorageIndex, r, Rno)))
                             PondContoursGrid.Select(r, 3, True)
                             Exit Sub
                         End If
@@ -473,6 +475,7 @@ Partial Public Class PondDesignWindow
                     Ins(StorageIndex, Y, Rno) = 0
                     Ts(StorageIndex, Y, Rno) = 0
                 Next
+                ZLast = X - 1
                 Exit For
             End If
         Next
