@@ -55,6 +55,7 @@ Partial Public Class PondDesignWindow
         Dim TotalStorageVol As Single
         Dim Jvp As Integer
         Dim Winv As Integer
+        Dim TopRow As Integer
         TotalStorageVol = 0
 
         ' Starts at -1 so the first contour with positive area lands at index 0. It stays -1 when
@@ -75,6 +76,7 @@ Partial Public Class PondDesignWindow
         For X = 0 To Grows
             If Cnt(Kst, X, Rno) > 0 Then
                 Winv = Winv + 1
+                TopRow = X
 
                 TempCnt(Winv) = Cnt(Kst, X, Rno)
                 TempElv(Winv) = Elev(Kst, X, Rno)
@@ -103,7 +105,7 @@ Partial Public Class PondDesignWindow
         ' Requires at least two kept contours. With one (Winv = 0) the total stays 0, and that
         ' also suppresses the storage-target and extended-detention overlays.
         If Winv > 0 Then
-            TotalStorageVol = Ts(StorageIndex, Winv, Rno)
+            TotalStorageVol = Ts(StorageIndex, TopRow, Rno)
         End If
 
         ' Sets a minimum extent of 10 feet (or its metric equivalent) so a tiny pond still gets a
@@ -228,12 +230,12 @@ Partial Public Class PondDesignWindow
             ReqdXdim = (yMax - yMin) * CanvasRatio
             xMax = xMax + (ReqdXdim - ActualXdim) * 0.5
             xMin = xMin - (ReqdXdim - ActualXdim) * 0.5
-            ' If widening left spare room, two tics are added (keeping the count even) and the 10%
-            ' margins are recomputed from the new count.
+            ' If widening left spare room, two tics are added (keeping the count even) and the
+            ' padded range is recentred on the new grid.
             If nXtics * XIntvl < (xMax - 2 * XIntvl) Then
                 nXtics = nXtics + 2
-                xMin = Xmn - 0.1 * (XIntvl * nXtics)
-                xMax = Xmn + 1.1 * (XIntvl * nXtics)
+                xMin = Xmn + 0.5 * (XIntvl * nXtics - ReqdXdim)
+                xMax = xMin + ReqdXdim
             End If
         End If
 
@@ -653,7 +655,7 @@ Partial Public Class PondDesignWindow
                     CanvasSch.Children.Add(PathCanvas3)
                     TargetsPlotted = TargetsPlotted + 1
 
-                    For X = 1 To TargetsPlotted
+                    For X = TargetsPlotted To TargetsPlotted
 
                         Dim PathCan As System.Windows.Shapes.Path
                         PathCan = New System.Windows.Shapes.Path()
