@@ -348,6 +348,7 @@ Partial Public Class PondDesignWindow
 
     Private Sub MenuPasteContours_Click(sender As Object, e As RoutedEventArgs) Handles MenuPasteContours.Click
         Dim Barrel As Single
+        Dim StopRead As Boolean = False
         For X = 0 To PondContoursGrid.Rows.Count - 1
             For Y = 0 To PondContoursGrid.Columns.Count - 1
                 PondContoursGrid.Item(X, Y) = ""
@@ -395,7 +396,7 @@ Partial Public Class PondDesignWindow
                         If Cnt(StorageIndex, X, Rno) < Cnt(StorageIndex, X - 1, Rno) Then
                             System.Windows.MessageBox.Show("Countours cannot decrease with stage.", "Contours", MessageBoxButton.OK, MessageBoxImage.Error)
                             Cnt(StorageIndex, X, Rno) = Cnt(StorageIndex, X - 1, Rno)
-                            Exit For
+                            StopRead = True
                         End If
                     End If
                     Select Case X
@@ -435,6 +436,7 @@ Partial Public Class PondDesignWindow
                                 Ts(StorageIndex, X, Rno) = 0
                             End If
                     End Select
+                    If StopRead Then Exit For
                 Next X
                 ' The pond bottom is always the elevation in the first pasted row.
                 CBtmElev(Rno) = Elev(StorageIndex, 0, Rno)
