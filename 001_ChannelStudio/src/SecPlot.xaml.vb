@@ -221,7 +221,7 @@ Partial Public Class MainWindow
                 Y2 = ScourPierStaElR(Z, 1, SecNo) - ScourBed
                 X0 = X2
                 X1a = PierStaWid(Z, 0, SecNo) + PierStaWid(Z, 1, SecNo) * 0.5
-                Y0 = ypiercenter - ScourDepthPiers(Z, SecNo) - ScourBed
+                Y0 = Y1a
                 Y1a = Y2
                 ' This mirrors the left wall. The first control point sits at the rim station on
                 ' the floor level and the second at the pier face on the rim level.
