@@ -99,6 +99,21 @@ Public Class ProfileTests
         Assert.Equal(102.7714, MainMod.ChHGL(3), 0.001)        'y+hv3 = EgJ 102.7624 + 0.1(0.1019 - hv3), hv3=(4/10y)^2/19.62
     End Sub
 
+    ' The same box on a 0.05 slope (inverts 102 and 100, 40 m long) in a supercritical run: the
+    ' barrel enters at critical depth and leaves at the supercritical depth of its own profile.
+    <Fact> Public Sub Culvert_SupercriticalBarrelLeavesBelowCriticalDepth()
+        Model.NewModel("Normal Depth")
+        Model.Trap(1, "Channel", 4, 20, 0.013, 99, 2)
+        Model.Trap(2, "Culvert", 4, 0, 0.013, 100, 2)
+        Model.Trap(3, "Channel", 4, 20, 0.013, 102, 2)
+        MainMod.CuShape(2) = 1 : MainMod.Nb(2) = 1 : MainMod.PRise(2) = 1 : MainMod.PSpan(2) = 2
+        MainMod.InvD(2) = 100 : MainMod.InvU(2) = 102 : MainMod.BrWid(2) = 40
+        Hydraulics.ComputeProfile(1, True)
+        Assert.Equal(102.7415, MainMod.HgUp(2), 0.001)                      'yc=(2^2/9.81)^(1/3)=0.7415
+        Assert.Equal(100.336, MainMod.HgDn(2), 0.01)                        'standard step in 10 reaches of 4 m from yc: y=0.336
+        Assert.Equal(MainMod.HgDn(2) + MainMod.HvDn(2), MainMod.EgD(2), 0.0001)
+    End Sub
+
     ' A broad-crested weir (crest 100.5, 3 m wide, 10 m long) with the tailwater under the
     ' crest: Q = C L H^1.5 with C = 0.5443 g^0.5; then drowned by the tailwater.
     <Fact> Public Sub Weir_HeadFromTheWeirEquation()
