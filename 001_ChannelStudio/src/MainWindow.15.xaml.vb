@@ -410,6 +410,10 @@ Partial Public Class MainWindow
         Hw = RiverSta(SecNo)
         Inset = Fix(Hw / 100)
         StaR = Hw - (Inset * 100)
+        If StaR >= 99.5! Then
+            Inset = Inset + 1
+            StaR = 0!
+        End If
         TextBlock.Content = TextBlock.Content & " - River Sta " & Format(Inset, "0") & "+" & Format(StaR, "00")
         If ResultsAreCurrent Then
             TextBlock.Content = TextBlock.Content & " - " & Format(QTot(SecNo), UnitFormat) & " " & UnitQ
