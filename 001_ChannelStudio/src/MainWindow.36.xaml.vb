@@ -21,6 +21,10 @@ Partial Public Class MainWindow
         Dim StaHun As Single = SecSta - (StaThou * 100)
         ' Station 1234 shows as "12+34". The digits before "+" are the station divided by 100 and
         ' truncated, and the remainder follows.
+        If StaHun >= 99.5! Then
+            StaThou = StaThou + 1
+            StaHun = 0!
+        End If
         QuickResultsGrid(0, 0) = Format(StaThou, "0") & "+" & Format(StaHun, "00")
 
         QuickResultsGrid(1, 0) = SecId(SecNo)
@@ -63,6 +67,10 @@ Partial Public Class MainWindow
         SecSta = RiverSta(SecNo)
         StaThou = Fix(SecSta / 100)
         StaHun = SecSta - (StaThou * 100)
+        If StaHun >= 99.5! Then
+            StaThou = StaThou + 1
+            StaHun = 0!
+        End If
         QuickResultsGrid(0, 0) = Format(StaThou, "0") & "+" & Format(StaHun, "00")
 
         QuickResultsGrid(1, 0) = SecId(SecNo)
@@ -154,6 +162,10 @@ Partial Public Class MainWindow
         Dim SecSta As Single = RiverSta(SecNo)
         Dim StaThou As Integer = Fix(SecSta / 100)
         Dim StaHun As Single = SecSta - (StaThou * 100)
+        If StaHun >= 99.5! Then
+            StaThou = StaThou + 1
+            StaHun = 0!
+        End If
         QuickResultsGrid(0, 0) = Format(StaThou, "0") & "+" & Format(StaHun, "00")
 
         QuickResultsGrid(1, 0) = SecId(SecNo)
@@ -243,6 +255,10 @@ Partial Public Class MainWindow
         Dim SecSta As Single = RiverSta(SecNo)
         Dim StaThou As Integer = Fix(SecSta / 100)
         Dim StaHun As Single = SecSta - (StaThou * 100)
+        If StaHun >= 99.5! Then
+            StaThou = StaThou + 1
+            StaHun = 0!
+        End If
         QuickResultsGrid(0, 0) = Format(StaThou, "0") & "+" & Format(StaHun, "00")
 
         QuickResultsGrid(1, 0) = SecId(SecNo)
