@@ -337,6 +337,10 @@ Public Sub UpdateSecInputGrid()
             ' Rows past TotSec are blanked, and their RiverSta and ChFlow entries are reset to 0.
             ' Any data stored beyond TotSec is lost on every refresh.
             If X <= TotSec Then         ''''' Populate all rows and enable filled cells
+                If RStation >= 99.5! Then
+                    MStation = MStation + 1
+                    RStation = 0!
+                End If
                 FlowInputGrid(X - 1, 0) = Format(MStation, "0") & "+" & Format(RStation, "00")
 
                 For Y = 1 To 3
@@ -385,6 +389,10 @@ Public Sub UpdateSecInputGrid()
                 River = RiverSta(X)
                 MStation = Fix(River / 100)
                 RStation = River - (MStation * 100)
+                If RStation >= 99.5! Then
+                    MStation = MStation + 1
+                    RStation = 0!
+                End If
                 dispBuffer = dispBuffer & "Sta " & Format(MStation, "0") & "+" & Format(RStation, "00")
             Else
                 dispBuffer = Format(X, "0") & " -" & Chr(13) & " "
