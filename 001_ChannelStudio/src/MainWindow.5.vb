@@ -35,6 +35,10 @@ Partial Public Class MainWindow
                 ' shown as "12+34".
                 Dim DistDownInt As Integer = CInt(Fix(DistDown / 100))
                 Dim DistDownDec As Single = DistDown - (DistDownInt * 100)
+                If DistDownDec >= 99.5! Then
+                    DistDownInt = DistDownInt + 1
+                    DistDownDec = 0!
+                End If
                 ResultsGrid.Item(count, 1) = Format(DistDownInt, "0") + "+" + Format(DistDownDec, "00")
                 ResultsGrid.Item(count, 2) = SecId(X)
                 ' The grid merges everything, so each data row must opt out. Otherwise equal
@@ -248,6 +252,10 @@ Partial Public Class MainWindow
                 Dim DistDown As Single = RiverSta(X)
                 Dim DistDownInt As Integer = CInt(Fix(DistDown / 100))
                 Dim DistDownDec As Single = DistDown - (DistDownInt * 100)
+                If DistDownDec >= 99.5! Then
+                    DistDownInt = DistDownInt + 1
+                    DistDownDec = 0!
+                End If
                 ResultsGrid.Item(count, 1) = Format(DistDownInt, "0") + "+" + Format(DistDownDec, "00")
                 ResultsGrid.Item(count, 2) = SecId(X)
                 ResultsGrid.Rows(count).AllowMerging = False
@@ -290,6 +298,10 @@ Partial Public Class MainWindow
                 Dim DistDown As Single = RiverSta(X)
                 Dim DistDownInt As Integer = CInt(Fix(DistDown / 100))
                 Dim DistDownDec As Single = DistDown - (DistDownInt * 100)
+                If DistDownDec >= 99.5! Then
+                    DistDownInt = DistDownInt + 1
+                    DistDownDec = 0!
+                End If
                 ResultsGrid.Item(count, 1) = Format(DistDownInt, "0") + "+" + Format(DistDownDec, "00")
                 ResultsGrid.Item(count, 2) = SecId(X)
                 ResultsGrid.Rows(count).AllowMerging = False
