@@ -328,6 +328,10 @@ Partial Public Class ReportViewer
                     ' gives "5+07".
                     Dim irs As Integer = Fix(rs / 100)
                     Dim rs2 As Single = rs - irs * 100
+                    If rs2 >= 99.5! Then
+                        irs = irs + 1
+                        rs2 = 0!
+                    End If
                     sRiverSta = Format(irs, "0") & "+" & Format(rs2, "00")
 
                     Dim sRlCh As String, sRlLOB As String, sRlROB As String, sSh As String
