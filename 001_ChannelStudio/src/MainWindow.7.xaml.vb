@@ -28,6 +28,10 @@ Partial Public Class MainWindow
         ' 1234.5 gives "12+34.5".
         ir = CInt(Fix(rf / 100))
         ifr = rf - ir * 100
+        If ifr >= 99.95! Then
+            ir = ir + 1
+            ifr = 0!
+        End If
         f11 = "River Sta = " + Format(ir, "0") + "+" + Format(ifr, "0.#")
         StatusBarReachL.Text = f11 + " " + UnitFeet
     End Sub
