@@ -4,6 +4,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports System.Windows.Threading
+Imports System.Globalization
 Partial Public Class MainWindow
     Inherits Window
 
@@ -253,8 +254,8 @@ Partial Public Class MainWindow
                 GridY = GridY + 1 / SubDiv
                 Y1 = YCanvasCh(BottomY + GridY * Scy)
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
         Next
         path.Data = Geometry.Parse(sData)
@@ -274,8 +275,8 @@ Partial Public Class MainWindow
             Y1 = YCanvasCh(BottomY) + CanvasCh.Height * 0.01
             X2 = X1
             Y2 = YCanvasCh(TopY)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             TextBlock = New Label
             TextBlock.IsHitTestVisible = False
             ' Labels subtract Scx because geometry is drawn at station + Scx. With BeginX = 0 and
@@ -342,8 +343,8 @@ Partial Public Class MainWindow
             X2 = XCanvasCh(BeginX + XTicks * Scx) + CanvasCh.Width * 0.01
             Y1 = YCanvasCh(BottomY + YT * Scy)
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             TextBlock = New Label
             ' Truncates to hundredths before formatting, so 101.257 reads 101.25.
             TextBlock.Content = Format(Fix((BottomY + YT * Scy) * 100) / 100, UnitFormat)
@@ -640,7 +641,7 @@ Partial Public Class MainWindow
                             If HStart Then
                                 X1 = InsXEnd + Scx
                                 Y1 = InsYEnd
-                                sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                                sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                                 InsXBegin = InsXEnd
                                 ' After the move to the entry crossing, the current point itself
                                 ' becomes the first vertex.
@@ -650,7 +651,7 @@ Partial Public Class MainWindow
                             End If
                             X2 = InsXEnd + Scx
                             Y2 = InsYEnd
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                             If LStart Then
                                 ' InsYBegin holds the exit station here, not an elevation. The
                                 ' energy grade segment below reads it as an X.
@@ -659,17 +660,17 @@ Partial Public Class MainWindow
                                 ' the entry point, so the fill's top edge is the water surface.
                                 X2 = InsXBegin + Scx
                                 Y2 = InsYEnd
-                                sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                                sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                                 LStart = False
-                                sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                                sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                                 ' Zeroing stops later dry points from being appended until the
                                 ' next entry crossing sets InsXEnd again.
                                 InsXEnd = 0
                                 InsYEnd = 0
                                 ' Energy grade segment at ChEGL over the same wetted span. It is
                                 ' drawn only for sections other than bridges and culverts.
-                                sDataZero = sDataZero & " M " & XCanvasCh(InsXBegin + Scx) & "," & YCanvasCh(ChEGL(SecNo))
-                                sDataZero = sDataZero & " L " & XCanvasCh(InsYBegin + Scx) & "," & YCanvasCh(ChEGL(SecNo))
+                                sDataZero = sDataZero & " M " & Convert.ToString(XCanvasCh(InsXBegin + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChEGL(SecNo)), CultureInfo.InvariantCulture)
+                                sDataZero = sDataZero & " L " & Convert.ToString(XCanvasCh(InsYBegin + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChEGL(SecNo)), CultureInfo.InvariantCulture)
                             End If
                         End If
                     End If
@@ -711,10 +712,10 @@ Partial Public Class MainWindow
                     path.StrokeThickness = 2
                     X1 = StaEl(1, 0, SecNo) + Scx
                     Y1 = ChLeft
-                    sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                     X2 = FindMaxSta(SecNo) + Scx
                     Y2 = Y1
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     path.Data = Geometry.Parse(sData)
                     CanvasCh.Children.Add(path)
                     TextBlock = New Label
@@ -811,11 +812,11 @@ Partial Public Class MainWindow
             Dim nn As Integer = UBound(GrndSta)
             X1 = XCanvasCh(GrndSta(0) + 1 * Scx)
             Y1 = YCanvasCh(GrndEl(0))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For X = 1 To nn
                 X2 = XCanvasCh(GrndSta(X) + 1 * Scx)
                 Y2 = YCanvasCh(GrndEl(X))
-                If X2 > 0 Or Y2 > 0 Then sData = sData & " L " & X2 & "," & Y2
+                If X2 > 0 Or Y2 > 0 Then sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
             ThisPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(ThisPath)
@@ -845,18 +846,18 @@ Partial Public Class MainWindow
         EmbankPath1.IsHitTestVisible = False
         'for stepping & plotting discrete XOverbank values must take X and Y from the same point
         X1 = StaEl(1, 0, SecNo) : Y1 = StaEl(1, 1, SecNo)
-        sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1) + Inset
+        sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1) + Inset, CultureInfo.InvariantCulture)
         For X = 1 To MaxSecPts
             X2 = StaEl(X, 0, SecNo) : Y2 = StaEl(X, 1, SecNo)
             If X2 > 0 Or Y2 > 0 Then
-                sData = sData & " L " & XCanvasCh(X2 + 1 * Scx) & "," & YCanvasCh(Y2) + Inset
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + 1 * Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2) + Inset, CultureInfo.InvariantCulture)
                 InsXEnd = X2
                 InsYEnd = Y2
             End If
         Next X
         X2 = InsXEnd + 2 * Scx
         Y2 = InsYEnd
-        sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2) + Inset
+        sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2) + Inset, CultureInfo.InvariantCulture)
         ' Animates ScaleX from -1 to 1 over 0.75 s about the centre of the tick span, so the
         ' reversed face appears to flip into place.
         If ImReversing Then
@@ -892,7 +893,7 @@ Partial Public Class MainWindow
                     Exit For
                 End If
             Next X
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
             X2 = X1
             Select Case SectionType(SecNo)
                 Case "Channel"
@@ -920,7 +921,7 @@ Partial Public Class MainWindow
                 Case "Weir"
                     Y2 = Y1
             End Select
-            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
             ThisPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(ThisPath)
         End If
@@ -940,7 +941,7 @@ Partial Public Class MainWindow
                     Exit For
                 End If
             Next X
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
             X2 = X1
             Select Case SectionType(SecNo)
                 Case "Channel"
@@ -965,7 +966,7 @@ Partial Public Class MainWindow
                 Case "Weir"
                     Y2 = Y1
             End Select
-            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
             ThisPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(ThisPath)
         End If
@@ -991,9 +992,9 @@ Partial Public Class MainWindow
             EmbankPath.StrokeDashArray = LineDashArray
             X1 = X1 + textSize.Width
             X2 = X1 + CanvasCh.Width * 0.045
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             EmbankPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(EmbankPath)
             X1 = X2
@@ -1035,9 +1036,9 @@ Partial Public Class MainWindow
                     EmbankPath.StrokeThickness = 5
                     X1 = X1 + textSize.Width
                     X2 = X1 + CanvasCh.Width * 0.045
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     Y2 = Y1
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     EmbankPath.Data = Geometry.Parse(sData)
                     CanvasCh.Children.Add(EmbankPath)
                     X1 = X2
@@ -1073,9 +1074,9 @@ Partial Public Class MainWindow
                         EmbankPath.StrokeThickness = 5
                         X1 = X1 + textSize.Width
                         X2 = X1 + CanvasCh.Width * 0.045
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Y2 = Y1
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         EmbankPath.Data = Geometry.Parse(sData)
                         CanvasCh.Children.Add(EmbankPath)
                         X1 = X2
@@ -1101,9 +1102,9 @@ Partial Public Class MainWindow
             EmbankPath.StrokeThickness = 5
             X1 = X1 + textSize.Width
             X2 = X1 + CanvasCh.Width * 0.045
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             EmbankPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(EmbankPath)
             X1 = X2
@@ -1155,9 +1156,9 @@ Partial Public Class MainWindow
             EmbankPath.StrokeDashArray = LineDashArray
             X1 = X1 + textSize.Width
             X2 = X1 + CanvasCh.Width * 0.045
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             EmbankPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(EmbankPath)
             X1 = X2
@@ -1179,9 +1180,9 @@ Partial Public Class MainWindow
             EmbankPath.StrokeThickness = 2
             X1 = X1 + textSize.Width
             X2 = X1 + CanvasCh.Width * 0.045
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             EmbankPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(EmbankPath)
             X1 = X2
@@ -1203,9 +1204,9 @@ Partial Public Class MainWindow
             EmbankPath.StrokeThickness = 4
             X1 = X1 + textSize.Width
             X2 = X1 + CanvasCh.Width * 0.045
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             EmbankPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(EmbankPath)
             X1 = X2
@@ -1236,9 +1237,9 @@ Partial Public Class MainWindow
                 EmbankPath.StrokeDashArray = LineDashArray
                 X1 = X1 + textSize.Width
                 X2 = X1 + CanvasCh.Width * 0.045
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 EmbankPath.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(EmbankPath)
             End If
@@ -1299,8 +1300,8 @@ Partial Public Class MainWindow
             Y1 = YCanvasCh(BottomY) + CanvasCh.Height * 0.025
             X2 = X1
             Y2 = YCanvasCh(TopY - Scy)
-            sData = " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             CLPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(CLPath)
             Dim textblock2 As TextBlock = New TextBlock
@@ -1327,15 +1328,15 @@ Partial Public Class MainWindow
             Y1 = YCanvasCh(BottomY) + CanvasCh.Height * 0.01
             X2 = X1
             Y2 = YCanvasCh(TopY - Scy)
-            sData = " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Dim r As Single = 16
             X2 = X2 + r
             Y2 = Y2 - r
             ' The arc starts 0.01 px above its end point. With the large-arc flag this draws an
             ' almost full circle of radius r, with the number centred at X2 - r.
-            sData = sData & " M " & X2 & "," & Y2 - 0.01
-            sData = sData & " A " & r & "," & r & ",0,1,0," & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 - 0.01, CultureInfo.InvariantCulture)
+            sData = sData & " A " & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(r, CultureInfo.InvariantCulture) & ",0,1,0," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             CLPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(CLPath)
 
@@ -1392,18 +1393,18 @@ Partial Public Class MainWindow
             path2.StrokeDashArray = LineDashArray
             ' Elevations come from section slot 0, while stations come from SecNo.
             X1 = StaEl(1, 0, SecNo) : Y1 = StaEl(1, 1, 0)
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
             For X = 1 To MaxSecPts
                 X2 = StaEl(X, 0, SecNo) : Y2 = StaEl(X, 1, 0)
                 If X2 > 0 Or Y2 > 0 Then
-                    sData = sData & " L " & XCanvasCh(X2 + 1 * Scx) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + 1 * Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     InsXEnd = X2
                     InsYEnd = Y2
                 End If
             Next X
             X2 = InsXEnd + 2 * Scx
             Y2 = InsYEnd
-            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
             path2.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(path2)
         End If
