@@ -5,6 +5,7 @@ Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports Microsoft.Win32
 Imports System.Windows.Threading
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -68,7 +69,7 @@ Partial Public Class MainWindow
             ' X1 and Y1 hold the start point, which later closes the left abutment path.
             X1 = xPt + Scx    'Assign StartPt X in terms of StaEl
             Y1 = y
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
             ' p1x keeps the offset station where the left bank meets the low chord. Later code
             ' subtracts Scx before comparing it with stations, and the deck underside starts here.
             p1x = CSng(X1)
@@ -86,7 +87,7 @@ Partial Public Class MainWindow
                         xPt = StaEl(X, 0, SecNo)
                         X2 = xPt + Scx
                         Y2 = y
-                        sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     End If
                 End If
             Next X
@@ -116,7 +117,7 @@ Partial Public Class MainWindow
                                 X2 = xPt + Scx
                                 Y2 = y
                             End If
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         Else
                             ' Reached when the previous point also lies right of StaAbL. This
                             ' point's own elevation is then used as the toe.
@@ -124,7 +125,7 @@ Partial Public Class MainWindow
                             xPt = StaAbL(SecNo)
                             X2 = xPt + Scx
                             Y2 = y
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         End If
                         Exit For
                     End If
@@ -137,8 +138,8 @@ Partial Public Class MainWindow
             ' Example: Elev 95, a toe at 85 and AbutSl 2 give abutOff 20, so the slope top is 20
             ' units left of the toe.
             abutOff = (Elev - Y2) * AbutSl(SecNo)
-            sData = sData & " L " & XCanvasCh(CSng(X3 - abutOff)) & "," & YCanvasCh(CSng(Y3))   ' Draw abutment line to toe
-            sData = sData & " L " & XCanvasCh(CSng(X1)) & "," & YCanvasCh(CSng(Y1))   ' Draw abutment toe to begin line
+            sData = sData & " L " & Convert.ToString(XCanvasCh(CSng(X3 - abutOff)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(CSng(Y3)), CultureInfo.InvariantCulture)   ' Draw abutment line to toe
+            sData = sData & " L " & Convert.ToString(XCanvasCh(CSng(X1)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(CSng(Y1)), CultureInfo.InvariantCulture)   ' Draw abutment toe to begin line
             pLAbut.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(pLAbut)     'Add pLAbut to Canvas for later calls
 
@@ -176,13 +177,13 @@ Partial Public Class MainWindow
                             xPt = StaAbR(SecNo)
                             X1 = xPt + Scx     'Assign StartPt X in terms of StaEl
                             Y1 = y
-                            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                         Else
                             y = StaEl(X, 1, SecNo)
                             xPt = StaAbR(SecNo)
                             X1 = xPt + Scx     'Assign StartPt X in terms of StaEl
                             Y1 = y
-                            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                         End If
                         Exit For
                     End If
@@ -205,7 +206,7 @@ Partial Public Class MainWindow
                             xPt = StaEl(X, 0, SecNo)
                             X2 = xPt + Scx
                             Y2 = y
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         End If
                     End If
                 Next X
@@ -242,13 +243,13 @@ Partial Public Class MainWindow
             ' when no right abutment is drawn.
             p3x = (CSng(X2))
             If sData = "" Then GoTo overabut
-            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
             X3 = StaAbR(SecNo) + Scx
             Y3 = Elev
             ' Closes the path along the low chord to the slope top, abutOff right of StaAbR, and
             ' then back to the toe.
-            sData = sData & " L " & XCanvasCh(X3 + abutOff) & "," & YCanvasCh(Y3)   ' Draw abutment line to toe
-            sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)   ' Draw abutment
+            sData = sData & " L " & Convert.ToString(XCanvasCh(X3 + abutOff), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y3), CultureInfo.InvariantCulture)   ' Draw abutment line to toe
+            sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)   ' Draw abutment
             pRAbut.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(pRAbut)
 #End Region
@@ -303,13 +304,13 @@ overabut:
                     Y1 = y
 
                     'Draw line down to Elev
-                    sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                     X2 = X1
                     Y2 = Elev
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     X2 = PierR + Scx
                     Y2 = Elev
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                     'Right Element
                     xPt = PierR
@@ -328,7 +329,7 @@ overabut:
                     Next
                     X2 = xPt + Scx
                     Y2 = y
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                     'Center run
                     For X = 1 To MaxSecPts
@@ -337,12 +338,12 @@ overabut:
                             xPt = StaEl(X, 0, SecNo)
                             X2 = xPt + Scx
                             Y2 = y
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         End If
                     Next
 
                     'Return to FirstPoint above main toe
-                    sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                     pPier.Data = Geometry.Parse(sData)
                     CanvasCh.Children.Add(pPier)
                 End If
@@ -375,10 +376,10 @@ overabut:
                 If BDeck > DeckHigh Then
                     X1 = StaEl(1, 0, SecNo) + Scx
                     Y1 = BDeck
-                    sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                     X2 = X1
                     Y2 = StaEl(1, 1, SecNo)
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)   'Draw deck to left abut
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)   'Draw deck to left abut
                     X = 1
                 Else
                     xPt = 0.0
@@ -410,7 +411,7 @@ overabut:
 
                     X1 = xPt + Scx    'Assign StartPt X in terms of StaEl
                     Y1 = y
-                    sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                 End If
                 ' Z marks where the ground walk starts: at the crossing index, or at 1 when the
                 ' deck starts over the first point.
@@ -424,7 +425,7 @@ overabut:
                             xPt = StaEl(X, 0, SecNo)
                             X2 = xPt + Scx
                             Y2 = y
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         End If
                     End If
                     ' The walk stops at the first ground point below the low chord. From there the
@@ -435,9 +436,9 @@ overabut:
                 'Draw deck over earth at Elev up to right abut
                 X2 = p1x
                 Y2 = Elev
-                sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                 X2 = p3x
-                sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 'Draw deck over right abutement
                 For X = 1 To MaxSecPts
@@ -449,7 +450,7 @@ overabut:
                             xPt = StaEl(X, 0, SecNo)
                             X2 = xPt + Scx
                             Y2 = y
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                             Z = X
                         End If
                     End If
@@ -467,9 +468,9 @@ overabut:
                     Next
                     X2 = xPt + Scx
                     Y2 = StaEl(1, 1, SecNo)
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)   'Draw additional deck over bulge
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)   'Draw additional deck over bulge
                     Y2 = BDeck
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)   'Draw additional deck over bulge
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)   'Draw additional deck over bulge
                 Else
 
                     'Draw deck to drop at BridgeDeck
@@ -495,9 +496,9 @@ overabut:
                     If xPt = 0 Then xPt = StaEl(Z, 0, SecNo)
                     X2 = xPt + Scx
                     Y2 = BDeck
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                 End If
-                sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
                 pBDeck.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(pBDeck)
