@@ -9,6 +9,7 @@ Imports Microsoft.VisualBasic.Logging
 Imports System.Windows.Markup
 Imports C1.WPF.FlexGrid
 Imports System.Windows.Media.Animation
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -57,8 +58,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(33)
         X2 = XCanvasCh(22.25)
         Y2 = YCanvasCh(33)
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -88,14 +89,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(32)
         X2 = XCanvasCh(20)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(16)
         Y1 = YCanvasCh(31)
         X2 = XCanvasCh(19)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -108,8 +109,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(40)
         X2 = XCanvasCh(86)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -135,14 +136,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(39)
         X2 = XCanvasCh(85)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(79)
         Y1 = YCanvasCh(38)
         X2 = XCanvasCh(84)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -157,16 +158,16 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(20)
         X2 = XCanvasCh(35)
         Y2 = YCanvasCh(50)
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(65)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(80)
         Y2 = YCanvasCh(32)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(22)
         X2 = XCanvasCh(88)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -181,14 +182,14 @@ Partial Public Class MainWindow
         Y2 = YCanvasCh(30)
         ' This assignment starts sData afresh instead of appending. It also drops anything left
         ' over from the embankment path.
-        sData = " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(88)
         Y1 = YCanvasCh(22)
         X2 = XCanvasCh(80)
         Y2 = YCanvasCh(32)
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -200,8 +201,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(22)
         X2 = X1
         Y2 = YCanvasCh(56)
-        sData = " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -246,8 +247,8 @@ Partial Public Class MainWindow
         Y2 = YCanvasCh(56)
         ' The middle marker starts at y = 45 on the embankment, not on the barrel, and ends at y =
         ' 56 with the end markers.
-        sData = " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -286,8 +287,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(24)
         X2 = X1
         Y2 = YCanvasCh(56)
-        sData = " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -328,16 +329,16 @@ Partial Public Class MainWindow
         X2 = XCanvasCh(20)
         Y1 = YCanvasCh(20)
         Y2 = YCanvasCh(30)
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(80)
         Y2 = YCanvasCh(32)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(22)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ' The figure is closed by drawing back to the first point rather than with Z. It stays an
         ' open figure, so the Triangle caps set above apply there.
-        sData = sData & " L " & CStr(X1) & "," & CStr(Y1)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -354,15 +355,15 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(19)
         X2 = X1
         Y2 = YCanvasCh(15)
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         X1 = XCanvasCh(80)
         Y1 = YCanvasCh(21)
         X2 = X1
         Y2 = YCanvasCh(17)
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ' The dimension line runs from (21,16) to (79,18). It rises 2 units like the barrel's
         ' lower edge, which goes from (20,20) to (80,22), and sits 4 units below it.
@@ -370,8 +371,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(16)
         X2 = XCanvasCh(79)
         Y2 = YCanvasCh(18)
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ' This is called twice with the endpoints swapped, once for each direction, so the Length
         ' dimension reads both ways.
         DrawLineArrow(CSng(X1), CSng(X2), CSng(Y1), CSng(Y2))
@@ -437,8 +438,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(20)
         X2 = XCanvasCh(17)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(CSng(X1), CSng(X2), CSng(Y1), CSng(Y2))
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
@@ -468,8 +469,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(25)
         X2 = XCanvasCh(30)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(CSng(X1), CSng(X2), CSng(Y1), CSng(Y2))
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
@@ -542,8 +543,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(50)
         X2 = XCanvasCh(30)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(CSng(X1), CSng(X2), CSng(Y1), CSng(Y2))
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
@@ -574,8 +575,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(22)
         X2 = XCanvasCh(91)
         Y2 = Y1
-        sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(CSng(X1), CSng(X2), CSng(Y1), CSng(Y2))
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
@@ -602,8 +603,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(40)
         X2 = X1
         Y2 = YCanvasCh(46)
-        sData = " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         aPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(aPath)
 
@@ -617,8 +618,8 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(43)
         X2 = XCanvasCh(12.75)
         Y2 = Y1
-        sData = " M " & CStr(X1) & "," & CStr(Y1)
-        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(CSng(X1), CSng(X2), CSng(Y1), CSng(Y2))
         DrawLineArrow(CSng(X2), CSng(X1), CSng(Y2), CSng(Y1))
         aPath.Data = Geometry.Parse(sData)
