@@ -10,6 +10,7 @@ Imports System.Windows.Markup
 
 Imports C1.WPF
 Imports System.Windows.Media.Animation
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -46,13 +47,13 @@ Partial Public Class MainWindow
         ' y=30.
         X1 = XCanvasCh(10) : Y1 = YCanvasCh(34)
         X2 = XCanvasCh(90) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(26)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(10)
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
 
@@ -65,8 +66,8 @@ Partial Public Class MainWindow
 
         X1 = XCanvasCh(10) : Y1 = YCanvasCh(30)
         X2 = XCanvasCh(90) : Y2 = YCanvasCh(30)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
         ZF6 = New Path
@@ -77,8 +78,8 @@ Partial Public Class MainWindow
 
         X1 = XCanvasCh(10) : Y1 = YCanvasCh(30)
         X2 = XCanvasCh(90) : Y2 = YCanvasCh(30)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ' This is a copy of the crest line rotated 20 degrees about its own midpoint (50,30). The
         ' two lines cross there and form the skew angle being annotated.
         ZF6.RenderTransform = New RotateTransform(20, XCanvasCh(50), YCanvasCh(30))
@@ -93,11 +94,11 @@ Partial Public Class MainWindow
 
         X1 = XCanvasCh(50) : Y1 = YCanvasCh(30)
         X2 = XCanvasCh(31.2) : Y2 = YCanvasCh(39)
-        sData = " M " & XCanvasCh(30) & "," & YCanvasCh(31)
+        sData = " M " & Convert.ToString(XCanvasCh(30), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(31), CultureInfo.InvariantCulture)
         ' In path arc syntax the pair after A is the radius pair, then rotation 20, small-arc flag
         ' 0 and sweep flag 1. The arc ends at the chart point (31.2,39) set just above.
         Dim rArc As Double = Math.Sqrt((XCanvasCh(30) - X1) ^ 2 + (YCanvasCh(31) - Y1) ^ 2)
-        sData = sData & " A " & rArc & "," & rArc & ",20,0,1," & X2 & "," & Y2
+        sData = sData & " A " & Convert.ToString(rArc, CultureInfo.InvariantCulture) & "," & Convert.ToString(rArc, CultureInfo.InvariantCulture) & ",20,0,1," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
 
@@ -153,13 +154,13 @@ Partial Public Class MainWindow
 
         X1 = XCanvasCh(35) : Y1 = YCanvasCh(yMax + 5)
         X2 = X1 : Y2 = YCanvasCh(yMin - 5)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(65)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(yMax + 5)
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
 
@@ -171,13 +172,13 @@ Partial Public Class MainWindow
 
         X1 = XCanvasCh(35) : Y1 = YCanvasCh(yMax + 5)
         X2 = X1 : Y2 = YCanvasCh(yMin - 5)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(65)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(yMax + 5)
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
 
@@ -191,12 +192,12 @@ Partial Public Class MainWindow
         ' are added after them and draw over them.
         X1 = XCanvasCh(35) : Y1 = YCanvasCh(45)
         X2 = XCanvasCh(65) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(35) : Y1 = YCanvasCh(15)
         X2 = XCanvasCh(65) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
 
@@ -207,12 +208,12 @@ Partial Public Class MainWindow
 
         X1 = XCanvasCh(35) : Y1 = YCanvasCh(46)
         X2 = XCanvasCh(65) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(35) : Y1 = YCanvasCh(14)
         X2 = XCanvasCh(65) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
 
@@ -227,24 +228,24 @@ Partial Public Class MainWindow
         ' inside the culvert at y=41 and y=19.
         X1 = XCanvasCh(3) : Y1 = YCanvasCh(30)
         X2 = XCanvasCh(9) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         X1 = XCanvasCh(91) : Y1 = YCanvasCh(30)
         X2 = XCanvasCh(97) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
 
         X1 = XCanvasCh(47) : Y1 = YCanvasCh(41)
         X2 = XCanvasCh(53) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         X1 = XCanvasCh(47) : Y1 = YCanvasCh(19)
         X2 = XCanvasCh(53) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         ZF6.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ZF6)
@@ -259,15 +260,15 @@ Partial Public Class MainWindow
         ' between the culvert edges at 45 and 15.
         X1 = XCanvasCh(66) : Y1 = YCanvasCh(46)
         X2 = XCanvasCh(71) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y1 = YCanvasCh(14) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(70) : Y1 = YCanvasCh(45)
         X2 = X1 : Y2 = YCanvasCh(15)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         ' The call is repeated with the ends swapped so both ends of the dimension line get an
         ' arrowhead.
