@@ -5,6 +5,7 @@ Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Media.Media3D
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -81,22 +82,22 @@ Partial Public Class MainWindow
                 X2 = XCanvasPl(XcrdR(X))      'XP value for end of reach
                 Y2 = YCanvasPl(YcrdR(X))      'YP value for end of reach
 
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 ' A quadratic curve through the reach PI is used only for reaches longer than
                 ' MinChannelLength, with DnsRn above zero and a turn over MinCurvAng. Otherwise
                 ' the reach is a straight line.
                 If Rlc(X) > MinChannelLength And DnsRn(X) > 0 And Math.Abs(AngRPt(X)) > MinCurvAng Then
-                    sData = sData & " Q " & XCanvasPl(XCrdRPI(X)) & "," & YCanvasPl(YCrdRPI(X)) & "," & X2 & "," & Y2
+                    sData = sData & " Q " & Convert.ToString(XCanvasPl(XCrdRPI(X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(YCrdRPI(X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Else
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
 
                 ' Only the first reach gets a direction arrow. The trailing move adds no visible
                 ' segment.
                 If X = 1 Then
                     DrawLineArrow(XCanvasPl(XcrdRD(X)), XCanvasPl(XcrdR(X)), YCanvasPl(YcrdRD(X)), YCanvasPl(YcrdR(X)))
-                    sData = sData & " M " & X2 & "," & Y2
+                    sData = sData & " M " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
                 Pn.Data = Geometry.Parse(sData)
                 CanvasPl.Children.Add(Pn)
@@ -198,10 +199,10 @@ Partial Public Class MainWindow
                     X1 = XCanvasPl(ChEdgeRX(1))
                     Y1 = YCanvasPl(ChEdgeRY(1))
 
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     X1 = XCanvasPl(XL(1))
                     Y1 = YCanvasPl(YL(1))
-                    sData = sData & " L " & X1 & "," & Y1
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 Else                        'From right bank to left bank(top)
                     For X = 1 To I
@@ -209,7 +210,7 @@ Partial Public Class MainWindow
                     Next
                     X1 = XCanvasPl(XL(1))
                     Y1 = YCanvasPl(YL(1))
-                    sData = sData & " M " & X1 & "," & Y1
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 End If
 
                 DXFPlan(S, 1, 1) = XL(1) : DXFPlan(S, 2, 1) = YL(1) : DXFPlan(S, 3, 1) = 0 : DXFPlan(S, 4, 1) = 0 : DXFPlan(S, 5, 1) = 0
@@ -225,7 +226,7 @@ Partial Public Class MainWindow
 
                     X2 = XCanvasPl(XL(X))
                     Y2 = YCanvasPl(YL(X))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     DXFPlan(S, 1, X) = XL(X) : DXFPlan(S, 2, X) = YL(X) : DXFPlan(S, 3, X) = 0 : DXFPlan(S, 4, X) = 0 : DXFPlan(S, 5, X) = 0
                 Next
@@ -241,7 +242,7 @@ Partial Public Class MainWindow
                     X2 = XCanvasPl(ChEdgeRX(M))
                     Y2 = YCanvasPl(ChEdgeRY(M))
 
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
 
             Next
@@ -270,7 +271,7 @@ Partial Public Class MainWindow
                 Pn.Opacity = 0.7
 
                 X1 = XCanvasPl(LastValues(1).X) : Y1 = YCanvasPl(LastValues(1).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
 
                 For K As Integer = 2 To I
@@ -278,14 +279,14 @@ Partial Public Class MainWindow
 
                     C1x = XCanvasPl(Values1(K - 1).X) : C1y = YCanvasPl(Values1(K - 1).Y)
                     C2x = XCanvasPl(Values2(K - 1).X) : C2y = YCanvasPl(Values2(K - 1).Y)
-                    sData = sData & " C " & C1x & "," & C1y & "," & C2x & "," & C2y & "," & X2 & "," & Y2
+                    sData = sData & " C " & Convert.ToString(C1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
 
                 ' A line across the last section joins the left edge to the right edge. The right
                 ' edge is then traced in reverse, so the fill is one closed loop back to the left
                 ' end of section 1.
                 X2 = XCanvasPl(ChEdgeRX(I)) : Y2 = YCanvasPl(ChEdgeRY(I))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 ReDim LastValues(I), Values1(0), Values2(0)
 
@@ -304,11 +305,11 @@ Partial Public Class MainWindow
 
                     C1x = XCanvasPl(Values1(K - 1).X) : C1y = YCanvasPl(Values1(K - 1).Y)
                     C2x = XCanvasPl(Values2(K - 1).X) : C2y = YCanvasPl(Values2(K - 1).Y)
-                    sData = sData & " C " & C1x & "," & C1y & "," & C2x & "," & C2y & "," & X2 & "," & Y2
+                    sData = sData & " C " & Convert.ToString(C1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
 
                 X2 = XCanvasPl(ChEdgeLX(1)) : Y2 = YCanvasPl(ChEdgeLY(1))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 Pn.Data = Geometry.Parse(sData)
                 CanvasPl.Children.Add(Pn)
@@ -368,18 +369,18 @@ Partial Public Class MainWindow
                     X1 = XCanvasPl(IneffRX(1))
                     Y1 = YCanvasPl(IneffRY(1))
 
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X1 = XCanvasPl(SIneffX(1))
                     Y1 = YCanvasPl(SIneffY(1))
-                    sData = sData & " L " & X1 & "," & Y1
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Else                        'From right bank to left bank(top)
                     For X = 1 To I
                         SIneffX(X) = IneffRX(X) : SIneffY(X) = IneffRY(X)
                     Next
                     X1 = XCanvasPl(SIneffX(1))
                     Y1 = YCanvasPl(SIneffY(1))
-                    sData = sData & " M " & X1 & "," & Y1
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 End If
                 DXFPlan(S, 1, 1) = SIneffX(1) : DXFPlan(S, 2, 1) = SIneffY(1) : DXFPlan(S, 3, 1) = 0 : DXFPlan(S, 4, 1) = 0 : DXFPlan(S, 5, 1) = 0
 
@@ -393,7 +394,7 @@ Partial Public Class MainWindow
 
                     X2 = XCanvasPl(SIneffX(X))
                     Y2 = YCanvasPl(SIneffY(X))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     DXFPlan(S, 1, X) = SIneffX(X) : DXFPlan(S, 2, X) = SIneffY(X) : DXFPlan(S, 3, X) = 0 : DXFPlan(S, 4, X) = 0 : DXFPlan(S, 5, X) = 0
                 Next
             Next
@@ -427,13 +428,13 @@ Partial Public Class MainWindow
                     Pn.StrokeThickness = 1.0
 
                     X1 = XCanvasPl(LastValues(1).X) : Y1 = YCanvasPl(LastValues(1).Y)
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     For K As Integer = 2 To I
                         X2 = XCanvasPl(LastValues(K).X) : Y2 = YCanvasPl(LastValues(K).Y)
 
                         C1x = XCanvasPl(Values1(K - 1).X) : C1y = YCanvasPl(Values1(K - 1).Y)
                         C2x = XCanvasPl(Values2(K - 1).X) : C2y = YCanvasPl(Values2(K - 1).Y)
-                        sData = sData & " C " & C1x & "," & C1y & "," & C2x & "," & C2y & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(C1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Next
 
                     Pn.Data = Geometry.Parse(sData)
@@ -612,17 +613,17 @@ Partial Public Class MainWindow
                     X1 = XCanvasPl(WSEdgeRX(1))
                     Y1 = YCanvasPl(WSEdgeRY(1))
 
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     X1 = XCanvasPl(XPW(1))
                     Y1 = YCanvasPl(YPW1(1))
-                    sData = sData & " L " & X1 & "," & Y1
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Else                        'From right bank to left bank(top)
                     For X = 1 To I
                         XPW(X) = WSEdgeRX(X) : YPW1(X) = WSEdgeRY(X)
                     Next
                     X1 = XCanvasPl(XPW(1))
                     Y1 = YCanvasPl(YPW1(1))
-                    sData = sData & " M " & X1 & "," & Y1
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 End If
 
                 DXFPlan(S, 1, 1) = XPW(1) : DXFPlan(S, 2, 1) = YPW1(1) : DXFPlan(S, 3, 1) = 0 : DXFPlan(S, 4, 1) = 0 : DXFPlan(S, 5, 1) = 0
@@ -670,7 +671,7 @@ Partial Public Class MainWindow
                     X2 = XCanvasPl(XPW(X))
                     Y2 = YCanvasPl(YPW1(X))
 
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     DXFPlan(S, 1, X) = XPW(X) : DXFPlan(S, 2, X) = YPW1(X) : DXFPlan(S, 3, X) = 0 : DXFPlan(S, 4, X) = 0 : DXFPlan(S, 5, X) = 0
                 Next
@@ -684,7 +685,7 @@ Partial Public Class MainWindow
                     X2 = XCanvasPl(WSEdgeRX(N))
                     Y2 = YCanvasPl(WSEdgeRY(N))
 
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
             Next
 
@@ -710,7 +711,7 @@ Partial Public Class MainWindow
                 Path3.StrokeThickness = 0
 
                 X1 = XCanvasPl(LastValues(1).X) : Y1 = YCanvasPl(LastValues(1).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 For K As Integer = 2 To I
                     X2 = XCanvasPl(LastValues(K).X) : Y2 = YCanvasPl(LastValues(K).Y)
@@ -719,15 +720,15 @@ Partial Public Class MainWindow
                     If Not InEffLB(K) Then
                         C1x = XCanvasPl(Values1(K - 1).X) : C1y = YCanvasPl(Values1(K - 1).Y)
                         C2x = XCanvasPl(Values2(K - 1).X) : C2y = YCanvasPl(Values2(K - 1).Y)
-                        sData = sData & " C " & C1x & "," & C1y & "," & C2x & "," & C2y & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(C1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Else
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
 
                 Next
 
                 X2 = XCanvasPl(WSEdgeRX(I)) : Y2 = YCanvasPl(WSEdgeRY(I))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 ReDim LastValues(I), Values1(0), Values2(0)
                 Dim A As Integer = I + 1
@@ -752,14 +753,14 @@ Partial Public Class MainWindow
                     If Not InEffRB(A) Then
                         C1x = XCanvasPl(Values1(K - 1).X) : C1y = YCanvasPl(Values1(K - 1).Y)
                         C2x = XCanvasPl(Values2(K - 1).X) : C2y = YCanvasPl(Values2(K - 1).Y)
-                        sData = sData & " C " & C1x & "," & C1y & "," & C2x & "," & C2y & "," & X2 & "," & Y2
+                        sData = sData & " C " & Convert.ToString(C1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(C2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Else
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next
 
                 X2 = XCanvasPl(WSEdgeLX(1)) : Y2 = YCanvasPl(WSEdgeLY(1))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 Path3.Data = Geometry.Parse(sData)
                 CanvasPl.Children.Add(Path3)
@@ -874,8 +875,8 @@ Partial Public Class MainWindow
                     X1 = XCanvasPl(XR) : Y1 = YCanvasPl(YR)
                     X2 = XCanvasPl(XL) : Y2 = YCanvasPl(YL)
 
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     If MenuSectionNumbers.IsChecked Then
                         ' The radius is SecCirWid converted to canvas pixels.
@@ -888,9 +889,9 @@ Partial Public Class MainWindow
                         ' Starting 0.01 above the end point lets the arc draw an almost full
                         ' circle, since an arc whose start and end coincide draws nothing. The
                         ' start is the rightmost point of the circle centred at XR1.
-                        sData = sData & " M " & X2 & "," & (Y2 - 0.01)
+                        sData = sData & " M " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 - 0.01, CultureInfo.InvariantCulture)
 
-                        sData = sData & " A " & CircWid & "," & CircWid & ",0,1,0," & X2 & "," & Y2
+                        sData = sData & " A " & Convert.ToString(CircWid, CultureInfo.InvariantCulture) & "," & Convert.ToString(CircWid, CultureInfo.InvariantCulture) & ",0,1,0," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     End If
 
