@@ -5,6 +5,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Media
 Imports System.Math
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -112,8 +113,8 @@ Partial Public Class MainWindow
                     X2 = XcrdST(SecNo) - Dx
                     Y2 = YcrdST(SecNo) - Dy
                     '---------------------------------------------------
-                    sData = " M " & XCanvasPl(X1) & "," & YCanvasPl(Y1)
-                    sData += " L " & XCanvasPl(X2) & "," & YCanvasPl(Y2)
+                    sData = " M " & Convert.ToString(XCanvasPl(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y1), CultureInfo.InvariantCulture)
+                    sData += " L " & Convert.ToString(XCanvasPl(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y2), CultureInfo.InvariantCulture)
                     Shp.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasPl.Children.Add(Shp)
 
@@ -128,11 +129,11 @@ Partial Public Class MainWindow
                         Shp.ToolTip = "Blocked Obstruction Area Left"
                         ' Quadrilateral from this section's line to the previous section's
                         ' line, closed back at the start.
-                        sData = " M " & XCanvasPl(X1) & "," & YCanvasPl(Y1)
-                        sData += " L " & XCanvasPl(X2) & "," & YCanvasPl(Y2)
-                        sData += " L " & XCanvasPl(X2k) & "," & YCanvasPl(Y2k)
-                        sData += " L " & XCanvasPl(X1k) & "," & YCanvasPl(Y1k)
-                        sData += " L " & XCanvasPl(X1) & "," & YCanvasPl(Y1)
+                        sData = " M " & Convert.ToString(XCanvasPl(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y1), CultureInfo.InvariantCulture)
+                        sData += " L " & Convert.ToString(XCanvasPl(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y2), CultureInfo.InvariantCulture)
+                        sData += " L " & Convert.ToString(XCanvasPl(X2k), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y2k), CultureInfo.InvariantCulture)
+                        sData += " L " & Convert.ToString(XCanvasPl(X1k), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y1k), CultureInfo.InvariantCulture)
+                        sData += " L " & Convert.ToString(XCanvasPl(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y1), CultureInfo.InvariantCulture)
 
                         Shp.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasPl.Children.Add(Shp)
@@ -215,8 +216,8 @@ Partial Public Class MainWindow
                         Y2 = YcrdST(SecNo) - Dy
 
 
-                        sData = " M " & XCanvasPl(X1) & "," & YCanvasPl(Y1)
-                        sData += " L " & XCanvasPl(X2) & "," & YCanvasPl(Y2)
+                        sData = " M " & Convert.ToString(XCanvasPl(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y1), CultureInfo.InvariantCulture)
+                        sData += " L " & Convert.ToString(XCanvasPl(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y2), CultureInfo.InvariantCulture)
 
                         Shp.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasPl.Children.Add(Shp)
@@ -228,12 +229,12 @@ Partial Public Class MainWindow
                             Shp.StrokeThickness = 1
                             Shp.Fill = Brushes.Gray
                             Shp.ToolTip = "Blocked Obstruction Area Right"
-                            sData = " M " & XCanvasPl(X1) & "," & YCanvasPl(Y1)
-                            sData += " L " & XCanvasPl(X2) & "," & YCanvasPl(Y2)
+                            sData = " M " & Convert.ToString(XCanvasPl(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y1), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvasPl(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y2), CultureInfo.InvariantCulture)
 
-                            sData += " L " & XCanvasPl(X2kR) & "," & YCanvasPl(Y2kR)
-                            sData += " L " & XCanvasPl(X1kR) & "," & YCanvasPl(Y1kR)
-                            sData += " L " & XCanvasPl(X1) & "," & YCanvasPl(Y1)
+                            sData += " L " & Convert.ToString(XCanvasPl(X2kR), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y2kR), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvasPl(X1kR), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y1kR), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvasPl(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPl(Y1), CultureInfo.InvariantCulture)
 
                             Shp.Data = System.Windows.Media.Geometry.Parse(sData)
                             CanvasPl.Children.Add(Shp)
@@ -357,7 +358,7 @@ Partial Public Class MainWindow
 
             X1 = Xl + Scx
             Y1 = Yl
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
             Sxy = X1
             ' After Exit For, X is the index of the crossing point, so the ground trace starts
@@ -374,7 +375,7 @@ Partial Public Class MainWindow
                         X2 = Xl + Scx
                         Y2 = Yl
 
-                        sData += " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                        sData += " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     End If
 
                 End If
@@ -405,7 +406,7 @@ Partial Public Class MainWindow
                                 X2 = Xl + Scx
                                 Y2 = Yl
                             End If
-                            sData += " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData += " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         Else
                             ' Reached when the point before already lies right of the station;
                             ' this point's elevation is used.
@@ -414,7 +415,7 @@ Partial Public Class MainWindow
                             X2 = Xl + Scx
                             Y2 = Yl
 
-                            sData += " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData += " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         End If
                         Exit For
                     End If
@@ -434,10 +435,10 @@ Partial Public Class MainWindow
             ' Vertical edge up to the stage at the ineffective station, as in the diagram.
             Y3 = Y1
 
-            sData += " L " & XCanvasCh(X3) & "," & YCanvasCh(Y3)
+            sData += " L " & Convert.ToString(XCanvasCh(X3), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y3), CultureInfo.InvariantCulture)
 
             'Close the ineffective flow area
-            sData += " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData += " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
             'redefine the sData as geometry
             Shp.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -517,7 +518,7 @@ Partial Public Class MainWindow
                                     Xl = StaInEffR(0, SecNo)
                                     X1 = Xl + Scx
                                     Y1 = Yl
-                                    sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                                    sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                                     Exit For
                                 End If
                             Else
@@ -525,7 +526,7 @@ Partial Public Class MainWindow
                                 Xl = StaInEffR(0, SecNo)
                                 X1 = Xl + Scx
                                 Y1 = Yl
-                                sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                                sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                                 Exit For
                             End If
                         End If
@@ -547,7 +548,7 @@ Partial Public Class MainWindow
                                 X2 = Xl + Scx
                                 Y2 = Yl
 
-                                sData += " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                                sData += " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                                 Z = X
                             End If
 
@@ -600,17 +601,17 @@ Partial Public Class MainWindow
                 ' is the last thing drawn.
                 If sData = "" Then Exit Sub
 
-                sData += " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                sData += " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 ' The stage line returns to the ineffective station before closing down to the
                 ' start.
                 X3 = StaInEffR(0, SecNo) + Scx
                 Y3 = Hr
 
-                sData += " L " & XCanvasCh(X3) & "," & YCanvasCh(Y3)
+                sData += " L " & Convert.ToString(XCanvasCh(X3), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y3), CultureInfo.InvariantCulture)
 
                 'Close the ineffective flow area
-                sData += " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                sData += " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
                 'redefine the sData as geometry
                 Shp.Data = System.Windows.Media.Geometry.Parse(sData)
