@@ -12,6 +12,7 @@ Imports C1.WPF
 Imports System.Windows.Media.Animation
 Imports System.Windows.Shapes
 Imports System.Windows.Markup
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -42,13 +43,13 @@ Partial Public Class MainWindow
 
         'Draw the y and x axis
         X1 = XCanvasCh(10) : Y1 = YCanvasCh(55) : X2 = X1 : Y2 = YCanvasCh(14)
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ' The head goes at the top end of the vertical axis.
         DrawLineArrow(X1, X2, Y1, Y2)
         X1 = XCanvasCh(9) : Y1 = YCanvasCh(15) : X2 = XCanvasCh(90) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ' Ends are passed reversed so the head lands at the far right of the horizontal axis.
         DrawLineArrow(X2, X1, Y2, Y1)
         DiagramPath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -109,8 +110,8 @@ Partial Public Class MainWindow
         DiagramPath.Stroke = HGLBrush
         DiagramPath.StrokeThickness = 3
         X1 = XCanvasCh(30) : Y1 = YCanvasCh(35) : X2 = XCanvasCh(70) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DiagramPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(DiagramPath)
 
@@ -134,11 +135,11 @@ Partial Public Class MainWindow
         ' Two short lines under the water line, the lower one narrower, both centred on station
         ' 50.
         X1 = XCanvasCh(45) : Y1 = YCanvasCh(34) : X2 = XCanvasCh(55) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(47) : Y1 = YCanvasCh(33) : X2 = XCanvasCh(53) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DiagramPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(DiagramPath)
 
@@ -149,24 +150,24 @@ Partial Public Class MainWindow
         ' This outline runs through the same ten vertices listed in xPt/yPt below, so the dots
         ' land on its corners.
         X1 = XCanvasCh(20) : Y1 = YCanvasCh(40) : X2 = XCanvasCh(30) : Y2 = Y1
-        sData = sData & " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(30)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(40)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(45) : Y2 = YCanvasCh(20)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(60)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(25)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(70)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(40)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(80)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DiagramPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(DiagramPath)
 
@@ -269,9 +270,9 @@ Partial Public Class MainWindow
         XmyDn1cr = DnXcrd - arlen * Math.Cos(angle1)
         XmyDn2cr = DnXcrd - arlen * Math.Cos(angle2)
 
-        sData = sData & " M " & XmyDn1cr & "," & YmyDn1cr
-        sData = sData & " L " & DnXcrd & "," & DnYcrd
-        sData = sData & " L " & XmyDn2cr & "," & YmyDn2cr & " Z"
+        sData = sData & " M " & Convert.ToString(XmyDn1cr, CultureInfo.InvariantCulture) & "," & Convert.ToString(YmyDn1cr, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(DnXcrd, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnYcrd, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(XmyDn2cr, CultureInfo.InvariantCulture) & "," & Convert.ToString(YmyDn2cr, CultureInfo.InvariantCulture) & " Z"
 
 
     End Sub
@@ -327,9 +328,9 @@ Partial Public Class MainWindow
             XmyD1crX = Xpkr + lnW * 0.65 * Math.Cos(angle1) : XmyD2crX = Xpkr + lnW * 0.65 * Math.Cos(angle2)
 
 
-            sData = sData & " M " & XmyD1crX & "," & YmyD1crY
-            sData = sData & " L " & Xpkr & "," & Ypkr
-            sData = sData & " L " & XmyD2crX & "," & YmyD2crY
+            sData = sData & " M " & Convert.ToString(XmyD1crX, CultureInfo.InvariantCulture) & "," & Convert.ToString(YmyD1crY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(Xpkr, CultureInfo.InvariantCulture) & "," & Convert.ToString(Ypkr, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(XmyD2crX, CultureInfo.InvariantCulture) & "," & Convert.ToString(YmyD2crY, CultureInfo.InvariantCulture)
 
             'Exceptional cases where the weir option is selected
             Dim Leng As Single
@@ -377,8 +378,8 @@ Partial Public Class MainWindow
         LPath.IsHitTestVisible = True
         LPath.Name = SectionType(Z)
         LPath.ToolTip = SectionType(Z)
-        sData = " M " & LXb & "," & LYb
-        sData = sData & " L " & LXt & "," & LYt
+        sData = " M " & Convert.ToString(LXb, CultureInfo.InvariantCulture) & "," & Convert.ToString(LYb, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(LXt, CultureInfo.InvariantCulture) & "," & Convert.ToString(LYt, CultureInfo.InvariantCulture)
         LPath.Data = System.Windows.Media.Geometry.Parse(sData)
 
         Canvas1.Children.Add(LPath)
