@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 ''' <summary>
 ''' The culvert as the section views draw it: the road embankment up to the high chord and the
@@ -31,11 +32,11 @@ Module CulvertDraw
             PrevS = S : PrevE = E : HavePrev = True
         Next
         If Road > 0 And Pts.Count > 1 Then
-            Dim sData As String = " M " & Pts(0).X & "," & Yc(Road)
+            Dim sData As String = " M " & Convert.ToString(Pts(0).X, CultureInfo.InvariantCulture) & "," & Convert.ToString(Yc(Road), CultureInfo.InvariantCulture)
             For Each P As Point In Pts
-                sData &= " L " & P.X & "," & P.Y
+                sData &= " L " & Convert.ToString(P.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(P.Y, CultureInfo.InvariantCulture)
             Next
-            sData &= " L " & Pts(Pts.Count - 1).X & "," & Yc(Road) & " Z"
+            sData &= " L " & Convert.ToString(Pts(Pts.Count - 1).X, CultureInfo.InvariantCulture) & "," & Convert.ToString(Yc(Road), CultureInfo.InvariantCulture) & " Z"
             Dim Emb As New Path
             Emb.Fill = EmbankBrushSec
             Emb.Stroke = EmbankColor
@@ -69,7 +70,7 @@ Module CulvertDraw
                         G = New RectangleGeometry(New Rect(New Point(L, T), New Point(R, B)))
                     Case CulvertShape.Arch, CulvertShape.Pipe
                         ' Half an ellipse on the invert, closed along the bottom.
-                        G = Geometry.Parse(" M " & L & "," & B & " A " & (R - L) * 0.5 & "," & (B - T) & " 0 0 1 " & R & "," & B & " Z")
+                        G = Geometry.Parse(" M " & Convert.ToString(L, CultureInfo.InvariantCulture) & "," & Convert.ToString(B, CultureInfo.InvariantCulture) & " A " & Convert.ToString((R - L) * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(B - T, CultureInfo.InvariantCulture) & " 0 0 1 " & Convert.ToString(R, CultureInfo.InvariantCulture) & "," & Convert.ToString(B, CultureInfo.InvariantCulture) & " Z")
                     Case Else
                         G = New EllipseGeometry(New Point((L + R) * 0.5, (T + B) * 0.5), (R - L) * 0.5, (B - T) * 0.5)
                 End Select
