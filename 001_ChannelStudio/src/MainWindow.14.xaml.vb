@@ -9,6 +9,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -241,8 +242,8 @@ Partial Public Class MainWindow
                 Y1 = YCanvasCh(BottomY + tY * Scy)
                 Y2 = Y1
 
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
         Next
 
@@ -274,8 +275,8 @@ Partial Public Class MainWindow
             X2 = X1
             Y2 = YCanvasCh(TopY)
 
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
             llb = New Label
@@ -336,8 +337,8 @@ Partial Public Class MainWindow
             Y1 = YCanvasCh(BottomY + YTickNo * Scy)
             Y2 = Y1
 
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
             llb = New Label
@@ -493,7 +494,7 @@ Partial Public Class MainWindow
             X1 = XCanvasCh(AxisOffsetStaX - LOBOBbr)
             Y1 = YCanvasCh(ChHGL(Z - 1))
 
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             ' create a curve from prev WS (downstream side) to upstream  face of fill bottom (at hw)
             Dim cb1x, cb1y, cb2x, cb2y As Single
@@ -508,7 +509,7 @@ Partial Public Class MainWindow
             ' below the high chord. The third and fourth therefore only see HgUp above the high
             ' chord, split by whether HgDn is above the high chord or between the chords. HgDn
             ' sets the level at the face at AxisOffsetStaX and HgUp the level at the far face.
-            sData = sData & " C " & cb1x & "," & cb1y & "," & cb2x & "," & cb2y & "," & X2 & "," & Y2
+            sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' if the water is below the low chord, draw a "S" shape and end it at the water elevation at the top of the upstream face of the fill
 
@@ -518,21 +519,21 @@ Partial Public Class MainWindow
                 Y2 = YCanvasCh(LCrdEl(Z))
                 X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
 
-                sData = sData & " S " & cb1x & "," & cb1y & "," & X2 & "," & Y2
+                sData = sData & " S " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
                 If HgUp(Z) > HCrdEl(Z) Then  'draw up the face
                     X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
                     Y2 = YCanvasCh(HCrdEl(Z))
 
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     ' draw hw over bridge
                     X2 = XCanvasCh(AxisOffsetStaX - (HgUp(Z) - HCrdEl(Z)) * CanvasCh.ActualWidth / CanvasCh.ActualHeight)
                     ' The overtopping water runs left of the face by the head over the high chord
                     ' times the canvas aspect ratio. For example, 2 units of head on an 800 by 400
                     ' canvas gives 4 units of station.
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     cb1y = YCanvasCh(HgUp(Z))
                     cb1x = CSng(X2)
@@ -540,7 +541,7 @@ Partial Public Class MainWindow
                     X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z) * 0.15)
                     Y2 = YCanvasCh(HgUp(Z))
 
-                    sData = sData & " S " & cb1x & "," & cb1y & "," & X2 & "," & Y2
+                    sData = sData & " S " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 End If
 
@@ -548,7 +549,7 @@ Partial Public Class MainWindow
                 X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
                 Y2 = YCanvasCh(HgUp(Z))
 
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ElseIf HgUp(Z) <= HCrdEl(Z) Then
                 ' if the water is below the high chord elevation, draw a "C" shape and end it at the water elevation at the downstream side of the opposite abutment
@@ -563,7 +564,7 @@ Partial Public Class MainWindow
                 Y2 = YCanvasCh(HgUp(Z))
                 X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
 
-                sData = sData & " C " & cb1x & "," & cb1y & "," & cb2x & "," & cb2y & "," & X2 & "," & Y2
+                sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ElseIf HgDn(Z) > HCrdEl(Z) And HgUp(Z) > HCrdEl(Z) Then
 
@@ -579,23 +580,23 @@ Partial Public Class MainWindow
                 Y2 = YCanvasCh(HgUp(Z))
                 X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
 
-                sData = sData & " C " & cb1x & "," & cb1y & "," & cb2x & "," & cb2y & "," & X2 & "," & Y2
+                sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ElseIf HgDn(Z) >= LCrdEl(Z) And HgDn(Z) <= HCrdEl(Z) And HgUp(Z) >= LCrdEl(Z) Then
 
                 ' draw to upstream face bottom
                 Y2 = YCanvasCh(HgDn(Z))
                 X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 If HgUp(Z) > HCrdEl(Z) Then  'draw up the face
                     X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
                     Y2 = YCanvasCh(HCrdEl(Z))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     ' draw hw over bridge
                     X2 = XCanvasCh(AxisOffsetStaX - (HgUp(Z) - HCrdEl(Z)) * CanvasCh.ActualWidth / CanvasCh.ActualHeight)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     cb1y = YCanvasCh(HgUp(Z))
                     cb1x = CSng(X2)
@@ -603,7 +604,7 @@ Partial Public Class MainWindow
                     X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z) * 0.15)
                     Y2 = YCanvasCh(HgUp(Z))
 
-                    sData = sData & " S " & cb1x & "," & cb1y & "," & X2 & "," & Y2
+                    sData = sData & " S " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 End If
 
@@ -611,7 +612,7 @@ Partial Public Class MainWindow
                 X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
                 Y2 = YCanvasCh(HgUp(Z))
 
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             End If
 
@@ -634,15 +635,15 @@ Partial Public Class MainWindow
             X2 = XCanvasCh(CSng(LOCHX + LOCHY))
             Y2 = cb2y
 
-            sData = sData & " C " & cb1x & "," & cb1y & "," & cb2x & "," & cb2y & "," & X2 & "," & Y2
+            sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y2 = YCanvasCh(ChInvEl(Z + 1))   ' to invert below section 2 thalweg
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))   ' to invert below section 1 thalweg
             Y2 = YCanvasCh(ChInvEl(Z))
 
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Thalweg invert at the scour profile
             cb1y = YCanvasCh(ChInvEl(Z))
@@ -656,7 +657,7 @@ Partial Public Class MainWindow
             X2 = XCanvasCh(CSng(AxisOffsetStaX + 0.154 * BrWid(Z)))
             Y2 = YCanvasCh(ChInvEl(Z) - ScourDepthBedCh(Z))
 
-            sData = sData & " C " & cb1x & "," & cb1y & "," & cb2x & "," & cb2y & "," & X2 & "," & Y2
+            sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Back under the bridge
             cb1x = XCanvasCh(CSng(AxisOffsetStaX - LOBOBbr * 0.5))
@@ -669,10 +670,10 @@ Partial Public Class MainWindow
             ' After this curve the path closes back to X1, Y1, which still hold the starting point
             ' set before the first curve. The branches in between change only X2, Y2 and the
             ' control points, so assigning X1 or Y1 there would break the outline.
-            sData = sData & " C " & cb1x & "," & cb1y & "," & cb2x & "," & cb2y & "," & X2 & "," & Y2
+            sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' close the path
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             ' add it to the canvas
             pf.Data = Geometry.Parse(sData)
@@ -694,7 +695,7 @@ Partial Public Class MainWindow
             ' share an edge with no gap.
             X1 = XCanvasCh(CSng(AxisOffsetStaX - LOBOBbr))
             Y1 = YCanvasCh(ChInvEl(Z))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             ' Add prev and present invert elevations with a vertical line between them and add that to the polygon
 
@@ -702,20 +703,20 @@ Partial Public Class MainWindow
             ' This stops one pixel off the bottom axis line, so the fill does not paint over it.
             Y2 = YCanvasCh(BottomY) - 1
 
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(CSng(LOCHX + LOCHY))
 
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y2 = YCanvasCh(ChInvEl(Z + 1))   ' to invert below section 2 thalweg
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
             X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))   ' to invert below section 1 thalweg
             Y2 = YCanvasCh(ChInvEl(Z))    ' below first section
 
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Thalweg invert at the scour profile
             cb1y = YCanvasCh(ChInvEl(Z))
@@ -725,7 +726,7 @@ Partial Public Class MainWindow
             X2 = XCanvasCh(CSng(AxisOffsetStaX + 0.154 * BrWid(Z)))
             Y2 = YCanvasCh(ChInvEl(Z) - ScourDepthBedCh(Z))
 
-            sData = sData & " C " & cb1x & "," & cb1y & "," & cb2x & "," & cb2y & "," & X2 & "," & Y2
+            sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Back under the bridge
             cb1x = XCanvasCh(CSng(AxisOffsetStaX - LOBOBbr * 0.5))
@@ -735,7 +736,7 @@ Partial Public Class MainWindow
             X2 = XCanvasCh(AxisOffsetStaX - LOBOBbr)
             Y2 = YCanvasCh(ChInvEl(Z))
 
-            sData = sData & " C " & cb1x & "," & cb1y & "," & cb2x & "," & cb2y & "," & X2 & "," & Y2
+            sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
             pz.Data = Geometry.Parse(sData)
@@ -754,19 +755,19 @@ Partial Public Class MainWindow
 
             X1 = XCanvasCh(AxisOffsetStaX - LOBOBbr)
             Y1 = YCanvasCh(ChInvEl(Z))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
 
             X2 = XCanvasCh(AxisOffsetStaX)   ' to the upstream face of the bridge
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))   ' to the downstream face of the bridge
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(LOCHX + LOCHY)   ' to invert below the next section
             Y2 = YCanvasCh(ChInvEl(Z + 1))
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ptb.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(ptb)
@@ -783,11 +784,11 @@ Partial Public Class MainWindow
                 X1 = XCanvasCh(CSng(AxisOffsetStaX + 0.154 * BrWid(Z)))
                 ' Insets of 5 and 4 pixels keep the arrowheads off the invert and scour lines.
                 Y1 = YCanvasCh(ChInvEl(Z)) + 5
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 X2 = X1
                 Y2 = YCanvasCh(ChInvEl(Z) - ScourDepthBedCh(Z)) - 4
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 DrawLineArrow(X1, X2, Y1, Y2)
                 DrawLineArrow(X2, X1, Y2, Y1)
@@ -822,19 +823,19 @@ Partial Public Class MainWindow
                     ' Leader from 8 pixels left of the face out to 0.7 tick, along the low chord.
                     X1 = XCanvasCh(AxisOffsetStaX) - 8
                     Y1 = YCanvasCh(LCrdEl(Z))
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X2 = XCanvasCh(CSng(AxisOffsetStaX - Scx * 0.7))
                     Y2 = Y1
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X1 = XCanvasCh(CSng(AxisOffsetStaX - Scx * 0.5))
                     Y1 = Y1 - 5
-                    sData = sData & " M " & X1 & "," & Y1
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X2 = X1
                     Y2 = YCanvasCh(CSng(LCrdEl(Z) + (HCrdEl(Z) - LCrdEl(Z)) * 0.75))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     DrawLineArrow(X1, X2, Y1, Y2)
 
@@ -845,11 +846,11 @@ Partial Public Class MainWindow
 
                     X1 = XCanvasCh(CSng(AxisOffsetStaX - Scx * 0.5))
                     Y1 = YCanvasCh(HgDn(Z)) + 1
-                    sData = sData & " M " & X1 & "," & Y1
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X2 = X1
                     Y2 = Y1 + Dy
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     DrawLineArrow(X1, X2, Y1, Y2)
 
@@ -889,11 +890,11 @@ Partial Public Class MainWindow
             Else
                 Y1 = YCanvasCh(CSng(ChInvEl(Z) + (LCrdEl(Z) - ChInvEl(Z)) * 0.5))
             End If
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(CSng(AxisOffsetStaX + BrWid(Z) * 0.55))
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             DrawLineArrow(X1, X2, Y1, Y2)
 
@@ -929,23 +930,23 @@ Partial Public Class MainWindow
         X1 = XCanvasCh(AxisOffsetStaX)              ' Left side top of bridge
         Y1 = YCanvasCh(HCrdEl(Z))
 
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
         ' from left to right along the high chord elevation
         X2 = XCanvasCh(AxisOffsetStaX + BrWid(Z))
         Y2 = Y1
 
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ' down the right side to the low chord elevation
         Y2 = YCanvasCh(LCrdEl(Z))
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ' close the polyline right to left along the low chord elevation
         X2 = X1
 
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
 
         pb.Data = Geometry.Parse(sData)
@@ -963,10 +964,10 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(HCrdEl(Z))
         ' Set 4 pixels below the high chord so the 10-pixel stroke sits mostly inside the deck; it
         ' spans 5% to 95% of the width.
-        sData = " M " & X1 & "," & (Y1 + 4)
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1 + 4, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(CSng(AxisOffsetStaX + BrWid(Z) * 0.95))
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & (Y2 + 4)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 + 4, CultureInfo.InvariantCulture)
 
         sB.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(sB)
@@ -1036,10 +1037,10 @@ Partial Public Class MainWindow
 
         X1 = X1 + labsz.Width
         X2 = X1 + 0.045 * CanvasCh.Width
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ptd.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ptd)
@@ -1069,9 +1070,9 @@ Partial Public Class MainWindow
 
             X1 = X1 + labsz.Width
             X2 = X1 + 0.045 * CanvasCh.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ptd.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(ptd)
@@ -1098,9 +1099,9 @@ Partial Public Class MainWindow
 
             X1 = X1 + labsz.Width
             X2 = X1 + 0.045 * CanvasCh.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ptd.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(ptd)
