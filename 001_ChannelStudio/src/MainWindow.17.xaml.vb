@@ -4,6 +4,7 @@ Imports C1.WPF.FlexGrid
 Imports System.Windows.Threading
 Imports System.Deployment.Application
 Imports System.IO
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -83,7 +84,7 @@ Partial Public Class MainWindow
                             Y1 = TempYS
                             ' Each new left crossing restarts the path and drops any outline begun
                             ' earlier.
-                            sData = " M " & XCanvasCh(CSng(X1)) & "," & YCanvasCh(CSng(Y1))
+                            sData = " M " & Convert.ToString(XCanvasCh(CSng(X1)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(CSng(Y1)), CultureInfo.InvariantCulture)
                             LXx = TempX
                             TempYS = StaEl(X, 1, SecNo)
                             TempX = StaEl(X, 0, SecNo)
@@ -91,14 +92,14 @@ Partial Public Class MainWindow
                         End If
                         X2 = TempX + Scx
                         Y2 = TempYS
-                        sData = sData & " L " & XCanvasCh(CSng(X2)) & "," & YCanvasCh(CSng(Y2))
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(CSng(X2)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(CSng(Y2)), CultureInfo.InvariantCulture)
                         ' A right crossing closes the shape back along the crest to the left
                         ' crossing and ends the scan.
                         If Cond2 Then
                             X2 = LXx + Scx
                             Y2 = TempYS
-                            sData = sData & " L " & XCanvasCh(CSng(X2)) & "," & YCanvasCh(CSng(Y2))
-                            sData = sData & " L " & XCanvasCh(CSng(X1)) & "," & YCanvasCh(CSng(Y1))
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(CSng(X2)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(CSng(Y2)), CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(CSng(X1)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(CSng(Y1)), CultureInfo.InvariantCulture)
                             Cond2 = False
                             TempX = 0
                             TempYS = 0
@@ -110,8 +111,8 @@ Partial Public Class MainWindow
             ' With no right crossing, the outline is closed along the crest level from the last
             ' point back to the start.
             If Not (Cond2) And sData <> "" Then
-                sData = sData & " L " & XCanvasCh(CSng(X2)) & "," & YCanvasCh(CSng(Y1))
-                sData = sData & " L " & XCanvasCh(CSng(X1)) & "," & YCanvasCh(CSng(Y1))
+                sData = sData & " L " & Convert.ToString(XCanvasCh(CSng(X2)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(CSng(Y1)), CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(CSng(X1)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(CSng(Y1)), CultureInfo.InvariantCulture)
             End If
             ' Any exception here or above is swallowed by the empty Catch, so nothing is drawn.
             Weirline.Data = Geometry.Parse(sData)
