@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -195,8 +196,8 @@ Partial Public Class ReportViewer
                 z1 += 1 / NoTics
                 Y1 = YCanvasCh(BeginZ + z1 * Scy)
                 Y2 = Y1
-                sData &= " M " & X1 & "," & Y1
-                sData &= " L " & X2 & "," & Y2
+                sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next Y
         Next X
         WaterProfile.Data = Geometry.Parse(sData)
@@ -218,8 +219,8 @@ Partial Public Class ReportViewer
             Y1 = YCanvasCh(BeginZ) + 0.01 * CanvasCh.Height
             X2 = X1
             Y2 = YCanvasCh(maxEL)
-            sData &= " M " & X1 & "," & Y1
-            sData &= " L " & X2 & "," & Y2
+            sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             lbl = New Label
             lbl.IsHitTestVisible = False
@@ -268,8 +269,8 @@ Partial Public Class ReportViewer
             X2 = XCanvasCh(BeginX + XTicks * Scx) + 0.01 * CanvasCh.Width
             Y1 = YCanvasCh(BeginZ + j * Scy)
             Y2 = Y1
-            sData &= " M " & X1 & "," & Y1
-            sData &= " L " & X2 & "," & Y2
+            sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             lbl = New Label
             ' Truncates to two decimals before formatting.
@@ -377,7 +378,7 @@ Partial Public Class ReportViewer
             ' returns to them.
             X1 = XCanvasCh(SaveBeginX - (SkewBack1))
             Y1 = YCanvasCh(ChHGL(Z - 1))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             ySRBank = CSng(YCanvasCh(ChHGL(Z - 1)))
             xr = CSng(XCanvasCh(SaveBeginX - Scx))
@@ -388,7 +389,7 @@ Partial Public Class ReportViewer
             ' Cubic to the level HgDn at the bridge's left face. In this block racuv holds an x
             ' value here and a y value later, and ybank the reverse, so check which role they hold
             ' before reusing them.
-            sData &= " C " & xr & "," & ySRBank & "," & racuv & "," & ybank & "," & X2 & "," & Y2
+            sData &= " C " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(racuv, CultureInfo.InvariantCulture) & "," & Convert.ToString(ybank, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Branches are tested in order. Any case with HgUp at or below HCrdEl that the first
             ' branch does not take goes to the second, so the last two only see HgUp above HCrdEl.
@@ -399,30 +400,30 @@ Partial Public Class ReportViewer
 
                 Y2 = YCanvasCh(LCrdEl(Z))
                 X2 = XCanvasCh(SaveBeginX + BrWid(Z))
-                sData &= " S " & xr & "," & ySRBank & "," & X2 & "," & Y2
+                sData &= " S " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
                 If HgUp(Z) > HCrdEl(Z) Then
                     X2 = XCanvasCh(SaveBeginX + BrWid(Z))
                     Y2 = YCanvasCh(HCrdEl(Z))
-                    sData &= " L " & X2 & "," & Y2
+                    sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     ' The outline runs back over the deck top by the depth above HCrdEl scaled by
                     ' the canvas aspect ratio, e.g. 2 units on an 800 by 400 canvas moves 4 units
                     ' left.
                     X2 = XCanvasCh(SaveBeginX - (HgUp(Z) - HCrdEl(Z)) * CanvasCh.ActualWidth / CanvasCh.ActualHeight)
-                    sData &= " L " & X2 & "," & Y2
+                    sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     ySRBank = CSng(YCanvasCh(HgUp(Z)))
                     xr = CSng(X2)
 
                     X2 = XCanvasCh(SaveBeginX + (BrWid(Z) * 0.15))
                     Y2 = YCanvasCh(HgUp(Z))
-                    sData &= " S " & xr & "," & ySRBank & "," & X2 & "," & Y2
+                    sData &= " S " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
 
                 X2 = XCanvasCh(SaveBeginX + BrWid(Z))
                 Y2 = YCanvasCh(HgUp(Z))
-                sData &= " L " & X2 & "," & Y2
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ElseIf HgUp(Z) <= HCrdEl(Z) Then
                 ySRBank = CSng(YCanvasCh(HgDn(Z)))
@@ -433,7 +434,7 @@ Partial Public Class ReportViewer
 
                 Y2 = YCanvasCh(HgUp(Z))
                 X2 = XCanvasCh(SaveBeginX + BrWid(Z))
-                sData &= " C " & xr & "," & ySRBank & "," & ybank & "," & racuv & "," & X2 & "," & Y2
+                sData &= " C " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(ybank, CultureInfo.InvariantCulture) & "," & Convert.ToString(racuv, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             ElseIf HgDn(Z) > HCrdEl(Z) And HgUp(Z) > HCrdEl(Z) Then
 
                 ySRBank = CSng(YCanvasCh(HgDn(Z)))
@@ -444,31 +445,31 @@ Partial Public Class ReportViewer
 
                 Y2 = YCanvasCh(HgUp(Z))
                 X2 = XCanvasCh(SaveBeginX + BrWid(Z))
-                sData &= " C " & xr & "," & ySRBank & "," & ybank & "," & racuv & "," & X2 & "," & Y2
+                sData &= " C " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(ybank, CultureInfo.InvariantCulture) & "," & Convert.ToString(racuv, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ElseIf HgDn(Z) >= LCrdEl(Z) And HgDn(Z) <= HCrdEl(Z) And HgUp(Z) >= LCrdEl(Z) Then
                 Y2 = YCanvasCh(HgDn(Z))
                 X2 = XCanvasCh(SaveBeginX + BrWid(Z))
-                sData &= " L " & X2 & "," & Y2
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 If HgUp(Z) > HCrdEl(Z) Then
                     X2 = XCanvasCh(SaveBeginX + BrWid(Z))
                     Y2 = YCanvasCh(HCrdEl(Z))
-                    sData &= " L " & X2 & "," & Y2
+                    sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X2 = XCanvasCh(SaveBeginX - (HgUp(Z) - HCrdEl(Z)) * CanvasCh.ActualWidth / CanvasCh.ActualHeight)
-                    sData &= " L " & X2 & "," & Y2
+                    sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     ySRBank = CSng(YCanvasCh(HgUp(Z)))
                     xr = CSng(X2)
 
                     X2 = XCanvasCh(SaveBeginX + (BrWid(Z) * 0.15))
                     Y2 = YCanvasCh(HgUp(Z))
-                    sData &= " S " & xr & "," & ySRBank & "," & X2 & "," & Y2
+                    sData &= " S " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
 
                 X2 = XCanvasCh(SaveBeginX + BrWid(Z))
                 Y2 = YCanvasCh(HgUp(Z))
-                sData &= " L " & X2 & "," & Y2
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             End If
 
             Dim SkewFwdX As Single = SaveBeginX + BrWid(Z)
@@ -484,16 +485,16 @@ Partial Public Class ReportViewer
             X2 = XCanvasCh(SkewFwdX + SkewFwd1)
             Y2 = racuv
 
-            sData &= " C " & xr & "," & ySRBank & "," & ybank & "," & racuv & "," & X2 & "," & Y2
+            sData &= " C " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(ybank, CultureInfo.InvariantCulture) & "," & Convert.ToString(racuv, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' The lower edge of the water follows the bed back to the start: the next invert, the
             ' right-face invert, then the scour hole.
             Y2 = YCanvasCh(ChInvEl(Z + 1))
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(SaveBeginX + BrWid(Z))
             Y2 = YCanvasCh(ChInvEl(Z))
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' The scour hole is the deepest ScourDepthBedCh at 15.4% of the width. These two
             ' curves are repeated for the bed below and must stay identical so the water and the
@@ -504,7 +505,7 @@ Partial Public Class ReportViewer
             ybank = xr
             X2 = XCanvasCh(SaveBeginX + (BrWid(Z)) * 0.154)
             Y2 = YCanvasCh(ChInvEl(Z) - ScourDepthBedCh(Z))
-            sData &= " C " & xr & "," & ySRBank & "," & ybank & "," & racuv & "," & X2 & "," & Y2
+            sData &= " C " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(ybank, CultureInfo.InvariantCulture) & "," & Convert.ToString(racuv, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             xr = CSng(XCanvasCh(SaveBeginX - (SkewBack1) * 0.5))
             ySRBank = CSng(YCanvasCh(ChInvEl(Z) - ScourDepthBedCh(Z)))
@@ -512,9 +513,9 @@ Partial Public Class ReportViewer
             racuv = CSng(YCanvasCh(ChInvEl(Z)))
             X2 = XCanvasCh(SaveBeginX - (SkewBack1))
             Y2 = YCanvasCh(ChInvEl(Z))
-            sData &= " C " & xr & "," & ySRBank & "," & ybank & "," & racuv & "," & X2 & "," & Y2
+            sData &= " C " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(ybank, CultureInfo.InvariantCulture) & "," & Convert.ToString(racuv, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
-            sData &= " L " & X1 & "," & Y1
+            sData &= " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             Water.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(Water)
@@ -533,22 +534,22 @@ Partial Public Class ReportViewer
 
             X1 = XCanvasCh(SaveBeginX - (SkewBack1))
             Y1 = YCanvasCh(ChInvEl(Z))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             X2 = X1
             ' The bed fill reaches down to the bottom gridline.
             Y2 = YCanvasCh(BeginZ) - 1
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(SaveBeginX + BrWid(Z) + SkewFwd1)
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y2 = YCanvasCh(ChInvEl(Z + 1))
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(SaveBeginX + BrWid(Z))
             Y2 = YCanvasCh(ChInvEl(Z))
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ySRBank = CSng(YCanvasCh(ChInvEl(Z)))
             xr = CSng(XCanvasCh(SaveBeginX + (BrWid(Z)) * 0.654))
@@ -556,7 +557,7 @@ Partial Public Class ReportViewer
             ybank = xr
             X2 = XCanvasCh(SaveBeginX + (BrWid(Z)) * 0.154)
             Y2 = YCanvasCh(ChInvEl(Z) - ScourDepthBedCh(Z))
-            sData &= " C " & xr & "," & ySRBank & "," & ybank & "," & racuv & "," & X2 & "," & Y2
+            sData &= " C " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(ybank, CultureInfo.InvariantCulture) & "," & Convert.ToString(racuv, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             xr = CSng(XCanvasCh(SaveBeginX - (SkewBack1) * 0.5))
             ySRBank = CSng(YCanvasCh(ChInvEl(Z) - ScourDepthBedCh(Z)))
@@ -564,7 +565,7 @@ Partial Public Class ReportViewer
             racuv = CSng(YCanvasCh(ChInvEl(Z)))
             X2 = XCanvasCh(SaveBeginX - (SkewBack1))
             Y2 = YCanvasCh(ChInvEl(Z))
-            sData &= " C " & xr & "," & ySRBank & "," & ybank & "," & racuv & "," & X2 & "," & Y2
+            sData &= " C " & Convert.ToString(xr, CultureInfo.InvariantCulture) & "," & Convert.ToString(ySRBank, CultureInfo.InvariantCulture) & "," & Convert.ToString(ybank, CultureInfo.InvariantCulture) & "," & Convert.ToString(racuv, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
             ChBed.Data = Geometry.Parse(sData)
@@ -580,18 +581,18 @@ Partial Public Class ReportViewer
 
             X1 = XCanvasCh(SaveBeginX - (SkewBack1))
             Y1 = YCanvasCh(ChInvEl(Z))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(SaveBeginX)
             Y2 = Y1
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(SaveBeginX + BrWid(Z))
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(SaveBeginX + BrWid(Z) + SkewFwd1)
             Y2 = YCanvasCh(ChInvEl(Z + 1))
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             ChBed.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(ChBed)
             '<---------------------------------- end original bed line --------------------------------->
@@ -605,11 +606,11 @@ Partial Public Class ReportViewer
                 ChBed.StrokeThickness = 1
                 X1 = XCanvasCh(SaveBeginX + (BrWid(Z)) * 0.154)
                 Y1 = YCanvasCh(ChInvEl(Z)) + 5
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 X2 = X1
                 Y2 = YCanvasCh(ChInvEl(Z) - ScourDepthBedCh(Z)) - 4
 
-                sData &= " L " & X2 & "," & Y2
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 DrawLineArrow(X1, X2, Y1, Y2)
                 DrawLineArrow(X2, X1, Y2, Y1)
@@ -641,19 +642,19 @@ Partial Public Class ReportViewer
                     ChBed.StrokeThickness = 1
                     X1 = XCanvasCh(SaveBeginX) - 8
                     Y1 = YCanvasCh(LCrdEl(Z))
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X2 = XCanvasCh(SaveBeginX - Scx * 0.7)
                     Y2 = Y1
-                    sData &= " L " & X2 & "," & Y2
+                    sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X1 = XCanvasCh(SaveBeginX - Scx * 0.5)
                     Y1 -= 5
-                    sData &= " M " & X1 & "," & Y1
+                    sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X2 = X1
                     Y2 = YCanvasCh(LCrdEl(Z) + (HCrdEl(Z) - LCrdEl(Z)) * 0.75)
-                    sData &= " L " & X2 & "," & Y2
+                    sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     DrawLineArrow(X1, X2, Y1, Y2)
 
@@ -663,11 +664,11 @@ Partial Public Class ReportViewer
 
                     X1 = XCanvasCh(SaveBeginX - Scx * 0.5)
                     Y1 = YCanvasCh(HgDn(Z)) + 1
-                    sData &= " M " & X1 & "," & Y1
+                    sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X2 = X1
                     Y2 = Y1 + dy
-                    sData &= " L " & X2 & "," & Y2
+                    sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     DrawLineArrow(X1, X2, Y1, Y2)
 
@@ -704,11 +705,11 @@ Partial Public Class ReportViewer
                 Y1 = YCanvasCh(ChInvEl(Z) + (LCrdEl(Z) - ChInvEl(Z)) * 0.5)
             End If
 
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             X2 = XCanvasCh(SaveBeginX + (BrWid(Z)) * 0.55)
             Y2 = Y1
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             DrawLineArrow(CSng(X1), CSng(X2), CSng(Y1), CSng(Y2))
 
@@ -738,16 +739,16 @@ Partial Public Class ReportViewer
         art.ToolTip = "Bridge Deck at Section " & Z.ToString
         X1 = XCanvasCh(SaveBeginX)
         Y1 = YCanvasCh(HCrdEl(Z))
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(SaveBeginX + BrWid(Z))
         Y2 = Y1
-        sData &= " L " & X2 & "," & Y2
+        sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         Y2 = YCanvasCh(LCrdEl(Z))
-        sData &= " L " & X2 & "," & Y2
+        sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = X1
-        sData &= " L " & X2 & "," & Y2
-        sData &= " L " & X1 & "," & Y1
+        sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
         art.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(art)
@@ -762,10 +763,10 @@ Partial Public Class ReportViewer
         X1 = XCanvasCh(SaveBeginX + (BrWid(Z)) * 0.05)
         Y1 = YCanvasCh(HCrdEl(Z))
         ' The roadway stripe is inset 5% at each end and drawn 4 pixels off the deck top line.
-        sData = " M " & X1 & "," & Y1 + 4
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1 + 4, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(SaveBeginX + (BrWid(Z)) * 0.95)
         Y2 = Y1
-        sData &= " L " & X2 & "," & Y2 + 4
+        sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 + 4, CultureInfo.InvariantCulture)
 
         RdWay.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(RdWay)
@@ -828,9 +829,9 @@ Partial Public Class ReportViewer
         ' Legend items are chained: X1 is carried forward past each label and sample line.
         X1 += Sz.Width
         X2 = X1 + 0.045 * CanvasCh.Width
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         Y2 = Y1
-        sData &= " L " & X2 & "," & Y2
+        sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ChBed1.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ChBed1)
@@ -855,9 +856,9 @@ Partial Public Class ReportViewer
             WSEL.StrokeThickness = 5
             X1 += Sz.Width
             X2 = X1 + 0.045 * CanvasCh.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             WSEL.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(WSEL)
@@ -881,9 +882,9 @@ Partial Public Class ReportViewer
             ChBed.StrokeThickness = 5
             X1 += Sz.Width
             X2 = X1 + 0.045 * CanvasCh.Width
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData &= " L " & X2 & "," & Y2
+            sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ChBed.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(ChBed)
