@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 
 Partial Public Class MainWindow
@@ -176,14 +177,14 @@ Partial Public Class MainWindow
                 Y1 = YCanvasCh(20)
                 X2 = X1
                 Y2 = YCanvasCh(20 - 1.5)
-                sData = sData + " M " & X1 & "," & Y1
-                sData = sData + " L " & X2 & "," & Y2
+                sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasCh(49.95) + 0.5 * W
-                sData = sData + " L " & X2 & "," & Y2
+                sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Y2 = YCanvasCh(20)
-                sData = sData + " L " & X2 & "," & Y2
+                sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasCh(50.1) - 0.5 * W
-                sData = sData + " L " & X2 & "," & Y2
+                sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 path.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(path)
 
@@ -196,14 +197,14 @@ Partial Public Class MainWindow
                 Y1 = YCanvasCh(20)
                 X2 = XCanvasCh(51.05) - 0.5 * W
                 Y2 = Y1
-                sData = sData + " M " & X1 & "," & Y1
-                sData = sData + " L " & X2 & "," & Y2
+                sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X1 = XCanvasCh(49) + 0.5 * W
                 Y1 = YCanvasCh(20)
                 X2 = XCanvasCh(49.9) + 0.5 * W
                 Y2 = Y1
-                sData = sData + " M " & X1 & "," & Y1
-                sData = sData + " L " & X2 & "," & Y2
+                sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 path.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(path)
 
@@ -221,14 +222,14 @@ Partial Public Class MainWindow
                     Y1 = YCanvasCh(20)
                     X2 = X1
                     Y2 = YCanvasCh(20 - 1.5)
-                    sData = sData + " M " & X1 & "," & Y1
-                    sData = sData + " L " & X2 & "," & Y2
+                    sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = XCanvasCh(49) + 0.5 * W
-                    sData = sData + " L " & X2 & "," & Y2
+                    sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Y2 = YCanvasCh(20)
-                    sData = sData + " L " & X2 & "," & Y2
+                    sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = XCanvasCh(51) - 0.5 * W
-                    sData = sData + " L " & X2 & "," & Y2
+                    sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     path.Data = Geometry.Parse(sData)
                     CanvasCh.Children.Add(path)
                 End If
@@ -256,8 +257,8 @@ Partial Public Class MainWindow
         End Select
         Y1 = YCanvasCh(25 - 0)
         Y2 = Y1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         path.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
         'erase 
@@ -287,14 +288,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(24)
         X2 = XCanvasCh(54)
         Y2 = Y1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(48)
         Y1 = YCanvasCh(23)
         X2 = XCanvasCh(52)
         Y2 = Y1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         path.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
 
@@ -318,20 +319,20 @@ Partial Public Class MainWindow
         X2 = XCanvasCh(44) - 0.5 * W
         Y2 = Y1
 
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         'bottom
         Y1 = YCanvasCh(R) - 0.5 * H
         Y2 = Y1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         'dimension line
         Y1 = YCanvasCh(R - 1) - 0.5 * H
         Y2 = YCanvasCh(R + 1) + 0.5 * H
         X1 = XCanvasCh(45) - 0.5 * W
         X2 = X1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ' The second call swaps the ends, so both ends of the dimension line get the same
         ' treatment.
@@ -375,15 +376,15 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(22) + 0.5 * H
         X2 = X1
         Y2 = YCanvasCh(18) + 0.5 * H
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
         X1 = XCanvasCh(50) + 0.5 * W
         X2 = X1
 
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
         Y1 = YCanvasCh(19) + 0.5 * H
@@ -392,8 +393,8 @@ Partial Public Class MainWindow
         ' The dimension line is inset one grid unit inside each extension line.
         X1 = XCanvasCh(51) - 0.5 * W
         X2 = XCanvasCh(49) + 0.5 * W
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         Call DrawLineArrow(X1, X2, Y1, Y2)
         Call DrawLineArrow(X2, X1, Y2, Y1)
@@ -433,17 +434,17 @@ Partial Public Class MainWindow
         X2 = XCanvasCh(30)
         Y2 = Y1
 
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         Y2 = YCanvasCh(49)
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(70)
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(55)
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = XCanvasCh(90)
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         path.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
@@ -461,8 +462,8 @@ Partial Public Class MainWindow
         X2 = XCanvasCh(69)
         Y2 = Y1
 
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         path.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
 
@@ -490,14 +491,14 @@ Partial Public Class MainWindow
         Y1 = YCanvasCh(54)
         X2 = XCanvasCh(55)
         Y2 = Y1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(48)
         Y1 = YCanvasCh(53)
         X2 = XCanvasCh(52)
         Y2 = Y1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         path.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
 
@@ -514,18 +515,18 @@ Partial Public Class MainWindow
         X2 = X1
         Y2 = YCanvasCh(44)
 
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(70)
         X2 = X1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y1 = YCanvasCh(45)
         Y2 = Y1
         X1 = XCanvasCh(31)
         X2 = XCanvasCh(69)
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Call DrawLineArrow(X1, X2, Y1, Y2)
         Call DrawLineArrow(X2, X1, Y2, Y1)
 
@@ -564,8 +565,8 @@ Partial Public Class MainWindow
         X2 = XCanvasCh(75)
         Y2 = Y1
 
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Call DrawLineArrow(X1, X2, Y1, Y2)
         path.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
@@ -600,16 +601,16 @@ Partial Public Class MainWindow
         Y2 = YCanvasCh(36)
         ' Assigning sData directly here starts a fresh path string, so no separate reset is
         ' needed.
-        sData = " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
         X1 = XCanvasCh(50.5)
         Y1 = YCanvasCh(38)
         X2 = XCanvasCh(54)
         Y2 = Y1
-        sData = sData + " M " & X1 & "," & Y1
-        sData = sData + " L " & X2 & "," & Y2
+        sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Call DrawLineArrow(X1, X2, Y1, Y2)
 
         path.Data = Geometry.Parse(sData)
