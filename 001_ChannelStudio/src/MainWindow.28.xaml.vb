@@ -10,6 +10,7 @@ Imports System.Windows.Controls.Primitives
 Imports C1.WPF.FlexGrid
 Imports System.IO
 Imports System.Windows.Markup
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -37,8 +38,8 @@ Partial Public Class MainWindow
         P.Stroke = HGLBrush : P.StrokeThickness = 3
         X1 = XCanvasCh(13) : Y1 = YCanvasCh(33)
         X2 = XCanvasCh(44) : Y2 = YCanvasCh(33)
-        sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -57,11 +58,11 @@ Partial Public Class MainWindow
         sData = ""
         P.Stroke = HGLBrush : P.StrokeThickness = 1
         X1 = XCanvasCh(26) : Y1 = YCanvasCh(32) : X2 = XCanvasCh(31) : Y2 = Y1
-        sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(27) : Y1 = YCanvasCh(31) : X2 = XCanvasCh(30) : Y2 = Y1
-        sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -69,8 +70,8 @@ Partial Public Class MainWindow
         sData = ""
         P.Stroke = HGLBrush : P.StrokeThickness = 3
         X1 = XCanvasCh(45) : Y1 = YCanvasCh(50) : X2 = XCanvasCh(86) : Y2 = Y1
-        sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -87,11 +88,11 @@ Partial Public Class MainWindow
         sData = ""
         P.Stroke = HGLBrush : P.StrokeThickness = 1
         X1 = XCanvasCh(66) : Y1 = YCanvasCh(49) : X2 = XCanvasCh(71) : Y2 = Y1
-        sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X1 = XCanvasCh(67) : Y1 = YCanvasCh(48) : X2 = XCanvasCh(70) : Y2 = Y1
-        sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -100,8 +101,8 @@ Partial Public Class MainWindow
         sData = ""
         P.Stroke = Brushes.Green : P.StrokeThickness = 4
         X1 = XCanvasCh(10) : Y1 = YCanvasCh(20) : X2 = XCanvasCh(90) : Y2 = YCanvasCh(20)
-        sData = " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -109,8 +110,8 @@ Partial Public Class MainWindow
         P = New System.Windows.Shapes.Path
         P.Stroke = Brushes.Gray : P.StrokeThickness = 2
         X1 = XCanvasCh(12) : Y1 = YCanvasCh(22) : X2 = X1 : Y2 = YCanvasCh(56)
-        sData = " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
         Dim el As New Ellipse
@@ -142,8 +143,8 @@ Partial Public Class MainWindow
         P = New System.Windows.Shapes.Path
         P.Stroke = Brushes.Gray : P.StrokeThickness = 2
         X1 = XCanvasCh(50) : Y1 = YCanvasCh(49) : X2 = X1 : Y2 = YCanvasCh(56)
-        sData = " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
         el = New Ellipse
@@ -169,8 +170,8 @@ Partial Public Class MainWindow
         P = New System.Windows.Shapes.Path
         P.Stroke = Brushes.Gray : P.StrokeThickness = 2
         X1 = XCanvasCh(88) : Y1 = YCanvasCh(24) : X2 = X1 : Y2 = YCanvasCh(56)
-        sData = " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
         el = New Ellipse
@@ -196,15 +197,15 @@ Partial Public Class MainWindow
         P = New System.Windows.Shapes.Path
         P.Stroke = Brushes.Gray : P.StrokeThickness = 2 : P.Fill = Brushes.LightGray
         X1 = XCanvasCh(45) : Y1 = YCanvasCh(20) : X2 = XCanvasCh(55) : Y2 = Y1
-        sData = " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = YCanvasCh(48)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = X1
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ' Last segment returns to the start point, closing the filled rectangle from x 45 to 55
         ' and y 20 to 48.
-        sData = sData + " L " + CStr(X1) + "," + CStr(Y1)
+        sData = sData + " L " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -212,8 +213,8 @@ Partial Public Class MainWindow
         P = New System.Windows.Shapes.Path
         P.Stroke = Brushes.DimGray : P.StrokeThickness = 1 : P.Fill = Brushes.DimGray
         X1 = XCanvasCh(45.5) : Y1 = YCanvasCh(38) : X2 = XCanvasCh(54.5) : Y2 = Y1
-        sData = " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         ' Second call swaps the endpoints so the dimension line is marked in both directions.
         DrawLineArrow(X2, X1, Y2, Y1)
@@ -253,8 +254,8 @@ Partial Public Class MainWindow
         sData = ""
         P.Stroke = Brushes.DimGray : P.StrokeThickness = 1 : P.Fill = Brushes.DimGray
         X1 = XCanvasCh(44.5) : Y1 = YCanvasCh(48) : X2 = XCanvasCh(37) : Y2 = Y1
-        sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         P.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
@@ -277,8 +278,8 @@ Partial Public Class MainWindow
         sData = ""
         P.Stroke = Brushes.DimGray : P.StrokeThickness = 1 : P.Fill = Brushes.DimGray
         X1 = XCanvasCh(44.5) : Y1 = YCanvasCh(38) : X2 = XCanvasCh(12.75) : Y2 = Y1
-        sData = " M " + CStr(X1) + "," + CStr(Y1)
-        sData = sData + " L " + CStr(X2) + "," + CStr(Y2)
+        sData = " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
         DrawLineArrow(X1, X2, Y1, Y2)
         DrawLineArrow(X2, X1, Y2, Y1)
         P.Data = Geometry.Parse(sData)
