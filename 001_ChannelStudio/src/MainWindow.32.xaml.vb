@@ -4,6 +4,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 
 Partial Public Class MainWindow
@@ -152,15 +153,15 @@ Partial Public Class MainWindow
                     ' point to 25 units past the intersection point, along the downstream bearing.
                     ' The second stub runs from the same point to the intersection point, then to
                     ' 25 units past this reach's point along its own bearing.
-                    sData = " M " & X1 & "," & Y1 & " L " & X2 & "," & Y2
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = XCanvas(XCrdRPI(RchNo))
                     Y2 = YCanvas(YCrdRPI(RchNo))
-                    sData = sData & " M " & X1 & "," & Y1 & " L " & X2 & "," & Y2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Dx = 25 * Math.Cos(Ag1)
                     Dy = 25 * Math.Sin(Ag1)
                     X2 = XCanvas(XcrdR(RchNo)) + Dx
                     Y2 = YCanvas(YcrdR(RchNo)) + Dy
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     ' A deflection of 90 degrees or more between the joined reaches is drawn in
                     ' red.
                     If Math.Abs(AngD) >= (Math.PI / 2) Then
