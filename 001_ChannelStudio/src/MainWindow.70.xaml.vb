@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 ''' <summary>
 ''' The model view (Canvas1): drawing the reaches, sections, structures, labels and backgrounds,
@@ -52,7 +53,7 @@ Partial Public Class MainWindow
                 Pn.Cursor = Cursors.Hand
                 Pn.ToolTip = "Reach " & R.ToString & If(ReachId(R) <> "", " (" & ReachId(R) & ")", "") & ", L = " & Format(ChRlc(R), "0.#") & " " & UnitFeet
             End If
-            Pn.Data = Geometry.Parse(" M " & XCanvas(XcrdRD(R)) & "," & YCanvas(YcrdRD(R)) & ReachPathData(R))
+            Pn.Data = Geometry.Parse(" M " & Convert.ToString(XCanvas(XcrdRD(R)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YcrdRD(R)), CultureInfo.InvariantCulture) & ReachPathData(R))
             Canvas1.Children.Add(Pn)
             If MenuReachNumbers.IsChecked Then
                 Dim tbr As New TextBlock
@@ -81,14 +82,14 @@ Partial Public Class MainWindow
             SecPath.Fill = Brushes.White
             SecPath.Cursor = Cursors.Hand
             SecPath.ToolTip = "Section " & S.ToString & ", River Sta " & Format(RiverSta(S), "0.#") & " (" & SectionType(S) & ")"
-            Dim sData As String = " M " & XCanvas(XcrdSB(S)) & "," & YCanvas(YcrdSB(S)) & " L " & XCanvas(XcrdST(S)) & "," & YCanvas(YcrdST(S))
+            Dim sData As String = " M " & Convert.ToString(XCanvas(XcrdSB(S)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YcrdSB(S)), CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(XcrdST(S)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YcrdST(S)), CultureInfo.InvariantCulture)
             ' The circle sits at XcrdSC, SecCirRad beyond the end of the line.
             Dim CircWid As Double = SecCirRad * Canvas1.Width / (xMax - xMin)
             If CircWid > 14 Then CircWid = 14
             If CircWid < 6 Then CircWid = 6
             If MenuSectionNumbers.IsChecked Then
                 Dim Cx As Double = XCanvas(XcrdSC(S)), Cy As Double = YCanvas(YcrdSC(S))
-                sData &= " M " & (Cx + CircWid) & "," & (Cy - 0.01) & " A " & CircWid & "," & CircWid & ",0,1,0," & (Cx + CircWid) & "," & Cy
+                sData &= " M " & Convert.ToString(Cx + CircWid, CultureInfo.InvariantCulture) & "," & Convert.ToString(Cy - 0.01, CultureInfo.InvariantCulture) & " A " & Convert.ToString(CircWid, CultureInfo.InvariantCulture) & "," & Convert.ToString(CircWid, CultureInfo.InvariantCulture) & ",0,1,0," & Convert.ToString(Cx + CircWid, CultureInfo.InvariantCulture) & "," & Convert.ToString(Cy, CultureInfo.InvariantCulture)
             End If
             SecPath.Data = Geometry.Parse(sData)
             Canvas1.Children.Add(SecPath)
@@ -117,8 +118,8 @@ Partial Public Class MainWindow
                 Ux /= Ul : Uy /= Ul
                 XcrdSLOB(S) = XcrdSCL(S) + (BStaL(S) - CLSta(S)) * Ux : YcrdSLOB(S) = YcrdSCL(S) + (BStaL(S) - CLSta(S)) * Uy
                 XcrdSROB(S) = XcrdSCL(S) + (BStaR(S) - CLSta(S)) * Ux : YcrdSROB(S) = YcrdSCL(S) + (BStaR(S) - CLSta(S)) * Uy
-                sL &= If(sL = "", " M ", " L ") & XCanvas(XcrdSLOB(S)) & "," & YCanvas(YcrdSLOB(S))
-                sR &= If(sR = "", " M ", " L ") & XCanvas(XcrdSROB(S)) & "," & YCanvas(YcrdSROB(S))
+                sL &= If(sL = "", " M ", " L ") & Convert.ToString(XCanvas(XcrdSLOB(S)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YcrdSLOB(S)), CultureInfo.InvariantCulture)
+                sR &= If(sR = "", " M ", " L ") & Convert.ToString(XCanvas(XcrdSROB(S)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YcrdSROB(S)), CultureInfo.InvariantCulture)
             Next
             If sL <> "" Then
                 Dim Ob As New Path
@@ -164,7 +165,7 @@ Partial Public Class MainWindow
         Dim sMain As String = ""
         For R As Integer = 1 To TotRch
             If DnsRn(R) <> R - 1 Then Exit For
-            If R = 1 Then sMain = " M " & XCanvas(XcrdRD(R)) & "," & YCanvas(YcrdRD(R))
+            If R = 1 Then sMain = " M " & Convert.ToString(XCanvas(XcrdRD(R)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YcrdRD(R)), CultureInfo.InvariantCulture)
             sMain &= ReachPathData(R)
         Next
         If sMain <> "" Then
@@ -180,9 +181,9 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Function ReachPathData(R As Integer) As String
         If Rlc(R) > MinChannelLength And DnsRn(R) > 0 And Math.Abs(AngRPt(R)) > MinCurvAng And (XCrdRPI(R) <> 0 Or YCrdRPI(R) <> 0) Then
-            Return " Q " & XCanvas(XCrdRPI(R)) & "," & YCanvas(YCrdRPI(R)) & "," & XCanvas(XcrdR(R)) & "," & YCanvas(YcrdR(R))
+            Return " Q " & Convert.ToString(XCanvas(XCrdRPI(R)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YCrdRPI(R)), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(XcrdR(R)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YcrdR(R)), CultureInfo.InvariantCulture)
         End If
-        Return " L " & XCanvas(XcrdR(R)) & "," & YCanvas(YcrdR(R))
+        Return " L " & Convert.ToString(XCanvas(XcrdR(R)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(YcrdR(R)), CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>
@@ -232,18 +233,18 @@ Partial Public Class MainWindow
             Tick = 2 * Pow
         End If
         Dim B As Double = Canvas1.Height - 1
-        Dim sData As String = " M 1," & B & " L " & Canvas1.Width & "," & B & " M 1," & B & " L 1,0"
+        Dim sData As String = " M 1," & Convert.ToString(B, CultureInfo.InvariantCulture) & " L " & Convert.ToString(Canvas1.Width, CultureInfo.InvariantCulture) & "," & Convert.ToString(B, CultureInfo.InvariantCulture) & " M 1," & Convert.ToString(B, CultureInfo.InvariantCulture) & " L 1,0"
         Dim V As Double = Math.Ceiling(xMin / Tick) * Tick
         While V <= xMax
             Dim Cx As Double = XCanvas(V)
-            sData &= " M " & Cx & "," & B & " L " & Cx & "," & (B - 6)
+            sData &= " M " & Convert.ToString(Cx, CultureInfo.InvariantCulture) & "," & Convert.ToString(B, CultureInfo.InvariantCulture) & " L " & Convert.ToString(Cx, CultureInfo.InvariantCulture) & "," & Convert.ToString(B - 6, CultureInfo.InvariantCulture)
             AxisLabel(Format(V, "0"), Cx + 2, B - 18)
             V += Tick
         End While
         V = Math.Ceiling(yMin / Tick) * Tick
         While V <= yMax
             Dim Cy As Double = YCanvas(V)
-            sData &= " M 1," & Cy & " L 7," & Cy
+            sData &= " M 1," & Convert.ToString(Cy, CultureInfo.InvariantCulture) & " L 7," & Convert.ToString(Cy, CultureInfo.InvariantCulture)
             AxisLabel(Format(V, "0"), 9, Cy - 8)
             V += Tick
         End While
