@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Media.Media3D
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 ''' <summary>
 ''' Structures in the section and 3D views: the culvert in the section view and the bridge
@@ -96,9 +97,9 @@ Partial Public Class MainWindow
         Pa.StrokeThickness = 1
         Pa.Fill = AbutBrush
         Pa.ToolTip = Tip
-        Dim sData As String = " M " & XCanvas3D(P(1, 1).X) & "," & YCanvas3D(P(1, 1).Y)
+        Dim sData As String = " M " & Convert.ToString(XCanvas3D(P(1, 1).X), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3D(P(1, 1).Y), CultureInfo.InvariantCulture)
         For I As Integer = 2 To UBound(P, 1)
-            sData &= " L " & XCanvas3D(P(I, 1).X) & "," & YCanvas3D(P(I, 1).Y)
+            sData &= " L " & Convert.ToString(XCanvas3D(P(I, 1).X), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3D(P(I, 1).Y), CultureInfo.InvariantCulture)
         Next
         Pa.Data = Geometry.Parse(sData & " Z")
         Canvas3D.Children.Add(Pa)
