@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 ''' <summary>
 ''' Editing the model view with the mouse and the model toolbar: adding and moving reaches,
@@ -53,12 +54,12 @@ Partial Public Class MainWindow
             ' The new reach is drawn from its start to the pointer, with the tangent of the reach
             ' it joins.
             For Each P As Path In Canvas1.Children.OfType(Of Path)()
-                If P.Name = "Reach" & Format(RchNo, "000") Then P.Data = Geometry.Parse(" M " & StartX & "," & StartY & ReachPathData(RchNo))
+                If P.Name = "Reach" & Format(RchNo, "000") Then P.Data = Geometry.Parse(" M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture) & ReachPathData(RchNo))
                 If P.Name = "Tangent" Then
                     Dim Len As Double = Math.Sqrt((MousePoint.X - StartX) ^ 2 + (MousePoint.Y - StartY) ^ 2)
                     Dim Bear As Double = BearingRPt(DnsRn(RchNo)) * Math.PI / 180
                     If DnsRn(RchNo) = 0 Then Bear = BearingR(RchNo) * Math.PI / 180
-                    P.Data = Geometry.Parse(" M " & StartX & "," & StartY & " L " & (StartX + Len * Math.Cos(Bear)) & "," & (StartY - Len * Math.Sin(Bear)))
+                    P.Data = Geometry.Parse(" M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture) & " L " & Convert.ToString(StartX + Len * Math.Cos(Bear), CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY - Len * Math.Sin(Bear), CultureInfo.InvariantCulture))
                 End If
             Next
             Canvas1.ToolTip = "Reach " & RchNo.ToString & ", L = " & Format(ChRlc(RchNo), "0.#") & " " & UnitFeet
