@@ -6,6 +6,7 @@ Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Media.Media3D
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -117,7 +118,7 @@ Partial Public Class ReportViewer
                 Y1 = MarginT + 54
                 X2 = CanvasFrame.Height - MarginT
                 Y2 = CanvasFrame.Width - MarginL
-                sData = sData & " M " & X1 & "," & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 sData = sData & " H " & X2
                 sData = sData & " V " & Y2
                 sData = sData & " H " & X1
@@ -126,7 +127,7 @@ Partial Public Class ReportViewer
                 ' Y2 now holds the footer line's y position. The note and project file labels
                 ' below sit on it, so this must run before them.
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 sData = sData & " H " & X2
                 gridLines.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(gridLines)
