@@ -6,6 +6,7 @@ Imports System.IO
 Imports System.Deployment.Application 
 Imports System.Windows.Shapes
 Imports System.Windows
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -146,7 +147,7 @@ Partial Public Class ReportViewer
                         X1 = MarginL
                         Y1 = MarginT + (5.5 + X) * gs
                         X2 = X1 + 40 * gs
-                        sData = sData & " M " & X1 & "," & Y1
+                        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         sData = sData & " H " & X2
                     End If
                 Next
@@ -161,7 +162,7 @@ Partial Public Class ReportViewer
                 sData = ""
                 X1 = MarginL : Y1 = MarginT + 2.25 * gs
                 X2 = X1 + 40 * gs : Y2 = Y1 + 27.75 * gs
-                sData = sData & " M " & X1 & "," & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 sData = sData & " H " & X2
                 sData = sData & " V " & Y2
                 sData = sData & " H " & X1
@@ -179,16 +180,16 @@ Partial Public Class ReportViewer
                 sData = ""
                 X1 = MarginL : Y1 = MarginT + 6 * gs
                 X2 = X1 + 40 * gs : Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 sData = sData & " H " & X2
                 X1 = MarginL : Y1 = MarginT + 3.75 * gs
                 X2 = X1 + 40 * gs : Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 sData = sData & " H " & X2
 
                 X1 = MarginL : Y1 = MarginT + 29 * gs
                 X2 = X1 + 40 * gs : Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 sData = sData & " H " & X2
 
                 ' group lines should not include option table
@@ -197,7 +198,7 @@ Partial Public Class ReportViewer
                 For X = 0 To UBound(gl)
                     X1 = MarginL + gl(X) * gs
                     Y1 = MarginT + 2.25 * gs : Y2 = Y1 + 26.75 * gs
-                    sData = sData & " M " & X1 & "," & Y1
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     sData = sData & " V " & Y2
                 Next
 
@@ -207,7 +208,7 @@ Partial Public Class ReportViewer
                 For X = 0 To UBound(ga)
                     X1 = MarginL + ga(X) * gs
                     Y1 = MarginT + 3.75 * gs : Y2 = Y1 + 25.25 * gs
-                    sData = sData & " M " & X1 & "," & Y1
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     sData = sData & " V " & Y2
                 Next
 
