@@ -6,6 +6,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
 	Inherits Window
@@ -87,7 +88,7 @@ Partial Public Class MainWindow
         Dim ScourBed As Single = 0
         X1 = leftInt
         Y1 = yleft
-        sData = " M " & XCanvasCh(X1 + Scx) & "," & YCanvasCh(Y1)
+        sData = " M " & Convert.ToString(XCanvasCh(X1 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
         X2 = X1
         ' Bed scour depends on zone: left overbank below BStaL, channel from BStaL to BStaR
         ' inclusive, and right overbank above BStaR.
@@ -99,7 +100,7 @@ Partial Public Class MainWindow
             ScourBed = ScourDepthBedROB(SecNo)
         End If
         Y2 = Y1 - ScourBed
-        sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+        sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
         For Y = 1 To MaxSecPts
             ' Vertices are appended in array order, so stations must ascend for the outline to run
             ' left to right. A point exactly at leftInt is excluded because the start vertices
@@ -111,14 +112,14 @@ Partial Public Class MainWindow
                 ElseIf X2 = BStaL(SecNo) Then
                     ScourBed = ScourDepthBedLOB(SecNo)
                     Y2 = StaEl(Y, 1, SecNo) - ScourBed
-                    sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                    sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     ScourBed = ScourDepthBedCh(SecNo)
                 ElseIf X2 > BStaL(SecNo) And X2 < BStaR(SecNo) Then
                     ScourBed = ScourDepthBedCh(SecNo)
                 ElseIf X2 = BStaR(SecNo) Then
                     ScourBed = ScourDepthBedCh(SecNo)
                     Y2 = StaEl(Y, 1, SecNo) - ScourBed
-                    sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                    sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     ScourBed = ScourDepthBedROB(SecNo)
                 ElseIf X2 > BStaR(SecNo) And X2 <= rightInt Then
                     ScourBed = ScourDepthBedROB(SecNo)
@@ -126,16 +127,16 @@ Partial Public Class MainWindow
                     ScourBed = ScourDepthBedROB(SecNo)
                 End If
                 Y2 = StaEl(Y, 1, SecNo) - ScourBed
-                sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
             End If
         Next
         X2 = rightInt
         ' ScourBed still holds the depth of the last vertex drawn, or of the start point when no
         ' station falls between the ends.
         Y2 = yright - ScourBed
-        sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+        sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
         Y2 = yright
-        sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+        sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
         Path.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(Path)
 
@@ -185,7 +186,7 @@ Partial Public Class MainWindow
                 End If
                 X1 = ScourPierStaElL(Z, 0, SecNo)
                 Y1 = ScourPierStaElL(Z, 1, SecNo) - ScourBed
-                sData = " M " & XCanvasCh(X1 + Scx) & "," & YCanvasCh(Y1)
+                sData = " M " & Convert.ToString(XCanvasCh(X1 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
                 If PierStaWid(Z, 0, SecNo) < BStaL(SecNo) Then
                     ScourBed = ScourDepthBedLOB(SecNo)
@@ -205,10 +206,10 @@ Partial Public Class MainWindow
                 ' The control points are (hole floor station, rim elevation) and (rim station,
                 ' floor elevation). The curve therefore leaves the rim and reaches the floor with
                 ' horizontal tangents, giving an S-shaped side wall.
-                sData = sData & " C " & XCanvasCh(X0 + Scx) & "," & YCanvasCh(Y0) & "," & XCanvasCh(X1a + Scx) & "," & YCanvasCh(Y1a) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                sData = sData & " C " & Convert.ToString(XCanvasCh(X0 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y0), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X1a + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1a), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 X2 = PierStaWid(Z, 0, SecNo) + PierStaWid(Z, 1, SecNo) * 0.5
-                sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 If ScourPierStaElR(Z, 0, SecNo) < BStaL(SecNo) Then
                     ScourBed = ScourDepthBedLOB(SecNo)
@@ -225,7 +226,7 @@ Partial Public Class MainWindow
                 Y1a = Y2
                 ' This mirrors the left wall. The first control point sits at the rim station on
                 ' the floor level and the second at the pier face on the rim level.
-                sData = sData & " C " & XCanvasCh(X0 + Scx) & "," & YCanvasCh(Y0) & "," & XCanvasCh(X1a + Scx) & "," & YCanvasCh(Y1a) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                sData = sData & " C " & Convert.ToString(XCanvasCh(X0 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y0), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X1a + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1a), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(Path)
             End If
@@ -270,7 +271,7 @@ Partial Public Class MainWindow
             End If
             X1 = ScourAbutStaElL(1, 0, SecNo)
             Y1 = ScourAbutStaElL(1, 1, SecNo) - ScourBed
-            sData = " M " & XCanvasCh(X1 + Scx) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
             If StaAbL(SecNo) < BStaL(SecNo) Then
                 ScourBed = ScourDepthBedLOB(SecNo)
@@ -287,10 +288,10 @@ Partial Public Class MainWindow
             X1a = X1
             Y0 = Y1
             Y1a = Y2
-            sData = sData & " C " & XCanvasCh(X0 + Scx) & "," & YCanvasCh(Y0) & "," & XCanvasCh(X1a + Scx) & "," & YCanvasCh(Y1a) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+            sData = sData & " C " & Convert.ToString(XCanvasCh(X0 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y0), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X1a + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1a), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
             X2 = StaAbL(SecNo) + ScourDepthAbutL(SecNo) * 0.5
-            sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+            sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
             If ScourAbutStaElR(1, 0, SecNo) < BStaL(SecNo) Then
                 ScourBed = ScourDepthBedLOB(SecNo)
@@ -305,7 +306,7 @@ Partial Public Class MainWindow
             X1a = StaAbL(SecNo) + ScourDepthAbutL(SecNo) * 0.5
             Y0 = ypiercenter - ScourDepthAbutL(SecNo) - ScourBed
             Y1a = Y2
-            sData = sData & " C " & XCanvasCh(X0 + Scx) & "," & YCanvasCh(Y0) & "," & XCanvasCh(X1a + Scx) & "," & YCanvasCh(Y1a) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+            sData = sData & " C " & Convert.ToString(XCanvasCh(X0 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y0), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X1a + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1a), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
             Path.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(Path)
         End If
@@ -345,7 +346,7 @@ Partial Public Class MainWindow
             End If
             X1 = ScourAbutStaElL(2, 0, SecNo)
             Y1 = ScourAbutStaElL(2, 1, SecNo) - ScourBed
-            sData = " M " & XCanvasCh(X1 + Scx) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
             If StaAbR(SecNo) < BStaL(SecNo) Then
                 ScourBed = ScourDepthBedLOB(SecNo)
@@ -360,10 +361,10 @@ Partial Public Class MainWindow
             X1a = X1
             Y0 = Y1
             Y1a = Y2
-            sData = sData & " C " & XCanvasCh(X0 + Scx) & "," & YCanvasCh(Y0) & "," & XCanvasCh(X1a + Scx) & "," & YCanvasCh(Y1a) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+            sData = sData & " C " & Convert.ToString(XCanvasCh(X0 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y0), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X1a + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1a), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
             X2 = StaAbR(SecNo) + ScourDepthAbutR(SecNo) * 0.5
-            sData &= " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+            sData &= " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
             If ScourAbutStaElR(2, 0, SecNo) < BStaL(SecNo) Then
                 ScourBed = ScourDepthBedLOB(SecNo)
@@ -378,7 +379,7 @@ Partial Public Class MainWindow
             X1a = StaAbR(SecNo) + ScourDepthAbutR(SecNo) * 0.5
             Y0 = ypiercenter - ScourDepthAbutR(SecNo) - ScourBed
             Y1a = Y2
-            sData = sData & " C " & XCanvasCh(X0 + Scx) & "," & YCanvasCh(Y0) & "," & XCanvasCh(X1a + Scx) & "," & YCanvasCh(Y1a) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+            sData = sData & " C " & Convert.ToString(XCanvasCh(X0 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y0), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X1a + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1a), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
             Path.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(Path)
