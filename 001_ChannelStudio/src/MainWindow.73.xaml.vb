@@ -202,6 +202,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub SetReachPI(R As Integer)
         Dim Ang1 As Double = Math.Abs(BearingR(R) - BearingRPt(DnsRn(R))) * Math.PI / 180
+        If Ang1 > Math.PI Then Ang1 = 2 * Math.PI - Ang1
         If Ang1 = 0 Or DnsRn(R) = 0 Then
             XCrdRPI(R) = XcrdRD(R)
             YCrdRPI(R) = YcrdRD(R)
