@@ -206,8 +206,7 @@ Partial Public Class MainWindow
 
             OpenProjectFile()
             Call Initialize()
-            ' A freshly loaded project counts as saved, but its results must be recomputed.
-            INeedSaved = False
+            ' OpenProjectFile marks a project read whole as saved; its results must be recomputed.
             ResultsAreCurrent = False
 
         End If
