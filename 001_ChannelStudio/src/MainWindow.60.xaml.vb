@@ -452,7 +452,6 @@ Partial Public Class MainWindow
         CSFilename = Path.GetFileName(FilePath)
         OpenProjectFile()
         Initialize()
-        INeedSaved = False
         ResultsAreCurrent = False
     End Sub
 
