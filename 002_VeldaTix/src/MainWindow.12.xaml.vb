@@ -260,10 +260,10 @@ Partial Public Class MainWindow
             ' OpenFile creates or overwrites the file. The format follows the typed file name, not
             ' the chosen filter, and any other ending is written as PNG.
             Using fs = dlg.OpenFile()
-                If dlg.SafeFileName.EndsWith(".jpg") Then
+                If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                     ' Save in image in jpg format
                     Export.SaveImage(HydroChart, fs, ImageFormat.Jpeg)
-                ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                ElseIf dlg.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                     ' Save in image in bmp format
                     Export.SaveImage(HydroChart, fs, ImageFormat.Bmp)
                 Else
