@@ -70,13 +70,13 @@ Partial Public Class PondDesignWindow
 
                 Case Else
                     ' Any other name is looked up as a C1Chart inside MainGrid. The format comes
-                    ' from the chosen file name's ending, and the match is case-sensitive, so any
-                    ' ending other than ".jpg" or ".bmp" saves as PNG.
+                    ' from the chosen file name's ending, so any ending other than ".jpg" or
+                    ' ".bmp" saves as PNG.
                     Dim chart1 As C1Chart = MainGrid.FindName(Chartname)
                     Using fs As System.IO.Stream = dlg.OpenFile()
-                        If dlg.SafeFileName.EndsWith(".jpg") Then
+                        If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                             chart1.SaveImage(fs, C1.WPF.C1Chart.Extended.ImageFormat.Jpeg)
-                        ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                        ElseIf dlg.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                             chart1.SaveImage(fs, C1.WPF.C1Chart.Extended.ImageFormat.Bmp)
                         Else
                             chart1.SaveImage(fs, C1.WPF.C1Chart.Extended.ImageFormat.Png)
