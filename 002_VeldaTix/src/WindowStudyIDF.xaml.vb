@@ -152,11 +152,11 @@ Partial Public Class WindowIDF
 
         If result = True Then
             Using file = dlg.OpenFile()
-                ' The image format follows the file name ending. The match is case-sensitive, and
-                ' any other name is written as PNG.
-                If dlg.SafeFileName.EndsWith(".jpg") Then
+                ' The image format follows the file name ending, and any other name is written
+                ' as PNG.
+                If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                     C1.WPF.C1Chart.Extended.Export.SaveImage(StormChart, file, C1.WPF.C1Chart.Extended.ImageFormat.Jpeg)
-                ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                ElseIf dlg.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                     C1.WPF.C1Chart.Extended.Export.SaveImage(StormChart, file, C1.WPF.C1Chart.Extended.ImageFormat.Bmp)
                 Else
                     C1.WPF.C1Chart.Extended.Export.SaveImage(StormChart, file, C1.WPF.C1Chart.Extended.ImageFormat.Png)
@@ -173,9 +173,9 @@ Partial Public Class WindowIDF
 
         If result = True Then
             Using file = dlg.OpenFile()
-                If dlg.SafeFileName.EndsWith(".jpg") Then
+                If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                     C1.WPF.C1Chart.Extended.Export.SaveImage(IDFChart, file, C1.WPF.C1Chart.Extended.ImageFormat.Jpeg)
-                ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                ElseIf dlg.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                     C1.WPF.C1Chart.Extended.Export.SaveImage(IDFChart, file, C1.WPF.C1Chart.Extended.ImageFormat.Bmp)
                 Else
                     C1.WPF.C1Chart.Extended.Export.SaveImage(IDFChart, file, C1.WPF.C1Chart.Extended.ImageFormat.Png)
