@@ -25,8 +25,13 @@ Partial Public Class WindowIDF
         myOFD.DefaultExt = ".cds" ' Required file extension
         myOFD.Filter = "Custom Design Storm file (.cds)|*.cds" ' Optional file extensions
         If myOFD.ShowDialog() Then
-            ' All ten custom slots are reset before reading, so a failed read leaves them empty
-            ' and keeps the previous file name.
+            ' All ten custom slots are reset before reading; a file refused for its units puts the
+            ' earlier storms back and keeps the previous file name.
+            Dim OldPt As Object = Pt.Clone()
+            Dim OldPr As Object = Pr.Clone()
+            Dim OldDistName As Object = DistName.Clone()
+            Dim OldStmDur As Object = StmDur.Clone()
+            Dim OldStmTI As Object = StmTI.Clone()
             For I As Integer = 21 To 30
                 Y = 0
                 For X = 0 To Pts
@@ -41,6 +46,11 @@ Partial Public Class WindowIDF
             OpenCustomStormFile(myOFD.FileName)
             If NoSolution = True Then
                 NoSolution = False
+                Pt = OldPt
+                Pr = OldPr
+                DistName = OldDistName
+                StmDur = OldStmDur
+                StmTI = OldStmTI
                 Exit Sub
             End If
             CustomStormFilename = IO.Path.GetFileName(myOFD.FileName)
