@@ -465,6 +465,7 @@ Partial Public Class MainWindow
     '***************************************************************************
     '***************************************************************************
     Private Sub btnSCS_Click(sender As Object, e As RoutedEventArgs) Handles btnSCS.Click
+        If HNo <= 0 Then HNo = 1
         If HNo <= MaxHyd And HydType(HNo) = Nothing Then
             If HNo <= 0 Then
                 HNo = 1
@@ -489,6 +490,7 @@ Partial Public Class MainWindow
     '***************************************************************************
     '***************************************************************************
     Private Sub btnRat_Click(sender As Object, e As RoutedEventArgs) Handles btnRat.Click
+        If HNo <= 0 Then HNo = 1
         If HNo <= MaxHyd And HydType(HNo) = Nothing Then
             If HNo <= 0 Then
                 HNo = 1
