@@ -394,6 +394,11 @@ Partial Public Class MainWindow
                     reachcx.Focus()
                     Exit Sub
                 End If
+                If Val(reachcm.Text) <= 0 Then
+                    MessageBox.Show("Exponent m must be > 0", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
+                    reachcm.Focus()
+                    Exit Sub
+                End If
 
             Case Else
         End Select
@@ -454,8 +459,7 @@ Partial Public Class MainWindow
 
             Case Else
 
-                ' Known x/m takes both coefficients as typed. Only x is checked, so m may be 0 or
-                ' negative.
+                ' Known x/m takes both coefficients as typed; both were checked to be above 0.
                 ReachX(HNo) = CSng(Val(reachcx.Text))
                 ReachM(HNo) = CSng(Val(reachcm.Text))
 
