@@ -106,6 +106,7 @@ Partial Public Class PondDesignWindow
                     Ins(StorageIndex, Y, Rno) = 0!
                     Ts(StorageIndex, Y, Rno) = 0!
                 Next
+                If X - 1 < lastrow Then lastrow = X - 1
                 Exit For
             End If
         Next
