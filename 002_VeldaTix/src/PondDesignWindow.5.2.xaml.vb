@@ -459,9 +459,7 @@ Partial Public Class PondDesignWindow
                     'Xlegend label and symbol
                     nLines = nLines + 1
                     Dim shp10 As Path
-                    ' The k-th legend entry stacks k swatches of 0.3 opacity at the same spot, so
-                    ' later entries look darker.
-                    For X = 1 To nLines
+                    For X = nLines To nLines
                         shp10 = New System.Windows.Shapes.Path()
                         shp10.Opacity = 0.3
                         shp10.Stroke = senBrush2
