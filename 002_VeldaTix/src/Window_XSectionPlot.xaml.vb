@@ -41,10 +41,10 @@ Partial Public Class PondDesignWindow
         Dim SortedIndex(3) As Integer
 
         ' This maps sorted position back to type index. When two types share a starting elevation,
-        ' both slots get the higher index.
+        ' each slot gets an index not already taken by an earlier slot.
         For Y = 0 To 3
             For X = 0 To 3
-                If Elev(X, 0, Rno) = Elevations(Y) Then
+                If Elev(X, 0, Rno) = Elevations(Y) And Array.IndexOf(SortedIndex, X, 0, Y) < 0 Then
                     SortedIndex(Y) = X
                 End If
             Next
