@@ -57,6 +57,7 @@ Public Class PondTests
         Weir(2, "Compound", 100.5, 3, 10) : WSEX(2, 1) = 2 : WSELUp(2, 1) = 101.5
         Weir(3, "Broad Crested", 100.5, 2.6, 5) : WSEX(3, 1) = 1
         Weir(4, "V-notch", 100.5, 2.5, 0)
+        Weir(5, "Cipoletti", 100.5, 3.37, 10)
         ComputeDischarge(1, 0)
         ' H = 1.5 at stage 102. The compound weir's 2-ft notch flows from its crest and the other
         ' 8 ft above 101.5; the broad-crested ends add 2 × 0.4 C WSEX H^2.5; a V-notch gives C H^2.5.
@@ -65,6 +66,8 @@ Public Class PondTests
         Assert.Equal(3 * 2 * h ^ 1.5 + 3 * 8 * 0.5 ^ 1.5, QWeir(20, 2, 1), 0.01)
         Assert.Equal(2.6 * 5 * h ^ 1.5 + 2 * 0.4 * 2.6 * 1 * h ^ 2.5, QWeir(20, 3, 1), 0.01)
         Assert.Equal(2.5 * h ^ 2.5, QWeir(20, 4, 1), 0.01)
+        ' The Cipoletti's 1:4 sides widen the flow area by H²/4.
+        Assert.Equal(3.37 * 10 * h ^ 1.5 / (10 * h + 0.25 * h ^ 2), VelWeir(20, 5, 1), 0.001)
         Assert.Equal(0, Dis(4, 1))
     End Sub
 
@@ -168,6 +171,26 @@ Public Class PondTests
         ' Stage over time from the running mass balance on 1000 sq ft; Mel is its highest point.
         Assert.Equal(100 + (1 - 3 / 13.0) * 60 / 1000, EvT(1, 2, 1), 0.0001)
         Assert.Equal(Enumerable.Range(0, 100).Max(Function(i) EvT(i, 2, 1)), Mel(2, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ConnectedPondsRouteEachEventFromAnEmptyLowerPond()
+        AllocateArrays() : Pond(40)
+        Weir(1, "Rectangular", 100, 3, 1)
+        ' Lower pond 2: 1000 cu ft a row from elevation 100, draining slowly, so it still holds
+        ' water when the first event ends.
+        For i As Integer = 0 To 40
+            Ele(i, 2) = 100 + i / 10 : Acst(i, 2) = 1000 * i : Dis(i, 2) = 0.05 * i
+        Next
+        Triangle(1, 10)
+        ActiveP(2) = True
+        For x As Integer = 0 To 30 : Hyd(x, 1, 2) = Hyd(x, 1, 1) : Next
+        Qpk(1, 2) = Qpk(1, 1)
+        HNo = 2 : InflowA(2) = 1 : Rn(2) = 1 : PondConnect(2) = True : LowerRn(2) = 2
+        ComputePondRoute(False)
+        ' The lower pond's level is the upper weir's tailwater; two equal events route alike.
+        Assert.True(Qpk(2, 1) > 0)
+        Assert.Equal(Enumerable.Range(0, 101).Select(Function(x) Hyd(x, 2, 1)), Enumerable.Range(0, 101).Select(Function(x) Hyd(x, 2, 2)))
     End Sub
 
     <Fact>
