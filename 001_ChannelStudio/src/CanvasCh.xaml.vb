@@ -3,6 +3,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -94,7 +95,7 @@ Partial Public Class ReportViewer
         X1 = leftInt
         Y1 = SNy
 
-        sData = " M " & XCanvasCh(X1 + Scx) & "," & YCanvasCh(Y1)
+        sData = " M " & Convert.ToString(XCanvasCh(X1 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
         'Now add bed scour points at leftInt bank and right bank
         X2 = X1
@@ -108,7 +109,7 @@ Partial Public Class ReportViewer
 
         Y2 = Y1 - ScourD
 
-        sData = sData & " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+        sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
         For Y = 1 To MaxSecPts
             If StaEl(Y, 0, SecNo) > leftInt And StaEl(Y, 0, SecNo) <= rightInt Then
@@ -120,14 +121,14 @@ Partial Public Class ReportViewer
                 ElseIf X2 = BStaL(SecNo) Then
                     ScourD = ScourDepthBedLOB(SecNo)
                     Y2 = StaEl(Y, 1, SecNo) - ScourD
-                    sData = sData & " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     ScourD = ScourDepthBedCh(SecNo)
                 ElseIf X2 > BStaL(SecNo) And X2 < BStaR(SecNo) Then
                     ScourD = ScourDepthBedCh(SecNo)
                 ElseIf X2 = BStaR(SecNo) Then
                     ScourD = ScourDepthBedCh(SecNo)
                     Y2 = StaEl(Y, 1, SecNo) - ScourD
-                    sData = sData & " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     ScourD = ScourDepthBedROB(SecNo)
                 ElseIf X2 > BStaR(SecNo) And X2 <= rightInt Then
                     ScourD = ScourDepthBedROB(SecNo)
@@ -136,7 +137,7 @@ Partial Public Class ReportViewer
                 End If
 
                 Y2 = StaEl(Y, 1, SecNo) - ScourD
-                sData = sData & " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
             End If
         Next
@@ -147,10 +148,10 @@ Partial Public Class ReportViewer
         X2 = rightInt
         Y2 = SX - ScourD
 
-        sData = sData & " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+        sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
         Y2 = SX
-        sData = sData & " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+        sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
         Path.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(Path)
@@ -204,7 +205,7 @@ Partial Public Class ReportViewer
 
                 X1 = ScourPierStaElL(Z, 0, SecNo)
                 Y1 = ScourPierStaElL(Z, 1, SecNo) - ScourD
-                sData = " M " & XCanvasCh(X1 + Scx) & "," & YCanvasCh(Y1)
+                sData = " M " & Convert.ToString(XCanvasCh(X1 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
                 If PierStaWid(Z, 0, SecNo) < BStaL(SecNo) Then
                     ScourD = ScourDepthBedLOB(SecNo)
@@ -226,11 +227,11 @@ Partial Public Class ReportViewer
 
                 ' Each control point swaps the x and y of the end points, so the curve is
                 ' horizontal at both its start and its end.
-                sData = sData & " C " & XCanvasCh(x4 + Scx) & "," & YCanvasCh(y3) & "," & XCanvasCh(x3 + Scx) & "," & YCanvasCh(y4) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                sData = sData & " C " & Convert.ToString(XCanvasCh(x4 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(y3), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(x3 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(y4), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 ' The bottom stays flat across the pier width, from face to face.
                 X2 = PierStaWid(Z, 0, SecNo) + PierStaWid(Z, 1, SecNo) * 0.5
-                sData = sData & " L " & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                 Dim HoleY As Single = Y2
 
 
@@ -250,7 +251,7 @@ Partial Public Class ReportViewer
                 y3 = HoleY
                 y4 = Y2
 
-                sData = sData & " C " & XCanvasCh(x4 + Scx) & "," & YCanvasCh(y3) & "," & XCanvasCh(x3 + Scx) & "," & YCanvasCh(y4) & "," & XCanvasCh(X2 + Scx) & "," & YCanvasCh(Y2)
+                sData = sData & " C " & Convert.ToString(XCanvasCh(x4 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(y3), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(x3 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(y4), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasCh(X2 + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 Path.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(Path)
