@@ -1,5 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -273,8 +274,8 @@ Partial Public Class ReportViewer
                 LevPt += (1 / dX)
                 Y1 = YCanvasCh(BeginY + (LevPt * Scy))
                 Y2 = Y1
-                sData = sData + " M " & X1 & "," & Y1
-                sData = sData + " L " & X2 & "," & Y2
+                sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next Y
         Next X
 
@@ -292,8 +293,8 @@ Partial Public Class ReportViewer
             Y1 = YCanvasCh(BeginY) + (0.01 * CanvasCh.Height)
             X2 = X1
             Y2 = YCanvasCh(YMx)
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Lbl = New Label
             Lbl.IsHitTestVisible = False
             ' Survey geometry is drawn shifted right by one Scx throughout, for example at the
@@ -361,8 +362,8 @@ Partial Public Class ReportViewer
             X2 = XCanvasCh(BeginX + XTicks * Scx) + (0.01 * CanvasCh.Width)
             Y1 = YCanvasCh(BeginY + (Y * Scy))
             Y2 = Y1
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Lbl = New Label
             ' Labels are truncated, not rounded, to two decimals.
             Lbl.Content = Format(Fix((BeginY + (Y * Scy)) * 100) / 100, UnitFormat)
@@ -562,7 +563,7 @@ Partial Public Class ReportViewer
                                 If LimitSecFlow Then
                                     X1 = LX1 + Scx
                                     Y1 = LY1
-                                    sData = sData + " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                                    sData = sData + " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                                     LastEmergedPoint = LX1
                                     LY1 = CSng(StaEl(X, 1, SNo))
                                     LX1 = CSng(StaEl(X, 0, SNo))
@@ -571,7 +572,7 @@ Partial Public Class ReportViewer
 
                                 X2 = LX1 + Scx
                                 Y2 = LY1
-                                sData = sData + " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                                sData = sData + " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                                 ' Closes the stretch: a line to the exit edge, back along YL to
                                 ' the entry edge, then to X1, Y1, which still hold the opening M
@@ -580,11 +581,11 @@ Partial Public Class ReportViewer
                                 If NewFlagA Then
                                     EmergePointR = LX1
                                     X2 = LastEmergedPoint + Scx
-                                    Y2 = LY1 : sData = sData + " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                                    Y2 = LY1 : sData = sData + " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                                     NewFlagA = False
-                                    sData = sData + " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
-                                    LPath1 = LPath1 + " M " & (XCanvasCh(LastEmergedPoint + Scx)) & "," & YCanvasCh(ChEGL(SNo))
-                                    LPath1 = LPath1 + " L " & (XCanvasCh(EmergePointR + Scx)) & "," & YCanvasCh(ChEGL(SNo))
+                                    sData = sData + " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
+                                    LPath1 = LPath1 + " M " & Convert.ToString(XCanvasCh(LastEmergedPoint + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChEGL(SNo)), CultureInfo.InvariantCulture)
+                                    LPath1 = LPath1 + " L " & Convert.ToString(XCanvasCh(EmergePointR + Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChEGL(SNo)), CultureInfo.InvariantCulture)
                                     LX1 = 0 : LY1 = 0
                                 End If
                             End If
@@ -630,10 +631,10 @@ Partial Public Class ReportViewer
 
                         X1 = StaEl(1, 0, SNo) + Scx
                         Y1 = HgElev
-                        sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                        sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                         X2 = FindMaxSta(SNo) + Scx
                         Y2 = Y1
-                        sData = sData + " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                        sData = sData + " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         PathEG.Data = Windows.Media.Geometry.Parse(sData)
                         CanvasCh.Children.Add(PathEG)
                         Lbl = New Label
@@ -748,12 +749,12 @@ Partial Public Class ReportViewer
             Dim UbGd As Integer = UBound(GrndSta)
             X1 = XCanvasCh(GrndSta(0) + 1 * Scx)
             Y1 = YCanvasCh(GrndEl(0))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For X = 1 To UbGd
                 X2 = XCanvasCh(GrndSta(X) + 1 * Scx)
                 Y2 = YCanvasCh(GrndEl(X))
                 If X2 > 0! Or Y2 > 0! Then
-                    sData = sData + " L " & X2 & "," & Y2
+                    sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
             Next
             PathGrnd.Data = Windows.Media.Geometry.Parse(sData)
@@ -769,19 +770,19 @@ Partial Public Class ReportViewer
         ' lead-out is the final segment, which ends one Scx past the last shifted point.
         X1 = CSng(StaEl(1, 0, SNo))
         Y1 = CSng(StaEl(1, 1, SNo))
-        sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+        sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
         For X = 1 To MaxSecPts
             X2 = StaEl(X, 0, SNo)
             Y2 = StaEl(X, 1, SNo)
             If X2 > 0! Or Y2 > 0! Then
-                sData = sData + " L " & XCanvasCh(X2 + 1 * Scx) & "," & YCanvasCh(Y2)
+                sData = sData + " L " & Convert.ToString(XCanvasCh(X2 + 1 * Scx), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                 LX1 = X2
                 LY1 = Y2
             End If
         Next
         X2 = LX1 + 2 * Scx
         Y2 = LY1
-        sData = sData + " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+        sData = sData + " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
         Path1.Data = Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(Path1)
         ' The bed elevation is taken from a survey point whose station equals BStaL exactly. The
@@ -801,7 +802,7 @@ Partial Public Class ReportViewer
                     Exit For
                 End If
             Next
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
             X2 = X1
             Select Case SectionType(SNo)
                 Case "Channel"
@@ -824,7 +825,7 @@ Partial Public Class ReportViewer
                 Case "Weir"
                     Y2 = Y1
             End Select
-            sData = sData + " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+            sData = sData + " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
             Path2.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(Path2)
         End If
@@ -843,7 +844,7 @@ Partial Public Class ReportViewer
                     Exit For
                 End If
             Next
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
             X2 = X1
             Select Case SectionType(SNo)
                 Case "Channel"
@@ -866,7 +867,7 @@ Partial Public Class ReportViewer
                 Case "Weir"
                     Y2 = Y1
             End Select
-            sData = sData + " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+            sData = sData + " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
             Path2.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(Path2)
         End If
@@ -892,9 +893,9 @@ Partial Public Class ReportViewer
             PathH.StrokeThickness = 5.0#
             X1 = X1 + TextSize.Width
             X2 = X1 + (0.045 * CanvasCh.Width)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathH.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(PathH)
             X1 = X2
@@ -919,9 +920,9 @@ Partial Public Class ReportViewer
 
             X1 = X1 + TextSize.Width
             X2 = X1 + (0.045 * CanvasCh.Width)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathH.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(PathH)
             X1 = X2
@@ -943,9 +944,9 @@ Partial Public Class ReportViewer
             PathH.StrokeThickness = 5.0#
             X1 = X1 + TextSize.Width
             X2 = X1 + (0.045 * CanvasCh.Width)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathH.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(PathH)
             X1 = X2
@@ -996,9 +997,9 @@ Partial Public Class ReportViewer
             PathH.StrokeDashArray = LineDashArray
             X1 = X1 + TextSize.Width
             X2 = X1 + (0.045 * CanvasCh.Width)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathH.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(PathH)
             X1 = X2
@@ -1020,9 +1021,9 @@ Partial Public Class ReportViewer
             PathH.StrokeThickness = 2.0#
             X1 = X1 + TextSize.Width
             X2 = X1 + (0.045 * CanvasCh.Width)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathH.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(PathH)
             X1 = X2
@@ -1044,9 +1045,9 @@ Partial Public Class ReportViewer
             PathH.StrokeThickness = 4.0#
             X1 = X1 + TextSize.Width
             X2 = X1 + (0.045 * CanvasCh.Width)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathH.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(PathH)
             X1 = X2
@@ -1077,9 +1078,9 @@ Partial Public Class ReportViewer
                 PathH.StrokeDashArray = LineDashArray
                 X1 = X1 + TextSize.Width
                 X2 = X1 + (0.045 * CanvasCh.Width)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Y2 = Y1
-                sData = sData + " L " & X2 & "," & Y2
+                sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 PathH.Data = Windows.Media.Geometry.Parse(sData)
                 CanvasCh.Children.Add(PathH)
 
@@ -1100,8 +1101,8 @@ Partial Public Class ReportViewer
             X2 = X1
             Y2 = YCanvasCh(YMx - Scy)
 
-            sData = " M " & X1 & "," & Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Dim r As Single = 16
             X2 = X2 + r
@@ -1110,7 +1111,7 @@ Partial Public Class ReportViewer
             ' start and the large-arc flag sweeps almost a full circle. The circle's centre is one
             ' radius above the top of the vertical line, so the circle sits on that line. The
             ' section number is centred there.
-            sData = sData & " M " & X2 & "," & Y2 - 0.01 & " A " & r & "," & r & ",0,1,0," & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 - 0.01, CultureInfo.InvariantCulture) & " A " & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(r, CultureInfo.InvariantCulture) & ",0,1,0," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathH.Data = Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(PathH)
             Dim NoText As New TextBlock
