@@ -5,6 +5,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -234,12 +235,12 @@ Partial Public Class MainWindow
                 X1 = XCanvas3D(PtRot(1, X).X)
                 Y1 = YCanvas3D(PtRot(1, X).Y)
 
-                sData = sData & " M " & X1 & "," & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 For Y = 2 To MaxSecPts
                     If StaEl(Y, 1, X) > 0 Then
                         X2 = XCanvas3D(PtRot(Y, X).X)
                         Y2 = YCanvas3D(PtRot(Y, X).Y)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next Y
 
@@ -267,11 +268,11 @@ Partial Public Class MainWindow
                     If StaEl(Y, 1, X - 1) > 0 Then
                         X2 = XCanvas3D(PtRot(Y, X - 1).X)
                         Y2 = YCanvas3D(PtRot(Y, X - 1).Y)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next Y
 
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
 JumpRight:
                 CPath.Data = Windows.Media.Geometry.Parse(sData)
@@ -335,7 +336,7 @@ JumpRight:
                         X1 = XCanvas3D(PtRot(Y, StartSec3D).X)
                         Y1 = YCanvas3D(PtRot(Y, StartSec3D).Y)
 
-                        sData = sData & " M " & X1 & "," & Y1
+                        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Exit For
                     End If
                 Next
@@ -346,7 +347,7 @@ JumpRight:
                             X2 = XCanvas3D(PtRot(Y, X).X)
                             Y2 = YCanvas3D(PtRot(Y, X).Y)
 
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Exit For
                         End If
                     Next
@@ -360,7 +361,7 @@ JumpRight:
                         X1 = XCanvas3D(PtRot(Y, StartSec3D).X)
                         Y1 = YCanvas3D(PtRot(Y, StartSec3D).Y)
 
-                        sData = sData & " M " & X1 & "," & Y1
+                        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Exit For
                     End If
                 Next
@@ -373,7 +374,7 @@ JumpRight:
                             X2 = XCanvas3D(PtRot(Y, X).X)
                             Y2 = YCanvas3D(PtRot(Y, X).Y)
 
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Exit For
                         End If
 
@@ -405,12 +406,12 @@ JumpRight:
 
             ' With colour on, an 8 px stroke centred 4 px lower has its top edge on the start
             ' section's ground line, so the band sits just below that line.
-            sData = " M " & X1 & "," & Y1 + GrnThick
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1 + GrnThick, CultureInfo.InvariantCulture)
             For Y = 2 To MaxSecPts
                 If StaEl(Y, 1, X) > 0 Then
                     X2 = XCanvas3D(PtRot(Y, X).X)
                     Y2 = YCanvas3D(PtRot(Y, X).Y)
-                    sData = sData & " L " & X2 & "," & Y2 + GrnThick
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 + GrnThick, CultureInfo.InvariantCulture)
                 End If
             Next Y
 
@@ -455,19 +456,19 @@ JumpRight:
 
                     X1 = XCanvas3D(PtCLRot(X).X)
                     Y1 = YCanvas3D(PtCLRot(X).Y)
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     ' A stem 2 RX long rises from the anchor to the bottom of a circle of radius
                     ' RX, centred 3 RX above the anchor.
                     Y2 = YCanvas3D(PtCLRot(X).Y) - (RX * 2)
-                    sData = sData & " L " & X1 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X2 = XCanvas3D(PtCLRot(X).X) + RX
                     Y2 = YCanvas3D(PtCLRot(X).Y) - (RX * 3)
                     ' The arc starts 0.01 above where it ends. An arc whose end points are equal
                     ' draws nothing, so this near-closed large arc draws the full circle.
-                    sData = sData & " M " & X2 & "," & Y2 - 0.01
-                    sData = sData & " A " & RX & "," & RX & ",0,1,0," & X2 & "," & Y2
+                    sData = sData & " M " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 - 0.01, CultureInfo.InvariantCulture)
+                    sData = sData & " A " & Convert.ToString(RX, CultureInfo.InvariantCulture) & "," & Convert.ToString(RX, CultureInfo.InvariantCulture) & ",0,1,0," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     SecCirPath.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3D.Children.Add(SecCirPath)
@@ -951,17 +952,17 @@ JumpRight:
                     sData = ""
                     X1 = XCanvas3D(WSRot(1, SecUp).X)
                     Y1 = YCanvas3D(WSRot(1, SecUp).Y)
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     ' A jump at the top section is traced down its left side before the loop
                     ' continues.
                     If Jump(SecUp) And Not InEffLB(SecUp) And Not InEffRB(SecUp) Then
                         X2 = XCanvas3D(JmpRot(1, SecUp).X)
                         Y2 = YCanvas3D(JmpRot(1, SecUp).Y)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         X2 = XCanvas3D(JmpRot(2, SecUp).X)
                         Y2 = YCanvas3D(JmpRot(2, SecUp).Y)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
 
                     ' Left side, going downstream
@@ -971,45 +972,45 @@ JumpRight:
                         If Jump(X) And Not InEffLB(X) And Not InEffRB(X) And SectionType(X) <> "Culvert" Then
                             X2 = XCanvas3D(JmpRot(1, X).X)
                             Y2 = YCanvas3D(JmpRot(1, X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             X2 = XCanvas3D(JmpRot(2, X).X)
                             Y2 = YCanvas3D(JmpRot(2, X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Else
                             X2 = XCanvas3D(WSRot(1, X).X)
                             Y2 = YCanvas3D(WSRot(1, X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next
 
                     X2 = XCanvas3D(WSRot(2, SecDn).X)
                     Y2 = YCanvas3D(WSRot(2, SecDn).Y)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     ' Right side, going upstream
                     For X = SecDn + 1 To SecUp
                         If Jump(X) And Not InEffLB(X) And Not InEffRB(X) And SectionType(X) <> "Culvert" Then
                             X2 = XCanvas3D(JmpRot(3, X).X)
                             Y2 = YCanvas3D(JmpRot(3, X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             X2 = XCanvas3D(JmpRot(4, X).X)
                             Y2 = YCanvas3D(JmpRot(4, X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             ' The path began at the top section's left edge, not at a jump point,
                             ' so the right side returns to that section's edge before closing.
                             If X = SecUp Then
                                 X2 = XCanvas3D(WSRot(2, X).X)
                                 Y2 = YCanvas3D(WSRot(2, X).Y)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             End If
                         Else
                             X2 = XCanvas3D(WSRot(2, X).X)
                             Y2 = YCanvas3D(WSRot(2, X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next
 
-                    sData = sData & " L " & X1 & "," & Y1
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     WSPath.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3D.Children.Add(WSPath)
 
@@ -1044,15 +1045,15 @@ JumpRight:
                                 AbutLPath.Fill = AbutBrush
                                 X1 = XCanvas3D(PlotAbutL3D(1, Y).X)
                                 Y1 = YCanvas3D(PlotAbutL3D(1, Y).Y)
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 ' MainMod.X serves here as a point counter. The next pass
                                 ' reassigns it before reading it.
                                 For MainMod.X = 2 To UBound(PlotAbutL3D, 1)
                                     X2 = XCanvas3D(PlotAbutL3D(MainMod.X, Y).X)
                                     Y2 = YCanvas3D(PlotAbutL3D(MainMod.X, Y).Y)
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Next
-                                sData = sData & " L " & X1 & "," & Y1
+                                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 AbutLPath.Data = Windows.Media.Geometry.Parse(sData)
                                 Canvas3D.Children.Add(AbutLPath)
                             End If
@@ -1065,13 +1066,13 @@ JumpRight:
                                 AbutRPath.Fill = AbutBrush
                                 X1 = XCanvas3D(PlotAbutR3D(1, Y).X)
                                 Y1 = YCanvas3D(PlotAbutR3D(1, Y).Y)
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 For MainMod.X = 2 To UBound(PlotAbutR3D, 1)
                                     X2 = XCanvas3D(PlotAbutR3D(MainMod.X, Y).X)
                                     Y2 = YCanvas3D(PlotAbutR3D(MainMod.X, Y).Y)
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Next
-                                sData = sData & " L " & X1 & "," & Y1
+                                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 AbutRPath.Data = Windows.Media.Geometry.Parse(sData)
                                 Canvas3D.Children.Add(AbutRPath)
                             End If
@@ -1094,11 +1095,11 @@ JumpRight:
                                 sData = ""
                                 X1 = XCanvas3D(BrRot(1, SecDn).X)
                                 Y1 = YCanvas3D(BrRot(1, SecDn).Y)
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 For MainMod.X = 2 To NumBrPts
                                     X2 = XCanvas3D(BrRot(MainMod.X, SecDn).X)
                                     Y2 = YCanvas3D(BrRot(MainMod.X, SecDn).Y)
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Next
                                 WSPath.Data = Windows.Media.Geometry.Parse(sData)
                                 Canvas3D.Children.Add(WSPath)
@@ -1117,16 +1118,16 @@ JumpRight:
                                 sData = ""
                                 X1 = XCanvas3D(BrRot(1, SecDn).X)
                                 Y1 = YCanvas3D(BrRot(1, SecDn).Y)
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 X2 = XCanvas3D(BrRot(2, SecDn).X)
                                 Y2 = YCanvas3D(BrRot(2, SecDn).Y)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 X2 = XCanvas3D(BrRot(7, SecDn).X)
                                 Y2 = YCanvas3D(BrRot(7, SecDn).Y)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 X2 = XCanvas3D(BrRot(8, SecDn).X)
                                 Y2 = YCanvas3D(BrRot(8, SecDn).Y)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 WSPath.Data = Windows.Media.Geometry.Parse(sData)
                                 Canvas3D.Children.Add(WSPath)
 
@@ -1140,13 +1141,13 @@ JumpRight:
                                     AbutLPath.Fill = AbutBrush
                                     X1 = XCanvas3D(PlotAbutL3D(1, Y).X)
                                     Y1 = YCanvas3D(PlotAbutL3D(1, Y).Y)
-                                    sData = " M " & X1 & "," & Y1
+                                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                     For MainMod.X = 2 To UBound(PlotAbutL3D, 1)
                                         X2 = XCanvas3D(PlotAbutL3D(MainMod.X, Y).X)
                                         Y2 = YCanvas3D(PlotAbutL3D(MainMod.X, Y).Y)
-                                        sData = sData & " L " & X2 & "," & Y2
+                                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     Next
-                                    sData = sData & " L " & X1 & "," & Y1
+                                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                     AbutLPath.Data = Windows.Media.Geometry.Parse(sData)
                                     Canvas3D.Children.Add(AbutLPath)
                                 End If
@@ -1159,13 +1160,13 @@ JumpRight:
                                     AbutRPath.Fill = AbutBrush
                                     X1 = XCanvas3D(PlotAbutR3D(1, Y).X)
                                     Y1 = YCanvas3D(PlotAbutR3D(1, Y).Y)
-                                    sData = " M " & X1 & "," & Y1
+                                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                     For MainMod.X = 2 To UBound(PlotAbutR3D, 1)
                                         X2 = XCanvas3D(PlotAbutR3D(MainMod.X, Y).X)
                                         Y2 = YCanvas3D(PlotAbutR3D(MainMod.X, Y).Y)
-                                        sData = sData & " L " & X2 & "," & Y2
+                                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                     Next
-                                    sData = sData & " L " & X1 & "," & Y1
+                                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                     AbutRPath.Data = Windows.Media.Geometry.Parse(sData)
                                     Canvas3D.Children.Add(AbutRPath)
                                 End If
@@ -1179,16 +1180,16 @@ JumpRight:
                                 sData = ""
                                 X1 = XCanvas3D(BrRot(3, SecDn).X)
                                 Y1 = YCanvas3D(BrRot(3, SecDn).Y)
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 X2 = XCanvas3D(BrRot(4, SecDn).X)
                                 Y2 = YCanvas3D(BrRot(4, SecDn).Y)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 X2 = XCanvas3D(BrRot(5, SecDn).X)
                                 Y2 = YCanvas3D(BrRot(5, SecDn).Y)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 X2 = XCanvas3D(BrRot(6, SecDn).X)
                                 Y2 = YCanvas3D(BrRot(6, SecDn).Y)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 WSPath.Data = Windows.Media.Geometry.Parse(sData)
                                 Canvas3D.Children.Add(WSPath)
 
@@ -1209,11 +1210,11 @@ JumpRight:
                                 sData = ""
                                 X1 = XCanvas3D(BrRot(1, SecDn).X)
                                 Y1 = YCanvas3D(BrRot(1, SecDn).Y)
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 For Y = 2 To NumBrPts
                                     X2 = XCanvas3D(BrRot(Y, SecDn).X)
                                     Y2 = YCanvas3D(BrRot(Y, SecDn).Y)
-                                    sData = sData & " L " & X2 & "," & Y2
+                                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 Next
                                 WSPath.Data = Windows.Media.Geometry.Parse(sData)
                                 Canvas3D.Children.Add(WSPath)
@@ -1246,11 +1247,11 @@ JumpRight:
 
                             X1 = XCanvas3D(BrRot(PtFrom, SecDn).X)
                             Y1 = YCanvas3D(BrRot(PtFrom, SecDn).Y)
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             For MainMod.X = PtFrom + 1 To PtTo
                                 X2 = XCanvas3D(BrRot(MainMod.X, SecDn).X)
                                 Y2 = YCanvas3D(BrRot(MainMod.X, SecDn).Y)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Next
                             WSPath.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3D.Children.Add(WSPath)
