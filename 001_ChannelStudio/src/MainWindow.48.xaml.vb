@@ -1,4 +1,5 @@
 Imports System.Windows
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -112,13 +113,13 @@ Partial Public Class MainWindow
                 End With
                 X1 = XCanvas3D(Rect2D(1, Y).X)
                 Y1 = YCanvas3D(Rect2D(1, Y).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 For X = 2 To 4
                     X2 = XCanvas3D(Rect2D(X, Y).X)
                     Y2 = YCanvas3D(Rect2D(X, Y).Y)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 bpath.Data = Windows.Media.Geometry.Parse(sData)
 
                 Canvas3D.Children.Add(bpath)
@@ -406,13 +407,13 @@ Partial Public Class MainWindow
                 End With
                 X1 = XCanvas3D(p2(1, Y).X)
                 Y1 = YCanvas3D(p2(1, Y).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 For X = 2 To idx
                     X2 = XCanvas3D(p2(X, Y).X)
                     Y2 = YCanvas3D(p2(X, Y).Y)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 bpath.Data = Windows.Media.Geometry.Parse(sData)
 
                 Canvas3D.Children.Add(bpath)
@@ -429,20 +430,20 @@ Partial Public Class MainWindow
                 ' chord corners, into the deck top.
                 X1 = XCanvas3D(p2(1, 1).X)
                 Y1 = YCanvas3D(p2(1, 1).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 X2 = XCanvas3D(p2(1, 2).X)
                 Y2 = YCanvas3D(p2(1, 2).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 X2 = XCanvas3D(p2(idx, 2).X)
                 Y2 = YCanvas3D(p2(idx, 2).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 X2 = XCanvas3D(p2(idx, 1).X)
                 Y2 = YCanvas3D(p2(idx, 1).Y)
-                sData = sData & " L " & X2 & "," & Y2
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 bpath.Data = Windows.Media.Geometry.Parse(sData)
 
                 Canvas3D.Children.Add(bpath)
@@ -457,14 +458,14 @@ Partial Public Class MainWindow
                 End With
                 X1 = XCanvas3D(p2(1, Y).X)
                 Y1 = YCanvas3D(p2(1, Y).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 For X = 2 To idx
                     X2 = XCanvas3D(p2(X, Y).X)
                     Y2 = YCanvas3D(p2(X, Y).Y)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 Next
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 bpath.Data = Windows.Media.Geometry.Parse(sData)
 
                 Canvas3D.Children.Add(bpath)
@@ -481,14 +482,14 @@ Partial Public Class MainWindow
 
                 X1 = XCanvas3D(p4(1, 1).X)
                 Y1 = YCanvas3D(p4(1, 1).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 For X = 2 To 4
                     X2 = XCanvas3D(p4(X, 1).X)
                     Y2 = YCanvas3D(p4(X, 1).Y)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 Next
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 bpath.Data = Windows.Media.Geometry.Parse(sData)
 
                 Canvas3D.Children.Add(bpath)
@@ -502,14 +503,14 @@ Partial Public Class MainWindow
 
                 X1 = XCanvas3D(p4(1, 3).X)
                 Y1 = YCanvas3D(p4(1, 3).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 For X = 2 To 4
                     X2 = XCanvas3D(p4(X, 3).X)
                     Y2 = YCanvas3D(p4(X, 3).Y)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 Next
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 bpath.Data = Windows.Media.Geometry.Parse(sData)
 
                 Canvas3D.Children.Add(bpath)
@@ -525,14 +526,14 @@ Partial Public Class MainWindow
 
                 X1 = XCanvas3D(p4(1, 2).X)
                 Y1 = YCanvas3D(p4(1, 2).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 For X = 2 To 4
                     X2 = XCanvas3D(p4(X, 2).X)
                     Y2 = YCanvas3D(p4(X, 2).Y)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 Next
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 bpath.Data = Windows.Media.Geometry.Parse(sData)
 
                 Canvas3D.Children.Add(bpath)
