@@ -9,6 +9,7 @@ Imports System.Windows.Shapes
 Imports System.Deployment.Application
 Imports System.Windows.Threading
 Imports System.Data.OleDb
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -191,14 +192,14 @@ Partial Public Class MainWindow
             Y1 = YCanvas3D(Pta(1, Y).Y)
             ' In the Geometry.Parse path syntax, M moves and L draws a line. The final L returns
             ' to the start to close the outline.
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For X = 2 To i
                 X2 = XCanvas3D(Pta(X, Y).X)
                 Y2 = YCanvas3D(Pta(X, Y).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             P1.Data = System.Windows.Media.Geometry.Parse(sData)
             Me.Canvas3D.Children.Add(P1)
 
@@ -217,14 +218,14 @@ Partial Public Class MainWindow
 
             X1 = XCanvas3D(Pta(1, Y).X)
             Y1 = YCanvas3D(Pta(1, Y).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For X = 2 To i
                 X2 = XCanvas3D(Pta(X, Y).X)
                 Y2 = YCanvas3D(Pta(X, Y).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             P1.Data = System.Windows.Media.Geometry.Parse(sData)
             Me.Canvas3D.Children.Add(P1)
 
@@ -308,15 +309,15 @@ Partial Public Class MainWindow
                 PL2.StrokeThickness = 1.0
                 X1 = XCanvas3D(Pt(1).X)
                 Y1 = YCanvas3D(Pt(1).Y)
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 For X = 2 To 4
                     X2 = XCanvas3D(Pt(X).X)
                     Y2 = YCanvas3D(Pt(X).Y)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next X
 
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 PL2.Data = Geometry.Parse(sData)
                 Me.Canvas3D.Children.Add(PL2)
             End If
@@ -429,14 +430,14 @@ Partial Public Class MainWindow
 
                         X1 = XCanvas3D(Pt(0).X)
                         Y1 = YCanvas3D(Pt(0).Y)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         ' Only points 0..iC-1 are used, because point iC repeats point 0 at 2*pi.
                         ' The fill closes the figure implicitly.
                         For X = 1 To iC - 1
                             X2 = XCanvas3D(Pt(X).X)
                             Y2 = YCanvas3D(Pt(X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Next X
 
                         cPath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -513,12 +514,12 @@ Partial Public Class MainWindow
                         cPath.StrokeThickness = 0.0
                         X1 = XCanvas3D(Pt(0).X)
                         Y1 = YCanvas3D(Pt(0).Y)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         For X = 1 To iC - 1
                             X2 = XCanvas3D(Pt(X).X)
                             Y2 = YCanvas3D(Pt(X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Next X
 
                         cPath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -594,12 +595,12 @@ Partial Public Class MainWindow
 
                         X1 = XCanvas3D(Pt(1).X)
                         Y1 = YCanvas3D(Pt(1).Y)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         For X = 2 To iC
                             X2 = XCanvas3D(Pt(X).X)
                             Y2 = YCanvas3D(Pt(X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Next X
 
                         ptf.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -658,12 +659,12 @@ Partial Public Class MainWindow
                         ptf.StrokeThickness = 1.0
                         X1 = XCanvas3D(Pt(1).X)
                         Y1 = YCanvas3D(Pt(1).Y)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         For X = 2 To iC
                             X2 = XCanvas3D(Pt(X).X)
                             Y2 = YCanvas3D(Pt(X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Next X
 
                         ptf.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -758,12 +759,12 @@ Partial Public Class MainWindow
 
                         X1 = XCanvas3D(Pt(0).X)
                         Y1 = YCanvas3D(Pt(0).Y)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         For X = 1 To iC
                             X2 = XCanvas3D(Pt(X).X)
                             Y2 = YCanvas3D(Pt(X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Next X
 
                         cPath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -836,12 +837,12 @@ Partial Public Class MainWindow
                         cPath.StrokeThickness = 1.0
                         X1 = XCanvas3D(Pt(0).X)
                         Y1 = YCanvas3D(Pt(0).Y)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         For X = 1 To iC
                             X2 = XCanvas3D(Pt(X).X)
                             Y2 = YCanvas3D(Pt(X).Y)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Next X
 
                         cPath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -929,19 +930,19 @@ Partial Public Class MainWindow
             cPath.Fill = EmbankBrushSec
             X1 = XCanvas3D(Pta(1, 1).X)
             Y1 = YCanvas3D(Pta(1, 1).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             X2 = XCanvas3D(Pta(1, 2).X)
             Y2 = YCanvas3D(Pta(1, 2).Y)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvas3D(Pta(i, 2).X)
             Y2 = YCanvas3D(Pta(i, 2).Y)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvas3D(Pta(i, 1).X)
             Y2 = YCanvas3D(Pta(i, 1).Y)
-            sData = sData & " L " & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             cPath.Data = System.Windows.Media.Geometry.Parse(sData)
             Me.Canvas3D.Children.Add(cPath)
@@ -957,15 +958,15 @@ Partial Public Class MainWindow
 
             X1 = XCanvas3D(PrevPt(1, 4).X)
             Y1 = YCanvas3D(PrevPt(1, 4).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             For X = 2 To 4
                 X2 = XCanvas3D(PrevPt(X, 4).X)
                 Y2 = YCanvas3D(PrevPt(X, 4).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             Pc.Data = System.Windows.Media.Geometry.Parse(sData)
             Me.Canvas3D.Children.Add(Pc)
@@ -978,15 +979,15 @@ Partial Public Class MainWindow
             Pz.Opacity = 0.9
             X1 = XCanvas3D(PrevPt(1, 1).X)
             Y1 = YCanvas3D(PrevPt(1, 1).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             'Start-- Fill Culvert Invert Area 
             For X = 2 To 4
                 X2 = XCanvas3D(PrevPt(X, 1).X)
                 Y2 = YCanvas3D(PrevPt(X, 1).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Pz.Data = System.Windows.Media.Geometry.Parse(sData)
             Me.Canvas3D.Children.Add(Pz)
 
@@ -997,15 +998,15 @@ Partial Public Class MainWindow
             Pz.Opacity = 0.9
             X1 = XCanvas3D(PrevPt(1, 3).X)
             Y1 = YCanvas3D(PrevPt(1, 3).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             'Start-- Fill Culvert Invert Area 
             For X = 2 To 4
                 X2 = XCanvas3D(PrevPt(X, 3).X)
                 Y2 = YCanvas3D(PrevPt(X, 3).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             Pz.Data = System.Windows.Media.Geometry.Parse(sData)
             Me.Canvas3D.Children.Add(Pz)
@@ -1019,15 +1020,15 @@ Partial Public Class MainWindow
             Pz.Opacity = 0.9
             X1 = XCanvas3D(PrevPt(1, 2).X)
             Y1 = YCanvas3D(PrevPt(1, 2).Y)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             'Start-- Fill Culvert Invert Area 
             For X = 2 To 4
                 X2 = XCanvas3D(PrevPt(X, 2).X)
                 Y2 = YCanvas3D(PrevPt(X, 2).Y)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Pz.Data = System.Windows.Media.Geometry.Parse(sData)
             Me.Canvas3D.Children.Add(Pz)
 
