@@ -8,6 +8,7 @@ Imports System.Windows.Media.Animation
 Imports System.Xaml
 Imports System.Windows.Markup
 Imports System.Windows.Controls.Primitives
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -39,7 +40,7 @@ Partial Public Class MainWindow
 
                         X1 = XCanvasPr(CSng(RiverSta(s + 1)))
                         Y1 = YCanvasPr(StartHGL)
-                        Ch4 = " M " & CStr(X1) & "," & CStr(Y1)
+                        Ch4 = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         If Jump(s + 1) = True Then
                             ' Bed slope of the reach. Inverts of 101.0 and 100.0 at stations 1100
@@ -55,7 +56,7 @@ Partial Public Class MainWindow
                             X2 = XCanvasPr(CSng(RiverSta(s) + JmpLoc(s + 1) + JmpLen(s + 1)))
                             Y2 = YCanvasPr(NewHGL)
 
-                            Ch4 = Ch4 + " L " + CStr(X2) + "," + CStr(Y2)
+                            Ch4 = Ch4 + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             X2 = XCanvasPr(CSng(RiverSta(s)))
                             Y2 = YCanvasPr(CSng(ChHGL(s) - CentroidY(s)))
                             ' Both control points share one X, halfway between station s and the
@@ -65,11 +66,11 @@ Partial Public Class MainWindow
                             StartY = YCanvasPr(CSng(NewHGL - Grade * JmpLen(s + 1) * 0.5))
                             EndY = Y2
                             ' Cubic Bezier that ends at section s, on that section's own line.
-                            Ch4 = Ch4 + " C " + CStr(EndX) + "," + CStr(StartY) + "," + CStr(StartX) + "," + CStr(EndY) + "," + CStr(X2) + "," + CStr(Y2)
+                            Ch4 = Ch4 + " C " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(StartY, CultureInfo.InvariantCulture) + "," + Convert.ToString(StartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture) + "," + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Else
                             X2 = XCanvasPr(CSng(RiverSta(s)))
                             Y2 = YCanvasPr(EndHGL)
-                            Ch4 = Ch4 + " L " + CStr(X2) + "," + CStr(Y2)
+                            Ch4 = Ch4 + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Case "Bridge", "Culvert", "Weir"
                         Continue For
