@@ -431,6 +431,10 @@ Partial Public Class ReportViewer
         ' Splits the river station into hundreds and remainder. Example: 1250 shows as 12+50.
         RStaM = CInt(Fix(RSta / 100))
         RStaC = RSta - (RStaM * 100)
+        If RStaC >= 99.5! Then
+            RStaM = RStaM + 1
+            RStaC = 0!
+        End If
         Lbl.Content = Lbl.Content & "River Sta " & Format(RStaM, "0") & "+" & Format(RStaC, "00")
 
         If ResultsAreCurrent Then Lbl.Content = Lbl.Content & " - " & Format(QTot(SNo), UnitFormat) & " " & UnitQ
