@@ -72,6 +72,10 @@ Partial Public Class MainWindow
             ' as "12+34".
             Dim XX As Integer = CInt(Fix(SCC / 100))
             Dim IB As Single = SCC - XX * 100
+            If IB >= 99.5! Then
+                XX = XX + 1
+                IB = 0!
+            End If
             Dim labeltext As String = SectionType(X) & " @ Sta " & Format(XX, "0") & "+" _
                 & Format(IB, "0")
 
