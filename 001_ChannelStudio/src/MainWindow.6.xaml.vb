@@ -7,6 +7,7 @@ Imports C1.WPF.FlexGrid
 Imports System.Windows.Threading
 Imports System.Deployment.Application
 Imports System.Windows.Shell
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -229,8 +230,8 @@ Partial Public Class MainWindow
             Y1 = StartY
             X2 = MousePoint.X
             Y2 = MousePoint.Y
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathU.Data = Geometry.Parse(sData)
             Canvas1.Children.Add(PathU) 'Place reach start geometry on screen
             ' RchNo was set to TotRch + 1 first, so the new reach takes the next index.
@@ -244,8 +245,8 @@ Partial Public Class MainWindow
             PathT.StrokeThickness = 1.0
             PathT.StrokeDashArray = LineDashArray
             PathT.Stroke = Brushes.Black
-            sData = " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             PathT.Data = Geometry.Parse(sData)
             Canvas1.Children.Add(PathT) 'Place tangent geometry on screen
         ElseIf TotRch > 0 Or BackMapOn = True Or SurfaceON = True And ImAddingSections = False Then 'Pan whole plan
