@@ -11,6 +11,7 @@ Imports System.Windows.Threading
 Imports C1.WPF.FlexGrid
 Imports System.Deployment.Application
 Imports System.Windows.Controls.Primitives
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -124,8 +125,8 @@ Partial Public Class ReportViewer
                         x1 = MarginL
                         y1 = MarginT + (5.5 + X) * gs
                         x2 = x1 + 40 * gs
-                        sData = sData & " M " & x1 & "," & y1
-                        sData = sData & " H " & x2
+                        sData = sData & " M " & Convert.ToString(x1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(x2, CultureInfo.InvariantCulture)
                     End If
                 Next
                 gridLines.Data = Geometry.Parse(sData)
@@ -144,11 +145,11 @@ Partial Public Class ReportViewer
                 ' The box runs from 2.25 to 30 units, leaving the strip between the rule at 29 and
                 ' the bottom edge for the footer line of flags and file name.
                 y2 = y1 + 27.75 * gs
-                sData = sData & " M " & x1 & "," & y1
-                sData = sData & " H " & x2
-                sData = sData & " V " & y2
-                sData = sData & " H " & x1
-                sData = sData & " V " & y1
+                sData = sData & " M " & Convert.ToString(x1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(x2, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(y2, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(x1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(y1, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
                 '
@@ -160,29 +161,29 @@ Partial Public Class ReportViewer
                 y1 = MarginT + 6 * gs
                 x2 = x1 + 40 * gs
                 y2 = y1
-                sData = sData & " M " & x1 & "," & y1
-                sData = sData & " H " & x2
+                sData = sData & " M " & Convert.ToString(x1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(x2, CultureInfo.InvariantCulture)
                 x1 = MarginL
                 y1 = MarginT + 3.75 * gs
                 x2 = x1 + 40 * gs
                 y2 = y1
-                sData = sData & " M " & x1 & "," & y1
-                sData = sData & " H " & x2
+                sData = sData & " M " & Convert.ToString(x1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(x2, CultureInfo.InvariantCulture)
                 '
                 x1 = MarginL
                 y1 = MarginT + 29 * gs
                 x2 = x1 + 40 * gs
                 y2 = y1
-                sData = sData & " M " & x1 & "," & y1
-                sData = sData & " H " & x2
+                sData = sData & " M " & Convert.ToString(x1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(x2, CultureInfo.InvariantCulture)
                 '
                 Dim ColBreak() As Single = New Single() {9, 15, 27}
                 For X = 0 To UBound(ColBreak)
                     x1 = MarginL + ColBreak(X) * gs
                     y1 = MarginT + 2.25 * gs
                     y2 = y1 + 26.75 * gs
-                    sData = sData & " M " & x1 & "," & y1
-                    sData = sData & " V " & y2
+                    sData = sData & " M " & Convert.ToString(x1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(y2, CultureInfo.InvariantCulture)
                 Next
                 ' These rules start below the group title row at 3.75 units, so each title spans
                 ' its whole group.
@@ -191,8 +192,8 @@ Partial Public Class ReportViewer
                     x1 = MarginL + ColBreak2(X) * gs
                     y1 = MarginT + 3.75 * gs
                     y2 = y1 + 25.25 * gs
-                    sData = sData & " M " & x1 & "," & y1
-                    sData = sData & " V " & y2
+                    sData = sData & " M " & Convert.ToString(x1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(y2, CultureInfo.InvariantCulture)
                 Next
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
