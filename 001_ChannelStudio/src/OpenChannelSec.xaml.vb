@@ -1,6 +1,7 @@
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits System.Windows.Window
@@ -63,7 +64,7 @@ Partial Public Class ReportViewer
                     If Y > 0.0 Or Z > 0.0 Then
                         If VBSl = True Then
                             X1 = Y + Scx : Y1 = Z
-                            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                             ' Q keeps the left crest station so the right end can close back along
                             ' the crest. Y and Z return to the actual ground point for the next
                             ' segment.
@@ -71,11 +72,11 @@ Partial Public Class ReportViewer
                             VBSl = False
                         End If
                         X2 = Y + Scx : Y2 = Z
-                        sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         If VBSr = True Then
                             X2 = Q + Scx : Y2 = Z
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
-                            sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                             VBSr = False
                             Y = 0.0 : Z = 0.0
                             ' Only the first crest-to-crest span is drawn.
@@ -87,8 +88,8 @@ Partial Public Class ReportViewer
             ' Without a right crossing, the shape closes flat at crest elevation from the last
             ' drawn point.
             If VBSr = False And sData <> "" Then
-                sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y1)
-                sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
             End If
             Path1.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(Path1)
