@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -110,8 +111,8 @@ Partial Public Class ReportViewer
                         X1 = MarginL
                         Y1 = MarginT + (5.5 + X) * gs
                         X2 = X1 + 40 * gs
-                        sData = sData & " M " & X1 & "," & Y1
-                        sData = sData & " H " & X2
+                        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                     End If
                 Next
 
@@ -130,11 +131,11 @@ Partial Public Class ReportViewer
                 ' The border runs from 2.25 to 30 grid units down and 40 units across. It encloses
                 ' the headers, the rows and the info line at 29.5.
                 Y2 = Y1 + 27.75 * gs
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
-                sData = sData & " V " & Y2
-                sData = sData & " H " & X1
-                sData = sData & " V " & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                 c1.Children.Add(gridLines)
@@ -149,22 +150,22 @@ Partial Public Class ReportViewer
                 Y1 = MarginT + 6 * gs
                 X2 = X1 + 40 * gs
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 'darker line for header groups
                 X1 = MarginL
                 Y1 = MarginT + 3.75 * gs
                 X2 = X1 + 40 * gs
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 'darker line for header columns
                 X1 = MarginL
                 Y1 = MarginT + 29 * gs
                 X2 = X1 + 40 * gs
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 ' These are the group dividers: SECTION 0-8, BRIDGE 8-14, DISCHARGE 14-20,
                 ' downstream 20-30 and upstream 30-40. They start at the top border.
                 Dim bXpositions() As Single = {8, 14, 20, 30}
@@ -172,8 +173,8 @@ Partial Public Class ReportViewer
                     X1 = MarginL + bXpositions(X) * gs
                     Y1 = MarginT + 2.25 * gs
                     Y2 = Y1 + 26.75 * gs
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " V " & Y2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
                 ' Column dividers start below the group header row at 3.75. Each column label is
                 ' centred between two of these lines, for example 0.625 between 0 and 1.25.
@@ -182,8 +183,8 @@ Partial Public Class ReportViewer
                     X1 = MarginL + uXpositions(X) * gs
                     Y1 = MarginT + 3.75 * gs
                     Y2 = Y1 + 25.25 * gs
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " V " & Y2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                 c1.Children.Add(gridLines)
