@@ -3,6 +3,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -126,8 +127,8 @@ Partial Public Class ReportViewer
                         X1 = MarginL
                         Y1 = MarginT + (5.5 + X) * gs
                         X2 = X1 + 40 * gs
-                        sData += " M " & X1 & "," & Y1
-                        sData += " H " & X2
+                        sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData += " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                     End If
                 Next
                 gridLines.Data = Geometry.Parse(sData)
@@ -143,11 +144,11 @@ Partial Public Class ReportViewer
                 X2 = X1 + 40 * gs
                 ' The outer box runs from 2.25 to 30 grid units down and is 40 grid units wide.
                 Y2 = Y1 + 27.75 * gs
-                sData += " M " & X1 & "," & Y1
-                sData += " H " & X2
-                sData += " V " & Y2
-                sData += " H " & X1
-                sData += " V " & Y1
+                sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData += " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+                sData += " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData += " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+                sData += " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 gridLines.Data = Geometry.Parse(sData)
                 cnvPage.Children.Add(gridLines)
@@ -161,22 +162,22 @@ Partial Public Class ReportViewer
                 Y1 = MarginT + 6 * gs
                 X2 = X1 + 40 * gs
                 Y2 = Y1
-                sData += " M " & X1 & "," & Y1
-                sData += " H " & X2
+                sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData += " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
                 X1 = MarginL
                 Y1 = MarginT + 3.75 * gs
                 X2 = X1 + 40 * gs
                 Y2 = Y1
-                sData += " M " & X1 & "," & Y1
-                sData += " H " & X2
+                sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData += " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
                 X1 = MarginL
                 Y1 = MarginT + 29 * gs
                 X2 = X1 + 40 * gs
                 Y2 = Y1
-                sData += " M " & X1 & "," & Y1
-                sData += " H " & X2
+                sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData += " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
                 Dim GridX() As Single = {8, 18, 24, 30}
 
@@ -186,8 +187,8 @@ Partial Public Class ReportViewer
                     X1 = MarginL + GridX(X) * gs
                     Y1 = MarginT + 2.25 * gs
                     Y2 = Y1 + 26.75 * gs
-                    sData += " M " & X1 & "," & Y1
-                    sData += " V " & Y2
+                    sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData += " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
 
                 Dim GridX2() As Single = {1.25, 3.25, 9.75, 11.5, 14.5, 16, 20, 22, 26, 28, 30, 32, 34, 36, 38}
@@ -196,8 +197,8 @@ Partial Public Class ReportViewer
                     X1 = MarginL + GridX2(X) * gs
                     Y1 = MarginT + 3.75 * gs
                     Y2 = Y1 + 25.25 * gs
-                    sData += " M " & X1 & "," & Y1
-                    sData += " V " & Y2
+                    sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData += " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
 
                 gridLines.Data = Geometry.Parse(sData)
