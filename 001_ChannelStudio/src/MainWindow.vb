@@ -119,16 +119,16 @@ Partial Public Class ReportViewer
                 X2 = CanvasFrame.Height - MarginT
                 Y2 = CanvasFrame.Width - MarginL
                 sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                sData = sData & " H " & X2
-                sData = sData & " V " & Y2
-                sData = sData & " H " & X1
-                sData = sData & " V " & Y1
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Y1 = CanvasFrame.Width - MarginL - 24
                 ' Y2 now holds the footer line's y position. The note and project file labels
                 ' below sit on it, so this must run before them.
                 Y2 = Y1
                 sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                sData = sData & " H " & X2
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(gridLines)
 
