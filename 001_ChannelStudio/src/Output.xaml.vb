@@ -148,7 +148,7 @@ Partial Public Class ReportViewer
                         Y1 = MarginT + (5.5 + X) * gs
                         X2 = X1 + 40 * gs
                         sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                        sData = sData & " H " & X2
+                        sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                     End If
                 Next
 
@@ -163,10 +163,10 @@ Partial Public Class ReportViewer
                 X1 = MarginL : Y1 = MarginT + 2.25 * gs
                 X2 = X1 + 40 * gs : Y2 = Y1 + 27.75 * gs
                 sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                sData = sData & " H " & X2
-                sData = sData & " V " & Y2
-                sData = sData & " H " & X1
-                sData = sData & " V " & Y1
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 gridLines.Data = Geometry.Parse(sData)
                 myCanvas.Children.Add(gridLines)
@@ -181,16 +181,16 @@ Partial Public Class ReportViewer
                 X1 = MarginL : Y1 = MarginT + 6 * gs
                 X2 = X1 + 40 * gs : Y2 = Y1
                 sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                sData = sData & " H " & X2
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 X1 = MarginL : Y1 = MarginT + 3.75 * gs
                 X2 = X1 + 40 * gs : Y2 = Y1
                 sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                sData = sData & " H " & X2
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
                 X1 = MarginL : Y1 = MarginT + 29 * gs
                 X2 = X1 + 40 * gs : Y2 = Y1
                 sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                sData = sData & " H " & X2
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
                 ' group lines should not include option table
 
@@ -199,7 +199,7 @@ Partial Public Class ReportViewer
                     X1 = MarginL + gl(X) * gs
                     Y1 = MarginT + 2.25 * gs : Y2 = Y1 + 26.75 * gs
                     sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                    sData = sData & " V " & Y2
+                    sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
 
                 ' Column separators start at the rule under the group titles, 3.75 units, so the
@@ -209,7 +209,7 @@ Partial Public Class ReportViewer
                     X1 = MarginL + ga(X) * gs
                     Y1 = MarginT + 3.75 * gs : Y2 = Y1 + 25.25 * gs
                     sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                    sData = sData & " V " & Y2
+                    sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
 
                 gridLines.Data = Geometry.Parse(sData)
