@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Shapes
 Imports System.Windows.Media
 Imports System.Windows.Controls
+Imports System.Globalization
 
 Partial Public Class ReportViewer
     Inherits Window
@@ -70,7 +71,7 @@ Partial Public Class ReportViewer
             X1 = XAbut + Scx
             Y1 = YT
 
-            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
             ' Leadd keeps the shifted left crossing station; the deck soffit later starts from
             ' here.
             Leadd = X1
@@ -87,7 +88,7 @@ Partial Public Class ReportViewer
                         XAbut = StaEl(X, 0, SNo)
                         X2 = XAbut + Scx
                         Y2 = YT
-                        sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     End If
                 End If
             Next X
@@ -125,7 +126,7 @@ Partial Public Class ReportViewer
                             X2 = XAbut + Scx
                             Y2 = YT
                         End If
-                        sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         Exit For
                     End If
                 End If
@@ -137,10 +138,10 @@ Partial Public Class ReportViewer
             ' closes back to the start.
             Y3 = Y1
 
-            sData = sData & " L " & XCanvasCh(X3) & "," & YCanvasCh(Y3)
+            sData = sData & " L " & Convert.ToString(XCanvasCh(X3), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y3), CultureInfo.InvariantCulture)
 
             'Bridge deck bottom LHS
-            sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+            sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
             BPath.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(BPath)
@@ -178,14 +179,14 @@ Partial Public Class ReportViewer
                             XAbut = StaAbR(SNo)
                             X1 = XAbut + Scx
                             Y1 = YT
-                            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                             Exit For
                         Else
                             YT = StaEl(X, 1, SNo)
                             XAbut = StaAbR(SNo)
                             X1 = XAbut + Scx
                             Y1 = YT
-                            sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                            sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                             Exit For
                         End If
                     End If
@@ -203,7 +204,7 @@ Partial Public Class ReportViewer
                             XAbut = StaEl(X, 0, SNo)
                             X2 = XAbut + Scx
                             Y2 = YT
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         End If
                     End If
                 Next X
@@ -243,13 +244,13 @@ Partial Public Class ReportViewer
             ' right-bank points.
             LeadR = X2
             If sData <> "" Then
-                sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 X3 = StaAbR(SNo) + Scx
                 Y3 = Xf
-                sData = sData & " L " & XCanvasCh(X3) & "," & YCanvasCh(Y3)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X3), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y3), CultureInfo.InvariantCulture)
 
-                sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
                 BPath1.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(BPath1)
@@ -303,15 +304,15 @@ Partial Public Class ReportViewer
 
                     X1 = XAbut + Scx
                     Y1 = YT
-                    sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
                     X2 = X1
                     Y2 = Xf
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                     X2 = XPierR + Scx
                     Y2 = Xf
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     'Draw and locate Pier
                     XAbut = XPierR
                     For X = 1 To MaxSecPts
@@ -329,7 +330,7 @@ Partial Public Class ReportViewer
                     Next X
                     X2 = XAbut + Scx
                     Y2 = YT
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                     For X = MaxSecPts To 1 Step -1
                         If StaEl(X, 0, SNo) > XPierL And StaEl(X, 0, SNo) < XPierR Then
@@ -337,12 +338,12 @@ Partial Public Class ReportViewer
                             XAbut = StaEl(X, 0, SNo)
                             X2 = XAbut + Scx
                             Y2 = YT
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         End If
                     Next X
 
 
-                    sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
                     PPath1.Data = Geometry.Parse(sData)
                     CanvasCh.Children.Add(PPath1)
@@ -384,10 +385,10 @@ Partial Public Class ReportViewer
                     ' and drops from the high chord to the first ground elevation.
                     X1 = StaEl(1, 0, SNo) + Scx
                     Y1 = HDEck
-                    sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                     X2 = X1
                     Y2 = StaEl(1, 1, SNo)
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     X = 1
                 Else
                     XAbut = 0
@@ -417,7 +418,7 @@ Partial Public Class ReportViewer
                     End If
                     X1 = XAbut + Scx
                     Y1 = YT
-                    sData = " M " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                    sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                 End If
 
                 'Bridge Deck Downstream Face
@@ -429,7 +430,7 @@ Partial Public Class ReportViewer
                             XAbut = StaEl(X, 0, SNo)
                             X2 = XAbut + Scx
                             Y2 = YT
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                         End If
                     End If
                     ' Stops at the first point below the low chord, so only bank points between
@@ -440,11 +441,11 @@ Partial Public Class ReportViewer
                 X2 = Leadd
                 ' Leadd and LeadR already include Scx, so they are not shifted again.
                 Y2 = Xf
-                sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 'Bridge Deck Top Ds
                 X2 = LeadR
-                sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                 'Bridge Deck Bottom
                 For X = 1 To MaxSecPts
@@ -456,7 +457,7 @@ Partial Public Class ReportViewer
                             XAbut = StaEl(X, 0, SNo)
                             X2 = XAbut + Scx
                             Y2 = YT
-                            sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                             Z = X
                         End If
                     End If
@@ -466,19 +467,19 @@ Partial Public Class ReportViewer
                     'Bridge Superstruture
                     DiffLead = 0
                     For Z = 1 To MaxSecPts
-                        ' Reads section SNo - 1. The largest station there with a positive
+                        ' Reads section SNo. The largest station there with a positive
                         ' elevation sets the right edge of the superstructure.
-                        If StaEl(Z, 1, SNo - 1) > 0 Then
+                        If StaEl(Z, 1, SNo) > 0 Then
                             'Find XT of downstream bed level
-                            If StaEl(Z, 0, SNo - 1) > DiffLead Then DiffLead = StaEl(Z, 0, SNo - 1)
+                            If StaEl(Z, 0, SNo) > DiffLead Then DiffLead = StaEl(Z, 0, SNo)
                         End If
                     Next Z
 
                     X2 = DiffLead + Scx
                     Y2 = StaEl(1, 1, SNo)
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                     Y2 = HDEck
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                 Else
                     XAbut = 0
                     YT = 0
@@ -505,9 +506,9 @@ Partial Public Class ReportViewer
 
                     X2 = XAbut + Scx
                     Y2 = HDEck
-                    sData = sData & " L " & XCanvasCh(X2) & "," & YCanvasCh(Y2)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
                 End If
-                sData = sData & " L " & XCanvasCh(X1) & "," & YCanvasCh(Y1)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
 
                 BPath2.Data = Geometry.Parse(sData)
                 ' The deck is added after the abutments and piers, so with equal Z order it is
