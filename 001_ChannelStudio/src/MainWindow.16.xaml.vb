@@ -332,7 +332,7 @@ overabut:
                     sData = sData & " L " & Convert.ToString(XCanvasCh(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y2), CultureInfo.InvariantCulture)
 
                     'Center run
-                    For X = 1 To MaxSecPts
+                    For X = MaxSecPts To 1 Step -1
                         If StaEl(X, 0, SecNo) > PierL And StaEl(X, 0, SecNo) < PierR Then
                             y = StaEl(X, 1, SecNo)
                             xPt = StaEl(X, 0, SecNo)
