@@ -104,8 +104,8 @@ Partial Public Class MainWindow
                         ChInputGrid.Select(icell + 1, 0)
                         icell = icell + 1
                     Else
-                        ChInputGrid.Select(icell - 1, 0)    'Cursor is moving up
-                        icell = icell - 1
+                        icell = icell - If(ChInputGrid.Rows(icell - 1).Visible, 1, 5)
+                        ChInputGrid.Select(icell, 0)    'Cursor is moving up (to row 8 past rows 9-12, hidden for station-elevation)
                     End If
                 End If
                 Select Case icell
