@@ -489,12 +489,14 @@ Partial Module CalcMod
                     BotCh = BotCh - NdArea
                     If SLInv(J) > 0 Then
                         Check = Qb * ManningN(J) / (ManningCoefficient * SLInv(J) ^ 0.5) 'Qp*nv / (ke*sqrt(S))
+                        HydraulicRadiusDown = BotCh / WpArch(J, yi)
                     Else
                         Check = NdArea
+                        HydraulicRadiusDown = 1
                     End If
 
                     ' If no step meets Check, NDepthVel(J) is left unchanged.
-                    If BotCh >= Check Then
+                    If BotCh * HydraulicRadiusDown ^ 0.667 >= Check Then
                         AreaDn = BotCh * BaseNodeCount(J)
                         NDepthVel(J) = Qb / AreaDn
                         Exit For
@@ -612,13 +614,15 @@ Partial Module CalcMod
             BotCh = BotCh - Barea
             If SLInv(J) > 0 Then
                 Check = Qb * ManningN(J) / (ManningCoefficient * SLInv(J) ^ 0.5) 'Qp*nv / (ke*sqrt(S))
+                HydraulicRadiusDown = BotCh / WpArch(J, yy)
             Else
                 Check = Barea
+                HydraulicRadiusDown = 1
             End If
 
             ' If no step meets Check, ArDn(J) is left unchanged and NDepth(J) keeps the last trial
             ' value.
-            If BotCh >= Check Then
+            If BotCh * HydraulicRadiusDown ^ 0.667 >= Check Then
                 ArDn(J) = BotCh * BaseNodeCount(J)
                 Exit For
             End If
