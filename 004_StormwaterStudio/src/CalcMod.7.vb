@@ -324,8 +324,8 @@ Variables:
 
         ArchAngle = 3.1515927
         Do
-            D = PSpan(J) * 0.5 * (1 - Cos(ArchAngle * 0.5))
-            D = D - (PSpan(J) * 0.5)
+            D = A * 0.5 * (1 - Cos(ArchAngle * 0.5))
+            D = D - (A * 0.5)
             Du = FF
             ArDn(J) = PSpan(J) * A * 0.125 * (ArchAngle - Sin(ArchAngle))
             ArDn(J) = ArDn(J) - (Ac)
