@@ -1167,7 +1167,9 @@ IterationCalcDone:
                 If (Math.Abs(HgUp(CursorX) - (InvU(CursorX) + DischargeCoeff(CursorX))) < 0.01 * SiFeetFactor And DepD(CursorX) > DischargeCoeff(CursorX) + 0.001) _
                 Or (LType(CursorX) = 0 And Math.Abs(DepD(CursorX) - DischargeCoeff(CursorX)) < 0.01 * SiFeetFactor And NDepth(CursorX) < DischargeCoeff(CursorX) And NDepth(CursorX) > 0) Then
 
+                    Area = ArDn(CursorX)
                     If LType(CursorX) = 0 Then CriticalDepth(CursorX) Else If LType(CursorX) = 3 Then CritDepthCh(QCh(CursorX), CursorX)
+                    ArDn(CursorX) = Area
 
                     SuperCrit(CursorX, CriticalAngle)
 
