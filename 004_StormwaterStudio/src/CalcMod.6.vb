@@ -315,7 +315,7 @@ setHeadLoc:
             Else
                 CC = GetCentroid(Dep(I) / PRise(X))
                 CC = CC * PRise(X)
-                If CC >= 1 Then CC = WSEim1 - Ds
+                If WSEim1 - Ds > Dep(I) Then CC = WSEim1 - Ds
             End If 'LType
 
             'solve for Momentum
