@@ -70,7 +70,7 @@ Partial Public Class ImportLandXML
             If EL1 Is Nothing Then
                 ' Fallback that looks for a LandXML element one level below the document element.
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
-                    EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 Is Nothing Then EL1 = anyNode.SelectSingleNode("LandXML")
                 Next
             End If
 
@@ -82,15 +82,13 @@ Partial Public Class ImportLandXML
                 Exit Sub
             End If
 
-            ' EL2 is typed XmlElement, so a comment or other non-element child here fails the cast
-            ' and ends in the Catch below.
-            For Each EL2 In EL1.ChildNodes
+            For Each EL2 In EL1.ChildNodes.OfType(Of XmlElement)()
                 Select Case EL2.Name
                     Case "Project"
                     Case "Units"
                         ' Only a mismatch is rejected. A Units element with neither Imperial nor
                         ' Metric is accepted as is.
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.ChildNodes.OfType(Of XmlElement)()
                             Select Case EL3.Name
                                 Case "Imperial"
                                     If GoMetric = True Then
@@ -186,7 +184,7 @@ Partial Public Class ImportLandXML
 
                 If EL1 Is Nothing Then
                     For Each anyNode In xmlDoc.DocumentElement.ChildNodes
-                        EL1 = anyNode.SelectSingleNode("LandXML")
+                        If EL1 Is Nothing Then EL1 = anyNode.SelectSingleNode("LandXML")
                     Next
                 End If
 
@@ -198,11 +196,11 @@ Partial Public Class ImportLandXML
                     Exit Sub
                 End If
 
-                For Each EL2 In EL1.ChildNodes
+                For Each EL2 In EL1.ChildNodes.OfType(Of XmlElement)()
                     Select Case EL2.Name
                         Case "Project"
                         Case "Units"
-                            For Each EL3 In EL2.ChildNodes
+                            For Each EL3 In EL2.ChildNodes.OfType(Of XmlElement)()
                                 Select Case EL3.Name
                                     Case "Imperial"
                                         If GoMetric = True Then
@@ -231,15 +229,15 @@ Partial Public Class ImportLandXML
                                 XMLBackOn = True
                                 ' Geometry is read only at section > item > CoordGeom >
                                 ' Line/Curve. Elements nested any other way are ignored.
-                                For Each EL3 In EL2.ChildNodes
-                                    For Each EL4 In EL3.ChildNodes
+                                For Each EL3 In EL2.ChildNodes.OfType(Of XmlElement)()
+                                    For Each EL4 In EL3.ChildNodes.OfType(Of XmlElement)()
                                         If EL4.Name = "CoordGeom" Then
-                                            For Each EL5 In EL4.ChildNodes
+                                            For Each EL5 In EL4.ChildNodes.OfType(Of XmlElement)()
                                                 Select Case EL5.Name
                                                     Case "Line"
                                                         lines = lines + 1
                                                         ReDim Preserve XMLL(2, lines)
-                                                        For Each EL6 In EL5.ChildNodes
+                                                        For Each EL6 In EL5.ChildNodes.OfType(Of XmlElement)()
                                                             Select Case EL6.Name
                                                                 Case "Start"
                                                                     c = EL6.InnerText
@@ -269,7 +267,7 @@ Partial Public Class ImportLandXML
                                                         ' A Curve without a rot attribute throws here and
                                                         ' aborts the whole import through the Catch.
                                                         clk = EL5.Attributes.GetNamedItem("rot").Value
-                                                        For Each EL6 In EL5.ChildNodes
+                                                        For Each EL6 In EL5.ChildNodes.OfType(Of XmlElement)()
                                                             Select Case EL6.Name
                                                                 Case "Start"
                                                                     c = EL6.InnerText
@@ -346,6 +344,7 @@ Partial Public Class ImportLandXML
                                                             start = finish
                                                             finish = hldr
                                                         End If
+                                                        If finish < start Then finish = finish + (2 * Math.PI)
                                                         XMLC(6, curves) = (finish - start) * 180 / Math.PI
                                                         ' A rot value other than "cw" is treated as
                                                         ' counterclockwise.
