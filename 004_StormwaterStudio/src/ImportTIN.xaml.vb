@@ -57,6 +57,7 @@ Partial Public Class ImportTIN
             If EL1 Is Nothing Then
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
                     EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 IsNot Nothing Then Exit For
                 Next
             End If
             If EL1 Is Nothing Then
@@ -71,11 +72,11 @@ Partial Public Class ImportTIN
                 End If
                 Return
             End If
-            For Each EL2 In EL1.ChildNodes
+            For Each EL2 In EL1.SelectNodes("*")
                 Select Case EL2.Name
                     Case "Project"
                     Case "Units"
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             Select Case EL3.Name
                                 Case "Imperial"
                                     If GoMetric Then
@@ -107,10 +108,10 @@ Partial Public Class ImportTIN
                         Next
                     Case "Surfaces"
                         'No real need to test for GeneratedSurfaces since they all have to be TIN
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             If EL3.Name = "Surface" Then
                                 SurfName = EL3.Attributes.GetNamedItem("name").Value
-                                For Each EL4 In EL3.ChildNodes
+                                For Each EL4 In EL3.SelectNodes("*")
                                     Select Case EL4.Name
                                         Case "Definition"
                                             If EL4.Attributes.GetNamedItem("surfType").Value = "TIN" Then
@@ -197,6 +198,7 @@ Partial Public Class ImportTIN
             If EL1 Is Nothing Then
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
                     EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 IsNot Nothing Then Exit For
                 Next
             End If
             If EL1 Is Nothing Then
@@ -207,11 +209,11 @@ Partial Public Class ImportTIN
                 Cursor = Cursors.Arrow
                 Return
             End If
-            For Each EL2 In EL1.ChildNodes
+            For Each EL2 In EL1.SelectNodes("*")
                 Select Case EL2.Name
                     Case "Project"
                     Case "Units"
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             Select Case EL3.Name
                                 Case "Imperial"
                                     If GoMetric Then
@@ -235,10 +237,10 @@ Partial Public Class ImportTIN
                         Next
                     Case "Surfaces"
                         'No real need to test for GeneratedSurfaces since they all have to be TIN
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             If EL3.Name = "Surface" Then
                                 If EL3.Attributes.GetNamedItem("name").Value = SurfName Then
-                                    For Each EL4 In EL3.ChildNodes
+                                    For Each EL4 In EL3.SelectNodes("*")
                                         Select Case EL4.Name
                                             Case "Definition"
                                                 If EL4.Attributes.GetNamedItem("surfType").Value = "TIN" Then
@@ -250,10 +252,10 @@ Partial Public Class ImportTIN
                                                     yMin3d = xMin3d
                                                     numPnts = 0
                                                     maxPntId = -1
-                                                    For Each EL5 In EL4.ChildNodes
+                                                    For Each EL5 In EL4.SelectNodes("*")
                                                         Select Case EL5.Name
                                                             Case "Pnts"
-                                                                For Each EL6 In EL5.ChildNodes
+                                                                For Each EL6 In EL5.SelectNodes("*")
                                                                     If EL6.Name = "P" Then
                                                                         numPnts += 1
                                                                         pntX = EL6.Attributes.GetNamedItem("id").Value
@@ -266,7 +268,7 @@ Partial Public Class ImportTIN
                                                                             maxPntId = CursorX
                                                                         End If
                                                                         pntY = EL6.InnerText
-                                                                        Dim strArray() As String = pntY.Split(New Char() {" "c})
+                                                                        Dim strArray() As String = pntY.Split(New Char() {}, StringSplitOptions.RemoveEmptyEntries)
                                                                         Dim x3d As Double = Val(strArray(0))
                                                                         Dim y3d As Double = Val(strArray(1))
                                                                         Dim elev3d As Double = Val(strArray(2))
@@ -294,12 +296,12 @@ Partial Public Class ImportTIN
                                                                     End If
                                                                 Next
                                                             Case "Faces"
-                                                                For Each EL6 In EL5.ChildNodes
+                                                                For Each EL6 In EL5.SelectNodes("*")
                                                                     If EL6.Name = "F" Then
                                                                         numFaces += 1
                                                                         ReDim Preserve TINOrder(numFaces)
                                                                         pntY = EL6.InnerText
-                                                                        Dim strArray() As String = pntY.Split(New Char() {" "c})
+                                                                        Dim strArray() As String = pntY.Split(New Char() {}, StringSplitOptions.RemoveEmptyEntries)
                                                                         TINOrder(numFaces).X = Val(strArray(0))
                                                                         TINOrder(numFaces).Y = Val(strArray(1))
                                                                         TINOrder(numFaces).Z = Val(strArray(2))
@@ -325,6 +327,8 @@ ImportDone:
         Catch ex As Exception
             SurfaceON = False
             Cursor = Cursors.Arrow
+            Msg = "XML file could not be imported successfully" & vbCrLf & ex.Message
+            MessageBox.Show(Msg, "LandXML Surface TIN Import", MessageBoxButton.OK, MessageBoxImage.Error)
             Close()
         End Try
     End Sub
@@ -356,6 +360,7 @@ ImportDone:
             If EL1 Is Nothing Then
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
                     EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 IsNot Nothing Then Exit For
                 Next
             End If
             If EL1 Is Nothing Then
@@ -366,11 +371,11 @@ ImportDone:
                 Cursor = Cursors.Arrow
                 Return
             End If
-            For Each EL2 In EL1.ChildNodes
+            For Each EL2 In EL1.SelectNodes("*")
                 Select Case EL2.Name
                     Case "Project"
                     Case "Units"
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             Select Case EL3.Name
                                 Case "Imperial"
                                     If GoMetric Then
@@ -394,10 +399,10 @@ ImportDone:
                         Next
                     Case "Surfaces"
                         'No real need to test for GeneratedSurfaces since they all have to be TIN
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             If EL3.Name = "Surface" Then
                                 If EL3.Attributes.GetNamedItem("name").Value = SurfNameEx Then
-                                    For Each EL4 In EL3.ChildNodes
+                                    For Each EL4 In EL3.SelectNodes("*")
                                         Select Case EL4.Name
                                             Case "Definition"
                                                 If EL4.Attributes.GetNamedItem("surfType").Value = "TIN" Then
@@ -409,10 +414,10 @@ ImportDone:
                                                     yMin3dEx = xMin3dEx
                                                     numPnts = 0
                                                     maxPntId = -1
-                                                    For Each EL5 In EL4.ChildNodes
+                                                    For Each EL5 In EL4.SelectNodes("*")
                                                         Select Case EL5.Name
                                                             Case "Pnts"
-                                                                For Each EL6 In EL5.ChildNodes
+                                                                For Each EL6 In EL5.SelectNodes("*")
                                                                     If EL6.Name = "P" Then
                                                                         numPnts += 1
                                                                         pntX = EL6.Attributes.GetNamedItem("id").Value
@@ -425,7 +430,7 @@ ImportDone:
                                                                             maxPntId = CursorX
                                                                         End If
                                                                         pntY = EL6.InnerText
-                                                                        Dim strArray() As String = pntY.Split(New Char() {" "c})
+                                                                        Dim strArray() As String = pntY.Split(New Char() {}, StringSplitOptions.RemoveEmptyEntries)
                                                                         Dim x3d As Double = Val(strArray(0))
                                                                         Dim y3d As Double = Val(strArray(1))
                                                                         Dim elev3d As Double = Val(strArray(2))
@@ -453,12 +458,12 @@ ImportDone:
                                                                     End If
                                                                 Next
                                                             Case "Faces"
-                                                                For Each EL6 In EL5.ChildNodes
+                                                                For Each EL6 In EL5.SelectNodes("*")
                                                                     If EL6.Name = "F" Then
                                                                         numFaces += 1
                                                                         ReDim Preserve TINOrderEx(numFaces)
                                                                         pntY = EL6.InnerText
-                                                                        Dim strArray() As String = pntY.Split(New Char() {" "c})
+                                                                        Dim strArray() As String = pntY.Split(New Char() {}, StringSplitOptions.RemoveEmptyEntries)
                                                                         TINOrderEx(numFaces).X = Val(strArray(0))
                                                                         TINOrderEx(numFaces).Y = Val(strArray(1))
                                                                         TINOrderEx(numFaces).Z = Val(strArray(2))
@@ -484,6 +489,8 @@ ImportDone:
         Catch ex As Exception
             SurfaceONEx = False
             Cursor = Cursors.Arrow
+            Msg = "XML file could not be imported successfully" & vbCrLf & ex.Message
+            MessageBox.Show(Msg, "LandXML Surface TIN Import", MessageBoxButton.OK, MessageBoxImage.Error)
             Close()
         End Try
     End Sub
