@@ -77,6 +77,7 @@ Module LandXML
                 ' Used when the LandXML element is not a top-level node.
                 For Each anyNode In xmlDoc.DocumentElement.ChildNodes
                     EL1 = anyNode.SelectSingleNode("LandXML")
+                    If EL1 IsNot Nothing Then Exit For
                 Next
             End If
             If EL1 Is Nothing Then
@@ -85,13 +86,13 @@ Module LandXML
                 Exit Sub
             End If
 
-            For Each EL2 In EL1.ChildNodes   'look to pick up the units and each PipeNetwork
+            For Each EL2 In EL1.SelectNodes("*")   'look to pick up the units and each PipeNetwork
                 Select Case EL2.Name
                     Case "Project"
                         projName = EL2.Attributes.GetNamedItem("name").Value
 
                     Case "Units"
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             Select Case EL3.Name
                                 Case "Imperial"
                                     If GoMetric Then
@@ -140,22 +141,22 @@ Module LandXML
                         ' below see only the last one.
                         PipeCount = 0       'reset counters for each PipeNetwork
                         StructCount = 0
-                        For Each EL3 In EL2.ChildNodes
+                        For Each EL3 In EL2.SelectNodes("*")
                             ' A network with no pipeNetType attribute fails here and ends the
                             ' whole open through the Catch below.
                             If EL3.Attributes.GetNamedItem("pipeNetType").Value = "storm" Then      'process only if stormwater network
                                 PipeNetworkCount += 1
-                                For Each EL4 In EL3.ChildNodes
+                                For Each EL4 In EL3.SelectNodes("*")
                                     Select Case EL4.Name
                                         Case "Structs"
-                                            For Each EL5 In EL4.ChildNodes
+                                            For Each EL5 In EL4.SelectNodes("*")
                                                 Select Case EL5.Name
                                                     Case "Struct"
                                                         StructCount += 1
                                                 End Select
                                             Next EL5
                                         Case "Pipes"
-                                            For Each EL5 In EL4.ChildNodes
+                                            For Each EL5 In EL4.SelectNodes("*")
                                                 Select Case EL5.Name
                                                     Case "Pipe"
                                                         PipeCount += 1
@@ -239,6 +240,7 @@ Module LandXML
         If EL1 Is Nothing Then                       'if it's not on level 1, look deeper for landxml tag
             For Each anyNode In xmlDoc.DocumentElement.ChildNodes
                 EL1 = anyNode.SelectSingleNode("LandXML")
+                If EL1 IsNot Nothing Then Exit For
             Next anyNode
         End If
         If EL1 Is Nothing Then
@@ -255,10 +257,10 @@ Module LandXML
         ' then fails. The failing statement is skipped and the field keeps its default (0 or
         ' Nothing), so incomplete elements import with zero values and raise no error.
         On Error Resume Next 'if attribute is not found move to next attribute
-        For Each EL2 In EL1.ChildNodes
+        For Each EL2 In EL1.SelectNodes("*")
             Select Case EL2.Name
                 Case "Units"
-                    For Each EL3 In EL2.ChildNodes
+                    For Each EL3 In EL2.SelectNodes("*")
                         Select Case EL3.Name
                             Case "Imperial"
                             Case "Metric"
@@ -266,17 +268,17 @@ Module LandXML
                     Next EL3
 
                 Case "PipeNetworks"
-                    For Each EL3 In EL2.ChildNodes      'cycle PipeNetworks loading Structs and Pipes
+                    For Each EL3 In EL2.SelectNodes("*")      'cycle PipeNetworks loading Structs and Pipes
                         Prefix = EL3.Name & ": " & EL3.Attributes.GetNamedItem("name").Value
                         ' PreviousPipeCount records S (structures) and PreviousStructCount records
                         ' P (pipes) as they were before this network. Both are used to roll the
                         ' network back.
                         Dim PreviousPipeCount As Integer = S
                         Dim PreviousStructCount As Integer = P
-                        For Each EL4 In EL3.ChildNodes
+                        For Each EL4 In EL3.SelectNodes("*")
                             Select Case EL4.Name
                                 Case "Structs"
-                                    For Each EL5 In EL4.ChildNodes
+                                    For Each EL5 In EL4.SelectNodes("*")
                                         Select Case EL5.Name
                                             Case "Struct"
                                                 ' At Max structures, the rest of this Structs
@@ -302,7 +304,7 @@ Module LandXML
                                                 ReDim Preserve StructInGs(S)
                                                 SId(S) = EL5.Attributes.GetNamedItem("name").Value
                                                 SRimElev(S) = CSng(EL5.Attributes.GetNamedItem("elevRim").Value)
-                                                For Each EL6 In EL5.ChildNodes
+                                                For Each EL6 In EL5.SelectNodes("*")
                                                     Select Case EL6.Name
                                                         Case "CircStruct"
                                                             SInletType(S) = "Manhole"
@@ -353,7 +355,7 @@ Module LandXML
                                                             ' of the shape element and this Inlet Feature comes
                                                             ' later decides SInletType.
                                                             If EL6.Attributes.GetNamedItem("code").Value = "Inlet" Then
-                                                                For Each EL7 In EL6.ChildNodes
+                                                                For Each EL7 In EL6.SelectNodes("*")
                                                                     Prefix = EL7.Attributes.GetNamedItem("label").Value
                                                                     Select Case Prefix
                                                                         Case "Type"
@@ -368,7 +370,7 @@ Module LandXML
                                         End Select
                                     Next EL5
                                 Case "Pipes"
-                                    For Each EL5 In EL4.ChildNodes
+                                    For Each EL5 In EL4.SelectNodes("*")
                                         Select Case EL5.Name
                                             Case "Pipe"
                                                 If P >= Max Then Exit For
@@ -386,7 +388,7 @@ Module LandXML
                                                 PId(P) = EL5.Attributes.GetNamedItem("name").Value
                                                 PrefStart(P) = EL5.Attributes.GetNamedItem("refStart").Value
                                                 PrefEnd(P) = EL5.Attributes.GetNamedItem("refEnd").Value
-                                                For Each EL6 In EL5.ChildNodes
+                                                For Each EL6 In EL5.SelectNodes("*")
                                                     Select Case EL6.Name
                                                         Case "CircPipe"
                                                             XLType(P) = "Cir"
@@ -792,6 +794,7 @@ Module LandXML
         If EL1 Is Nothing Then                       'if it's not on level 1, look deeper for landxml tag
             For Each anyNode In xmlDoc.DocumentElement.ChildNodes
                 EL1 = anyNode.SelectSingleNode("LandXML")
+                If EL1 IsNot Nothing Then Exit For
             Next anyNode
         End If
         If EL1 Is Nothing Then
@@ -803,18 +806,18 @@ Module LandXML
 
         On Error Resume Next 'if attribute is not found move to next attribute
 
-        For Each EL2 In EL1.ChildNodes
+        For Each EL2 In EL1.SelectNodes("*")
             Select Case EL2.Name
                 Case "Project"
                     EL2.Attributes.GetNamedItem("name").Value = projName
 
                 Case "PipeNetworks"
-                    For Each EL3 In EL2.ChildNodes      'cycle PipeNetworks loading Structs and Pipes
+                    For Each EL3 In EL2.SelectNodes("*")      'cycle PipeNetworks loading Structs and Pipes
                         Prefix = EL3.Name & ": " & EL3.Attributes.GetNamedItem("name").Value
-                        For Each EL4 In EL3.ChildNodes
+                        For Each EL4 In EL3.SelectNodes("*")
                             Select Case EL4.Name
                                 Case "Structs"
-                                    For Each EL5 In EL4.ChildNodes
+                                    For Each EL5 In EL4.SelectNodes("*")
                                         Select Case EL5.Name
                                             Case "Struct"
                                                 ' NextId is cleared on every pass, so after the loop
@@ -832,7 +835,7 @@ Module LandXML
                                                 ' the outfall. That is the case if one of its "in"
                                                 ' inverts names a line whose DnsLn is 0.
                                                 If NextId = Nothing Then                                    'if nothing look for a Pipe
-                                                    For Each EL6 In EL5.ChildNodes
+                                                    For Each EL6 In EL5.SelectNodes("*")
                                                         If EL6.Name = "Invert" Then
                                                             For CursorX = 1 To LastLineNo
                                                                 Prefix = EL6.Attributes.GetNamedItem("flowDir").Value
@@ -854,7 +857,7 @@ Module LandXML
                                                         'update the centerline coordinates
                                                         EL5.Attributes.GetNamedItem("elevRim").Value = Format(GroundElevationDown(CursorX), UnitFormat)       'Rim elevation
                                                         EL5.Attributes.GetNamedItem("elevSump").Value = Format(InvD(CursorX), UnitFormat)     'Invert Elevation
-                                                        For Each EL6 In EL5.ChildNodes
+                                                        For Each EL6 In EL5.SelectNodes("*")
                                                             Select Case EL6.Name
                                                                 Case "CircStruct"
                                                                 Case "InletStruct"
@@ -877,7 +880,7 @@ Module LandXML
                                                     ' update the centerline coordinates
                                                     EL5.Attributes.GetNamedItem("elevRim").Value = Format(EndElevations(CursorX), UnitFormat)        'Rim elevation
                                                     EL5.Attributes.GetNamedItem("elevSump").Value = Format(InvU(CursorX), UnitFormat)     'Invert Elevation
-                                                    For Each EL6 In EL5.ChildNodes
+                                                    For Each EL6 In EL5.SelectNodes("*")
                                                         Select Case EL6.Name
                                                             Case "CircStruct"
                                                             Case "RectStruct"
@@ -903,7 +906,7 @@ Module LandXML
                                                             Case "StructFlow"
                                                             Case "Feature"
                                                                 If EL6.Attributes.GetNamedItem("code").Value = "Inlet" Then
-                                                                    For Each EL7 In EL6.ChildNodes
+                                                                    For Each EL7 In EL6.SelectNodes("*")
                                                                         Prefix = EL7.Attributes.GetNamedItem("label").Value
                                                                         Select Case Prefix
                                                                             Case "Type"
@@ -924,7 +927,7 @@ Module LandXML
                                         End Select
                                     Next EL5
                                 Case "Pipes"
-                                    For Each EL5 In EL4.ChildNodes
+                                    For Each EL5 In EL4.SelectNodes("*")
                                         Select Case EL5.Name
                                             Case "Pipe"
                                                 For CursorX = 1 To LastLineNo
@@ -944,7 +947,7 @@ Module LandXML
                                                     On Error GoTo 0
                                                     Exit Sub                                'may not provide enough error trapping
                                                 End If
-                                                For Each EL6 In EL5.ChildNodes
+                                                For Each EL6 In EL5.SelectNodes("*")
                                                     Select Case EL6.Name
                                                         Case "CircPipe"
                                                             EL6.Attributes.GetNamedItem("diameter").Value = Format(PRise(CursorX) * XInchPerFt, UnitFormat)
