@@ -445,10 +445,18 @@ Partial Public Class CompositeReportWindow
             ' zero, so negative stations get a negative fraction.
             StaWhole = Fix(Sta / 1000)
             StaFraction = Sta - (StaWhole * 1000)
+            If Format(StaFraction, "#00.##") = "1000" Then
+                StaWhole += 1
+                StaFraction = 0
+            End If
             NowSta = "Sta " & Format(StaWhole, "0") & "+" & Format(StaFraction, "#00.##")
         Else
             StaWhole = Fix(Sta / 100)
             StaFraction = Sta - (StaWhole * 100)
+            If Format(StaFraction, "#00.##") = "100" Then
+                StaWhole += 1
+                StaFraction = 0
+            End If
             NowSta = "Sta " & Format(StaWhole, "0") & "+" & Format(StaFraction, "#00.##")
         End If
 
