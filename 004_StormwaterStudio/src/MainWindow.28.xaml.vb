@@ -253,10 +253,18 @@ Partial Public Class MainWindow
         If GoMetric Then
             SLabx = CInt(Fix(Labx / 1000))
             S100x = Labx - SLabx * 1000
+            If Format(S100x, "#00.##") = "1000" Then
+                SLabx += 1
+                S100x = 0
+            End If
             SLine = "Sta " & Format(SLabx, "0") & "+" & Format(S100x, "#00.##")
         Else
             SLabx = CInt(Fix(Labx / 100))
             S100x = Labx - SLabx * 100
+            If Format(S100x, "#00.##") = "100" Then
+                SLabx += 1
+                S100x = 0
+            End If
             SLine = "Sta " & Format(SLabx, "0") & "+" & Format(S100x, "#00.##")
         End If
         ' At JNo 0 the label names the line downstream of the profile, or "Outfall" where there is
