@@ -567,6 +567,10 @@ Partial Public Class MainWindow
                 ' 12+34.50".
                 DispSta1 = Fix(DispSta / 100)
                 DispSta2 = DispSta - (DispSta1 * 100)
+                If Format(DispSta2, "00.00#") = Format(100, "00.00#") Then
+                    DispSta1 += 1
+                    DispSta2 = 0
+                End If
                 TextStr = "Sta " + Format(DispSta1, "0") + "+" + Format(DispSta2, "00.00#")
 
                 ' When the structure has a downstream line, it is named by that line's InLid, or
@@ -1515,6 +1519,10 @@ Partial Public Class MainWindow
                     DispSta = XCord(CursorX)
                     DispSta1 = Fix(DispSta / 100)
                     DispSta2 = DispSta - (DispSta1 * 100)
+                    If Format(DispSta2, "00.00#") = Format(100, "00.00#") Then
+                        DispSta1 += 1
+                        DispSta2 = 0
+                    End If
                     TextStr = "Sta " + Format(DispSta1, "0") + "+" + Format(DispSta2, "00.00#")
 
                     ' The structure is named by this line's InLid, or by its line number when
