@@ -555,9 +555,9 @@ Partial Public Class MainWindow
                 ' The selection box is anchored at MouseX and MouseY. When the drag goes left or
                 ' up, Left and Top follow the cursor so that width and height stay positive.
                 Dim wid As Double = MousePoint.X - MouseX
-                If wid < 0 Then SelRectDrag.SetValue(Canvas.LeftProperty, MousePoint.X)
+                SelRectDrag.SetValue(Canvas.LeftProperty, If(wid < 0, MousePoint.X, MouseX))
                 Dim hgt As Double = MousePoint.Y - MouseY
-                If hgt < 0 Then SelRectDrag.SetValue(Canvas.TopProperty, MousePoint.Y)
+                SelRectDrag.SetValue(Canvas.TopProperty, If(hgt < 0, MousePoint.Y, MouseY))
 
                 SelRectDrag.Width = Math.Abs(MousePoint.X - MouseX)
                 SelRectDrag.Height = Math.Abs(MousePoint.Y - MouseY)
