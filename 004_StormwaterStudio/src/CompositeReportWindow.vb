@@ -111,15 +111,15 @@ Partial Public Class CompositeReportWindow
             Dim pImage As New Image
             If Report.Portrait Then
                 ' The image is inset 4 units inside the border on every side (8 in total) and kept
-                ' below the 54-unit header band.
+                ' below the 2.25-grid-unit header band.
                 pImage.Width = newPage.Width - (2 * MarginT) - 8
-                pImage.Height = newPage.Height - (2 * MarginL) - 8 - 54
+                pImage.Height = newPage.Height - (2 * MarginL) - 8 - (2.25 * _gridScale)
             Else
                 pImage.Width = newPage.Height - (2 * MarginT) - 8
                 pImage.Height = newPage.Width - (2 * MarginL) - 8 - 54
             End If
             pImage.Source = BasinModelImage.Source
-            Canvas.SetTop(pImage, MarginT + 54 + 4)
+            Canvas.SetTop(pImage, If(Report.Portrait, MarginT + (2.25 * _gridScale), MarginT + 54) + 4)
             Canvas.SetLeft(pImage, MarginL + 4)
             pageCanvas.Children.Add(pImage)
 
