@@ -436,10 +436,10 @@ Partial Public Class MainWindow
 
         ' A cancelled or closed dialog returns False or Nothing, and neither passes this test.
         If result = True Then
-            ' The match is case-sensitive; any other name is saved as a project file. Saving as
+            ' The match ignores case; any other name is saved as a project file. Saving as
             ' .stm leaves the project file name and path unchanged, so a later Save still writes
             ' the last project file.
-            If saveDlg.FileName.EndsWith(".stm") Then
+            If saveDlg.FileName.EndsWith(".stm", StringComparison.OrdinalIgnoreCase) Then
                 StmFilename = System.IO.Path.GetFileName(saveDlg.FileName)
                 StmFilePath = saveDlg.FileName
                 SaveSTMFile()
