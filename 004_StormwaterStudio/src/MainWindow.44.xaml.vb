@@ -507,11 +507,12 @@ Partial Public Class MainWindow
             UpdateMRF()
         Catch ex As Exception
             MsgBox(ex.Message)
+            Exit Sub
         Finally
         End Try
 
-        ' Runs after success and failure alike, so the unsaved flag is cleared and the title reset
-        ' even when the write failed.
+        ' Runs only after success; a failed write returns from the Catch, so the project stays
+        ' marked unsaved.
         INeedSaved.ProjectFile = False
         Me.Title = SwsFilename + " - " + ProdName + AppVersion
     End Sub
