@@ -153,7 +153,7 @@ Partial Public Class MainWindow
                         Else
                             SaveDialog()
                         End If
-                        INeedSaved.ProjectFile = False
+                        If SwsFilename <> Nothing And SwsFilePath <> Nothing Then INeedSaved.ProjectFile = False
                     End If
             End Select
         Else
