@@ -639,6 +639,8 @@ Partial Public Class MainWindow
         Catch ex As Exception
             Mouse.OverrideCursor = Nothing
             MsgBox(ex.Message)
+            ProjTitle = ""
+            SwsFilename = ""
         Finally
             FileClose(Filenum)
         End Try
