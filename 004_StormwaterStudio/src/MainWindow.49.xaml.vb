@@ -431,11 +431,11 @@ Partial Public Class MainWindow
         If saveFile1.ShowDialog() Then
             ' Save file. Which format to use depends on file's extension.
             Using stream As Stream = saveFile1.OpenFile()
-                ' The format depends only on the typed extension, matched case-sensitively. Any
-                ' other ending is saved as HTML.
-                If saveFile1.SafeFileName.EndsWith(".csv") Then
+                ' The format depends only on the typed extension, in any case. Any other ending
+                ' is saved as HTML.
+                If saveFile1.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
                     fname.Save(stream, FileFormat.Csv)
-                ElseIf saveFile1.SafeFileName.EndsWith(".txt") Then
+                ElseIf saveFile1.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then
                     fname.Save(stream, FileFormat.Text)
                 Else
                     fname.Save(stream, FileFormat.Html)
