@@ -1525,11 +1525,11 @@ Public Class WindowIDF
         Dim result? As Boolean = dlg.ShowDialog()
         If result = True Then
             Using s = dlg.OpenFile()
-                ' The extension test is case-sensitive, and anything other than .jpg or .bmp is
+                ' The extension test ignores case, and anything other than .jpg or .bmp is
                 ' saved as PNG.
-                If dlg.SafeFileName.EndsWith(".jpg") Then
+                If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                     Export.SaveImage(IDFChart, s, ImageFormat.Jpeg)
-                ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                ElseIf dlg.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                     Export.SaveImage(IDFChart, s, ImageFormat.Bmp)
                 Else
                     Export.SaveImage(IDFChart, s, ImageFormat.Png)
@@ -1548,9 +1548,9 @@ Public Class WindowIDF
         If result = True Then
             Using s = dlg.OpenFile()
                 ' Anything other than .csv or .txt is saved as HTML.
-                If dlg.SafeFileName.EndsWith(".csv") Then
+                If dlg.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
                     SelectedGrid.Save(s, FileFormat.Csv)
-                ElseIf dlg.SafeFileName.EndsWith(".txt") Then
+                ElseIf dlg.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then
                     SelectedGrid.Save(s, FileFormat.Text)
                 Else
                     SelectedGrid.Save(s, FileFormat.Html)
