@@ -389,8 +389,8 @@ Partial Public Class MainWindow
                     EndX = XCanvas(EndX) + 100
                     EndY = YCanvas(EndY) - 100
                     If EndY < 0 Then EndY = 0
-                    ' Only the left and top edges are clamped at 0. A crop rectangle that falls
-                    ' outside the bitmap throws and ends up in the Catch.
+                    ' The left and top edges are clamped at 0 here, the right and bottom ones
+                    ' below, so the crop rectangle stays inside the bitmap.
                     Dim w As Integer = EndX - CurrentX 'make cropped bitmap size same as canvas size in screen
                     If w >= Canvas1.ActualWidth Then
                         w = Canvas1.ActualWidth
@@ -402,6 +402,8 @@ Partial Public Class MainWindow
                         h = Canvas1.ActualHeight
                         EndY = 0
                     End If
+                    If CurrentX > Canvas1.ActualWidth - w Then CurrentX = Canvas1.ActualWidth - w
+                    If EndY > Canvas1.ActualHeight - h Then EndY = Canvas1.ActualHeight - h
                     Dim cb = New CroppedBitmap(rtb,
                                New Int32Rect(CurrentX, EndY, w, h))
                     BasinModelImage.Height = h
