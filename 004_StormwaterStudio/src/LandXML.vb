@@ -1021,7 +1021,7 @@ SaveError:
             Prefix = "<LandXML xmlns=" & Quote & "http://www.landxml.org/schema/LandXML-1.1" & Quote & " xmlns:xsi=" & Quote & "http://www.w3.org/2001/XMLSchema-instance" & Quote & " xsi:schemaLocation=" & Quote & "http://www.landxml.org/schema/LandXML-1.1 http://www.landxml.org/schema/LandXML-1.1/LandXML-1.1.xsd" & Quote & " version=" & Quote & "1.1" & Quote & " date=" & Quote & Format(EXTime, "yyyy-MM-dd") & Quote & " time=" & Quote & Format(EXTime, "HH:mm:ss") & Quote & " readOnly=" & Quote & "false" & Quote & " language=" & Quote & "English" & Quote & ">"
             PrintLine(FileNo, Prefix)
 
-            Prefix = "<Project name=" & Quote & ProjTitle & Quote & " desc=" & Quote & "Stormwater Studio" & Quote & "/>" 'Writes the Project Data
+            Prefix = "<Project name=" & Quote & System.Security.SecurityElement.Escape(ProjTitle) & Quote & " desc=" & Quote & "Stormwater Studio" & Quote & "/>" 'Writes the Project Data
             PrintLine(FileNo, Prefix)
 
             Prefix = "<Units>"
