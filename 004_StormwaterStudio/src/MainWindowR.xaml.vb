@@ -106,10 +106,7 @@ Partial Public Class MainWindow
                                 NewRise = Int(NewRise / 150)
                                 NewRise = NewRise * 150 - 150
                             ElseIf NewRise >= 225 Then
-                                ' CInt rounds to the nearest value while the other steps use Int,
-                                ' which floors. 860 gives 11 * 75 - 75 = 750, but 870 gives 12 *
-                                ' 75 - 75 = 825.
-                                NewRise = CInt(NewRise / 75)
+                                NewRise = Int(NewRise / 75)
                                 NewRise = NewRise * 75 - 75
                             End If
                             ' Omitted sizes are stepped past to the next smaller standard.
