@@ -78,9 +78,7 @@ Partial Public Class MainWindow
                         ElseIf Prev >= 900 Then
                             Prev = Int(Prev / 150) : Prev *= 150 : Prev += 150
                         ElseIf Prev >= 75 Then
-                            ' CInt rounds to nearest instead of down, so 560 mm goes to 600 but
-                            ' 590 mm goes to 675, skipping 600; Int is used in the other steps.
-                            Prev = CInt(Prev / 75) : Prev *= 75 : Prev += 75
+                            Prev = Int(Prev / 75) : Prev *= 75 : Prev += 75
                         End If
                         ' Omit21, Omit27 and Omit33 skip the same three sizes in both unit
                         ' systems.
