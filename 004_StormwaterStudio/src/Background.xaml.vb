@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Media.Animation
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Public Class Background
     Dim xMax As Single = 100
@@ -55,13 +56,13 @@ Public Class Background
         EndY = YCanvas(55)
         ' The outline runs from (5,5) up to (5,55), across to (95,55), down, and back, leaving a
         ' 5-unit margin.
-        StrConvert = StrConvert & " M " & CurrentX & "," & CurrentY
-        StrConvert = StrConvert & " L " & EndX & "," & EndY
+        StrConvert = StrConvert & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        StrConvert = StrConvert & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndX = XCanvas(95)
-        StrConvert = StrConvert & " L " & EndX & "," & EndY
+        StrConvert = StrConvert & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndY = CurrentY
-        StrConvert = StrConvert & " L " & EndX & "," & EndY
-        StrConvert = StrConvert & " L " & CurrentX & "," & CurrentY
+        StrConvert = StrConvert & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+        StrConvert = StrConvert & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         sp.Data = System.Windows.Media.Geometry.Parse(StrConvert)
         Canvas1.Children.Add(sp)
 
