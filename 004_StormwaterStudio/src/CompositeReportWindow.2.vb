@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits System.Windows.Window
@@ -87,8 +88,8 @@ Partial Public Class CompositeReportWindow
                 For CursorX = 2 To Lpp Step 2
                     If (pn * Lpp) + CursorX <= LastLineNo Then
                         CurrentX = MarginL : CurrentY = MarginT + (5.5 + CursorX) * _gridScale : EndX = CurrentX + (40 * _gridScale)
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " H " & EndX
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                     End If
                 Next
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)             'Light Gray Grid lines on every other line
@@ -102,11 +103,11 @@ Partial Public Class CompositeReportWindow
                 ' between the bottom rule at 29 and this edge.
                 CurrentX = MarginL : CurrentY = MarginT + 2.25 * _gridScale
                 EndX = CurrentX + 40 * _gridScale : EndY = CurrentY + 27.75 * _gridScale
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
-                sData = sData & " V " & EndY
-                sData = sData & " H " & CurrentX
-                sData = sData & " V " & CurrentY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                 c.Children.Add(gridLines)
 
@@ -116,26 +117,26 @@ Partial Public Class CompositeReportWindow
                 sData = ""
                 CurrentX = MarginL : CurrentY = MarginT + 6 * _gridScale
                 EndX = CurrentX + 40 * _gridScale : EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 '
                 CurrentX = MarginL + 6.5 * _gridScale : CurrentY = MarginT + 4 * _gridScale
                 EndX = CurrentX + 3 * _gridScale : EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 CurrentX = MarginL + 11 * _gridScale : CurrentY = MarginT + 4 * _gridScale
                 EndX = CurrentX + 6 * _gridScale : EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 CurrentX = MarginL + 23 * _gridScale : CurrentY = MarginT + 4 * _gridScale
                 EndX = CurrentX + 15 * _gridScale : EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 'second horizontal line
                 CurrentX = MarginL : CurrentY = MarginT + 29 * _gridScale
                 EndX = CurrentX + 40 * _gridScale : EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 
 
                 'Table Vertical Line positions
@@ -143,8 +144,8 @@ Partial Public Class CompositeReportWindow
                 For CursorX = 0 To UBound(xLine)
                     CurrentX = MarginL + (xLine(CursorX) * _gridScale) : CurrentY = MarginT + 2.25 * _gridScale
                     EndY = CurrentY + 26.75 * _gridScale
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " V " & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Next
                 ' These sub-column rules start at the group rule (4), so each group heading spans
                 ' its two sub-columns. The positions equal the group heading centres.
@@ -152,8 +153,8 @@ Partial Public Class CompositeReportWindow
                 For CursorX = 0 To UBound(xLine2)
                     CurrentX = MarginL + (xLine2(CursorX) * _gridScale) : CurrentY = MarginT + 4 * _gridScale
                     EndY = CurrentY + 25 * _gridScale
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " V " & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Next
 
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
