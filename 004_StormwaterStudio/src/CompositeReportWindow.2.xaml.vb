@@ -4,6 +4,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits Window
@@ -75,8 +76,8 @@ Partial Public Class CompositeReportWindow
             CurrentY = MarginT + 1.5 * _gridScale
             EndX = CurrentX + 30 * _gridScale
             EndY = CurrentY
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " H " & EndX
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cvPage.Children.Add(gridLines)
 
@@ -115,14 +116,14 @@ Partial Public Class CompositeReportWindow
             CurrentX = MarginL + 8 * _gridScale
             CurrentY = MarginT + 9.5 * _gridScale
             EndX = CurrentX + 22 * _gridScale
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " H " & EndX
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             CurrentY = MarginT + 18.5 * _gridScale
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " H " & EndX
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             CurrentY = MarginT + 26.5 * _gridScale
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " H " & EndX
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cvPage.Children.Add(gridLines)
 
@@ -135,8 +136,8 @@ Partial Public Class CompositeReportWindow
             CurrentX = MarginL
             CurrentY = MarginT + 7 * _gridScale
             EndX = CurrentX + cvPage.Width - MarginL - MarginR
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " H " & EndX
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cvPage.Children.Add(gridLines)
 
@@ -148,8 +149,8 @@ Partial Public Class CompositeReportWindow
             CurrentX = MarginL + 7 * _gridScale
             CurrentY = MarginT + 6.5 * _gridScale
             EndX = CurrentX + 19 * _gridScale
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " H " & EndX
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cvPage.Children.Add(gridLines)
 
@@ -164,8 +165,8 @@ Partial Public Class CompositeReportWindow
             CurrentY = MarginT + 6 * _gridScale
             EndX = CurrentX
             EndY = CurrentY + 31 * _gridScale
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " V " & EndY
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cvPage.Children.Add(gridLines)
 
@@ -185,8 +186,8 @@ Partial Public Class CompositeReportWindow
                     EndY = CurrentY + 30 * _gridScale
                 End If
                 CurrentX = MarginL + 8 * _gridScale + CursorX * 6 * _gridScale
-                sData += " M " & CurrentX & "," & CurrentY
-                sData += " V " & EndY
+                sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData += " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             Next CursorX
             gridLines.Data = Geometry.Parse(sData)
             cvPage.Children.Add(gridLines)
@@ -201,8 +202,8 @@ Partial Public Class CompositeReportWindow
             EndY = CurrentY + 30 * _gridScale
             For CursorX = 1 To 30
                 CurrentY = MarginT + (7 + CursorX) * _gridScale
-                sData += " M " & CurrentX & "," & CurrentY
-                sData += " H " & EndX
+                sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             Next
             ' The loop above draws rows 8 to 37 at full width. Row 7 is drawn only from x = 8
             ' rightwards, so the Description heading cell spans rows 6 to 8 without a line through
@@ -211,8 +212,8 @@ Partial Public Class CompositeReportWindow
             EndX = CurrentX + 22 * _gridScale
             CurrentY = MarginT + 7 * _gridScale
             EndY = CurrentY
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " H " & EndX
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cvPage.Children.Add(gridLines)
 
@@ -226,11 +227,11 @@ Partial Public Class CompositeReportWindow
             CurrentY = MarginT + 6 * _gridScale
             EndX = CurrentX + 30 * _gridScale
             EndY = CurrentY + 31 * _gridScale
-            sData += " M " & CurrentX & "," & CurrentY
-            sData += " H " & EndX
-            sData += " V " & EndY
-            sData += " H " & CurrentX
-            sData += " V " & CurrentY
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+            sData += " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData += " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+            sData += " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cvPage.Children.Add(gridLines)
 
