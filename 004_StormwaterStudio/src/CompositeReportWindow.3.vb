@@ -3,6 +3,7 @@ Imports System.Windows
 Imports System.Windows.Shapes
 Imports System.Windows.Controls
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits System.Windows.Window
@@ -430,8 +431,8 @@ Partial Public Class CompositeReportWindow
                     kay1 = kay1 + (1 / fy)
                     CurrentY = YCanvas2(BeginY + (kay1 * ScaleY))
                     MainMod.EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 Next ColumnIndex
             Next CursorX
             Grid1.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -455,8 +456,8 @@ Partial Public Class CompositeReportWindow
             ' With GridLineVert set, every station gets a line. Otherwise only the two edges are
             ' drawn.
             If GridLineVert Or CursorX = 0 Or CursorX = kay Then
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             End If
 
             'Station labels
@@ -516,8 +517,8 @@ Partial Public Class CompositeReportWindow
             CurrentY = YCanvas2(BeginY + (TickNo * ScaleY))
             MainMod.EndY = CurrentY
 
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
             'Left side label #1
             lbl1 = New Label()
@@ -692,11 +693,11 @@ Partial Public Class CompositeReportWindow
             CurrentY = YCanvas2(JuncInv)
             MainMod.EndY = YCanvas2(JuncInv - XTicks)
 
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " V " & MainMod.EndY
-            sData = sData & " H " & MainMod.EndX
-            sData = sData & " V " & CurrentY
-            sData = sData & " H " & CurrentX
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
 
             Path1.Data = System.Windows.Media.Geometry.Parse(sData)
             ' The base slab is skipped for a weir.
@@ -727,12 +728,12 @@ Partial Public Class CompositeReportWindow
             End If
 
             sData = ""
-            sData = sData & " M " & CurrentX & "," & CurrentY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             MainMod.EndY = YCanvas2(tHU)
-            sData = sData & " V " & MainMod.EndY
-            sData = sData & " H " & MainMod.EndX
-            sData = sData & " V " & CurrentY
-            sData = sData & " H " & CurrentX
+            sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
 
             Path2.Data = System.Windows.Media.Geometry.Parse(sData)
             Canvas2.Children.Add(Path2)
@@ -832,15 +833,15 @@ Partial Public Class CompositeReportWindow
                 ' Stroke thickness is in pixels, so subtracting it lifts the box outline off the
                 ' invert by one stroke.
                 CurrentY = YCanvas2(InvU(LNo)) - WeirBox.StrokeThickness
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 MainMod.EndY = YCanvas2(tHU)
-                sData = sData & " V " & MainMod.EndY
+                sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 MainMod.EndX = XCanvas2(XCord(CursorX))
-                sData = sData & " H " & MainMod.EndX
+                sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
                 CurrentY = YCanvas2(InvU(LNo)) - WeirBox.StrokeThickness
-                sData = sData & " V " & CurrentY
+                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 MainMod.EndX = CurrentX
-                sData = sData & " H " & MainMod.EndX
+                sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
                 WeirBox.Data = System.Windows.Media.Geometry.Parse(sData)
                 Canvas2.Children.Add(WeirBox)
 
@@ -883,11 +884,11 @@ Partial Public Class CompositeReportWindow
                             CurrentY = YCanvas2(DivInv)
                             MainMod.EndY = YCanvas2(DivInv - XTicks)
 
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " V " & MainMod.EndY
-                            sData = sData & " H " & MainMod.EndX
-                            sData = sData & " V " & CurrentY
-                            sData = sData & " H " & CurrentX
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                            sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+                            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
 
                             Path1.Data = System.Windows.Media.Geometry.Parse(sData)
                             Canvas2.Children.Add(Path1)
@@ -908,13 +909,13 @@ Partial Public Class CompositeReportWindow
                                 DivPath.StrokeThickness = 2
                             End If
 
-                            sData = sData & " M " & CurrentX & "," & CurrentY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             MainMod.EndY = YCanvas2(tHU)
-                            sData = sData & " V " & MainMod.EndY
+                            sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             MainMod.EndX = XCanvas2(XCord(CursorX) + tWid)
-                            sData = sData & " H " & MainMod.EndX
-                            sData = sData & " V " & CurrentY
-                            sData = sData & " H " & CurrentX
+                            sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+                            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
 
                             DivPath.Data = System.Windows.Media.Geometry.Parse(sData)
                             Canvas2.Children.Add(DivPath)
@@ -965,11 +966,11 @@ Partial Public Class CompositeReportWindow
                 CurrentY = YCanvas2(UpInv)
                 MainMod.EndY = YCanvas2(UpInv - XTicks)
 
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " V " & MainMod.EndY
-                sData = sData & " H " & MainMod.EndX
-                sData = sData & " V " & CurrentY
-                sData = sData & " H " & CurrentX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
 
                 LineUp.Data = System.Windows.Media.Geometry.Parse(sData)
                 Canvas2.Children.Add(LineUp)
@@ -995,13 +996,13 @@ Partial Public Class CompositeReportWindow
                     LineUp2.StrokeThickness = 2
                 End If
 
-                sData = sData & " M " & CurrentX & "," & CurrentY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 MainMod.EndY = YCanvas2(tHU)
-                sData = sData & " V " & MainMod.EndY
+                sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 MainMod.EndX = XCanvas2(XCord(CursorX) + tWid)
-                sData = sData & " H " & MainMod.EndX
-                sData = sData & " V " & CurrentY
-                sData = sData & " H " & CurrentX
+                sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
 
                 LineUp2.Data = System.Windows.Media.Geometry.Parse(sData)
                 Canvas2.Children.Add(LineUp2)
@@ -1130,8 +1131,8 @@ Partial Public Class CompositeReportWindow
                 MainMod.EndY = YCanvas2(InvD(LNo) + tCD)
             End If
 
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
             ' At an outfall the band ends at station 0. Otherwise it ends at the downstream
             ' structure face, Wd from station 0.
@@ -1141,7 +1142,7 @@ Partial Public Class CompositeReportWindow
                 MainMod.EndX = XCanvas2(XCord(CursorX - 1) + Wd)
             End If
 
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
             If DnsLn(LNo) = 0 Then
                 MainMod.EndX = XCanvas2(XCord(CursorX - 1))
@@ -1150,9 +1151,9 @@ Partial Public Class CompositeReportWindow
             End If
             MainMod.EndY = YCanvas2(InvD(LNo))
 
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
-            sData = sData & " L " & CurrentX & "," & CurrentY
+            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
             ' Order matters. The skew is centred on the upstream corner (CurrentX, CurrentY), and
             ' the rotation is centred on the downstream invert corner, which MainMod.EndX/EndY
@@ -1206,8 +1207,8 @@ Partial Public Class CompositeReportWindow
             MainMod.EndX = CurrentX
             MainMod.EndY = YCanvas2(InvU(LNo)) + Path2.StrokeThickness * 0.5
 
-            sData = " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
             MainMod.EndX = XCanvas2(XCord(CursorX - 1) + Wd)
             ' With a downstream structure, the end is pulled back half a stroke and then dropped
@@ -1215,14 +1216,14 @@ Partial Public Class CompositeReportWindow
             If DnsLn(LNo) > 0 Then MainMod.EndX = MainMod.EndX - (Path2.StrokeThickness * 0.5)
             MainMod.EndY = YCanvas2(InvD(LNo)) + Path2.StrokeThickness * 0.5
 
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             If DnsLn(LNo) > 0 Then
                 If InvU(DnsLn(LNo)) = 0 Then
                     MainMod.EndY = YCanvas2(InvD(LNo))
                 Else
                     MainMod.EndY = YCanvas2(InvU(DnsLn(LNo)))
                 End If
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             End If
 
             Path2.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -1417,13 +1418,13 @@ Partial Public Class CompositeReportWindow
             ' later stations are measured from there, and the first slot with both values zero
             ' ends the list.
             CurrentY = YCanvas2(ProfileElevationsEx(LNo, 0)) + LineGrnd4.StrokeThickness * 0.5
-            Sdata4 = " M " & CurrentX & "," & CurrentY
+            Sdata4 = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             For ConnectingScanIndex = 1 To MaxGndPts
                 If ProfileStationsEx(LNo, ConnectingScanIndex) = 0 And ProfileElevationsEx(LNo, ConnectingScanIndex) = 0 Then Exit For
                 MainMod.EndX = XCanvas2(XCord(CursorX - 1) + ProfileStationsEx(LNo, ConnectingScanIndex))
                 MainMod.EndY = YCanvas2(ProfileElevationsEx(LNo, ConnectingScanIndex)) + LineGrnd4.StrokeThickness * 0.5
 
-                Sdata4 = Sdata4 & " L " & MainMod.EndX & "," & MainMod.EndY
+                Sdata4 = Sdata4 & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
             Next
             LineGrnd4.Data = System.Windows.Media.Geometry.Parse(Sdata4)
@@ -1446,18 +1447,18 @@ Partial Public Class CompositeReportWindow
             End If
             MainMod.EndY = YCanvas2(tHU) + LineGrnd.StrokeThickness * 0.5
 
-            sData = " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         Else
             CurrentX = XCanvas2(XCord(CursorX - 1))
             CurrentY = YCanvas2(ProfileElevations(LNo, 0)) + LineGrnd.StrokeThickness * 0.5
-            sData = " M " & CurrentX & "," & CurrentY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             For ConnectingScanIndex = 1 To MaxGndPts
                 If ProfileStations(LNo, ConnectingScanIndex) = 0 And ProfileElevations(LNo, ConnectingScanIndex) = 0 Then Exit For
                 MainMod.EndX = XCanvas2(XCord(CursorX - 1) + ProfileStations(LNo, ConnectingScanIndex))
                 MainMod.EndY = YCanvas2(ProfileElevations(LNo, ConnectingScanIndex)) + LineGrnd.StrokeThickness * 0.5
 
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             Next
 
             ' The dashed design line for a channel runs tCD above the inverts.
@@ -1481,8 +1482,8 @@ Partial Public Class CompositeReportWindow
 
                 MainMod.EndY = YCanvas2(InvU(LNo) + tCD)
 
-                sDataDesign = " M " & CurrentX & "," & CurrentY
-                sDataDesign = sDataDesign & " L " & MainMod.EndX & "," & MainMod.EndY
+                sDataDesign = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sDataDesign = sDataDesign & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 PathGrndDsgn.Data = System.Windows.Media.Geometry.Parse(sDataDesign)
                 Canvas2.Children.Add(PathGrndDsgn)
             End If 'End if channel
@@ -1550,7 +1551,7 @@ Partial Public Class CompositeReportWindow
                         End If
                     End If
 
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                     ' A channel that empties into a non-channel structure, when that line flows
                     ' part full or the structure is a weir, gets a drop curve over DepD(LNo)
@@ -1565,12 +1566,12 @@ Partial Public Class CompositeReportWindow
 
                             MainMod.EndX = XCanvas2(XCord(CursorX - 1) + DepD(LNo))
                             MainMod.EndY = YCanvas2(HgDn(LNo))
-                            sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         Else
                             MainMod.EndX = XCanvas2(XCord(CursorX - 1) + AddLen)
                             MainMod.EndY = YCanvas2(HgDn(LNo))
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
                     Else
                         Y21 = CurrentY
@@ -1585,13 +1586,13 @@ Partial Public Class CompositeReportWindow
 
                         MainMod.EndX = XCanvas2(XCord(CursorX - 1) + AddLen)
                         MainMod.EndY = Y22
-                        sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     End If
 
                     'Jump hydraulics
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1) + AddLen + JmpLoc(LNo))
                     MainMod.EndY = YCanvas2(HgJ2(LNo))
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                     Dim JmpEnd As Single
                     Dim JmpX As Single = XCord(CursorX - 1) + AddLen
@@ -1604,7 +1605,7 @@ Partial Public Class CompositeReportWindow
                     Y21 = YCanvas2(HgJ2(LNo))
                     X22 = X21
                     JmpEnd = XCanvas2(JmpX + JmpLoc(LNo) + JmpLen(LNo))
-                    sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & JmpEnd & "," & MainMod.EndY
+                    sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(JmpEnd, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     ' Channels hand the upstream end to UpstreamChnTrans instead of adding the
                     ' straight segment.
                     If LType(LNo) = jCHANNEL Then
@@ -1612,7 +1613,7 @@ Partial Public Class CompositeReportWindow
                     Else
                         MainMod.EndX = XCanvas2(XCord(CursorX) - WdU)
                         MainMod.EndY = YCanvas2(HgUp(LNo))
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     End If
                 Else
                     If DnsLn(LNo) > 0 Then
@@ -1626,7 +1627,7 @@ Partial Public Class CompositeReportWindow
                         Else
                             CurrentY = YCanvas2(HgJa(DnsLn(LNo)))
                         End If
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                         If LType(LNo) = jCHANNEL Then 'Draw Parabolic Channel
                             If LType(DnsLn(LNo)) <> jCHANNEL And (DepU(DnsLn(LNo)) < PRise(DnsLn(LNo)) Or Inltype(DnsLn(LNo)) = iWEIR) Then
@@ -1638,11 +1639,11 @@ Partial Public Class CompositeReportWindow
 
                                 MainMod.EndX = XCanvas2(XCord(CursorX - 1) + DepD(LNo))
                                 MainMod.EndY = YCanvas2(HgDn(LNo))
-                                sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             Else
                                 MainMod.EndX = XCanvas2(XCord(CursorX - 1) + WdD)
                                 MainMod.EndY = YCanvas2(HgDn(LNo))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                         Else
                             Y21 = CurrentY
@@ -1657,7 +1658,7 @@ Partial Public Class CompositeReportWindow
 
                             MainMod.EndX = XCanvas2(XCord(CursorX - 1) + WdD)
                             MainMod.EndY = Y22
-                            sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
 
                         If LType(LNo) = jCHANNEL Then
@@ -1665,14 +1666,14 @@ Partial Public Class CompositeReportWindow
                         Else
                             MainMod.EndX = XCanvas2(XCord(CursorX) - WdU)
                             MainMod.EndY = YCanvas2(HgUp(LNo))
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
                     Else 'No downstream line
 
                         ' At an outfall the line starts at station 0 at HgDn.
                         CurrentX = XCanvas2(XCord(CursorX - 1))
                         CurrentY = YCanvas2(HgDn(LNo))
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                         If LType(LNo) = jCHANNEL Then
                             UpstreamChnTrans(WdU, LNo)
@@ -1680,7 +1681,7 @@ Partial Public Class CompositeReportWindow
                             MainMod.EndX = XCanvas2(XCord(CursorX) - WdU)
                             MainMod.EndY = YCanvas2(HgUp(LNo))
 
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
                     End If
 
@@ -1703,7 +1704,7 @@ Partial Public Class CompositeReportWindow
                     End If
 
                     MainMod.EndY = Y22
-                    sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                 ElseIf LType(LNo) = jCHANNEL Then
 
@@ -1711,10 +1712,10 @@ Partial Public Class CompositeReportWindow
                     LineHGL.Opacity = 0.7
 
                     MainMod.EndY = YCanvas2(InvU(LNo))
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1) + WdD)
                     MainMod.EndY = YCanvas2(InvD(LNo)) - (LineHGL.StrokeThickness * 0.5)
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 End If
 
                 LineHGL.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -1740,24 +1741,24 @@ Partial Public Class CompositeReportWindow
                     End If
 
                     CurrentY = YCanvas2(GroundElevationDown(LNo))
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     MainMod.EndX = XCanvas2(XCord(CursorX) - (2 * XTicks))
                     MainMod.EndY = YCanvas2(WeirElev(LNo))
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     MainMod.EndX = XCanvas2(XCord(CursorX))
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                     MainMod.EndY = YCanvas2(HgJa(LNo))
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                     MainMod.EndX = XCanvas2(XCord(CursorX) - (2 * XTicks))
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                     MainMod.EndX = CurrentX
                     MainMod.EndY = YCanvas2(GroundElevationDown(LNo) + GutterDepth(LNo))
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
-                    sData = sData & " L " & CurrentX & "," & CurrentY
+                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                     LineHGL.Data = System.Windows.Media.Geometry.Parse(sData)
 
@@ -1806,7 +1807,7 @@ Partial Public Class CompositeReportWindow
                             CurrentY = YCanvas2(EgJa(DnsLn(LNo)))
                         End If
                     End If
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     Y21 = CurrentY
                     If Inltype(DnsLn(LNo)) = iOUTLET Then
                         X21 = XCanvas2(XCord(CursorX - 1) + (0.5 * WdD1))
@@ -1817,12 +1818,12 @@ Partial Public Class CompositeReportWindow
                     X22 = X21
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1) + AddLen)
                     MainMod.EndY = Y22
-                    sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1) + AddLen + JmpLoc(LNo))
                     ' On the energy line the jump levels are HGL plus the velocity heads HvJ2 and
                     ' HvJ1, following the same shape as the HGL jump above.
                     MainMod.EndY = YCanvas2(HgJ2(LNo) + HvJ2(LNo))
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                     Dim JmpEnd As Single
                     Dim JmpX As Single = XCord(CursorX - 1) + AddLen
@@ -1835,14 +1836,14 @@ Partial Public Class CompositeReportWindow
                     Y21 = YCanvas2(HgJ2(LNo) + HvJ2(LNo))
                     X22 = X21
                     JmpEnd = XCanvas2(JmpX + JmpLoc(LNo) + JmpLen(LNo))
-                    sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & JmpEnd & "," & MainMod.EndY
+                    sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(JmpEnd, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     If LType(LNo) = jCHANNEL Then
                         UpstreamChnTransEGL(WdU1, LNo)
                     Else
                         MainMod.EndX = XCanvas2(XCord(CursorX) - WdU1)
                         MainMod.EndY = YCanvas2(EgU(LNo))
 
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     End If
                 Else
                     If DnsLn(LNo) > 0 Then
@@ -1856,7 +1857,7 @@ Partial Public Class CompositeReportWindow
                         Else
                             CurrentY = YCanvas2(EgJa(DnsLn(LNo)))
                         End If
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         Y21 = CurrentY
                         If Inltype(DnsLn(LNo)) = iOUTLET Then
                             X21 = XCanvas2(XCord(CursorX - 1) + (0.5 * WdD1))
@@ -1867,25 +1868,25 @@ Partial Public Class CompositeReportWindow
                         X22 = X21
                         MainMod.EndX = XCanvas2(XCord(CursorX - 1) + (WdD1))
                         MainMod.EndY = Y22
-                        sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                         If LType(LNo) = jCHANNEL Then
                             UpstreamChnTransEGL(WdU1, LNo)
                         Else
                             MainMod.EndX = XCanvas2(XCord(CursorX) - WdU1)
                             MainMod.EndY = YCanvas2(EgU(LNo))
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
                     Else
                         CurrentX = XCanvas2(XCord(CursorX - 1))
                         CurrentY = YCanvas2(EgD(LNo))
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         If LType(LNo) = jCHANNEL Then
                             UpstreamChnTransEGL(WdU1, LNo)
                         Else
                             MainMod.EndX = XCanvas2(XCord(CursorX) - WdU1)
                             MainMod.EndY = YCanvas2(EgU(LNo))
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
                     End If
                 End If
@@ -1903,7 +1904,7 @@ Partial Public Class CompositeReportWindow
                     End If
 
                     MainMod.EndY = Y22
-                    sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 End If
 
                 LineEGL.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -2047,11 +2048,11 @@ Partial Public Class CompositeReportWindow
                         CurrentY = YCanvas2(EndInv + tCD)
                         MainMod.EndX = XCanvas2(0 - Wd - Jcw1)
                         MainMod.EndY = YCanvas2(EndInv + tCD - Jcw1 * SLInv(ColumnIndex))
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                         MainMod.EndY = YCanvas2(EndInv - Jcw1 * SLInv(ColumnIndex))
-                        sData = sData & " V " & MainMod.EndY
+                        sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                         ' A weir with InlEdge 2 shifts the closing point by PRise.
                         If Inltype(ColumnIndex) = iWEIR And InlEdge(ColumnIndex) = 2 Then
@@ -2060,7 +2061,7 @@ Partial Public Class CompositeReportWindow
                             MainMod.EndX = XCanvas2(0 - Wd)
                         End If
                         MainMod.EndY = YCanvas2(EndInv)
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         Line3.Data = System.Windows.Media.Geometry.Parse(sData)
 
                         Canvas2.Children.Add(Line3)
@@ -2074,11 +2075,11 @@ Partial Public Class CompositeReportWindow
                         CurrentY = YCanvas2(InvD(LNo))
                         MainMod.EndX = CurrentX
                         MainMod.EndY = YCanvas2(EndInv) + Line3.StrokeThickness * 0.5
-                        sData = " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         MainMod.EndX = XCanvas2(0 - Wd - Jcw1)
                         MainMod.EndY = YCanvas2(EndInv - Jcw1 * SLInv(ColumnIndex)) + Line3.StrokeThickness * 0.5
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         Line3.Data = System.Windows.Media.Geometry.Parse(sData)
                         Canvas2.Children.Add(Line3)
                     End If
@@ -2170,7 +2171,7 @@ Partial Public Class CompositeReportWindow
                     If SurfaceON Then
                         CurrentX = XCanvas2(0)
                         CurrentY = YCanvas2(ProfileElevations(LNo, 0)) + LineGrnd1.StrokeThickness * 0.5
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         Dim CntMerge As Integer = -1
                         Dim Thickness As Double = 0
                         ' CntMerge ends as the number of positive elevation slots of the
@@ -2190,7 +2191,7 @@ Partial Public Class CompositeReportWindow
                             MainMod.EndX = XCanvas2(0 - Thickness)
                             MainMod.EndY = YCanvas2(ProfileElevations(DnsLn(LNo), ConnectingScanIndex)) + LineGrnd1.StrokeThickness * 0.5
 
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             If Thickness = Jcw1 + Wd Then
                                 Exit For
                             End If
@@ -2211,8 +2212,8 @@ Partial Public Class CompositeReportWindow
                         ' of that line is the divisor.
                         MainMod.EndY = YCanvas2(tHU - (tHU - tHD1) / ReachLengths(ColumnIndex) * Jcw1) + LineGrnd1.StrokeThickness * 0.5
 
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     End If
                     LineGrnd1.Data = System.Windows.Media.Geometry.Parse(sData)
                     Canvas2.Children.Add(LineGrnd1)
@@ -2227,7 +2228,7 @@ Partial Public Class CompositeReportWindow
                         LineGrnd1.Opacity = 0.8
                         CurrentX = XCanvas2(0)
                         CurrentY = YCanvas2(ProfileElevationsEx(LNo, 0)) + LineGrnd1.StrokeThickness * 0.5
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         Dim CntMerge As Integer = -1
                         Dim Thickness As Double = 0
                         For ConnectingScanIndex = 0 To MaxGndPts
@@ -2239,7 +2240,7 @@ Partial Public Class CompositeReportWindow
                             If Thickness > Jcw1 + Wd Then Thickness = Jcw1 + Wd
                             MainMod.EndX = XCanvas2(0 - Thickness)
                             MainMod.EndY = YCanvas2(ProfileElevationsEx(DnsLn(LNo), ConnectingScanIndex)) + LineGrnd1.StrokeThickness * 0.5
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             If Thickness = Jcw1 + Wd Then
                                 Exit For
                             End If
@@ -2261,7 +2262,7 @@ Partial Public Class CompositeReportWindow
                         ' a reach of 100 and Jcw1 18 give 101.64.
                         CurrentY = YCanvas2(HgUp(DnsLn(LNo)) - (HgUp(DnsLn(LNo)) - HgDn(DnsLn(LNo))) / ReachLengths(DnsLn(LNo)) * Jcw1)
 
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                         If LType(DnsLn(LNo)) = jCHANNEL Then
 
@@ -2277,7 +2278,7 @@ Partial Public Class CompositeReportWindow
 
                             MainMod.EndY = YCanvas2(HgDn(LNo))
 
-                            sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         Else
                             ' At a weir the HGL steps over PRise instead of Wd and finishes at
                             ' station 0.
@@ -2288,7 +2289,7 @@ Partial Public Class CompositeReportWindow
                             End If
 
                             MainMod.EndY = YCanvas2(HgUp(DnsLn(LNo)))
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             Y21 = MainMod.EndY
 
@@ -2306,7 +2307,7 @@ Partial Public Class CompositeReportWindow
                             Else
                                 MainMod.EndX = XCanvas2(0 + (0.5 * Wd))
                             End If
-                            sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
 
                         ' A channel stub HGL is closed down to the inverts and filled, like the
@@ -2319,12 +2320,12 @@ Partial Public Class CompositeReportWindow
                             MainMod.EndX = XCanvas2(0 - Wd) - (0.5 * LineHGL1.StrokeThickness)
 
                             MainMod.EndY = YCanvas2(InvU(ColumnIndex)) - (LineHGL1.StrokeThickness * 0.5)
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             MainMod.EndX = XCanvas2(0 - Wd - Jcw1) + (0.5 * LineHGL1.StrokeThickness)
                             MainMod.EndY = YCanvas2(InvU(ColumnIndex) - (Jcw1 * SLInv(ColumnIndex)))
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             MainMod.EndY = CurrentY
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
 
                         LineHGL1.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -2350,23 +2351,23 @@ Partial Public Class CompositeReportWindow
 
                                 CurrentX = XCanvas2(0)
                                 CurrentY = YCanvas2(CrestElev2)
-                                sData = " M " & CurrentX & "," & CurrentY
+                                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                                 MainMod.EndX = CurrentX
                                 MainMod.EndY = YCanvas2(CrestElev2 + Ho2)
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 MainMod.EndX = XCanvas2(0 - XTicks * 2)
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 MainMod.EndY = YCanvas2(CrestElev2 + Ho2 - Slp2)
                                 MainMod.EndX = XCanvas2(0 - Wd - Jcw1)
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 MainMod.EndY = YCanvas2(CrestElev2 - Slp2)
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
-                                sData = sData & " L " & CurrentX & "," & CurrentY
+                                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 overtop.Data = System.Windows.Media.Geometry.Parse(sData)
                                 Canvas2.Children.Add(overtop)
                             End If
@@ -2386,7 +2387,7 @@ Partial Public Class CompositeReportWindow
                         ' the HGL, from EgU toward EgD.
                         CurrentY = YCanvas2(EgU(DnsLn(LNo)) - (EgU(DnsLn(LNo)) - EgD(DnsLn(LNo))) / ReachLengths(DnsLn(LNo)) * Jcw1)
 
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                         If LType(DnsLn(LNo)) = jCHANNEL Then
 
@@ -2400,7 +2401,7 @@ Partial Public Class CompositeReportWindow
 
                             MainMod.EndY = YCanvas2(EgD(LNo))
 
-                            sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         Else
                             If Inltype(DnsLn(LNo)) = iWEIR Then
                                 MainMod.EndX = XCanvas2(0 - PRise(DnsLn(LNo)))
@@ -2409,7 +2410,7 @@ Partial Public Class CompositeReportWindow
                             End If
 
                             MainMod.EndY = YCanvas2(EgU(DnsLn(LNo)))
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             Y21 = MainMod.EndY
 
@@ -2427,7 +2428,7 @@ Partial Public Class CompositeReportWindow
                             Else
                                 MainMod.EndX = XCanvas2(0 + (0.5 * Wd))
                             End If
-                            sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
 
                         EglSpartD.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -2552,15 +2553,15 @@ Partial Public Class CompositeReportWindow
                             CurrentY = YCanvas2(InvD(ConnectingScanIndex) + tCD)
                             MainMod.EndX = XCanvas2(XCord(1) + tWid + Jcw2)
                             MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + tCD + (Jcw2 * SLInv(ConnectingScanIndex)))
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + (Jcw2 * SLInv(ConnectingScanIndex)))
-                            sData = sData & " V " & MainMod.EndY
+                            sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             MainMod.EndX = XCanvas2(XCord(1) + tWid)
                             MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex))
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             myline1.Data = System.Windows.Media.Geometry.Parse(sData)
 
                             Canvas2.Children.Add(myline1)
@@ -2589,13 +2590,13 @@ Partial Public Class CompositeReportWindow
 
                             MainMod.EndX = CurrentX
                             MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex)) + (0.5 * myline1.StrokeThickness)
-                            sData = " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             MainMod.EndX = XCanvas2(XCord(1) + tWid + Jcw2)
                             MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + (Jcw2 * SLInv(ConnectingScanIndex))) + (0.5 * myline1.StrokeThickness)
 
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             myline1.Data = System.Windows.Media.Geometry.Parse(sData)
 
                             Canvas2.Children.Add(myline1)
@@ -2681,7 +2682,7 @@ Partial Public Class CompositeReportWindow
                         If SurfaceON Then
                             CurrentX = XCanvas2(XCord(1))
                             CurrentY = YCanvas2(ProfileElevations(ConnectingScanIndex, 0)) + LineGrnd1.StrokeThickness * 0.5
-                            sData = sData & " M " & CurrentX & "," & CurrentY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                             For ColumnIndex = 1 To MaxGndPts
 
@@ -2697,7 +2698,7 @@ Partial Public Class CompositeReportWindow
                                 MainMod.EndX = XCanvas2(XCord(1) + PLen)
                                 MainMod.EndY = YCanvas2(ProfileElevations(ConnectingScanIndex, ColumnIndex)) + LineGrnd1.StrokeThickness * 0.5
 
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 If PLen >= (Jcw2 + tWid) Then Exit For
                             Next
@@ -2710,8 +2711,8 @@ Partial Public Class CompositeReportWindow
                             ' Jcw2 over that line's reach length.
                             MainMod.EndY = YCanvas2(tHU + ((tHD1 - tHU) / ReachLengths(ConnectingScanIndex) * Jcw2)) + LineGrnd1.StrokeThickness * 0.5
 
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                         End If
                         LineGrnd1.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -2729,7 +2730,7 @@ Partial Public Class CompositeReportWindow
                             LineGrnd1.Opacity = 0.8
                             CurrentX = XCanvas2(XCord(1))
                             CurrentY = YCanvas2(ProfileElevationsEx(ConnectingScanIndex, 0)) + LineGrnd1.StrokeThickness * 0.5
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             For ColumnIndex = 1 To MaxGndPts
                                 PLen = ProfileStationsEx(ConnectingScanIndex, ColumnIndex)
                                 If PLen > (Jcw2 + tWid) Then
@@ -2737,7 +2738,7 @@ Partial Public Class CompositeReportWindow
                                 End If
                                 MainMod.EndX = XCanvas2(XCord(1) + PLen)
                                 MainMod.EndY = YCanvas2(ProfileElevationsEx(ConnectingScanIndex, ColumnIndex)) + LineGrnd1.StrokeThickness * 0.5
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 If PLen >= (Jcw2 + tWid) Then Exit For
                             Next
                             LineGrnd1.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -2762,7 +2763,7 @@ Partial Public Class CompositeReportWindow
                                 CurrentY = YCanvas2(HgJa(LNo))
                             End If
 
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             If LType(ConnectingScanIndex) = jCHANNEL Then 'Draw Parabolic Channel
 
                                 ' For an upstream channel, the drop curve over DepD is used when
@@ -2776,11 +2777,11 @@ Partial Public Class CompositeReportWindow
 
                                     MainMod.EndX = XCanvas2(XCord(1) + DepD(ConnectingScanIndex))
                                     MainMod.EndY = YCanvas2(HgDn(ConnectingScanIndex))
-                                    sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 Else
                                     MainMod.EndX = XCanvas2(XCord(1) + tWid)
                                     MainMod.EndY = YCanvas2(HgDn(ConnectingScanIndex))
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 End If
 
 
@@ -2800,7 +2801,7 @@ Partial Public Class CompositeReportWindow
                                 Y22 = YCanvas2(HgDn(ConnectingScanIndex))
                                 MainMod.EndY = Y22
 
-                                sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             End If
 
@@ -2809,7 +2810,7 @@ Partial Public Class CompositeReportWindow
                             ' 200 and Jcw2 20 give 105.2.
                             MainMod.EndY = YCanvas2(HgDn(ConnectingScanIndex) + (((HgUp(ConnectingScanIndex) - HgDn(ConnectingScanIndex)) / ReachLengths(ConnectingScanIndex)) * Jcw2))
                             MainMod.EndX = XCanvas2(XCord(1) + tWid + Jcw2) - (0.5 * LineHGL1.StrokeThickness)
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             If LType(ConnectingScanIndex) = jCHANNEL Then
 
@@ -2819,15 +2820,15 @@ Partial Public Class CompositeReportWindow
                                 MainMod.EndX = XCanvas2(XCord(1) + tWid + Jcw2) - (0.5 * LineHGL1.StrokeThickness)
 
                                 MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + (Jcw2 * SLInv(ConnectingScanIndex))) - (LineHGL1.StrokeThickness * 0.5)
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 MainMod.EndX = XCanvas2(XCord(1) + tWid) + (0.5 * LineHGL1.StrokeThickness)
 
                                 MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex)) - (LineHGL1.StrokeThickness * 0.5)
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 MainMod.EndY = CurrentY
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
 
                             LineHGL1.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -2852,21 +2853,21 @@ Partial Public Class CompositeReportWindow
                                     CurrentX = XCanvas2(XCord(1) + tWid)
                                     CurrentY = YCanvas2(WeirElev(ConnectingScanIndex) - (Slp * ReachLengths(ConnectingScanIndex))) + (0.5 * overtop.StrokeThickness)
 
-                                    sData = " M " & CurrentX & "," & CurrentY
+                                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                                     MainMod.EndX = XCanvas2(XCord(1) + tWid + Jcw2)
                                     MainMod.EndY = YCanvas2(WeirElev(ConnectingScanIndex) - (Slp * (ReachLengths(ConnectingScanIndex) - Jcw2)))
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                     MainMod.EndY = YCanvas2(WeirElev(ConnectingScanIndex) - (Slp * (ReachLengths(ConnectingScanIndex) - Jcw2)) + Ho)
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                     MainMod.EndX = CurrentX
                                     MainMod.EndY = YCanvas2(WeirElev(ConnectingScanIndex) - (Slp * (ReachLengths(ConnectingScanIndex))) + Ho) + (0.5 * overtop.StrokeThickness)
 
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
-                                    sData = sData & " L " & CurrentX & "," & CurrentY
+                                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     overtop.Data = System.Windows.Media.Geometry.Parse(sData)
                                     Canvas2.Children.Add(overtop)
                                 End If
@@ -2887,7 +2888,7 @@ Partial Public Class CompositeReportWindow
                                 CurrentY = YCanvas2(EgJa(LNo))
                             End If
 
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                             ' At an outlet the curve spans a quarter and a half of the rise, and
                             ' otherwise three quarters of tWid and the full tWid.
@@ -2905,11 +2906,11 @@ Partial Public Class CompositeReportWindow
                             Y22 = YCanvas2(EgD(ConnectingScanIndex))
                             MainMod.EndY = Y22
 
-                            sData = sData & " C " & X21 & "," & Y21 & "," & X22 & "," & Y22 & "," & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " C " & Convert.ToString(X21, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             MainMod.EndY = YCanvas2(EgD(ConnectingScanIndex) + (((EgU(ConnectingScanIndex) - EgD(ConnectingScanIndex)) / ReachLengths(ConnectingScanIndex)) * Jcw2))
                             MainMod.EndX = XCanvas2(XCord(1) + tWid + Jcw2)
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
 
                             LineEGL1.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -3054,8 +3055,8 @@ Partial Public Class CompositeReportWindow
                 pathX1.Stroke = TINColorEx
                 pathX1.StrokeThickness = 2
                 pathX1.StrokeDashArray = LineDashArray
-                sData = " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 pathX1.Data = System.Windows.Media.Geometry.Parse(sData)
                 Canvas2.Children.Add(pathX1)
             End If
@@ -3087,8 +3088,8 @@ Partial Public Class CompositeReportWindow
             sData = ""
             path2Y.Stroke = System.Windows.Media.Brushes.DarkGreen
             path2Y.StrokeThickness = 2
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             path2Y.Data = System.Windows.Media.Geometry.Parse(sData)
             Canvas2.Children.Add(path2Y)
 
@@ -3118,8 +3119,8 @@ Partial Public Class CompositeReportWindow
                     path3Y.Stroke = System.Windows.Media.Brushes.DarkGreen
                     path3Y.StrokeThickness = 1
                     path3Y.StrokeDashArray = LineDashArray
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     path3Y.Data = System.Windows.Media.Geometry.Parse(sData)
                     Canvas2.Children.Add(path3Y)
 
@@ -3161,8 +3162,8 @@ Partial Public Class CompositeReportWindow
                 sData = ""
                 path4Y.Stroke = System.Windows.Media.Brushes.DodgerBlue
                 path4Y.StrokeThickness = 2
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 path4Y.Data = System.Windows.Media.Geometry.Parse(sData)
                 Canvas2.Children.Add(path4Y)
 
@@ -3193,8 +3194,8 @@ Partial Public Class CompositeReportWindow
                 path5Y.Stroke = System.Windows.Media.Brushes.Black
                 path5Y.StrokeThickness = 1
                 path5Y.StrokeDashArray = LineDashArray
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 path5Y.Data = System.Windows.Media.Geometry.Parse(sData)
                 Canvas2.Children.Add(path5Y)
 
