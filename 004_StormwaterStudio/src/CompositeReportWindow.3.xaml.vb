@@ -4,6 +4,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits Window
@@ -132,8 +133,8 @@ Partial Public Class CompositeReportWindow
                         CurrentX = MarginL
                         CurrentY = MarginT + (4.5 + CursorX) * _gridScale
                         EndX = pageContent.Height - MarginT
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " H " & EndX
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                     End If
                 Next
                 gridLines.Data = Geometry.Parse(sData)
@@ -148,11 +149,11 @@ Partial Public Class CompositeReportWindow
                 CurrentY = MarginT + 54
                 EndX = pageContent.Height - MarginT
                 EndY = pageContent.Width - MarginL
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
-                sData = sData & " V " & EndY
-                sData = sData & " H " & CurrentX
-                sData = sData & " V " & CurrentY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 PageCanvas.Children.Add(gridLines)
 
@@ -165,16 +166,16 @@ Partial Public Class CompositeReportWindow
                 CurrentY = MarginT + 5 * _gridScale
                 EndX = pageContent.Height - MarginT
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 CurrentX = MarginL
                 ' This horizontal line sits 24 units above the frame bottom and marks off the
                 ' strip where the notes are centred.
                 CurrentY = pageContent.Width - MarginL - 24
                 EndX = pageContent.Height - MarginT
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 Dim ColPos As Single = 0
                 ' ColPos accumulates column widths in grid units. The line-number column takes 1.5
                 ' and each custom column adds its index-3 value, so each separator sits at that
@@ -191,8 +192,8 @@ Partial Public Class CompositeReportWindow
                         CurrentX = MarginL + ColPos * _gridScale
                         CurrentY = MarginT + 2.25 * _gridScale
                         EndY = pageContent.Width - MarginL - 24
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " V " & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     End If
                 Next
                 gridLines.Data = Geometry.Parse(sData)
