@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
+Imports System.Globalization
 Partial Public Class CompositeReportWindow
     Inherits Window
 
@@ -124,13 +125,13 @@ Partial Public Class CompositeReportWindow
 
         ' Path runs through all Nx+1 arch points and returns to the first one, shifted one unit
         ' right. Every point is raised one canvas unit.
-        sData = " M " & XCanvas2(CX(0) + CLX) + Adjust & "," & YCanvas2(Yx(0) + LwrInv - PipeRise) - 1
+        sData = " M " & Convert.ToString(XCanvas2(CX(0) + CLX) + Adjust, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas2(Yx(0) + LwrInv - PipeRise) - 1, CultureInfo.InvariantCulture)
 
         For CursorX = 1 To Nx
-            sData = sData & " L " & XCanvas2(CX(CursorX) + CLX) + Adjust & "," & YCanvas2(Yx(CursorX) + LwrInv - PipeRise) - 1
+            sData = sData & " L " & Convert.ToString(XCanvas2(CX(CursorX) + CLX) + Adjust, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas2(Yx(CursorX) + LwrInv - PipeRise) - 1, CultureInfo.InvariantCulture)
         Next
 
-        sData = sData & " L " & XCanvas2(CX(0) + CLX) + Adjust + 1 & "," & YCanvas2(Yx(0) + LwrInv - PipeRise) - 1
+        sData = sData & " L " & Convert.ToString(XCanvas2(CX(0) + CLX) + Adjust + 1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas2(Yx(0) + LwrInv - PipeRise) - 1, CultureInfo.InvariantCulture)
         PathArch.Data = Geometry.Parse(sData)
         Canvas2.Children.Add(PathArch)
 
@@ -208,9 +209,9 @@ Partial Public Class CompositeReportWindow
         ArrX1 = DnXcrd - ArrowHd * Math.Cos(Theta1)
         ArrX2 = DnXcrd - ArrowHd * Math.Cos(Theta2)
 
-        sData = sData & " M " & ArrX1 & "," & ArrY1
-        sData = sData & " L " & DnXcrd & "," & DnYcrd
-        sData = sData & " L " & ArrX2 & "," & ArrY2 & " Z"
+        sData = sData & " M " & Convert.ToString(ArrX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ArrY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(DnXcrd, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnYcrd, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ArrX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ArrY2, CultureInfo.InvariantCulture) & " Z"
     End Sub
     ''' <summary>
     ''' Labels line LNo with length, size, barrel count and slope. The label is placed on the pipe
@@ -395,10 +396,10 @@ Partial Public Class CompositeReportWindow
             ' This writes MainMod.EndY as a canvas scratch value. The class field EndY, used as an
             ' elevation in DrawProfileJunctLabel, is not touched.
             MainMod.EndY = RightAngleLead
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & EndX & "," & MainMod.EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             EndX = EndX + 0.1 * DesSize.Width
-            sData = sData & " H " & EndX
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             Path0.Data = Geometry.Parse(sData)
             Canvas2.Children.Add(Path0)
         End If
@@ -683,12 +684,12 @@ Partial Public Class CompositeReportWindow
         CurrentY = YCanvas2(Top + (0.2 * ScaleY))
         EndX = XCanvas2(LeaderLabX(JNo))
         MainMod.EndY = YCanvas2(Top + (0.5 * ScaleY))
-        sData = sData & " M " & CurrentX & "," & CurrentY
-        sData = sData & " L " & EndX & "," & MainMod.EndY
+        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         ' The class field EndY is a world elevation here, while MainMod.EndY receives its canvas
         ' y.
         MainMod.EndY = YCanvas2(EndY - (0.2 * ScaleY))
-        sData = sData & " V " & MainMod.EndY
+        sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         LeadrLinePath.Data = Geometry.Parse(sData)
         Canvas2.Children.Add(LeadrLinePath)
 
