@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Class CompositeReportWindow
     Inherits System.Windows.Window
@@ -39,8 +40,8 @@ Partial Class CompositeReportWindow
                 gridLines = New System.Windows.Shapes.Path()
                 gridLines.Stroke = Brushes.Black
                 gridLines.StrokeThickness = 1
-                sData = " M " & MarginL & "," & MarginT + 2.25 * _gridScale & " H " & MarginL + 40 * _gridScale & " V " & MarginT + 30 * _gridScale &
-                        " H " & MarginL & " Z M " & MarginL & "," & MarginT + 6 * _gridScale & " H " & MarginL + 40 * _gridScale
+                sData = " M " & Convert.ToString(MarginL, CultureInfo.InvariantCulture) & "," & Convert.ToString(MarginT + 2.25 * _gridScale, CultureInfo.InvariantCulture) & " H " & Convert.ToString(MarginL + 40 * _gridScale, CultureInfo.InvariantCulture) & " V " & Convert.ToString(MarginT + 30 * _gridScale, CultureInfo.InvariantCulture) &
+                        " H " & Convert.ToString(MarginL, CultureInfo.InvariantCulture) & " Z M " & Convert.ToString(MarginL, CultureInfo.InvariantCulture) & "," & Convert.ToString(MarginT + 6 * _gridScale, CultureInfo.InvariantCulture) & " H " & Convert.ToString(MarginL + 40 * _gridScale, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pagecanvas.Children.Add(gridLines)
 
