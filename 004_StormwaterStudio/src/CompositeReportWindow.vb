@@ -5,6 +5,7 @@ Imports System.Windows.Shapes
 Imports Microsoft.Win32
 Imports System.Windows
 Imports System.Windows.Documents
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits System.Windows.Window
@@ -101,11 +102,11 @@ Partial Public Class CompositeReportWindow
             End If
             ' Path mini-language: move to the top-left corner, then horizontal and vertical lines
             ' trace a closed rectangular border.
-            sData = sData + " M " & CurrentX & "," & CurrentY
-            sData = sData + " H " & EndX
-            sData = sData + " V " & EndY
-            sData = sData + " H " & CurrentX
-            sData = sData + " V " & CurrentY
+            sData = sData + " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+            sData = sData + " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+            sData = sData + " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
 
             Dim pImage As New Image
@@ -240,11 +241,11 @@ Partial Public Class CompositeReportWindow
             sData = ""
             CurrentX = MarginL : CurrentY = MarginT + 54
             EndX = newPage.Height - MarginT : EndY = newPage.Width - MarginL
-            sData = sData + " M " & CurrentX & "," & CurrentY
-            sData = sData + " H " & EndX
-            sData = sData + " V " & EndY
-            sData = sData + " H " & CurrentX
-            sData = sData + " V " & CurrentY
+            sData = sData + " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+            sData = sData + " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+            sData = sData + " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
 
             Dim pImage As New Image
