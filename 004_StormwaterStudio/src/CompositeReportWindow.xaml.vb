@@ -4,6 +4,7 @@ Imports C1.WPF.C1Chart
 Imports System.Windows.Documents
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits Window
@@ -77,14 +78,14 @@ Partial Public Class CompositeReportWindow
             CurrentX = MarginL
             CurrentY = MarginT + 5.5 * _gridScale
             EndX = CurrentX + 27 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " H " & EndX
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             ' Only the polynomial form has a fourth coefficient, so only then is the row at 7.5
             ' shaded.
             If IdfType = "Poly" Then
                 CurrentY = MarginT + 7.5 * _gridScale
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             End If
             gridLines.Data = Geometry.Parse(sData)
             pageCanvas.Children.Add(gridLines)
@@ -101,37 +102,37 @@ Partial Public Class CompositeReportWindow
             CurrentY = MarginT + 2 * _gridScale
             EndX = CurrentX + 30 * _gridScale
             EndY = CurrentY + 6 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " H " & EndX
-            sData = sData & " V " & EndY
-            sData = sData & " H " & CurrentX
-            sData = sData & " V " & CurrentY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             CurrentX = MarginL + 3 * _gridScale
             CurrentY = MarginT + 2 * _gridScale
             EndY = CurrentY + 6 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " V " & EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             CurrentY = MarginT + 3 * _gridScale
             EndY = CurrentY + 5 * _gridScale
             ' Verticals at 6 through 27, plus the box edge at 30, give nine three-unit curve
             ' columns. CurveCount must stay at 9 or less for every label to fall inside the box.
             For CursorX = 6 To 27 Step 3
                 CurrentX = MarginL + CursorX * _gridScale
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " V " & EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             Next
             ' This line starts at x = 3, so the left label cell spans rows 2 to 4 and holds both
             ' "Equation" and "Coefficients".
             CurrentX = MarginL + 3 * _gridScale
             CurrentY = MarginT + 3 * _gridScale
             EndX = CurrentX + 27 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " H " & EndX
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             CurrentX = MarginL
             CurrentY = MarginT + 4 * _gridScale
             EndX = CurrentX + 30 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " H " & EndX
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             pageCanvas.Children.Add(gridLines)
 
@@ -253,8 +254,8 @@ Partial Public Class CompositeReportWindow
                 CurrentX = MarginL
                 CurrentY = MarginT + (12.5 + CursorX) * _gridScale
                 EndX = CurrentX + 27 * _gridScale
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             pageCanvas.Children.Add(gridLines)
@@ -270,39 +271,39 @@ Partial Public Class CompositeReportWindow
             CurrentY = MarginT + 9 * _gridScale
             EndX = CurrentX + 30 * _gridScale
             EndY = CurrentY + 15 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " H " & EndX
-            sData = sData & " V " & EndY
-            sData = sData & " H " & CurrentX
-            sData = sData & " V " & CurrentY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             CurrentY = EndY
             EndY = pageCanvas.Height - MarginB
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " V " & EndY
-            sData = sData & " H " & EndX
-            sData = sData & " V " & CurrentY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             CurrentX = MarginL + 3 * _gridScale
             CurrentY = MarginT + 9 * _gridScale
             EndY = CurrentY + 15 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " V " & EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             CurrentY = MarginT + 10 * _gridScale
             EndY = CurrentY + 14 * _gridScale
             For CursorX = 6 To 27 Step 3
                 CurrentX = MarginL + CursorX * _gridScale
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " V " & EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             Next
             CurrentX = MarginL + 3 * _gridScale
             CurrentY = MarginT + 10 * _gridScale
             EndX = CurrentX + 27 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " H " & EndX
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             CurrentX = MarginL
             CurrentY = MarginT + 11 * _gridScale
             EndX = CurrentX + 30 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " H " & EndX
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             pageCanvas.Children.Add(gridLines)
 
