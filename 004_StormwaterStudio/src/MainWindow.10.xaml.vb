@@ -7,6 +7,7 @@ Imports System.Windows.Automation.Peers
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -94,7 +95,7 @@ Partial Public Class MainWindow
             'start water surface at centerline of downstream metering section
             CurrentX = XCanvas(CenterlineX - PipeLen) + DnsShift - 1
             CurrentY = YCanvas(CenterlineY + (WD * 0.5))
-            sData += " M " & CurrentX & "," & CurrentY
+            sData += " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
             If Jump(L) Then
                 'do downstream portion of jump
@@ -102,7 +103,7 @@ Partial Public Class MainWindow
                 Db = PSpan(L) + InSx(L) * (JCW1) * 2
                 EndX = XCanvas(CenterlineX - PipeLen + JmpLoc(L))
                 EndY = YCanvas(CenterlineY + (Db * 0.5))
-                sData += " L " & EndX & "," & EndY
+                sData += " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 'do upstream portion of jump
                 JCW2 = HgJ1(L) - InvD(L) - SLInv(L) * (JmpLoc(L) + JmpLen(L))
                 ' Yb is set only here and is read again only under the same Jump(L) test on the
@@ -110,12 +111,12 @@ Partial Public Class MainWindow
                 Yb = PSpan(L) + InSx(L) * (JCW2) * 2
                 EndX = XCanvas(CenterlineX - PipeLen + JmpLoc(L) + JmpLen(L))
                 EndY = YCanvas(CenterlineY + (Yb * 0.5))
-                sData += " L " & EndX & "," & EndY
+                sData += " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             End If
 
             EndX = XCanvas(CenterlineX) - UpsShift + 1
             EndY = YCanvas(CenterlineY + (WU * 0.5))
-            sData += " L " & EndX & "," & EndY
+            sData += " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
             ' The upstream end is closed with a half-circle of radius half the water width. This
             ' matches the round end cap of the channel line.
@@ -134,27 +135,27 @@ Partial Public Class MainWindow
             ' A grading reach joining the upstream end gets a straight edge instead of the round
             ' cap, as the channel line gets a flat cap.
             If EP = -1 Then
-                sData += " A " & r & "," & Sw & ",90,1,1," & EndX & "," & EndY
+                sData += " A " & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(Sw, CultureInfo.InvariantCulture) & ",90,1,1," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             Else
-                sData += " L " & EndX & "," & EndY
+                sData += " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             End If
 
             If Jump(L) Then
                 'do upstream portion of jump
                 EndX = XCanvas(CenterlineX - PipeLen + JmpLoc(L) + JmpLen(L))
                 EndY = YCanvas(CenterlineY - (Yb * 0.5))
-                sData += " L " & EndX & "," & EndY
+                sData += " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 'do downstream portion of jump
                 EndX = XCanvas(CenterlineX - PipeLen + JmpLoc(L))
                 EndY = YCanvas(CenterlineY - (Db * 0.5))
-                sData += " L " & EndX & "," & EndY
+                sData += " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             End If
 
             ' Returns along the other bank to the start x, closing the outline.
             EndX = CurrentX
             EndY = YCanvas(CenterlineY - (WD * 0.5))
-            sData += " L " & EndX & "," & EndY
-            sData += " L " & CurrentX & "," & CurrentY
+            sData += " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData += " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
             ' Rotates about the upstream end, the same centre DrawChannels uses, so water and
             ' channel stay aligned.
@@ -218,11 +219,11 @@ Partial Public Class MainWindow
             ' used.
             If (IntPt.X = -1 And IntPt.Y = -1) Or Abs(Ang(L)) < 5 Then
                 'draw straight lines
-                sData = " M " & UpL.X & "," & UpL.Y
-                sData += " L " & DnL.X & "," & DnL.Y
-                sData += " L " & DnR.X & "," & DnR.Y
-                sData += " L " & UpR.X & "," & UpR.Y
-                sData += " L " & UpL.X & "," & UpL.Y
+                sData = " M " & Convert.ToString(UpL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpL.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(DnL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnL.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(DnR.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnR.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(UpR.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpR.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(UpL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpL.Y, CultureInfo.InvariantCulture)
             Else
                 ' Each side is bent around the intersection point, so its radius is that point's
                 ' distance to the corner.
@@ -235,13 +236,13 @@ Partial Public Class MainWindow
                 ' Sweep follows the sign of the deflection. The opposite side runs in reverse, so
                 ' its sweep is flipped below.
                 If Ang(L) < 0.0 Then sw = 0 Else sw = 1
-                sData = " M " & UpL.X & "," & UpL.Y
-                sData += " A " & r & "," & r & "," & Math.Abs(Ang(L)) & "," & la & "," & sw & "," & DnL.X & "," & DnL.Y
-                sData += " L " & DnR.X & "," & DnR.Y
+                sData = " M " & Convert.ToString(UpL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpL.Y, CultureInfo.InvariantCulture)
+                sData += " A " & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(Math.Abs(Ang(L)), CultureInfo.InvariantCulture) & "," & Convert.ToString(la, CultureInfo.InvariantCulture) & "," & Convert.ToString(sw, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnL.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(DnR.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnR.Y, CultureInfo.InvariantCulture)
                 r = GetDistBetweenTwoPts(IntPt, DnR)
                 If sw = 0 Then sw = 1 Else sw = 0
-                sData += " A " & r & "," & r & "," & Math.Abs(Ang(L)) & "," & la & "," & sw & "," & UpR.X & "," & UpR.Y
-                sData += " L " & UpL.X & "," & UpL.Y
+                sData += " A " & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(Math.Abs(Ang(L)), CultureInfo.InvariantCulture) & "," & Convert.ToString(la, CultureInfo.InvariantCulture) & "," & Convert.ToString(sw, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpR.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpR.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(UpL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpL.Y, CultureInfo.InvariantCulture)
             End If
 
             tp.Data = Geometry.Parse(sData)
@@ -385,11 +386,11 @@ Partial Public Class MainWindow
             Dim IntPt As Point = GetIntersectionPt(UpL, UpR, DnL, DnR, False)
             If (IntPt.X = -1 And IntPt.Y = -1) Or Abs(Ang(L)) < 5 Then
                 'draw straight lines
-                sData = " M " & UpL.X & "," & UpL.Y
-                sData += " L " & DnL.X & "," & DnL.Y
-                sData += " L " & DnR.X & "," & DnR.Y
-                sData += " L " & UpR.X & "," & UpR.Y
-                sData += " L " & UpL.X & "," & UpL.Y
+                sData = " M " & Convert.ToString(UpL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpL.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(DnL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnL.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(DnR.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnR.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(UpR.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpR.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(UpL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpL.Y, CultureInfo.InvariantCulture)
             Else
                 Dim r = GetDistBetweenTwoPts(IntPt, UpL)
                 Dim sw As Integer
@@ -397,13 +398,13 @@ Partial Public Class MainWindow
                 Dim a = Math.Abs(Ang(L))
                 If a >= 180.0 Then la = 1 Else la = 0
                 If Ang(L) < 0.0 Then sw = 0 Else sw = 1
-                sData = " M " & UpL.X & "," & UpL.Y
-                sData += " A " & r & "," & r & "," & Math.Abs(Ang(L)) & "," & la & "," & sw & "," & DnL.X & "," & DnL.Y
-                sData += " L " & DnR.X & "," & DnR.Y
+                sData = " M " & Convert.ToString(UpL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpL.Y, CultureInfo.InvariantCulture)
+                sData += " A " & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(Math.Abs(Ang(L)), CultureInfo.InvariantCulture) & "," & Convert.ToString(la, CultureInfo.InvariantCulture) & "," & Convert.ToString(sw, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnL.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(DnR.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnR.Y, CultureInfo.InvariantCulture)
                 r = GetDistBetweenTwoPts(IntPt, DnR)
                 If sw = 0 Then sw = 1 Else sw = 0
-                sData += " A " & r & "," & r & "," & Math.Abs(Ang(L)) & "," & la & "," & sw & "," & UpR.X & "," & UpR.Y
-                sData += " L " & UpL.X & "," & UpL.Y
+                sData += " A " & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(r, CultureInfo.InvariantCulture) & "," & Convert.ToString(Math.Abs(Ang(L)), CultureInfo.InvariantCulture) & "," & Convert.ToString(la, CultureInfo.InvariantCulture) & "," & Convert.ToString(sw, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpR.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpR.Y, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(UpL.X, CultureInfo.InvariantCulture) & "," & Convert.ToString(UpL.Y, CultureInfo.InvariantCulture)
             End If
 
             tp.Data = Geometry.Parse(sData)
