@@ -7,6 +7,7 @@ Imports System.Windows.Shapes
 Imports System.Windows.Media
 Imports System.Windows.Media.Animation
 Imports System.Windows.Documents
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -303,15 +304,15 @@ Partial Public Class MainWindow
                 ' transform.
                 CurrentX = XCanvas(ReachEndXs(L) - L2 * 0.5)
                 CurrentY = YCanvas(Ycrd(L) - W2 * 0.5)
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
                 EndY = YCanvas(Ycrd(L) + W2 * 0.5)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas(ReachEndXs(L) + L2 * 0.5)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndY = CurrentY
-                sData = sData & " L " & EndX & "," & EndY
-                sData = sData & " L " & CurrentX & "," & CurrentY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                 'Catch horiz bars
                 LL = Bearing(L)
@@ -323,8 +324,8 @@ Partial Public Class MainWindow
                         CurrentY = YCanvas(Ycrd(L) + W2 * 0.166)
                         EndX = XCanvas(ReachEndXs(L) + L2 * 0.5)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         ' A grate with DepInl > 0 adds two diagonals from the outer corners to
                         ' the quarter points of the bar.
                         If DepInl(L) > 0 And Inltype(L) = 1 Then
@@ -332,14 +333,14 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas(Ycrd(L) - W2 * 0.5)
                             EndX = XCanvas(ReachEndXs(L) - L2 * 0.25)
                             EndY = YCanvas(Ycrd(L) + W2 * 0.166)
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             CurrentX = XCanvas(ReachEndXs(L) + L2 * 0.5)
                             CurrentY = YCanvas(Ycrd(L) - W2 * 0.5)
                             EndX = XCanvas(ReachEndXs(L) + L2 * 0.25)
                             EndY = YCanvas(Ycrd(L) + W2 * 0.166)
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         End If
                         ' Three bars sit at 0.166 × W2 steps from the edge. With W2 = 6 they
                         ' fall at -2.0, -1.0 and 0.0 from the centre. Three cross bars sit at
@@ -350,16 +351,16 @@ Partial Public Class MainWindow
                             For ConnectingScanIndex = 1 To 3
                                 CurrentY = YCanvas(Ycrd(L) - W2 * 0.5 + W2 * 0.166 * ConnectingScanIndex)
                                 EndY = CurrentY
-                                sData = sData & " M " & CurrentX & "," & CurrentY
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Next
                             CurrentY = YCanvas(Ycrd(L) - W2 * 0.5)
                             EndY = YCanvas(Ycrd(L) + W2 * 0.166)
                             For ConnectingScanIndex = 1 To 3
                                 CurrentX = XCanvas(ReachEndXs(L) - L2 * 0.5 + L2 * 0.25 * ConnectingScanIndex)
                                 EndX = CurrentX
-                                sData = sData & " M " & CurrentX & "," & CurrentY
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Next
                         End If
                     Case 4 'Combo,bars
@@ -384,15 +385,15 @@ Partial Public Class MainWindow
                             ' they stay fixed in pixels at any zoom.
                             CurrentX = XCanvas(ReachEndXs(L) - L2 * 0.5) - 4
                             CurrentY = YCanvas(Ycrd(L) - W2 * 0.5) + 4
-                            dataC = " M " & CurrentX & "," & CurrentY
+                            dataC = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             EndX = CurrentX
                             EndY = YCanvas(Ycrd(L) + W2 * 0.5) - 4
-                            dataC = dataC & " L " & EndX & "," & EndY
+                            dataC = dataC & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L) + L2 * 0.5) + 4
-                            dataC = dataC & " L " & EndX & "," & EndY
+                            dataC = dataC & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = CurrentY
-                            dataC = dataC & " L " & EndX & "," & EndY
-                            dataC = dataC & " L " & CurrentX & "," & CurrentY
+                            dataC = dataC & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                            dataC = dataC & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             pathC.Data = Media.Geometry.Parse(dataC)
                             LR = New RotateTransform
                             LR.CenterX = XCanvas(ReachEndXs(L))
@@ -412,22 +413,22 @@ Partial Public Class MainWindow
                         ' Vanes are inset 0.5 × SiFeetFactor from each of the four edges.
                         CurrentY = YCanvas(Ycrd(L) - W2 * 0.5 + 0.5 * SiFeetFactor)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         CurrentY = YCanvas(Ycrd(L) + W2 * 0.5 - 0.5 * SiFeetFactor)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         CurrentY = YCanvas(Ycrd(L) - W2 * 0.5)
                         EndY = YCanvas(Ycrd(L) + W2 * 0.5)
                         CurrentX = XCanvas(ReachEndXs(L) - L2 * 0.5 + 0.5 * SiFeetFactor)
                         EndX = CurrentX
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         CurrentX = XCanvas(ReachEndXs(L) + L2 * 0.5 - 0.5 * SiFeetFactor)
                         EndX = CurrentX
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     Case 5  'Multi-slot curb
                         For LN As Integer = L + 1 To Max   'Look for a following culvert
                             If LType(LN) = 3 And DnsLn(LN) = L Then
@@ -443,16 +444,16 @@ Partial Public Class MainWindow
                         For ConnectingScanIndex = 1 To 3
                             CurrentY = YCanvas(Ycrd(L) - W2 * 0.5 + W2 * 0.25 * ConnectingScanIndex)
                             EndY = CurrentY
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
                         CurrentY = YCanvas(Ycrd(L) - W2 * 0.5)
                         EndY = YCanvas(Ycrd(L) + W2 * 0.5)
                         For ConnectingScanIndex = 1 To 3
                             CurrentX = XCanvas(ReachEndXs(L) - L2 * 0.5 + L2 * 0.25 * ConnectingScanIndex)
                             EndX = CurrentX
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
                 End Select
                 ' Every subpath is collected in sData and parsed once, so all bars share one
@@ -485,13 +486,13 @@ Partial Public Class MainWindow
                         CurrentY = YCanvas(Ycrd(L) + W2 * 0.166)
                         EndX = XCanvas(ReachEndXs(L) + L2 * 0.5)
                         EndY = CurrentY
-                        ss = " M " & CurrentX & "," & CurrentY
-                        ss = ss & " L " & EndX & "," & EndY
+                        ss = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        ss = ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndY = YCanvas(Ycrd(L) + W2 * 0.5)
-                        ss = ss & " L " & EndX & "," & EndY
+                        ss = ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
-                        ss = ss & " L " & EndX & "," & EndY
-                        ss = ss & " L " & CurrentX & "," & CurrentY
+                        ss = ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        ss = ss & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         pathI.Data = Media.Geometry.Parse(ss)
                         LR = New RotateTransform
                         LR.CenterX = XCanvas(ReachEndXs(L))
@@ -592,17 +593,17 @@ Partial Public Class MainWindow
                         path1.StrokeThickness = 1
                         CurrentX = XCanvas(ReachEndXs(L) - FW1 * 0.5)
                         CurrentY = YCanvas(Ycrd(L))
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
                         EndY = YCanvas(Ycrd(L) + FL1)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = XCanvas(ReachEndXs(L) + FW1 * 0.5)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndY = YCanvas(Ycrd(L) - FL1)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
-                        sData = sData & " L " & EndX & "," & EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         path1.Data = Media.Geometry.Parse(sData)
                         LR = New RotateTransform
                         LR.CenterX = XCanvas(ReachEndXs(L))
@@ -659,11 +660,11 @@ Partial Public Class MainWindow
                                     Next
                                     CurrentX = x(0) + ReachEndXs(L)
                                     CurrentY = y(0) + Ycrd(L) + W1
-                                    sData = " M " & XCanvas(CurrentX) & "," & YCanvas(CurrentY)
+                                    sData = " M " & Convert.ToString(XCanvas(CurrentX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(CurrentY), CultureInfo.InvariantCulture)
                                     For count = 1 To numpts
                                         EndX = x(count) + ReachEndXs(L)
                                         EndY = y(count) + Ycrd(L) + W1
-                                        sData = sData & " L " & XCanvas(EndX) & "," & YCanvas(EndY)
+                                        sData = sData & " L " & Convert.ToString(XCanvas(EndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(EndY), CultureInfo.InvariantCulture)
                                     Next
                                     path3.Data = Media.Geometry.Parse(sData)
                                     CurrentX = XCanvas(ReachEndXs(L))
@@ -701,15 +702,15 @@ Partial Public Class MainWindow
                                     ' -1.41..1.41.
                                     CurrentX = x(0) + ReachEndXs(L) + Dc1 * 0.5
                                     CurrentY = y(0) + Ycrd(L) + W1
-                                    sData = " M " & XCanvas(CurrentX) & "," & YCanvas(CurrentY)
+                                    sData = " M " & Convert.ToString(XCanvas(CurrentX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(CurrentY), CultureInfo.InvariantCulture)
                                     For count = 1 To numpts
                                         EndX = x(count) + ReachEndXs(L) + Dc1 * 0.5
                                         EndY = y(count) + Ycrd(L) + W1
-                                        sData = sData & " L " & XCanvas(EndX) & "," & YCanvas(EndY)
+                                        sData = sData & " L " & Convert.ToString(XCanvas(EndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(EndY), CultureInfo.InvariantCulture)
                                     Next
                                     ' The half ellipse is open, so a line back to the first
                                     ' point closes the flat side.
-                                    sData = sData & " L " & XCanvas(CurrentX) & "," & YCanvas(CurrentY)
+                                    sData = sData & " L " & Convert.ToString(XCanvas(CurrentX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(CurrentY), CultureInfo.InvariantCulture)
                                     path3.Data = Media.Geometry.Parse(sData)
                                     CurrentX = XCanvas(ReachEndXs(L))
                                     CurrentY = YCanvas(Ycrd(L))
@@ -731,15 +732,15 @@ Partial Public Class MainWindow
                                     pathR.ToolTip = "Headwall - " & GetHeadwallEdge(InlEdge(L))
                                     CurrentX = XCanvas(ReachEndXs(L) - L1 * 0.5)
                                     CurrentY = YCanvas(Ycrd(L) + PSpan(L) * 0.5 + W1)
-                                    sData = " M " & CurrentX & "," & CurrentY
+                                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     EndX = XCanvas(ReachEndXs(L) + L1 * 0.5)
                                     EndY = CurrentY
-                                    sData = sData & " L " & EndX & "," & EndY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                     EndY = YCanvas(Ycrd(L) - PSpan(L) * 0.5 + W1)
-                                    sData = sData & " L " & EndX & "," & EndY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                     EndX = CurrentX
-                                    sData = sData & " L " & EndX & "," & EndY
-                                    sData = sData & " L " & CurrentX & "," & CurrentY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     pathR.Data = Media.Geometry.Parse(sData)
                                     LR = New RotateTransform
                                     LR.CenterX = XCanvas(ReachEndXs(L))
@@ -778,16 +779,16 @@ Partial Public Class MainWindow
                                 Next
                                 CurrentX = XCanvas(ReachEndXs(L) + FW1 * 0.5)
                                 CurrentY = YCanvas(Ycrd(L) + LC * 0.5)            'TR
-                                sData = " M " & CurrentX & "," & CurrentY
+                                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas(ReachEndXs(L) - FW1 * 0.5)
                                 EndY = YCanvas(Ycrd(L) + WtrW * 0.5)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndY = YCanvas(Ycrd(L) - WtrW * 0.5)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = CurrentX
                                 EndY = YCanvas(Ycrd(L) - LC * 0.5)
-                                sData = sData & " L " & EndX & "," & EndY
-                                sData = sData & " L " & CurrentX & "," & CurrentY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 pathW.Data = Media.Geometry.Parse(sData)
                             Else
                                 ' The water reach is 1.41 × depth above the invert plus half
@@ -797,15 +798,15 @@ Partial Public Class MainWindow
                                 If y6 > FW1 Then y6 = FW1
                                 CurrentX = XCanvas(ReachEndXs(L) + FW1 * 0.5)
                                 CurrentY = YCanvas(Ycrd(L) + DL * OutWid)
-                                sData = " M " & CurrentX & "," & CurrentY
+                                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 EndX = CurrentX
                                 EndY = YCanvas(Ycrd(L) - DL * OutWid)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas(ReachEndXs(L) + FW1 * 0.5 - y6)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndY = CurrentY
-                                sData = sData & " L " & EndX & "," & EndY
-                                sData = sData & " L " & CurrentX & "," & CurrentY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 pathW.Data = Media.Geometry.Parse(sData)
                             End If
 
@@ -833,15 +834,15 @@ Partial Public Class MainWindow
                             ' start rather than the node.
                             CurrentX = XCanvas(ReachStartXs(L))
                             CurrentY = YCanvas(YcrdD(L) + WeirLen(L) * 0.5 + Shft)
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachStartXs(L) + ReachLengths(L) - FW1 * 0.5)
                             EndY = CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas(YcrdD(L) - WeirLen(L) * 0.5 - Shft)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = CurrentX
-                            sData = sData & " L " & EndX & "," & EndY
-                            sData = sData & " L " & CurrentX & "," & CurrentY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             LR = New RotateTransform
                             LR.CenterX = XCanvas(ReachStartXs(L))
                             LR.CenterY = YCanvas(YcrdD(L))
@@ -873,21 +874,21 @@ Partial Public Class MainWindow
                                 path3.Cursor = Input.Cursors.Hand
                                 CurrentX = XCanvas(ReachStartXs(L))
                                 CurrentY = YCanvas(YcrdD(L) + WeirLen(L) * 0.5)
-                                sData = " M " & CurrentX & "," & CurrentY
+                                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas(ReachStartXs(L) + ReachLengths(L) - FW1 * 0.5)
                                 EndY = CurrentY
-                                sData = sData & " L " & EndX & "," & EndY   'TR
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)   'TR
                                 EndX = XCanvas(ReachStartXs(L) + ReachLengths(L) - FW1 * 0.5)
                                 EndY = YCanvas(YcrdD(L) + WeirLen(L) * 0.5)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndY = YCanvas(YcrdD(L) - WeirLen(L) * 0.5)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas(ReachStartXs(L) + ReachLengths(L) - FW1 * 0.5)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndY = YCanvas(YcrdD(L) - WeirLen(L) * 0.5)
                                 EndX = CurrentX
-                                sData = sData & " L " & EndX & "," & EndY
-                                sData = sData & " L " & CurrentX & "," & CurrentY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 path3.Data = Media.Geometry.Parse(sData)
                                 LR = New RotateTransform
                                 LR.CenterX = XCanvas(ReachStartXs(L))
@@ -914,15 +915,15 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas(Ycrd(L))
                             EndX = XCanvas(ReachEndXs(L))
                             EndY = YCanvas(Ycrd(L) + DL * 0.5)
-                            sData = " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L) + Shft * 2)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas(Ycrd(L) - DL * 0.5)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L))
-                            sData = sData & " L " & EndX & "," & EndY
-                            sData = sData & " L " & CurrentX & "," & CurrentY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             path1.Data = Media.Geometry.Parse(sData)
                             LR = New RotateTransform
                             LR.CenterX = XCanvas(ReachEndXs(L))
@@ -945,15 +946,15 @@ Partial Public Class MainWindow
                                 sData = ""
                                 CurrentX = XCanvas(ReachStartXs(L))
                                 CurrentY = YCanvas(YcrdD(L) + WeirLen(L) * 0.5 + Shft * 1)
-                                sData = " M " & CurrentX & "," & CurrentY
+                                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas(ReachStartXs(L) + ReachLengths(L) + Shft * 0)
                                 EndY = CurrentY
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndY = YCanvas(YcrdD(L) - WeirLen(L) * 0.5 - Shft * 1)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = CurrentX
-                                sData = sData & " L " & EndX & "," & EndY
-                                sData = sData & " L " & CurrentX & "," & CurrentY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 LR = New RotateTransform
                                 LR.CenterX = XCanvas(ReachStartXs(L))
                                 LR.CenterY = YCanvas(YcrdD(L))
@@ -987,21 +988,21 @@ Partial Public Class MainWindow
                                     path3.Cursor = Input.Cursors.Hand
                                     CurrentX = XCanvas(ReachStartXs(L))
                                     CurrentY = YCanvas(YcrdD(L) + WeirLen(L) * 0.5)
-                                    sData = " M " & CurrentX & "," & CurrentY
+                                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     EndX = XCanvas(ReachStartXs(L) + ReachLengths(L))
                                     EndY = CurrentY
-                                    sData = sData & " L " & EndX & "," & EndY   'TR
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)   'TR
                                     EndX = XCanvas(ReachStartXs(L) + ReachLengths(L) + Shft * 2) + 1  '+1 gives a continuous line
                                     EndY = YCanvas(YcrdD(L) + WtrW * 0.5)
-                                    sData = sData & " L " & EndX & "," & EndY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                     EndY = YCanvas(YcrdD(L) - WtrW * 0.5)
-                                    sData = sData & " L " & EndX & "," & EndY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                     EndX = XCanvas(ReachStartXs(L) + ReachLengths(L))
                                     EndY = YCanvas(YcrdD(L) - WeirLen(L) * 0.5)
-                                    sData = sData & " L " & EndX & "," & EndY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                     EndX = CurrentX
-                                    sData = sData & " L " & EndX & "," & EndY
-                                    sData = sData & " L " & CurrentX & "," & CurrentY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     path3.Data = Media.Geometry.Parse(sData)
                                     LR = New RotateTransform
                                     LR.CenterX = XCanvas(ReachStartXs(L))
@@ -1020,33 +1021,33 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas(Ycrd(L))
                             EndX = XCanvas(ReachEndXs(L))
                             EndY = YCanvas(Ycrd(L) + DL * 0.5)
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L) + W2 * Math.Cos(45 * Math.PI / 180))
                             EndY = YCanvas(Ycrd(L) + DL * 0.5 + W2 * Math.Sin(45 * Math.PI / 180))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L) + W2 * Math.Cos(45 * Math.PI / 180) + Shft * Math.Cos(45 * Math.PI / 180))
                             EndY = YCanvas(Ycrd(L) + DL * 0.5 + W2 * Math.Sin(45 * Math.PI / 180) - Shft * Math.Sin(45 * Math.PI / 180))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L) + Shft)
                             ' The inner return is set back by Shft × sin 22.5°, about 0.383 ×
                             ' Shft, so the wing wall shows thickness.
                             EndY = YCanvas(Ycrd(L) + DL * 0.5 - Shft * Math.Sin(22.5 * Math.PI / 180))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas(Ycrd(L) - DL * 0.5 + Shft * Math.Sin(22.5 * Math.PI / 180))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L) + W2 * Math.Cos(45 * Math.PI / 180) + Shft * Math.Cos(45 * Math.PI / 180))
                             EndY = YCanvas(Ycrd(L) - DL * 0.5 - W2 * Math.Sin(45 * Math.PI / 180) + Shft * Math.Sin(45 * Math.PI / 180))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L) + W2 * Math.Cos(45 * Math.PI / 180))
                             EndY = YCanvas(Ycrd(L) - DL * 0.5 - W2 * Math.Sin(45 * Math.PI / 180))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L))
                             EndY = YCanvas(Ycrd(L) - DL * 0.5)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas(ReachEndXs(L))
                             EndY = YCanvas(Ycrd(L))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             path1.Data = Media.Geometry.Parse(sData)
                             LR = New RotateTransform
                             LR.CenterX = XCanvas(ReachEndXs(L))
@@ -1080,17 +1081,17 @@ Partial Public Class MainWindow
                                 CurrentY = YCanvas(Ycrd(L) + DL * 0.5 - Shft * Math.Sin(22.5 * Math.PI / 180))
                                 EndX = XCanvas(ReachEndXs(L) + W2 * Math.Cos(45 * Math.PI / 180) + Shft * Math.Cos(45 * Math.PI / 180))
                                 EndY = YCanvas(Ycrd(L) + DL * 0.5 + W2 * Math.Sin(45 * Math.PI / 180) - Shft * Math.Sin(45 * Math.PI / 180))
-                                sData = sData & " M " & CurrentX & "," & CurrentY
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas(ReachEndXs(L) + W2 * Math.Cos(45 * Math.PI / 180) + Shft * Math.Cos(45 * Math.PI / 180))
                                 EndY = YCanvas(Ycrd(L) - DL * 0.5 - W2 * Math.Sin(45 * Math.PI / 180) + Shft * Math.Sin(45 * Math.PI / 180))
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas(ReachEndXs(L) + Shft)
                                 EndY = YCanvas(Ycrd(L) - DL * 0.5 + Shft * Math.Sin(22.5 * Math.PI / 180))
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 CurrentX = XCanvas(ReachEndXs(L) + Shft)
                                 CurrentY = YCanvas(Ycrd(L) + DL * 0.5 - Shft * Math.Sin(22.5 * Math.PI / 180))
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 path2.Data = Media.Geometry.Parse(sData)
                                 LR = New RotateTransform
                                 LR.CenterX = XCanvas(ReachEndXs(L))
@@ -1120,15 +1121,15 @@ Partial Public Class MainWindow
                                 sData = ""
                                 CurrentX = XCanvas(ReachStartXs(L))
                                 CurrentY = YCanvas(YcrdD(L) + WeirLen(L) * 0.5 + Shft)
-                                sData = " M " & CurrentX & "," & CurrentY
+                                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas(ReachStartXs(L) + ReachLengths(L) + Shft * 0)
                                 EndY = CurrentY
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndY = YCanvas(YcrdD(L) - WeirLen(L) * 0.5 - Shft)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = CurrentX
-                                sData = sData & " L " & EndX & "," & EndY
-                                sData = sData & " L " & CurrentX & "," & CurrentY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 LR = New RotateTransform
                                 LR.CenterX = XCanvas(ReachStartXs(L))
                                 LR.CenterY = YCanvas(YcrdD(L))
@@ -1158,21 +1159,21 @@ Partial Public Class MainWindow
                                     path3.Cursor = Input.Cursors.Hand
                                     CurrentX = XCanvas(ReachStartXs(L))
                                     CurrentY = YCanvas(YcrdD(L) + WeirLen(L) * 0.5)
-                                    sData = " M " & CurrentX & "," & CurrentY
+                                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     EndX = XCanvas(ReachStartXs(L) + ReachLengths(L))
                                     EndY = CurrentY
-                                    sData = sData & " L " & EndX & "," & EndY   'TR
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)   'TR
                                     EndX = XCanvas(ReachStartXs(L) + ReachLengths(L) + Shft * 1) + 1  '+1 gives a continuous line
                                     EndY = YCanvas(YcrdD(L) + WtrW * 0.5)
-                                    sData = sData & " L " & EndX & "," & EndY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                     EndY = YCanvas(YcrdD(L) - WtrW * 0.5)
-                                    sData = sData & " L " & EndX & "," & EndY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                     EndX = XCanvas(ReachStartXs(L) + ReachLengths(L))
                                     EndY = YCanvas(YcrdD(L) - WeirLen(L) * 0.5)
-                                    sData = sData & " L " & EndX & "," & EndY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                     EndX = CurrentX
-                                    sData = sData & " L " & EndX & "," & EndY
-                                    sData = sData & " L " & CurrentX & "," & CurrentY
+                                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     path3.Data = Media.Geometry.Parse(sData)
 
                                     LR = New RotateTransform
@@ -1252,31 +1253,31 @@ Partial Public Class MainWindow
                     CurrentY = YCanvas(YcrdD(L))
                     EndX = XCanvas(ReachStartXs(L))
                     EndY = YCanvas(YcrdD(L) + DL)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L) + DW * Math.Cos(45 * Math.PI / 180))  'Half wing wid
                     EndY = YCanvas(YcrdD(L) + DL + DW * Math.Sin(45 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L) + DW * Math.Cos(45 * Math.PI / 180) + FW1 * Math.Cos(45 * Math.PI / 180))
                     EndY = YCanvas(YcrdD(L) + DL + DW * Math.Sin(45 * Math.PI / 180) - FW1 * Math.Sin(45 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L) + FW1)
                     EndY = YCanvas(YcrdD(L) + DL - FW1 * Math.Sin(22.5 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas(YcrdD(L) - DL + FW1 * Math.Sin(22.5 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L) + DW * Math.Cos(45 * Math.PI / 180) + FW1 * Math.Cos(45 * Math.PI / 180))
                     EndY = YCanvas(YcrdD(L) - DL - DW * Math.Sin(45 * Math.PI / 180) + FW1 * Math.Sin(45 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L) + DW * Math.Cos(45 * Math.PI / 180))
                     EndY = YCanvas(YcrdD(L) - DL - DW * Math.Sin(45 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L))
                     EndY = YCanvas(YcrdD(L) - DL)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L))
                     EndY = YCanvas(YcrdD(L))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     path1.Data = Media.Geometry.Parse(sData)
                     LR = New RotateTransform
                     LR.CenterX = XCanvas(ReachStartXs(L))
@@ -1298,17 +1299,17 @@ Partial Public Class MainWindow
                     CurrentY = YCanvas(YcrdD(L) + DL - FW1 * Math.Sin(22.5 * Math.PI / 180))
                     EndX = XCanvas(ReachStartXs(L) + DW * Math.Cos(45 * Math.PI / 180) + FW1 * Math.Cos(45 * Math.PI / 180))
                     EndY = YCanvas(YcrdD(L) + DL + DW * Math.Sin(45 * Math.PI / 180) - FW1 * Math.Sin(45 * Math.PI / 180))
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L) + DW * Math.Cos(45 * Math.PI / 180) + FW1 * Math.Cos(45 * Math.PI / 180))
                     EndY = YCanvas(YcrdD(L) - DL - DW * Math.Sin(45 * Math.PI / 180) + FW1 * Math.Sin(45 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L) + FW1)
                     EndY = YCanvas(YcrdD(L) - DL + FW1 * Math.Sin(22.5 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas(ReachStartXs(L) + FW1)
                     CurrentY = YCanvas(YcrdD(L) + DL - FW1 * Math.Sin(22.5 * Math.PI / 180))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     path2.Data = Media.Geometry.Parse(sData)
                     LR = New RotateTransform
                     LR.CenterX = XCanvas(ReachStartXs(L))
@@ -1337,15 +1338,15 @@ Partial Public Class MainWindow
                         ' The water wedge spreads at 25° across while advancing at 45° along,
                         ' so it stays inside the wings.
                         EndY = YCanvas(YcrdD(L) + PipeSpan * 0.5 + DW * Math.Sin(25 * Math.PI / 180) - FW1 * Math.Sin(25 * Math.PI / 180))
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY      'TL
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)      'TL
                         EndX = XCanvas(ReachStartXs(L) + DW * Math.Cos(45 * Math.PI / 180) + FW1 * Math.Cos(45 * Math.PI / 180))
                         EndY = YCanvas(YcrdD(L) - PipeSpan * 0.5 - DW * Math.Sin(25 * Math.PI / 180) + FW1 * Math.Sin(25 * Math.PI / 180))
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = XCanvas(ReachStartXs(L) + FW1)
                         EndY = YCanvas(YcrdD(L) - PipeSpan * 0.5)
-                        sData = sData & " L " & EndX & "," & EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         path2.Data = Media.Geometry.Parse(sData)
                         LR = New RotateTransform
                         LR.CenterX = XCanvas(ReachStartXs(L))
@@ -1495,15 +1496,15 @@ Partial Public Class MainWindow
                     ' The apron flares from ±DL at the outfall to ±(DL + 0.67 × DW × 0.25) at
                     ' DW out. Example: DL 3 and DW 8 give ±4.34.
                     EndY = YCanvas(YcrdD(L) + DL + 0.67 * DW * 0.25)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY      'Top
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)      'Top
                     EndX = XCanvas(ReachStartXs(L) + DW)
                     EndY = YCanvas(YcrdD(L) - DL - 0.67 * DW * 0.25)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas(ReachStartXs(L))
                     EndY = YCanvas(YcrdD(L) - DL)
-                    sData = sData & " L " & EndX & "," & EndY
-                    sData = sData & " L " & CurrentX & "," & CurrentY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     path1.Data = Media.Geometry.Parse(sData)
                     LR = New RotateTransform
                     LR.CenterX = XCanvas(ReachStartXs(L))
@@ -1528,15 +1529,15 @@ Partial Public Class MainWindow
                         ' The water starts at the pipe half-span and flares at 0.15 rather
                         ' than 0.25, so it stays inside the apron.
                         EndY = YCanvas(YcrdD(L) + DL + 0.67 * DW * 0.15)
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY      'TL
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)      'TL
                         EndX = XCanvas(ReachStartXs(L) + DW)
                         EndY = YCanvas(YcrdD(L) - DL - 0.67 * DW * 0.15)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = XCanvas(ReachStartXs(L))
                         EndY = YCanvas(YcrdD(L) - PipeSpan * 0.5)
-                        sData = sData & " L " & EndX & "," & EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         path1.Data = Media.Geometry.Parse(sData)
                         LR = New RotateTransform
                         LR.CenterX = XCanvas(ReachStartXs(L))
@@ -1572,8 +1573,8 @@ Partial Public Class MainWindow
                 CurrentY = YCanvas(YcrdD(L))
                 EndX = XCanvas(ReachStartXs(L) - W * 1 * Math.Cos(45 * Math.PI / 180) - DW * 2 * Math.Cos(45 * Math.PI / 180))
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                 LR = New RotateTransform
                 LR.CenterX = XCanvas(ReachStartXs(L))
