@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -108,8 +109,8 @@ Partial Public Class MainWindow
             Xd = EndX - Xd * D
             Yd = EndY - CurrentY
             Yd = EndY - Yd * D
-            sData = sData & " M " & Xd & "," & Yd
-            sData = sData & " L " & Xu & "," & Yu
+            sData = sData & " M " & Convert.ToString(Xd, CultureInfo.InvariantCulture) & "," & Convert.ToString(Yd, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(Xu, CultureInfo.InvariantCulture) & "," & Convert.ToString(Yu, CultureInfo.InvariantCulture)
             ' Xu is the junction end, so the arrowhead points at the junction. It must run before
             ' the Parse below.
             If H > 75 Then DrawLineArrow(Xu, Xd, Yu, Yd)
@@ -261,16 +262,16 @@ Partial Public Class MainWindow
             CurrentY = YCanvas(Ycrd(L)) + D * 0.667
             ' Circle arc from 0.667·D below the junction line to 0.667·D above it, then two arcs
             ' back to a point Ofst right of the junction, giving a teardrop shape.
-            sData = " M " & CurrentX & "," & CurrentY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             EndX = CurrentX
             EndY = YCanvas(Ycrd(L)) - D * 0.667
-            sData = sData & " A " & D & "," & D & ",270,1,0," & EndX & "," & EndY
+            sData = sData & " A " & Convert.ToString(D, CultureInfo.InvariantCulture) & "," & Convert.ToString(D, CultureInfo.InvariantCulture) & ",270,1,0," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             'flowline arc
             EndX = XCanvas(ReachEndXs(L)) + Ofst
             EndY = YCanvas(Ycrd(L))
-            sData = sData & " A " & (2 * D) & "," & (2 * D) & ",45,0,1," & EndX & "," & EndY
-            sData = sData & " M " & EndX & "," & EndY
-            sData = sData & " A " & (2 * D) & "," & (2 * D) & ",45,0,1," & CurrentX & "," & CurrentY
+            sData = sData & " A " & Convert.ToString((2 * D), CultureInfo.InvariantCulture) & "," & Convert.ToString((2 * D), CultureInfo.InvariantCulture) & ",45,0,1," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData & " M " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData & " A " & Convert.ToString((2 * D), CultureInfo.InvariantCulture) & "," & Convert.ToString((2 * D), CultureInfo.InvariantCulture) & ",45,0,1," & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             Daa.Data = System.Windows.Media.Geometry.Parse(sData)
 
             b = Bearing(L)
@@ -366,8 +367,8 @@ Partial Public Class MainWindow
                 Xd = EndX - Xd * D
                 Yd = EndY - CurrentY
                 Yd = EndY - Yd * D
-                sData = sData & " M " & Xd & "," & Yd
-                sData = sData & " L " & Xu & "," & Yu
+                sData = sData & " M " & Convert.ToString(Xd, CultureInfo.InvariantCulture) & "," & Convert.ToString(Yd, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(Xu, CultureInfo.InvariantCulture) & "," & Convert.ToString(Yu, CultureInfo.InvariantCulture)
                 ' Xd lies at the CurrentX end, so the arrowhead points toward the downstream inlet
                 ' or stub end.
                 If D > 0.5 Then DrawLineArrow(Xd, Xu, Yd, Yu)
@@ -379,8 +380,8 @@ Partial Public Class MainWindow
                 EndY = YCanvas(Ycrd(CursorX))
                 ' The start point is 0.1 above the end point, so this large arc draws an almost
                 ' full circle. Identical endpoints would make the arc draw nothing.
-                sData = sData & " M " & EndX & "," & (EndY - 0.1)
-                sData = sData & " A " & Radius & "," & Radius & ",0,1,0," & EndX & "," & EndY
+                sData = sData & " M " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString((EndY - 0.1), CultureInfo.InvariantCulture)
+                sData = sData & " A " & Convert.ToString(Radius, CultureInfo.InvariantCulture) & "," & Convert.ToString(Radius, CultureInfo.InvariantCulture) & ",0,1,0," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             End If
         Next
         Gp.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -428,8 +429,8 @@ Partial Public Class MainWindow
                 Xd = EndX - Xd * D
                 Yd = EndY - CurrentY
                 Yd = EndY - Yd * D
-                sData = sData & " M " & Xd & "," & Yd
-                sData = sData & " L " & Xu & "," & Yu
+                sData = sData & " M " & Convert.ToString(Xd, CultureInfo.InvariantCulture) & "," & Convert.ToString(Yd, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(Xu, CultureInfo.InvariantCulture) & "," & Convert.ToString(Yu, CultureInfo.InvariantCulture)
                 If D > 0.5 Then DrawLineArrow(Xd, Xu, Yd, Yu)
             End If
         Next
@@ -473,8 +474,8 @@ Partial Public Class MainWindow
         Y4 = DnYcrd - D * Math.Sin(AngX2)
         X3 = DnXcrd - D * Math.Cos(AngX1)
         X4 = DnXcrd - D * Math.Cos(AngX2)
-        sData = sData & " M " & X3 & "," & Y3
-        sData = sData & " L " & DnXcrd & "," & DnYcrd
-        sData = sData & " L " & X4 & "," & Y4 & " Z"
+        sData = sData & " M " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(DnXcrd, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnYcrd, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y4, CultureInfo.InvariantCulture) & " Z"
     End Sub
 End Class
