@@ -6,6 +6,7 @@ Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports System.Windows.Resources
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -167,8 +168,8 @@ Partial Public Class MainWindow
                     y1 = YCanvas(DXFL(2, CursorX))
                     X2 = XCanvas(DXFL(3, CursorX))
                     y2 = YCanvas(DXFL(4, CursorX))
-                    sData = sData & " M " & X1 & "," & y1  'Move Start
-                    sData = sData & " L " & X2 & "," & y2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)  'Move Start
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(y2, CultureInfo.InvariantCulture)
                 Next
                 'Plot Arcs
                 Dim RadX As Double
@@ -213,9 +214,9 @@ Partial Public Class MainWindow
                             IsItLarge = 0
                     End Select
                     'Move to Arc start
-                    sData = sData & " M " & X1 & "," & y1
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y1, CultureInfo.InvariantCulture)
                     'Arc to Arc End
-                    sData = sData & " A " & RadX & "," & RadY & "," & TotalDeflA & "," & IsItLarge & ",0," & X2 & "," & y2
+                    sData = sData & " A " & Convert.ToString(RadX, CultureInfo.InvariantCulture) & "," & Convert.ToString(RadY, CultureInfo.InvariantCulture) & "," & Convert.ToString(TotalDeflA, CultureInfo.InvariantCulture) & "," & Convert.ToString(IsItLarge, CultureInfo.InvariantCulture) & ",0," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(y2, CultureInfo.InvariantCulture)
                     CursorX = CursorX + 1
                 Loop
                 DXFPath.Data = Geometry.Parse(sData)
