@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -394,8 +395,8 @@ Partial Public Class MainWindow
                     RX = RX + 1 / AddTicks
                     CurrentY = YCanvas2(BeginY + RX * Scy)
                     MainMod.EndY = CurrentY ' The points on the line are on the same horizontall plane.
-                    sData = sData + " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData + " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 Next
             Next
             Path.Data = Geometry.Parse(sData)
@@ -416,8 +417,8 @@ Partial Public Class MainWindow
             MainMod.EndX = CurrentX
             MainMod.EndY = YCanvas2(EndY)
             If ProfVertLinesOn = True Or CursorX = 0 Or CursorX = XTicks Then 'draw all vertiacal lines if ProfVertLinesOn =true or just draw 1st and last
-                sData = sData & " M " & CurrentX & "," & CurrentY ' added M to avoid line between tick marks
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) ' added M to avoid line between tick marks
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             End If
             legend = New System.Windows.Controls.Label
             XPos = BeginX + CursorX * Scx
@@ -474,8 +475,8 @@ Partial Public Class MainWindow
             MainMod.EndX = XCanvas2(BeginX + XTicks * Scx) + Canvas2.Width * 0.01 * YPos
             CurrentY = YCanvas2(BeginY + TickY * Scy)
             MainMod.EndY = CurrentY
-            sData = sData & " M " & CurrentX & "," & CurrentY ' added M to avoid line between tick marks
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) ' added M to avoid line between tick marks
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             legend = New System.Windows.Controls.Label
             ' Elevations are truncated, not rounded, to two decimals before formatting, so 93.456
             ' is shown from 93.45.
@@ -630,11 +631,11 @@ Partial Public Class MainWindow
             MainMod.EndY = YCanvas2(InvDn - (HalfWidth))
             ' M, V, H, V, H traces a closed rectangle: a base slab from InvDn down by HalfWidth, 2
             ' × RlcDn wide.
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " V " & MainMod.EndY
-            sData = sData & " H " & MainMod.EndX
-            sData = sData & " V " & CurrentY
-            sData = sData & " H " & CurrentX
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
             Polyline.Data = Geometry.Parse(sData)
             ' A weir gets no base slab, only the narrower body built next.
             If Inltype(DnsLn(SelSet(1))) <> 7 Then Canvas2.Children.Add(Polyline)
@@ -662,13 +663,13 @@ Partial Public Class MainWindow
                 MainMod.EndX = XCanvas2(XCord(0) + (RlcDn))
             End If
             sData = ""
-            sData = sData & " M " & CurrentX & "," & CurrentY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             ' The body runs from the base invert up to HvU, the structure top.
             MainMod.EndY = YCanvas2(HvU)
-            sData = sData & " V " & MainMod.EndY
-            sData = sData & " H " & MainMod.EndX
-            sData = sData & " V " & CurrentY
-            sData = sData & " H " & CurrentX
+            sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
             Polyline2.Data = Geometry.Parse(sData)
             Canvas2.Children.Add(Polyline2)
         End If
@@ -774,14 +775,14 @@ Partial Public Class MainWindow
                 ' edge, not its center, lies on the surface elevation. The same offset is used on
                 ' the ground lines below.
                 CurrentY = YCanvas2(ProfileElevationsEx(SelSet(CursorX), 0)) + (TinLineDash.StrokeThickness * 0.5)
-                sDataEx = " M " & CurrentX & "," & CurrentY
+                sDataEx = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 For ConnectingScanIndex = 1 To MaxGndPts
                     ' A point with both station and elevation 0 ends the list, and later slots are
                     ' not read.
                     If ProfileStationsEx(SelSet(CursorX), ConnectingScanIndex) = 0 And ProfileElevationsEx(SelSet(CursorX), ConnectingScanIndex) = 0 Then Exit For 'avoids lines when grnd surface width > the pipe runs creating false lines within surface
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1) + ProfileStationsEx(SelSet(CursorX), ConnectingScanIndex))
                     MainMod.EndY = YCanvas2(ProfileElevationsEx(SelSet(CursorX), ConnectingScanIndex)) + (TinLineDash.StrokeThickness * 0.5)
-                    sDataEx = sDataEx & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sDataEx = sDataEx & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 Next ConnectingScanIndex
                 TinLineDash.Data = Geometry.Parse(sDataEx)
                 Canvas2.Children.Add(TinLineDash)
@@ -805,17 +806,17 @@ Partial Public Class MainWindow
                     MainMod.EndX = XCanvas2(XCord(CursorX) - RlcUp) 'change the pipe for other inlet
                 End If
                 MainMod.EndY = YCanvas2(HvU) + LineDash.StrokeThickness * 0.5 'HvU is the elevation of the line pipe (used for all lines)
-                sData = " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             Else  'Draw the NRCS Surface Polyline (which should be entered from the right hand side)
                 CurrentX = XCanvas2(XCord(CursorX - 1))
                 CurrentY = YCanvas2(ProfileElevations(SelSet(CursorX), 0)) + LineDash.StrokeThickness * 0.5
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 For ConnectingScanIndex = 1 To MaxGndPts
                     If ProfileStations(SelSet(CursorX), ConnectingScanIndex) = 0 And ProfileElevations(SelSet(CursorX), ConnectingScanIndex) = 0 Then Exit For 'avoids lines when grnd surface width > the pipe runs creating false lines within surface
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1) + ProfileStations(SelSet(CursorX), ConnectingScanIndex))
                     MainMod.EndY = YCanvas2(ProfileElevations(SelSet(CursorX), ConnectingScanIndex)) + LineDash.StrokeThickness * 0.5
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 Next ConnectingScanIndex
                 ' For a channel the design depth is a dashed line at invert plus PRpls at both
                 ' ends, within the same structure offsets as the ground.
@@ -838,8 +839,8 @@ Partial Public Class MainWindow
                         MainMod.EndX = XCanvas2(XCord(CursorX) - RlcUp) 'change the pipe for other inlet
                     End If
                     MainMod.EndY = YCanvas2(InvU(SelSet(CursorX)) + PRpls)
-                    LCULDrop = " M " & CurrentX & "," & CurrentY
-                    LCULDrop = LCULDrop & " L " & MainMod.EndX & "," & MainMod.EndY
+                    LCULDrop = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    LCULDrop = LCULDrop & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     ChannelSectPoly.Data = Geometry.Parse(LCULDrop)
                     Canvas2.Children.Add(ChannelSectPoly)
                 End If
@@ -874,7 +875,7 @@ Partial Public Class MainWindow
                         MainMod.EndY = YCanvas2(InvU(SelSet(CursorX)) + PRise(SelSet(CursorX))) + 2 'gives the pipe slight width at the bottom of pipe to the grnd line
                     End If
                 End If
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                 MainMod.EndX = CurrentX
                 ' Keep the top of the hole in the ground at the invert of the pipe for confirmation of invert
@@ -887,9 +888,9 @@ Partial Public Class MainWindow
                         MainMod.EndY = YCanvas2(InvD(SelSet(CursorX)) + PRise(SelSet(CursorX))) + 2 'ver 25.00
                     End If
                 End If
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 'back to the starting point (CurrentX,CurrentY)
-                sData = sData & " L " & CurrentX & "," & CurrentY
+                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             End If
             LineDash.Data = Geometry.Parse(sData)
             Canvas2.Children.Add(LineDash)
@@ -929,15 +930,15 @@ Partial Public Class MainWindow
                     ' the stroke thickness above the upstream invert up to HvU.
                     CurrentX = XCanvas2((XCord(CursorX) - 2 * (HalfWidth))) 'used this version because there is no elbow
                     CurrentY = YCanvas2(InvU(SelSet(CursorX))) - PolyLine7.StrokeThickness 'used to keep thick weir line from image extent increasing
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     MainMod.EndY = YCanvas2(HvU)
-                    sData = sData & " V " & MainMod.EndY
+                    sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     MainMod.EndX = XCanvas2(XCord(CursorX)) 'No elbow W/O
-                    sData = sData & " H " & MainMod.EndX
+                    sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
                     CurrentY = YCanvas2(InvU(SelSet(CursorX))) - PolyLine7.StrokeThickness
-                    sData = sData & " V " & CurrentY
+                    sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     MainMod.EndX = CurrentX
-                    sData = sData & " H " & MainMod.EndX
+                    sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
                     PolyLine7.Data = Geometry.Parse(sData)
                     Canvas2.Children.Add(PolyLine7)
                 Case 8
@@ -974,11 +975,11 @@ Partial Public Class MainWindow
                                 If InvU(ConnectingScanIndex) < InvDn And InvU(ConnectingScanIndex) <> 0 Then InvDn = InvU(ConnectingScanIndex)
                                 CurrentY = YCanvas2(InvDn)
                                 MainMod.EndY = YCanvas2(InvDn - (HalfWidth))
-                                sData = sData & " M " & CurrentX & "," & CurrentY
-                                sData = sData & " V " & MainMod.EndY
-                                sData = sData & " H " & MainMod.EndX
-                                sData = sData & " V " & CurrentY
-                                sData = sData & " H " & CurrentX
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                                sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+                                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
                                 PolyLineMain8.Data = Geometry.Parse(sData)
                                 Canvas2.Children.Add(PolyLineMain8)
                                 'Draw Diversion Line
@@ -997,13 +998,13 @@ Partial Public Class MainWindow
                                     PolyLineDiv.Stroke = LineColor
                                     PolyLineDiv.StrokeThickness = 2
                                 End If
-                                sData = sData & " M " & CurrentX & "," & CurrentY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 MainMod.EndY = YCanvas2(HvU)
-                                sData = sData & " V " & MainMod.EndY
+                                sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 MainMod.EndX = XCanvas2(XCord(CursorX) + RlcUp)
-                                sData = sData & " H " & MainMod.EndX
-                                sData = sData & " V " & CurrentY
-                                sData = sData & " H " & CurrentX
+                                sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+                                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
                                 PolyLineDiv.Data = Geometry.Parse(sData)
                                 Canvas2.Children.Add(PolyLineDiv)
                                 Exit For 'don't go through again- only one instance for the Main Diversion Line should be drawn
@@ -1046,11 +1047,11 @@ Partial Public Class MainWindow
                     Next
                     CurrentY = YCanvas2(InvDn)
                     MainMod.EndY = YCanvas2(InvDn - (HalfWidth))
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " V " & MainMod.EndY
-                    sData = sData & " H " & MainMod.EndX
-                    sData = sData & " V " & CurrentY
-                    sData = sData & " H " & CurrentX
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
                     PolyLineV.Data = Geometry.Parse(sData)
                     Canvas2.Children.Add(PolyLineV)
 
@@ -1073,13 +1074,13 @@ Partial Public Class MainWindow
                         PolyLine4.StrokeThickness = 2
                     End If
                     ' This rectangle is the structure body, from the slab top at InvDn up to HvU.
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     MainMod.EndY = YCanvas2(HvU)
-                    sData = sData & " V " & MainMod.EndY
+                    sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     MainMod.EndX = XCanvas2(XCord(CursorX) + RlcUp)
-                    sData = sData & " H " & MainMod.EndX
-                    sData = sData & " V " & CurrentY
-                    sData = sData & " H " & CurrentX
+                    sData = sData & " H " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
                     PolyLine4.Data = Geometry.Parse(sData)
                     Canvas2.Children.Add(PolyLine4)
             End Select
@@ -1286,14 +1287,14 @@ Partial Public Class MainWindow
                 ' The outline is traced at the downstream invert, starting from the upstream end:
                 ' up to the crown, across to the downstream end, down to the invert and back. The
                 ' transforms below then give it its slope.
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 If DnsLn(SelSet(CursorX)) = 0 Then
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1))
                 Else
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1) + RlcDn)
                 End If
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 'straihgt divder
                 If DnsLn(SelSet(CursorX)) = 0 Then
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1))
@@ -1301,9 +1302,9 @@ Partial Public Class MainWindow
                     MainMod.EndX = XCanvas2(XCord(CursorX - 1) + RlcDn)
                 End If
                 MainMod.EndY = YCanvas2(InvD(SelSet(CursorX)))
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
-                sData = sData & " L " & CurrentX & "," & CurrentY
+                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 ' A skew of Angle followed by a rotation of the same Angle keeps the pipe's end
                 ' walls vertical while tilting its crown and invert. The downstream invert corner
                 ' stays fixed through both transforms, because it is on the skew's center line and
@@ -1362,8 +1363,8 @@ Partial Public Class MainWindow
                 End If
                 MainMod.EndX = CurrentX
                 MainMod.EndY = YCanvas2(InvU(SelSet(CursorX))) + (LineTRCV.StrokeThickness * 0.5)
-                sData = " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                 ' The path then runs to the downstream end. When a downstream line exists, it
                 ' drops to that line's upstream invert, or to this line's InvD when that invert is
@@ -1371,14 +1372,14 @@ Partial Public Class MainWindow
                 MainMod.EndX = XCanvas2(XCord(CursorX - 1) + (RlcDn)) 'change point again for upstream line
                 If DnsLn(SelSet(CursorX)) > 0 Then MainMod.EndX = MainMod.EndX - (LineTRCV.StrokeThickness * 0.5)
                 MainMod.EndY = YCanvas2(InvD(SelSet(CursorX))) + (LineTRCV.StrokeThickness * 0.5)
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 If DnsLn(SelSet(CursorX)) > 0 Then
                     If InvU(DnsLn(SelSet(CursorX))) = 0 Then
                         MainMod.EndY = YCanvas2(InvD(SelSet(CursorX)))
                     Else
                         MainMod.EndY = YCanvas2(InvU(DnsLn(SelSet(CursorX))))
                     End If
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 End If
                 LineTRCV.Data = Geometry.Parse(sData)
                 Canvas2.Children.Add(LineTRCV)
@@ -1587,7 +1588,7 @@ Partial Public Class MainWindow
                                 CurrentY = YCanvas2(HgJa(DnsLn(SelSet(CursorX))))
                             End If
                         End If
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         If LType(SelSet(CursorX)) = 3 And DnsLn(SelSet(CursorX)) > 0 Then
                             ' When this channel drains into a pipe that is not full, or into a
                             ' weir, the step to HgDn is a curve spanning DepD horizontally.
@@ -1603,12 +1604,12 @@ Partial Public Class MainWindow
                                 ChLCX = ChLIX
                                 MainMod.EndX = XCanvas2(XCord(CursorX - 1) + DepD(SelSet(CursorX))) 'up of pipe in street
                                 MainMod.EndY = YCanvas2(HgDn(SelSet(CursorX)))
-                                sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             Else
                                 MainMod.EndX = XCanvas2(XCord(CursorX - 1) + pulup)
                                 MainMod.EndY = YCanvas2(HgDn(SelSet(CursorX)))
-                                sData = sData & " M " & CurrentX & "," & CurrentY
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                         Else
                             ChLIY = CurrentY
@@ -1621,12 +1622,12 @@ Partial Public Class MainWindow
                             ChLCX = ChLIX
                             MainMod.EndX = XCanvas2(XCord(CursorX - 1) + (pulup))
                             MainMod.EndY = ChLCY
-                            sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                            sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
 
                         MainMod.EndX = XCanvas2((XCord(CursorX - 1) + pulup + (JmpLoc(SelSet(CursorX)))))
                         MainMod.EndY = YCanvas2(HgJ2(SelSet(CursorX))) 'END at this point
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                         'With straight grade 
                         Dim GeWidth As Single
@@ -1639,13 +1640,13 @@ Partial Public Class MainWindow
                         ChLIY = YCanvas2(HgJ2(SelSet(CursorX)))
                         ChLCX = ChLIX
                         GeWidth = XCanvas2(GEx + JmpLoc(SelSet(CursorX)) + JmpLen(SelSet(CursorX)))
-                        sData = sData + " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(GeWidth) & "," & CStr(MainMod.EndY)
+                        sData = sData + " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(GeWidth, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         If LType(SelSet(CursorX)) = 3 Then
                             UpstreamChnTrans(intlpUp)
                         Else
                             MainMod.EndX = XCanvas2((XCord(CursorX) - intlpUp)) 'Shifts the pt to the left to close the elbow
                             MainMod.EndY = YCanvas2(HgUp(SelSet(CursorX)))
-                            sData = sData + " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData + " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
                     Else
                         ' Without a jump, the HGL runs from the downstream junction grade through
@@ -1662,7 +1663,7 @@ Partial Public Class MainWindow
                             Else
                                 CurrentY = YCanvas2(HgJa(DnsLn(SelSet(CursorX)))) 'change to hgJa
                             End If
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             If LType(SelSet(CursorX)) = 3 Then
                                 If LType(DnsLn(SelSet(CursorX))) <> 3 And (DepU(DnsLn(SelSet(CursorX))) < PRise(DnsLn(SelSet(CursorX))) Or Inltype(DnsLn(SelSet(CursorX))) = 7) Then
                                     ChLIY = CurrentY
@@ -1671,11 +1672,11 @@ Partial Public Class MainWindow
                                     ChLCX = ChLIX
                                     MainMod.EndX = XCanvas2((XCord(CursorX - 1) + DepD(SelSet(CursorX)))) 'up of pipe in street
                                     MainMod.EndY = YCanvas2(HgDn(SelSet(CursorX)))
-                                    sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                    sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 Else
                                     MainMod.EndX = XCanvas2((XCord(CursorX - 1) + intlp))
                                     MainMod.EndY = YCanvas2(HgDn(SelSet(CursorX)))
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 End If
                             Else
                                 ChLIY = CurrentY
@@ -1688,25 +1689,25 @@ Partial Public Class MainWindow
                                 ChLCX = ChLIX
                                 MainMod.EndX = XCanvas2((XCord(CursorX - 1) + intlp))
                                 MainMod.EndY = ChLCY
-                                sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                             If LType(SelSet(CursorX)) = 3 Then
                                 UpstreamChnTrans(intlpUp)
                             Else
                                 MainMod.EndX = XCanvas2((XCord(CursorX) - intlpUp)) 'moves the starting point 1 foot and the width, 1 foot over
                                 MainMod.EndY = YCanvas2(HgUp(SelSet(CursorX)))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                         Else
                             CurrentX = XCanvas2(XCord(CursorX - 1))
                             CurrentY = YCanvas2(HgDn(SelSet(CursorX)))
-                            sData = sData & " M " & CurrentX & "," & CurrentY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             If LType(SelSet(CursorX)) = 3 Then
                                 UpstreamChnTrans(intlpUp)
                             Else
                                 MainMod.EndX = XCanvas2((XCord(CursorX) - intlpUp)) 'moves the starting point 1 foot and the width, 1 foot over
                                 MainMod.EndY = YCanvas2(HgUp(SelSet(CursorX)))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                         End If
                     End If
@@ -1725,17 +1726,17 @@ Partial Public Class MainWindow
                             MainMod.EndX = XCanvas2((XCord(CursorX) + (0.5 * intlpUp)))
                         End If
                         MainMod.EndY = ChLCY
-                        sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                        sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     Else
                         ' For channels the HGL is closed down to the channel bottom and filled.
                         If LType(SelSet(CursorX)) = 3 Then
                             Polyline3.Fill = Brushes.DodgerBlue
                             Polyline3.Opacity = 0.7
                             MainMod.EndY = YCanvas2(InvU(SelSet(CursorX))) 'point at the starting point vertically
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             MainMod.EndX = XCanvas2((XCord(CursorX - 1) + intlp)) 'moves the starting point the street depth over
                             MainMod.EndY = YCanvas2(InvD(SelSet(CursorX))) - (Polyline3.StrokeThickness * 0.5)
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
                     End If
                     Polyline3.Data = Geometry.Parse(sData)
@@ -1757,20 +1758,20 @@ Partial Public Class MainWindow
                             CurrentX = XCanvas2((XCord(CursorX - 1) + (0.5 * intlp)))
                         End If
                         CurrentY = YCanvas2(GroundElevationDown(SelSet(CursorX)))
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         MainMod.EndX = XCanvas2(XCord(CursorX) - (2 * (HalfWidth)))
                         MainMod.EndY = YCanvas2(WeirElev(SelSet(CursorX)))
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         MainMod.EndX = XCanvas2(XCord(CursorX))
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         MainMod.EndY = YCanvas2(HgJa(SelSet(CursorX)))
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         MainMod.EndX = XCanvas2(XCord(CursorX) - (2 * (HalfWidth)))
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         MainMod.EndX = CurrentX
                         MainMod.EndY = YCanvas2(GroundElevationDown(SelSet(CursorX)) + GutterDepth(SelSet(CursorX)))
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         Polyline3.Data = Geometry.Parse(sData)
                         Canvas2.Children.Add(Polyline3)
                     End If
@@ -1816,7 +1817,7 @@ Partial Public Class MainWindow
                                 CurrentY = YCanvas2(EgJa(DnsLn(SelSet(CursorX))))
                             End If
                         End If
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         ChLIY = CurrentY
                         If Inltype(DnsLn(SelSet(CursorX))) = 8 Then
                             ChLIX = XCanvas2((XCord(CursorX - 1) + (0.5 * intlp2)))
@@ -1827,11 +1828,11 @@ Partial Public Class MainWindow
                         ChLCX = ChLIX
                         MainMod.EndX = XCanvas2((XCord(CursorX - 1) + (pulup)))
                         MainMod.EndY = ChLCY
-                        sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                        sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         MainMod.EndX = XCanvas2((XCord(CursorX - 1) + (pulup) + (JmpLoc(SelSet(CursorX)))))
                         ' At the jump ends the EGL is drawn at HgJ2 + HvJ2 and at HgJ1 + HvJ1.
                         MainMod.EndY = YCanvas2((HgJ2(SelSet(CursorX)) + HvJ2(SelSet(CursorX))))
-                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         'With straight grade 
                         Dim GeWidth As Single
                         Dim GEx As Single = (XCord(CursorX - 1) + pulup) 'Start of the DH grade line
@@ -1841,13 +1842,13 @@ Partial Public Class MainWindow
                         ChLIY = YCanvas2(HgJ2(SelSet(CursorX)) + HvJ2(SelSet(CursorX)))
                         ChLCX = ChLIX
                         GeWidth = XCanvas2(GEx + JmpLoc(SelSet(CursorX)) + JmpLen(SelSet(CursorX)))
-                        sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(GeWidth) & "," & CStr(MainMod.EndY)
+                        sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(GeWidth, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         If LType(SelSet(CursorX)) = 3 Then
                             UpstreamChnTransEGL(intlpUp2)
                         Else
                             MainMod.EndX = XCanvas2((XCord(CursorX) - intlpUp2)) 'Shifts the pt to the left to close the elbow
                             MainMod.EndY = YCanvas2(EgU(SelSet(CursorX)))
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If
                     Else
                         If DnsLn(SelSet(CursorX)) > 0 Then
@@ -1861,7 +1862,7 @@ Partial Public Class MainWindow
                             Else
                                 CurrentY = YCanvas2(EgJa(DnsLn(SelSet(CursorX))))
                             End If
-                            sData = sData & " M " & CurrentX & "," & CurrentY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             ChLIY = CurrentY
                             If Inltype(DnsLn(SelSet(CursorX))) = 8 Then
                                 ChLIX = XCanvas2((XCord(CursorX - 1) + (0.5 * intlp2)))
@@ -1872,24 +1873,24 @@ Partial Public Class MainWindow
                             ChLCX = ChLIX
                             MainMod.EndX = XCanvas2((XCord(CursorX - 1) + (intlp2)))
                             MainMod.EndY = ChLCY
-                            sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                            sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             If LType(SelSet(CursorX)) = 3 Then
                                 UpstreamChnTransEGL(intlpUp2)
                             Else
                                 MainMod.EndX = XCanvas2((XCord(CursorX) - intlpUp2)) 'moves the starting point 1 foot and the width, 1 foot over
                                 MainMod.EndY = YCanvas2(EgU(SelSet(CursorX)))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                         Else
                             CurrentX = XCanvas2(XCord(CursorX - 1))
                             CurrentY = YCanvas2(EgD(SelSet(CursorX)))
-                            sData = sData & " M " & CurrentX & "," & CurrentY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             If LType(SelSet(CursorX)) = 3 Then
                                 UpstreamChnTransEGL(intlpUp2)
                             Else
                                 MainMod.EndX = XCanvas2((XCord(CursorX) - intlpUp2)) 'moves the starting point 1 foot and the width, 1 foot over
                                 MainMod.EndY = YCanvas2(EgU(SelSet(CursorX)))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                         End If
                     End If
@@ -1906,7 +1907,7 @@ Partial Public Class MainWindow
                         MainMod.EndY = ChLIY
                         ' The control points are listed from EgU and then EgJa, the same step
                         ' order as the HGL's upstream transition.
-                        sData = sData & " C " & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                        sData = sData & " C " & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     End If
                     PulSpan.Data = Geometry.Parse(sData)
                     Canvas2.Children.Add(PulSpan)
@@ -2007,7 +2008,7 @@ Partial Public Class MainWindow
                         If SurfaceON = True Then 'add Grnd surface if SurfaceON=True
                             CurrentX = XCanvas2(0)
                             CurrentY = YCanvas2(ProfileElevations(SelSet(1), 0)) + LineDashDN.StrokeThickness * 0.5
-                            sData = sData & " M " & CurrentX & "," & CurrentY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             ' ct ends as the count of positive elevations in the downstream line's
                             ' TIN profile, less one. It is taken as the index of that profile's
                             ' last point, which is placed at x = 0. The walk then starts from the
@@ -2032,7 +2033,7 @@ Partial Public Class MainWindow
                                 End If
                                 MainMod.EndX = XCanvas2(0 - offset)
                                 MainMod.EndY = YCanvas2(ProfileElevations(DnsLn(SelSet(1)), ConnectingScanIndex)) + LineDashDN.StrokeThickness * 0.5
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 If offset = AdjHd + RlcDn Then
                                     Exit For
                                 End If
@@ -2045,8 +2046,8 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas2(HvU2) + LineDashDN.StrokeThickness * 0.5
                             MainMod.EndX = XCanvas2(0 - RlcDn - AdjHd)
                             MainMod.EndY = YCanvas2(HvU2 - (HvU2 - HvD2) / ReachLengths(ColumnIndex) * AdjHd) + LineDashDN.StrokeThickness * 0.5
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                         End If  'end of surfaceon loop
                         If Prof3DOn = True And ProfGrndOn = True Then
                             If LType(ColumnIndex) = 3 Then
@@ -2054,15 +2055,15 @@ Partial Public Class MainWindow
                             Else
                                 MainMod.EndY = YCanvas2(InvU2 + PRpls - (AdjHd * SLInv(ColumnIndex))) + 2 'moved down a little so pipe does not overlap the 3DRect outline
                             End If
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             MainMod.EndX = CurrentX
                             If LType(ColumnIndex) = 3 Then
                                 MainMod.EndY = YCanvas2(InvU2) + 1
                             Else
                                 MainMod.EndY = YCanvas2(InvU2 + PRpls) + 2 'ver 26.00 increased to 2 from 1 (matching top)
                             End If
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
-                            sData = sData & " L " & CurrentX & "," & CurrentY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         End If
                         LineDashDN.Data = Geometry.Parse(sData)
                         Canvas2.Children.Add(LineDashDN)
@@ -2075,7 +2076,7 @@ Partial Public Class MainWindow
                             LineDashDN.Opacity = 0.8
                             CurrentX = XCanvas2(0)
                             CurrentY = YCanvas2(ProfileElevationsEx(SelSet(1), 0)) + LineDashDN.StrokeThickness * 0.5
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             Dim ct As Integer = -1
                             Dim offset As Double = 0.0
                             For ConnectingScanIndex = 0 To MaxGndPts ' search the number of points in the pipe for the index
@@ -2091,7 +2092,7 @@ Partial Public Class MainWindow
                                 End If
                                 MainMod.EndX = XCanvas2(0 - offset)
                                 MainMod.EndY = YCanvas2(ProfileElevationsEx(DnsLn(SelSet(1)), ConnectingScanIndex)) + LineDashDN.StrokeThickness * 0.5
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 If offset = AdjHd + RlcDn Then
                                     Exit For
                                 End If
@@ -2155,17 +2156,17 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas2(InvU2 + PRpls)
                             MainMod.EndX = XCanvas2(0 - RlcDn - AdjHd)
                             MainMod.EndY = YCanvas2(InvU2 + PRpls - (AdjHd * SLInv(ColumnIndex)))
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             MainMod.EndY = YCanvas2(InvU2 - (AdjHd * SLInv(ColumnIndex))) 'point at DnLine departure
-                            sData = sData & " V " & MainMod.EndY
+                            sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             If Inltype(ColumnIndex) = 7 And InlEdge(ColumnIndex) = 2 Then
                                 MainMod.EndX = XCanvas2((0 - RlcDn + PRise(ColumnIndex))) 'used for weir on US (away from ) flange 
                             Else
                                 MainMod.EndX = XCanvas2(0 - RlcDn)
                             End If
                             MainMod.EndY = YCanvas2(InvU2)
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             'Gray Fill Outline line for 3D
                             LineTRCC.Data = Geometry.Parse(sData)
                             Canvas2.Children.Add(LineTRCC)
@@ -2190,12 +2191,12 @@ Partial Public Class MainWindow
                             End If
                             MainMod.EndX = CurrentX
                             MainMod.EndY = YCanvas2(InvU2) + (LineTRCC.StrokeThickness * 0.5)
-                            sData = " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             MainMod.EndX = XCanvas2(0 - RlcDn - AdjHd)
                             MainMod.EndY = YCanvas2(InvU2 - (AdjHd * SLInv(ColumnIndex))) + (LineTRCC.StrokeThickness * 0.5)
-                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                             LineTRCC.Data = Geometry.Parse(sData)
                             Canvas2.Children.Add(LineTRCC)
@@ -2275,7 +2276,7 @@ Partial Public Class MainWindow
                             ' The stub's HGL starts at the grade interpolated AdjHd below HgUp.
                             ' Example: HgUp 104, HgDn 103, reach 100 and AdjHd 18 give 103.82.
                             CurrentY = YCanvas2((HgUp(DnsLn(SelSet(CursorX))) - ((HgUp(DnsLn(SelSet(CursorX))) - HgDn(DnsLn(SelSet(CursorX)))) / ReachLengths(DnsLn(SelSet(CursorX))) * AdjHd)))
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             If LType(DnsLn(SelSet(CursorX))) = 3 Then
                                 Dim constchlslope As Single = (HgUp(DnsLn(SelSet(CursorX))) - HgDn(DnsLn(SelSet(CursorX)))) / ReachLengths(DnsLn(SelSet(CursorX)))
                                 ChLIY = YCanvas2((HgUp(DnsLn(SelSet(CursorX))) - constchlslope * AdjHd * 0.5))
@@ -2284,7 +2285,7 @@ Partial Public Class MainWindow
                                 ChLCX = ChLIX
                                 MainMod.EndX = XCanvas2(0 - RlcDn) - PolyLineDn.StrokeThickness * 0.5
                                 MainMod.EndY = YCanvas2(HgDn(SelSet(CursorX)))
-                                sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             Else
                                 ' The line reaches HgUp at the structure edge, or one rise out for
                                 ' a weir, then steps to HgJa. It ends at x = 0 for a weir and
@@ -2295,7 +2296,7 @@ Partial Public Class MainWindow
                                     MainMod.EndX = XCanvas2(0 - RlcDn)
                                 End If
                                 MainMod.EndY = YCanvas2(HgUp(DnsLn(SelSet(CursorX))))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 ChLIY = MainMod.EndY
                                 If Inltype(DnsLn(SelSet(CursorX))) = 7 Then
                                     ChLIX = XCanvas2(0 - (0.5 * PRise(DnsLn(SelSet(CursorX)))))
@@ -2310,7 +2311,7 @@ Partial Public Class MainWindow
                                 Else
                                     MainMod.EndX = XCanvas2(0 + (0.5 * RlcDn)) 'change the location ot HgLine in terms of feet
                                 End If
-                                sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                             'stays put drawing to here
                             If LType(DnsLn(SelSet(CursorX))) = 3 Then
@@ -2320,12 +2321,12 @@ Partial Public Class MainWindow
                                 PolyLineDn.Opacity = 0.7
                                 MainMod.EndX = XCanvas2(0 - RlcDn) - PolyLineDn.StrokeThickness * 0.5
                                 MainMod.EndY = YCanvas2(InvU(ColumnIndex)) - (PolyLineDn.StrokeThickness * 0.5)
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 MainMod.EndX = XCanvas2(0 - RlcDn - AdjHd) + (PolyLineDn.StrokeThickness * 0.5)
                                 MainMod.EndY = YCanvas2((InvU(ColumnIndex) - (AdjHd * SLInv(ColumnIndex))))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 MainMod.EndY = CurrentY
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
 
                             PolyLineDn.Data = Geometry.Parse(sData)
@@ -2347,19 +2348,19 @@ Partial Public Class MainWindow
                                     PolyLineOvr.Opacity = 0.7
                                     CurrentX = XCanvas2(0)
                                     CurrentY = YCanvas2(BottomPt)
-                                    sData = " M " & CurrentX & "," & CurrentY
+                                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     MainMod.EndX = CurrentX
                                     MainMod.EndY = YCanvas2(BottomPt + DHead)
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                     MainMod.EndX = XCanvas2(0 - HalfWidth * 2)
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                     MainMod.EndY = YCanvas2(BottomPt + DHead - Grade)
                                     MainMod.EndX = XCanvas2(0 - RlcDn - AdjHd)
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                     MainMod.EndY = YCanvas2(BottomPt - Grade)
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
-                                    sData = sData & " L " & CurrentX & "," & CurrentY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                                     PolyLineOvr.Data = Geometry.Parse(sData)
                                     Canvas2.Children.Add(PolyLineOvr)
@@ -2376,7 +2377,7 @@ Partial Public Class MainWindow
                             PolyLineDnEGL.StrokeDashArray = LineDashArray
                             CurrentX = XCanvas2(0 - RlcDn - AdjHd)
                             CurrentY = YCanvas2((EgU(DnsLn(SelSet(CursorX))) - ((EgU(DnsLn(SelSet(CursorX))) - EgD(DnsLn(SelSet(CursorX)))) / ReachLengths(DnsLn(SelSet(CursorX))) * AdjHd)))
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             If LType(DnsLn(SelSet(CursorX))) = 3 Then
                                 Dim ChLSpan As Single = (EgU(DnsLn(SelSet(CursorX))) - EgD(DnsLn(SelSet(CursorX)))) / ReachLengths(DnsLn(SelSet(CursorX)))
                                 ChLIY = YCanvas2((EgU(DnsLn(SelSet(CursorX))) - ChLSpan * AdjHd * 0.5))
@@ -2385,7 +2386,7 @@ Partial Public Class MainWindow
                                 ChLCX = ChLIX
                                 MainMod.EndX = XCanvas2(0 - RlcDn)
                                 MainMod.EndY = YCanvas2(EgD(SelSet(CursorX)))
-                                sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             Else
                                 If Inltype(DnsLn(SelSet(CursorX))) = 7 Then
                                     MainMod.EndX = XCanvas2(0 - PRise(DnsLn(SelSet(CursorX))))
@@ -2393,7 +2394,7 @@ Partial Public Class MainWindow
                                     MainMod.EndX = XCanvas2(0 - RlcDn)
                                 End If
                                 MainMod.EndY = YCanvas2(EgU(DnsLn(SelSet(CursorX))))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 ChLIY = MainMod.EndY
                                 If Inltype(DnsLn(SelSet(CursorX))) = 7 Then
                                     ChLIX = XCanvas2((0 - (0.5 * PRise(DnsLn(SelSet(CursorX))))))
@@ -2408,7 +2409,7 @@ Partial Public Class MainWindow
                                 Else
                                     MainMod.EndX = XCanvas2((0 + (0.5 * RlcDn)))
                                 End If
-                                sData = sData + " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                sData = sData + " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                             PolyLineDnEGL.Data = Geometry.Parse(sData)
                             Canvas2.Children.Add(PolyLineDnEGL)
@@ -2492,13 +2493,13 @@ Partial Public Class MainWindow
                                 Dim Sta As Single
                                 CurrentX = XCanvas2(XCord(1))
                                 CurrentY = YCanvas2(ProfileElevations(ConnectingScanIndex, 0)) + LineDashUS.StrokeThickness * 0.5
-                                sData = sData & " M " & CurrentX & "," & CurrentY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 For ColumnIndex = 1 To MaxGndPts
                                     Sta = ProfileStations(ConnectingScanIndex, ColumnIndex)
                                     If Sta > AdjHU + RlcUp Then Sta = AdjHU + RlcUp
                                     MainMod.EndX = XCanvas2(XCord(1) + Sta)
                                     MainMod.EndY = YCanvas2(ProfileElevations(ConnectingScanIndex, ColumnIndex)) + LineDashUS.StrokeThickness * 0.5
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                     If Sta >= (AdjHU + RlcUp) Then Exit For 'stop at the end of the pipe
                                 Next ColumnIndex
                             Else
@@ -2508,8 +2509,8 @@ Partial Public Class MainWindow
                                 CurrentY = YCanvas2(HvD2) + LineDashUS.StrokeThickness * 0.5
                                 MainMod.EndX = XCanvas2(XCord(1) + RlcUp + AdjHU)
                                 MainMod.EndY = YCanvas2(HvD2 + ((HvU2 - HvD2) / ReachLengths(ConnectingScanIndex) * AdjHU)) + LineDashUS.StrokeThickness * 0.5
-                                sData = sData & " M " & CurrentX & "," & CurrentY
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                             End If
                             If Prof3DOn = True And ProfGrndOn = True Then
                                 If LType(ConnectingScanIndex) = 3 Then
@@ -2517,15 +2518,15 @@ Partial Public Class MainWindow
                                 Else
                                     MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + PRpls + (AdjHU * SLInv(ConnectingScanIndex))) + 2 'moved down a little so pipe does not overlap the 3DRect outline
                                 End If
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 MainMod.EndX = CurrentX
                                 If LType(ConnectingScanIndex) = 3 Then
                                     MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex)) + 1
                                 Else
                                     MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + PRpls) + 2 'ver 26.00 increased to 2 from 1 (matching top)
                                 End If
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
-                                sData = sData & " L " & CurrentX & "," & CurrentY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             End If
                             LineDashUS.Data = Geometry.Parse(sData)
                             Canvas2.Children.Add(LineDashUS)
@@ -2539,13 +2540,13 @@ Partial Public Class MainWindow
                                 LineDashUS.Opacity = 0.8
                                 CurrentX = XCanvas2(XCord(1))
                                 CurrentY = YCanvas2(ProfileElevationsEx(ConnectingScanIndex, 0)) + LineDashUS.StrokeThickness * 0.5
-                                sData = " M " & CurrentX & "," & CurrentY
+                                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 For ColumnIndex = 1 To MaxGndPts
                                     Sta = ProfileStationsEx(ConnectingScanIndex, ColumnIndex)
                                     If Sta > AdjHU + RlcUp Then Sta = AdjHU + RlcUp
                                     MainMod.EndX = XCanvas2(XCord(1) + Sta)
                                     MainMod.EndY = YCanvas2(ProfileElevationsEx(ConnectingScanIndex, ColumnIndex)) + LineDashUS.StrokeThickness * 0.5
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                     If Sta >= (AdjHU + RlcUp) Then Exit For 'stop at the end of the pipe
                                 Next ColumnIndex
                                 LineDashUS.Data = Geometry.Parse(sData)
@@ -2610,14 +2611,14 @@ Partial Public Class MainWindow
                                 MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + PRpls + (AdjHU * SLInv(ConnectingScanIndex)))
 
                                 'Determine the line path for the other lines, first draw the straight grade line
-                                sData = sData & " M " & CurrentX & "," & CurrentY
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                 MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + (AdjHU * SLInv(ConnectingScanIndex))) 'plot the pipe line 
-                                sData = sData & " V " & MainMod.EndY
+                                sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 MainMod.EndX = XCanvas2(XCord(1) + RlcUp)
                                 MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex))
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 'Draw Polyline around cross section line (Connector Box) which Empties it self (exits at the bottom left hg
                                 LineTRCS.Data = Geometry.Parse(sData)
@@ -2650,12 +2651,12 @@ Partial Public Class MainWindow
                                 End If
                                 MainMod.EndX = CurrentX
                                 MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex)) + (LineTRCS.StrokeThickness * 0.5)
-                                sData = " M " & CurrentX & "," & CurrentY
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 MainMod.EndX = XCanvas2((XCord(1) + RlcUp + AdjHU)) 'does not add in PSpan here so grade line props are shown
                                 MainMod.EndY = YCanvas2((InvD(ConnectingScanIndex) + (AdjHU * SLInv(ConnectingScanIndex)))) + (LineTRCS.StrokeThickness * 0.5)
-                                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                 LineTRCS.Data = Geometry.Parse(sData)
                                 Canvas2.Children.Add(LineTRCS)
@@ -2743,7 +2744,7 @@ Partial Public Class MainWindow
                                     Else
                                         CurrentY = YCanvas2(HgJa(SelSet(1))) 'v32 - change added tp connect to plupse chains from inlet
                                     End If
-                                    sData = " M " & CurrentX & "," & CurrentY
+                                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     If LType(ConnectingScanIndex) = 3 Then
                                         If DepU(SelSet(1)) < PRise(SelSet(1)) Or Inltype(SelSet(1)) = 7 Then
                                             ChLIY = CSng(CurrentY)
@@ -2752,11 +2753,11 @@ Partial Public Class MainWindow
                                             ChLCX = ChLIX
                                             MainMod.EndX = XCanvas2((XCord(1) + (DepD(ConnectingScanIndex)))) 'up of pipe in street
                                             MainMod.EndY = YCanvas2(HgDn(ConnectingScanIndex))
-                                            sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                            sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                         Else
                                             MainMod.EndX = XCanvas2((XCord(1) + RlcUp))  'leaves it at a full RlcUp
                                             MainMod.EndY = YCanvas2(HgDn(ConnectingScanIndex))
-                                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                         End If
                                     Else
                                         ChLIY = CSng(CurrentY)
@@ -2775,7 +2776,7 @@ Partial Public Class MainWindow
                                         Else
                                             MainMod.EndX = XCanvas2((XCord(1) + (RlcUp)))
                                         End If
-                                        sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                        sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                     End If
                                     ' After the step the HGL follows the stub's grade for AdjHU
                                     ' and stops half a stroke short of the stub's end.
@@ -2783,18 +2784,18 @@ Partial Public Class MainWindow
                                     MainMod.EndX = XCanvas2((XCord(1) + RlcUp + AdjHU))
                                     'drop it in the pipe for 2 
                                     MainMod.EndX = MainMod.EndX - PolyLineUp.StrokeThickness * 0.5
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                     If LType(ConnectingScanIndex) = 3 Then
                                         PolyLineUp.Opacity = 0.7
                                         PolyLineUp.Fill = Brushes.DodgerBlue
                                         MainMod.EndX = XCanvas2(XCord(1) + RlcUp + AdjHU) - PolyLineUp.StrokeThickness * 0.5
                                         MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex) + (AdjHU * SLInv(ConnectingScanIndex))) - PolyLineUp.StrokeThickness * 0.5
-                                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                         MainMod.EndX = XCanvas2(XCord(1) + RlcUp) + PolyLineUp.StrokeThickness * 0.5
                                         MainMod.EndY = YCanvas2(InvD(ConnectingScanIndex)) - (PolyLineUp.StrokeThickness * 0.5)
-                                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                         MainMod.EndY = CurrentY
-                                        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                     End If
 
                                     PolyLineUp.Data = Geometry.Parse(sData)
@@ -2817,16 +2818,16 @@ Partial Public Class MainWindow
                                             ' meet the weir elevation one full reach upstream; its
                                             ' top is DHead2 higher.
                                             CurrentY = YCanvas2(WeirElev(ConnectingScanIndex) - (Grade2 * ReachLengths(ConnectingScanIndex))) + PolyLineOvr.StrokeThickness * 0.5
-                                            sData = " M " & CurrentX & "," & CurrentY
+                                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                             MainMod.EndX = XCanvas2(XCord(1) + (RlcUp) + AdjHU)
                                             MainMod.EndY = YCanvas2(WeirElev(ConnectingScanIndex) - (Grade2 * (ReachLengths(ConnectingScanIndex) - AdjHU)))
-                                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                             MainMod.EndY = YCanvas2(WeirElev(ConnectingScanIndex) - (Grade2 * (ReachLengths(ConnectingScanIndex) - AdjHU)) + DHead2) 'added vertically here
-                                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                                             MainMod.EndX = CurrentX
                                             MainMod.EndY = YCanvas2(WeirElev(ConnectingScanIndex) - (Grade2 * ReachLengths(ConnectingScanIndex)) + DHead2) + PolyLineOvr.StrokeThickness * 0.5
-                                            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
-                                            sData = sData & " L " & CurrentX & "," & CurrentY
+                                            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
+                                            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                                             PolyLineOvr.Data = Geometry.Parse(sData)
                                             Canvas2.Children.Add(PolyLineOvr)
@@ -2847,7 +2848,7 @@ Partial Public Class MainWindow
                                     Else
                                         CurrentY = YCanvas2(EgJa(SelSet(1)))
                                     End If
-                                    sData = " M " & CurrentX & "," & CurrentY
+                                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                     If Inltype(SelSet(1)) = 8 Then
                                         ChLIX = XCanvas2((XCord(1) + (0.25 * PRpls)))
                                         ChLCX = ChLIX
@@ -2862,11 +2863,11 @@ Partial Public Class MainWindow
                                     ChLCY = YCanvas2(EgD(ConnectingScanIndex))
                                     MainMod.EndY = ChLCY
 
-                                    sData = sData & " C " & CStr(ChLIX) & "," & CStr(ChLIY) & "," & CStr(ChLCX) & "," & CStr(ChLCY) & "," & CStr(MainMod.EndX) & "," & CStr(MainMod.EndY)
+                                    sData = sData & " C " & Convert.ToString(ChLIX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLIY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChLCY, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                     MainMod.EndY = YCanvas2(EgD(ConnectingScanIndex) + ((EgU(ConnectingScanIndex) - EgD(ConnectingScanIndex)) / ReachLengths(ConnectingScanIndex) * AdjHU))
                                     MainMod.EndX = XCanvas2((XCord(1) + RlcUp + AdjHU))
-                                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
 
                                     PolyLineUpEGL.Data = Geometry.Parse(sData)
                                     Canvas2.Children.Add(PolyLineUpEGL)
@@ -3023,8 +3024,8 @@ Partial Public Class MainWindow
             PolyLine3.Stroke = TINColorEx
             PolyLine3.StrokeThickness = 2
             PolyLine3.StrokeDashArray = LineDashArray
-            sData = " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
             PolyLine3.Data = Geometry.Parse(sData)
             Canvas2.Children.Add(PolyLine3)
         End If
@@ -3072,8 +3073,8 @@ Partial Public Class MainWindow
                 GrndLegendLine.Opacity = 0.7
             End If
         End If
-        sData = sData & " M " & CurrentX & "," & CurrentY
-        sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         GrndLegendLine.Data = Geometry.Parse(sData)
         Canvas2.Children.Add(GrndLegendLine)
 
@@ -3103,8 +3104,8 @@ Partial Public Class MainWindow
                     PolyLine31.Stroke = Brushes.DarkGreen
                     PolyLine31.StrokeThickness = 1
                     PolyLine31.StrokeDashArray = LineDashArray
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                     PolyLine31.Data = Geometry.Parse(sData)
                     Canvas2.Children.Add(PolyLine31)
                     XAdj = XAdj + 50 + 10 + (1 * (ExtentSize.Width) + 20) 'Used to shift list of choices over
@@ -3137,8 +3138,8 @@ Partial Public Class MainWindow
                 sData = ""
                 PolyLine3.Stroke = Brushes.DodgerBlue
                 PolyLine3.StrokeThickness = 2
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 PolyLine3.Data = Geometry.Parse(sData)
                 Canvas2.Children.Add(PolyLine3)
                 XAdj = XAdj + 50 + 10 + (1 * (ExtentSize.Width) + 20) 'Used to shift list of choices over
@@ -3165,8 +3166,8 @@ Partial Public Class MainWindow
                 PolyLineEGL.Stroke = Brushes.Black
                 PolyLineEGL.StrokeThickness = 1 '2 changed in rev. 30.00
                 PolyLineEGL.StrokeDashArray = LineDashArray
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & MainMod.EndX & "," & MainMod.EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(MainMod.EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
                 PolyLineEGL.Data = Geometry.Parse(sData)
                 Canvas2.Children.Add(PolyLineEGL)
                 XAdj = XAdj + 50 + 10 + (1 * (ExtentSize.Width) + 20) 'Used to shift list of choices over
