@@ -3,6 +3,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 #End Region
 
@@ -132,12 +133,12 @@ Partial Public Class MainWindow
 
         'draw new pipe
         '+1 or -1 to obscure transition inverts flatter than 1:1 
-        sData = " M " & CStr(XCanvas2(X(0) + XCtr) + RsUstr) & "," & CStr(YCanvas2(Y(0) + V1 - PipeRise) - 1)
+        sData = " M " & Convert.ToString(XCanvas2(X(0) + XCtr) + RsUstr, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas2(Y(0) + V1 - PipeRise) - 1, CultureInfo.InvariantCulture)
         ' CursorX is shared with other routines, and this loop leaves it at NSeg + 1.
         For CursorX = 1 To NSeg
-            sData = sData & " L " & CStr(XCanvas2(X(CursorX) + XCtr) + RsUstr) & "," & CStr(YCanvas2(Y(CursorX) + V1 - PipeRise) - 1)
+            sData = sData & " L " & Convert.ToString(XCanvas2(X(CursorX) + XCtr) + RsUstr, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas2(Y(CursorX) + V1 - PipeRise) - 1, CultureInfo.InvariantCulture)
         Next
-        sData = sData & " L " & CStr(XCanvas2(X(0) + XCtr) + RsUstr + 1) & "," & CStr(YCanvas2(Y(0) + V1 - PipeRise) - 1)
+        sData = sData & " L " & Convert.ToString(XCanvas2(X(0) + XCtr) + RsUstr + 1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas2(Y(0) + V1 - PipeRise) - 1, CultureInfo.InvariantCulture)
 
         MyPath.Data = Geometry.Parse(sData)
         Canvas2.Children.Add(MyPath)
@@ -158,7 +159,7 @@ Partial Public Class MainWindow
         HG = (HgUp(SelSet(CursorX)) - HgDn(SelSet(CursorX))) / ReachLengths(SelSet(CursorX))
         EndX = XCanvas2(XCord(CursorX) - PRise(SelSet(CursorX)))
         MainMod.EndY = YCanvas2(HgUp(SelSet(CursorX)) - HG * PRise(SelSet(CursorX)))
-        sData = sData & " L " & CStr(EndX) & "," & CStr(MainMod.EndY)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         ' Only lines numbered after this one are searched for one draining into it. If none is
         ' found the transition stays straight at HgUp.
         For ConnectingScanIndex = SelSet(CursorX) + 1 To LastLineNo
@@ -174,11 +175,11 @@ Partial Public Class MainWindow
             MainMod.EndY = YCanvas2(HgDn(ConnectingScanIndex))
             ' Both control points share one x half a rise upstream, so the curve bends vertically
             ' onto the connecting line's HgDn at the manhole face.
-            sData = sData & " C " & CStr(CntlX1) & "," & CStr(CntlY1) & "," & CStr(CntlX2) & "," & CStr(CntlY2) & "," & CStr(EndX) & "," & CStr(MainMod.EndY)
+            sData = sData & " C " & Convert.ToString(CntlX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CntlY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CntlX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CntlY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         Else
             EndX = XCanvas2(XCord(CursorX) - MHRad)
             MainMod.EndY = YCanvas2(HgUp(SelSet(CursorX)))
-            sData = sData & " L " & CStr(EndX) & "," & CStr(MainMod.EndY)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         End If
     End Sub
 
@@ -192,7 +193,7 @@ Partial Public Class MainWindow
         EG = (EgU(SelSet(CursorX)) - EgD(SelSet(CursorX))) / ReachLengths(SelSet(CursorX))
         EndX = XCanvas2(XCord(CursorX) - PRise(SelSet(CursorX)))
         MainMod.EndY = YCanvas2(EgU(SelSet(CursorX)) - EG * PRise(SelSet(CursorX)))
-        sData = sData & " L " & CStr(EndX) & "," & CStr(MainMod.EndY)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         For ConnectingScanIndex = SelSet(CursorX) + 1 To LastLineNo
             If DnsLn(ConnectingScanIndex) = SelSet(CursorX) Then InChn = True : Exit For
         Next
@@ -204,11 +205,11 @@ Partial Public Class MainWindow
             Dim CntlX2 As Single = CntlX1
             EndX = XCanvas2(XCord(CursorX) - MHRad)
             MainMod.EndY = YCanvas2(EgD(ConnectingScanIndex))
-            sData = sData & " C " & CStr(CntlX1) & "," & CStr(CntlY1) & "," & CStr(CntlX2) & "," & CStr(CntlY2) & "," & CStr(EndX) & "," & CStr(MainMod.EndY)
+            sData = sData & " C " & Convert.ToString(CntlX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CntlY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CntlX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CntlY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         Else
             EndX = XCanvas2(XCord(CursorX) - MHRad)
             MainMod.EndY = YCanvas2(EgU(SelSet(CursorX)))
-            sData = sData & " L " & CStr(EndX) & "," & CStr(MainMod.EndY)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         End If
     End Sub
 
@@ -455,10 +456,10 @@ Partial Public Class MainWindow
         CurrentY = YCanvas2(Top + 0.2 * Scy)
         EndX = XCanvas2(LeaderLabX(JNo))
         MainMod.EndY = YCanvas2(Top + 0.5 * Scy)
-        sData = sData & " M " & CStr(CurrentX) & "," & CStr(CurrentY)
-        sData = sData & " L " & CStr(EndX) & "," & CStr(MainMod.EndY)
+        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         MainMod.EndY = YCanvas2(EndY - 0.2 * Scy)
-        sData = sData & " V " & CStr(MainMod.EndY)
+        sData = sData & " V " & Convert.ToString(MainMod.EndY, CultureInfo.InvariantCulture)
         MyPath.Data = Geometry.Parse(sData)
         Canvas2.Children.Add(MyPath)
 
