@@ -6,6 +6,7 @@ Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports Microsoft.Win32
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -204,11 +205,11 @@ Partial Public Class MainWindow
             End If
             EndX = CurrentX                                        'leader end
             EndY = YLab1
-            sData &= " M " & CurrentX & "," & CurrentY                 'draw line
-            sData &= " L " & EndX & "," & EndY
+            sData &= " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)                 'draw line
+            sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             EndX += 0.1 * s1.Width
             ' A horizontal tick of 10% of the label width joins the leader to the label.
-            sData &= " H " & EndX                             'draw horz line
+            sData &= " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)                             'draw horz line
             l3.Data = Geometry.Parse(sData)
             Canvas2.Children.Add(l3)            'line
         End If
