@@ -1,5 +1,6 @@
 Imports Microsoft.Win32
 Imports C1.WPF
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -418,8 +419,8 @@ Partial Public Class MainWindow
                     Dim Ys As Single = YWorld3(CurrentY)
                     ' Paths are built as WPF path markup in canvas pixels: M move, L line, Q
                     ' quadratic, C cubic. Geometry.Parse turns the markup into a geometry.
-                    sData = " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + GuG)
                     If DepInl(LineNo) > 0 And DCurbOpening <> "Inclined" And Inltype(LineNo) = 1 Then
                         EndY = YCanvas3(YZero + DepInl(LineNo) / InchesPerFt + InSx(LineNo) * GuG)
@@ -428,7 +429,7 @@ Partial Public Class MainWindow
                     Else
                         EndY = YCanvas3(YZero + InSw(LineNo) * GuG)
                     End If
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                     EndX = XCanvas3(XZero)
                     If InletView = True Then
@@ -442,39 +443,39 @@ Partial Public Class MainWindow
                             EndY = YCanvas3(YZero)
                         End If
                     End If
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     ' The inlet view continues the water down into the opening, and the water's
                     ' inner boundary is shaped by the inlet type.
                     If InletView = True Then 'Only a portion of inlet spread in inlet view
                         If DCurbOpening = "Inclined" And Inltype(LineNo) = 1 Then
                             EndX = XCanvas3(XZero - 0.5 * SiFeetFactor)
                             EndY = YCanvas3(YZero - 0.5 * SiFeetFactor)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero - 0.5 * SiFeetFactor - InletDepth(LineNo) * 0.5)
                             EndY = YCanvas3(YZero - 1 * SiFeetFactor)
                             Px = EndX
                             Py = YCanvas3(YZero - 0.75 * SiFeetFactor)
-                            sData = sData & " Q " & Px & "," & Py & "," & EndX & "," & EndY
+                            sData = sData & " Q " & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero - 0.5 * SiFeetFactor - InletDepth(LineNo) * 1.5)
                             EndY = YCanvas3(YZero - 1 * SiFeetFactor)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Px = EndX
                             EndX = CurrentX
                             EndY = CurrentY
                             Py = CurrentY
-                            sData = sData & " Q " & Px & "," & Py & "," & EndX & "," & EndY
+                            sData = sData & " Q " & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         ElseIf Inltype(LineNo) = 2 Then
-                            sData = sData & " L " & CurrentX & "," & CurrentY
+                            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         Else
                             EndX = XCanvas3(XZero - InletDepth(LineNo))
                             EndY = YCanvas3(YZero - 1 * SiFeetFactor)
 
                             Px = EndX
                             Py = YCanvas3(YZero - 0.5 * SiFeetFactor)
-                            sData = sData & " Q " & Px & "," & Py & "," & EndX & "," & EndY
+                            sData = sData & " Q " & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero - InletDepth(LineNo) * 2)
                             EndY = YCanvas3(YZero - 1 * SiFeetFactor)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                             ' Ys is in world units, so it can be compared directly with InclinSL.
                             ' When the water is at or below the curb top, a quadratic brings the
@@ -484,7 +485,7 @@ Partial Public Class MainWindow
                                 EndX = CurrentX
                                 EndY = CurrentY
                                 Py = CurrentY
-                                sData = sData & " Q " & Px & "," & Py & "," & EndX & "," & EndY
+                                sData = sData & " Q " & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Else
                                 Px = EndX
                                 Py1 = XCanvas3(XZero)
@@ -496,11 +497,11 @@ Partial Public Class MainWindow
                                 EndX = Py1
                                 EndY = Px2
                                 Py = CurrentY
-                                sData = sData & " C " & Px & "," & Py & "," & Py1 & "," & Px2 & "," & EndX & "," & EndY
+                                sData = sData & " C " & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Px2, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             End If
                         End If
                     Else
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     End If
                     Pth.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Pth)
@@ -524,27 +525,27 @@ Partial Public Class MainWindow
                     If DCurbOpening = "Inclined" And Inltype(LineNo) = 1 Then
                         CurrentX = XCanvas3(XZero)
                         CurrentY = YCanvas3(DimY + clrFt * 0.25)
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
                         EndY = YCanvas3(DimY) + 8
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     End If
                     CurrentX = XCanvas3(XZero + InletSprd)
                     CurrentY = YCanvas3(DimY + clrFt * 0.25)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     ' Pixel offsets of 8 and 10 stop the extension lines just short of the
                     ' dimension line and the water surface.
                     EndY = YCanvas3(Ys) - 10
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     ' The dimension line is inset 5 px at each end. DrawLineArrow is called once
                     ' in each direction.
                     CurrentX = XCanvas3(XZero) + 5
                     CurrentY = YCanvas3(DimY)
                     EndX = XCanvas3(XZero + InletSprd) - 5
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                     DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                     Pth.Data = Windows.Media.Geometry.Parse(sData)
@@ -598,15 +599,15 @@ Partial Public Class MainWindow
                         CurrentY = YCanvas3(YZero - 1 * SiFeetFactor)
                         EndX = CurrentX
                         EndY = YCanvas3(YZero - 0.5 * SiFeetFactor)
-                        sData = " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Pnts(0).X = CurrentX
                         Pnts(0).Y = CurrentY
                         Pnts(1).X = EndX
                         Pnts(1).Y = EndY
                         EndX = XCanvas3(XZero)
                         EndY = YCanvas3(YZero)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Pnts(2).X = EndX
                         Pnts(2).Y = EndY
                     ElseIf Inltype(LineNo) = 2 Or Inltype(LineNo) = 3 Then
@@ -615,8 +616,8 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas3(YZero + InclinTop)
                             EndX = CurrentX
                             EndY = YCanvas3(YZero)
-                            sData = " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         End If
                         Dim GrPth As Windows.Shapes.Path
                         ' Cnt starts at -2 and steps by 2 before use, so the first bar begins at
@@ -633,16 +634,16 @@ Partial Public Class MainWindow
                             ' Each bar is 1 inch deep (1 / InchesPerFt).
                             CurrentX = XCanvas3(XZero + Cnt * GrDv)
                             CurrentY = YCanvas3(YZero + Cnt * GrDv * StreetX)
-                            Ss = " M " & CurrentX & "," & CurrentY
+                            Ss = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + Cnt * GrDv + GrDv)
                             EndY = YCanvas3(YZero + Cnt * GrDv * StreetX + GrDv * StreetX)
-                            Ss = Ss & " L " & EndX & "," & EndY
+                            Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas3(YZero + Cnt * GrDv * StreetX + GrDv * StreetX - 1 / InchesPerFt)
-                            Ss = Ss & " L " & EndX & "," & EndY
+                            Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = CurrentX
                             EndY = YCanvas3(YZero + Cnt * GrDv * StreetX - 1 / InchesPerFt)
-                            Ss = Ss & " L " & EndX & "," & EndY
-                            Ss = Ss & " L " & CurrentX & "," & CurrentY
+                            Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                            Ss = Ss & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             GrPth.Data = Windows.Media.Geometry.Parse(Ss)
                             Canvas3.Children.Add(GrPth)
                         Next
@@ -652,7 +653,7 @@ Partial Public Class MainWindow
                         GrPth.StrokeThickness = 2
                         CurrentX = XCanvas3(XZero)
                         CurrentY = YCanvas3(YZero - 1 / InchesPerFt)
-                        Ss = " M " & CurrentX & "," & CurrentY
+                        Ss = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         ' The grate frame line runs to whichever is wider, GuG or GtW(LineNo).
                         If GuG <= GtW(LineNo) Then
                             EndX = XCanvas3(XZero + GtW(LineNo))
@@ -663,24 +664,24 @@ Partial Public Class MainWindow
                             EndY = YCanvas3(YZero + GuG * StreetX - 1 / InchesPerFt)
                             CurrentY = YCanvas3(YZero + GuG * StreetX)
                         End If
-                        Ss = Ss & " L " & EndX & "," & EndY
+                        Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndY = CurrentY
-                        Ss = Ss & " L " & EndX & "," & EndY
+                        Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         GrPth.Data = Windows.Media.Geometry.Parse(Ss)
                         Canvas3.Children.Add(GrPth)
 
                         If Inltype(LineNo) = 3 Then
                             CurrentX = XCanvas3(XZero)
                             CurrentY = YCanvas3(YZero)
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         End If
                     Else
                         CurrentX = XCanvas3(XZero)
                         CurrentY = YCanvas3(YZero - 1 * SiFeetFactor)
                         EndX = CurrentX
                         EndY = YCanvas3(YZero)
-                        sData = " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Pnts(0).X = CurrentX
                         Pnts(0).Y = CurrentY
                         Pnts(1).X = CurrentX
@@ -695,7 +696,7 @@ Partial Public Class MainWindow
                     Else
                         EndY = YCanvas3(YZero + InSw(LineNo) * GuG)
                     End If
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     Pnts(3).X = EndX
                     Pnts(3).Y = EndY
                     ' For types 2 and 3 there is no curb, so points 0 to 2 collapse onto point 3,
@@ -715,7 +716,7 @@ Partial Public Class MainWindow
                     Else
                         EndY = YCanvas3(YZero + InSw(LineNo) * GuG + GuXs * (MaxXSurf - (XZero + GuG)))
                     End If
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     Pnts(4).X = EndX
                     Pnts(4).Y = EndY
                     Pnts(5).X = Pnts(4).X
@@ -752,11 +753,11 @@ Partial Public Class MainWindow
                     Pth2.Fill = Brushes.LightGray
                     Pth2.StrokeThickness = 1
                     Dim Poly As String
-                    Poly = " M " & Pnts(0).X & "," & Pnts(0).Y
+                    Poly = " M " & Convert.ToString(Pnts(0).X, CultureInfo.InvariantCulture) & "," & Convert.ToString(Pnts(0).Y, CultureInfo.InvariantCulture)
                     For CursorX = 1 To 9
-                        Poly = Poly & " L " & Pnts(CursorX).X & "," & Pnts(CursorX).Y
+                        Poly = Poly & " L " & Convert.ToString(Pnts(CursorX).X, CultureInfo.InvariantCulture) & "," & Convert.ToString(Pnts(CursorX).Y, CultureInfo.InvariantCulture)
                     Next
-                    Poly = Poly & " L " & Pnts(0).X & "," & Pnts(0).Y
+                    Poly = Poly & " L " & Convert.ToString(Pnts(0).X, CultureInfo.InvariantCulture) & "," & Convert.ToString(Pnts(0).Y, CultureInfo.InvariantCulture)
                     Pth2.Data = Windows.Media.Geometry.Parse(Poly)
                     Canvas3.Children.Add(Pth2)
 
@@ -779,10 +780,10 @@ Partial Public Class MainWindow
                             ' Five gaps give five arrows.
                             CurrentX = XCanvas3(XZero + Cnt * GrDv + GrDv * 1.5)
                             CurrentY = YCanvas3(YZero + Cnt * GrDv * StreetX - 2 / InchesPerFt)
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             EndX = CurrentX
                             EndY = YCanvas3(YZero + Cnt * GrDv * StreetX - 5 / InchesPerFt)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                             PthI.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(PthI)
@@ -802,18 +803,18 @@ Partial Public Class MainWindow
                         CurrentY = YCanvas3(InclinSL)
                         EndX = XCanvas3(XZero - GrTh * Math.Cos(Math.PI / 4) + clrFt * Math.Cos(Math.PI / 4))
                         EndY = YCanvas3(InclinSL + clrFt * Math.Sin(Math.PI / 4))
-                        sData = " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Px = XCanvas3(XZero - GrTh * Math.Cos(Math.PI / 4) + clrFt)
                         Py = YCanvas3(InclinSL + clrFt)
                         EndY = Py
-                        sData = sData & " Q " & Px & "," & Py & "," & EndX & "," & EndY
+                        sData = sData & " Q " & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = XCanvas3(XZero - InletToCrown)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndY = YCanvas3(InclinSL)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Pth1.Data = Windows.Media.Geometry.Parse(sData)
                         Canvas3.Children.Add(Pth1)
 
@@ -825,10 +826,10 @@ Partial Public Class MainWindow
                             PthL.Fill = Brushes.DodgerBlue
                             CurrentX = XCanvas3(XZero - GrTh * Math.Cos(Math.PI / 4) - 0.06 * SiFeetFactor)
                             CurrentY = YCanvas3(InclinSL - 0.06 * SiFeetFactor)
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero - GrTh * Math.Cos(Math.PI / 4) - 0.4 * SiFeetFactor)
                             EndY = YCanvas3(InclinSL - 0.4 * SiFeetFactor)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             PthL.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(PthL)
                             PthL = New Windows.Shapes.Path
@@ -839,10 +840,10 @@ Partial Public Class MainWindow
                             ' lines.
                             CurrentX = XCanvas3(XZero - 0.25 * SiFeetFactor) - 3
                             CurrentY = YCanvas3(YZero - 0.25 * SiFeetFactor) - 3
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero - 0.25 * SiFeetFactor - GrTh * Math.Cos(Math.PI / 4)) + 3
                             EndY = YCanvas3(YZero - 0.25 * SiFeetFactor + GrTh * Math.Sin(Math.PI / 4)) + 3
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                             DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                             PthL.Data = Windows.Media.Geometry.Parse(sData)
@@ -870,12 +871,12 @@ Partial Public Class MainWindow
                         Py = YCanvas3(InclinSL + clrFt)
                         EndX = XCanvas3(XZero - InletToCrown)
                         EndY = YCanvas3(InclinSL + clrFt * 0.75)
-                        sData = " M " & CurrentX & "," & CurrentY
-                        sData = sData & " V " & EndY
-                        sData = sData & " Q " & CurrentX & "," & Py & "," & Px & "," & Py
-                        sData = sData & " H " & EndX
-                        sData = sData & " V " & CurrentY
-                        sData = sData & " H " & CurrentX
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " Q " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+                        sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
                         Pth1.Data = Windows.Media.Geometry.Parse(sData)
                         Canvas3.Children.Add(Pth1)
 
@@ -893,8 +894,8 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas3(YZero + StreetX * GuG)
                             EndX = XCanvas3(XZero)
                             EndY = YCanvas3(YZero + InclinTop)
-                            sData = " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Pth.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(Pth)
 
@@ -904,22 +905,22 @@ Partial Public Class MainWindow
                             Pth3.Fill = Brushes.DodgerBlue
                             CurrentX = XCanvas3(XZero) - 10
                             CurrentY = YCanvas3(YZero)
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             ' The leaders are 40 px long, and the vertical dimension runs 10 px in
                             ' from their far end, trimmed 15 px at each end.
                             EndX = CurrentX - 40
                             EndY = CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             CurrentY = YCanvas3(YZero + InclinTop)
                             EndY = CurrentY
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             CurrentX = EndX + 10
                             EndX = CurrentX
                             CurrentY = YCanvas3(YZero) + 15
                             EndY = YCanvas3(YZero + InclinTop + GrTh) - 15
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Pth3.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(Pth3)
 
@@ -1028,21 +1029,21 @@ Partial Public Class MainWindow
                     Pth1.StrokeThickness = 2
                     CurrentX = XCanvas3(XZero - InletToCrown)
                     CurrentY = YCanvas3(InclinSL + clrFt)
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - clrFt * 0.25 * CanvasSizeRatio3)
                     EndY = CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3(InclinSL + clrFt * 0.75)
                     Px = XCanvas3(XZero)
                     Py = YCanvas3(InclinSL + clrFt)
                     EndX = XCanvas3(XZero)
-                    sData = sData & " Q " & Px & "," & Py & "," & EndX & "," & EndY
+                    sData = sData & " Q " & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     If DepInl(LineNo) > 0 Then
                         EndY = YCanvas3(YZero + TopWidth + clrFt * 0.2)
                     Else
                         EndY = YCanvas3(YZero + clrFt * 0.2)
                     End If
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     ' The curb foot rounding is scaled by CanvasSizeRatio3 like the nose, and GuS
                     ' tilts its end to follow the gutter slope.
                     EndX = XCanvas3(XZero + clrFt * 0.2 * CanvasSizeRatio3)
@@ -1054,34 +1055,34 @@ Partial Public Class MainWindow
                         Py = YCanvas3(YZero)
                         EndY = YCanvas3(YZero + GuS * clrFt * 0.2 * CanvasSizeRatio3)
                     End If
-                    sData = sData & " Q " & Px & "," & Py & "," & EndX & "," & EndY
+                    sData = sData & " Q " & Convert.ToString(Px, CultureInfo.InvariantCulture) & "," & Convert.ToString(Py, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + GuG)
                     If DepInl(LineNo) > 0 Then
                         EndY = YCanvas3(YZero + DepInl(LineNo) / InchesPerFt + InSx(LineNo) * GuG)
                     Else
                         EndY = YCanvas3(YZero + GuS * GuG)
                     End If
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     If DepInl(LineNo) > 0 Then
                         EndY = YCanvas3(YZero + TopWidth - 0.5 * SiFeetFactor)
                     Else
                         EndY = YCanvas3(YZero - 0.5 * SiFeetFactor)
                     End If
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - 1 * SiFeetFactor)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3(InclinSL)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - InletToCrown)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3(InclinSL + clrFt)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - 1 * SiFeetFactor)
                     EndY = YCanvas3(InclinSL)
                     ' The curb back line is a separate subpath, so it does not join the outline.
-                    sData = sData & " M " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3(InclinSL + clrFt)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                     Dim Pth2 As New Windows.Shapes.Path
                     Pth2.Stroke = Brushes.LightGray
@@ -1097,8 +1098,8 @@ Partial Public Class MainWindow
                     End If
                     ' Ss draws a thick light grey band 5 px offset under the street line to show
                     ' pavement depth.
-                    sData = sData & " M " & EndX & "," & EndY
-                    Ss = " M " & EndX & "," & EndY + 5
+                    sData = sData & " M " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    Ss = " M " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY + 5, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(MaxXSurf)
                     If DepInl(LineNo) > 0 Then
                         ' With a depression, the street line continues from the raised gutter edge
@@ -1107,8 +1108,8 @@ Partial Public Class MainWindow
                     Else
                         EndY = YCanvas3(YZero + GuS * GuG + InSx(LineNo) * (MaxXSurf - (XZero + GuG)))
                     End If
-                    sData = sData & " L " & EndX & "," & EndY
-                    Ss = Ss & " L " & EndX & "," & EndY + 5
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY + 5, CultureInfo.InvariantCulture)
                     Pth2.Data = Windows.Media.Geometry.Parse(Ss)
                     Canvas3.Children.Add(Pth2)
 
@@ -1191,15 +1192,15 @@ Partial Public Class MainWindow
                 CurrentX = XCanvas3(XZero - InletToCrown * 0.5)
                 ' The outer top of each block follows the GuS slope over clrFt.
                 CurrentY = YCanvas3(YZero + GuS * clrFt)
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
                 EndY = YCanvas3(YZero + GrTh)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero - InletToCrown * 0.5 + clrFt)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndY = YCanvas3(YZero)
-                sData = sData & " L " & EndX & "," & EndY
-                sData = sData & " L " & CurrentX & "," & CurrentY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 Pth1.Data = Windows.Media.Geometry.Parse(sData)
                 Canvas3.Children.Add(Pth1)
 
@@ -1209,15 +1210,15 @@ Partial Public Class MainWindow
                 Pth1.StrokeThickness = 2
                 CurrentX = XCanvas3(XZero + InletToCrown * 0.5)
                 CurrentY = YCanvas3(YZero + GuS * clrFt)
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
                 EndY = YCanvas3(YZero + GrTh)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + InletToCrown * 0.5 - clrFt)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndY = YCanvas3(YZero)
-                sData = sData & " L " & EndX & "," & EndY
-                sData = sData & " L " & CurrentX & "," & CurrentY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 Pth1.Data = Windows.Media.Geometry.Parse(sData)
                 Canvas3.Children.Add(Pth1)
 
@@ -1228,15 +1229,15 @@ Partial Public Class MainWindow
                 Pth1.StrokeThickness = 2
                 CurrentX = XCanvas3(XZero - InletToCrown * 0.5)
                 CurrentY = YCanvas3(YZero + GrTh)
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
                 EndY = YCanvas3(YZero + GrTh + clrFt)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + InletToCrown * 0.5)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndY = CurrentY
-                sData = sData & " L " & EndX & "," & EndY
-                sData = sData & " L " & CurrentX & "," & CurrentY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 Pth1.Data = Windows.Media.Geometry.Parse(sData)
                 Canvas3.Children.Add(Pth1)
 
@@ -1255,16 +1256,16 @@ Partial Public Class MainWindow
                     Pth.Opacity = 0.6
                     CurrentX = XCanvas3(XZero - Ss * 0.5)
                     CurrentY = YCanvas3(YZero + IWD)
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + Ss * 0.5)
                     EndY = CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + InL(LineNo) / 8)
                     EndY = YCanvas3(YZero)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - InL(LineNo) / 8)
-                    sData = sData & " L " & EndX & "," & EndY
-                    sData = sData & " L " & CurrentX & "," & CurrentY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     Pth.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Pth)
                 End If
@@ -1291,15 +1292,15 @@ Partial Public Class MainWindow
                 CurrentX = XCanvas3(XZero - InletToCrown * 0.5 + clrFt - SagW)
                 ' Each side rises at InSx over SagW from the opening edge.
                 CurrentY = YCanvas3(YZero + SagW * InSx(LineNo)) + StreetSag
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero - InletToCrown * 0.5 + clrFt)
                 EndY = YCanvas3(YZero) + StreetSag
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + InletToCrown * 0.5 - clrFt)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + InletToCrown * 0.5 - clrFt + SagW)
                 EndY = CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Pth1.Data = Windows.Media.Geometry.Parse(sData)
                 Canvas3.Children.Add(Pth1)
 
@@ -1338,20 +1339,20 @@ Partial Public Class MainWindow
                 End If
                 CurrentX = XCanvas3(XZero - InletToCrown * 0.5 + clrFt)
                 CurrentY = YCanvas3(YZero + GrTh + clrFt) - 5
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
                 EndY = YCanvas3(YZero + InletTW)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 CurrentX = XCanvas3(XZero + InletToCrown * 0.5 - clrFt)
-                sData = sData & " M " & CurrentX & "," & CurrentY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 CurrentX = XCanvas3(XZero - InletToCrown * 0.5 + clrFt) + 5
                 CurrentY = YCanvas3(YZero + InletTW) + 5
-                sData = sData & " M " & CurrentX & "," & CurrentY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + InletToCrown * 0.5 - clrFt) - 5
                 EndY = CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                 DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                 TsL = New Label
@@ -1373,10 +1374,10 @@ Partial Public Class MainWindow
                 If ResultsAreCurrent = False Or SurfWaterOn = False Then
                     CurrentX = XCanvas3(XZero)
                     CurrentY = YCanvas3(YZero) - 5
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     EndY = YCanvas3(YZero + GrTh) + 5
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                     DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                     TsL = New Label
@@ -1399,26 +1400,26 @@ Partial Public Class MainWindow
                     Dim IWD As Single = InletDepth(LineNo)
                     CurrentX = XCanvas3(XZero - InletToCrown * 0.5 + clrFt - InlS)
                     CurrentY = YCanvas3(YZero + IWD) - 5
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     EndY = YCanvas3(YZero + InletTW)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(XZero + InletToCrown * 0.5 - clrFt + InlS)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(XZero - InletToCrown * 0.5 + clrFt - InlS) + 5
                     CurrentY = YCanvas3(YZero + InletTW) + 5
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - InletToCrown * 0.5 + clrFt) - 5
                     EndY = CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                     DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                     CurrentX = XCanvas3(XZero + InletToCrown * 0.5 - clrFt + InlS) - 5
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + InletToCrown * 0.5 - clrFt) + 5
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                     DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
 
@@ -1464,16 +1465,16 @@ Partial Public Class MainWindow
                     Pth.Opacity = 0.6
                     CurrentX = XCanvas3(XZero - InlS * 0.5)
                     CurrentY = YCanvas3(YZero + IWD)
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + InlS * 0.5)
                     EndY = CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + InletToCrown * 0.5)
                     EndY = YCanvas3(YZero)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - InletToCrown * 0.5)
-                    sData = sData & " L " & EndX & "," & EndY
-                    sData = sData & " L " & CurrentX & "," & CurrentY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     Pth.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Pth)
 
@@ -1486,20 +1487,20 @@ Partial Public Class MainWindow
                     InletTW = IWD + 0.33 * SiFeetFactor
                     CurrentX = XCanvas3(XZero - InlS * 0.5)
                     CurrentY = YCanvas3(YZero + IWD) - 5
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     EndY = YCanvas3(YZero + InletTW)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(XZero + InlS * 0.5)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(XZero - InlS * 0.5) + 5
                     CurrentY = YCanvas3(YZero + InletTW) + 5
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + InlS * 0.5) - 5
                     EndY = CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                     DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                     Pth.Data = Windows.Media.Geometry.Parse(sData)
@@ -1545,15 +1546,15 @@ Partial Public Class MainWindow
                 End If
                 CurrentX = XCanvas3(XZero - InletToCrown * 0.5 - SagW)
                 CurrentY = YCanvas3(YZero + SagW * InSx(LineNo)) + StreetSag
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero - InletToCrown * 0.5)
                 EndY = YCanvas3(YZero) + StreetSag
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + InletToCrown * 0.5)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + InletToCrown * 0.5 + SagW)
                 EndY = CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 StPth.Data = Windows.Media.Geometry.Parse(sData)
                 Canvas3.Children.Add(StPth)
 
@@ -1571,15 +1572,15 @@ Partial Public Class MainWindow
                     Cnt = Cnt + 2
                     CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5 + Cnt * GrDv)
                     CurrentY = YCanvas3(YZero)
-                    Ss = " M " & CurrentX & "," & CurrentY
+                    Ss = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - GtW(LineNo) * 0.5 + Cnt * GrDv + GrDv)
                     EndY = CurrentY
-                    Ss = Ss & " L " & EndX & "," & EndY
+                    Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3(YZero - 1 / InchesPerFt)
-                    Ss = Ss & " L " & EndX & "," & EndY
+                    Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
-                    Ss = Ss & " L " & EndX & "," & EndY
-                    Ss = Ss & " L " & CurrentX & "," & CurrentY
+                    Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    Ss = Ss & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     Pth2.Data = Windows.Media.Geometry.Parse(Ss)
                     Canvas3.Children.Add(Pth2)
                 Next
@@ -1590,16 +1591,16 @@ Partial Public Class MainWindow
                 Pth2.Fill = Brushes.DimGray
                 CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5)
                 CurrentY = YCanvas3(YZero)
-                Ss = " M " & CurrentX & "," & CurrentY
+                Ss = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + GtW(LineNo) * 0.5)
                 EndY = CurrentY
-                Ss = Ss & " L " & EndX & "," & EndY
+                Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5)
                 CurrentY = YCanvas3(YZero - 1 / InchesPerFt)
-                Ss = Ss & " M " & CurrentX & "," & CurrentY
+                Ss = Ss & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + GtW(LineNo) * 0.5)
                 EndY = CurrentY
-                Ss = Ss & " L " & EndX & "," & EndY
+                Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Pth2.Data = Windows.Media.Geometry.Parse(Ss)
                 Canvas3.Children.Add(Pth2)
 
@@ -1615,10 +1616,10 @@ Partial Public Class MainWindow
                         Cnt = Cnt + 2
                         CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5 + Cnt * GrDv + GrDv * 1.5)
                         CurrentY = YCanvas3(YZero - 2 / InchesPerFt)
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
                         EndY = YCanvas3(YZero - 5 / InchesPerFt)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                         PthI.Data = Windows.Media.Geometry.Parse(sData)
                         Canvas3.Children.Add(PthI)
@@ -1636,20 +1637,20 @@ Partial Public Class MainWindow
                     InletTW = 0.33 * SiFeetFactor
                     CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5)
                     CurrentY = YCanvas3(YZero) - 5
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     EndY = YCanvas3(YZero + InletTW)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(XZero + GtW(LineNo) * 0.5)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5) + 5
                     CurrentY = YCanvas3(YZero + InletTW) + 5
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + GtW(LineNo) * 0.5) - 5
                     EndY = CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                     DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                     Pth1.Data = Windows.Media.Geometry.Parse(sData)
@@ -1675,20 +1676,20 @@ Partial Public Class MainWindow
                         InletTW = 0.66 * SiFeetFactor
                         CurrentX = XCanvas3(XZero - InGw(LineNo) * 0.5)
                         CurrentY = YCanvas3(YZero) - 5
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
                         EndY = YCanvas3(YZero + InletTW)
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         CurrentX = XCanvas3(XZero + InGw(LineNo) * 0.5)
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         CurrentX = XCanvas3(XZero - InGw(LineNo) * 0.5) + 5
                         CurrentY = YCanvas3(YZero + InletTW) + 5
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = XCanvas3(XZero + InGw(LineNo) * 0.5) - 5
                         EndY = CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                         DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                         Pth1.Data = Windows.Media.Geometry.Parse(sData)
@@ -1772,19 +1773,19 @@ Partial Public Class MainWindow
                 ' face 0.33 further down because no separate footing is drawn for it.
                 CurrentX = XCanvas3(XZero - WeirHeight)
                 CurrentY = YCanvas3(YZero)
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(XZero + WeirHeight)
                 EndY = CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 If InlEdge(LineNo) = 2 Then
                     EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) - 0.33 * SiFeetFactor)
                 Else
                     EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)))
                 End If
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
-                sData = sData & " L " & EndX & "," & EndY
-                sData = sData & " L " & CurrentX & "," & CurrentY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 Pth1.Data = Windows.Media.Geometry.Parse(sData)
                 Canvas3.Children.Add(Pth1)
 
@@ -1797,10 +1798,10 @@ Partial Public Class MainWindow
                     Pth1.Opacity = 0.7
                     CurrentX = XCanvas3(XZero - WeirLen(LineNo) * 0.5)
                     CurrentY = YCanvas3(YZero) + Pth1.StrokeThickness * 0.5
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + WeirLen(LineNo) * 0.5)
                     EndY = CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     Pth1.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Pth1)
                 End If
@@ -1816,15 +1817,15 @@ Partial Public Class MainWindow
                     Pth1.Opacity = 0.9
                     CurrentX = XCanvas3(XZero - WeirHeight)
                     CurrentY = YCanvas3(YZero)
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero - WeirHeight - WeirLength)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3(YZero - WeirLength)
-                    sData = sData & " L " & EndX & "," & EndY
-                    sData = sData & " L " & CurrentX & "," & CurrentY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     Pth1.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Pth1)
 
@@ -1835,15 +1836,15 @@ Partial Public Class MainWindow
                     Pth1.Opacity = 0.9
                     CurrentX = XCanvas3(XZero + WeirHeight)
                     CurrentY = YCanvas3(YZero)
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + WeirHeight + WeirLength)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3(YZero - WeirLength)
-                    sData = sData & " L " & EndX & "," & EndY
-                    sData = sData & " L " & CurrentX & "," & CurrentY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     Pth1.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Pth1)
 
@@ -1853,17 +1854,17 @@ Partial Public Class MainWindow
                     Pth1.StrokeThickness = 1
                     CurrentX = XCanvas3(XZero - WeirHeight - WeirLength)
                     CurrentY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)))
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(XZero + WeirHeight + WeirLength)
                     EndY = CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     ' The footing extends 0.333 ft-scaled below the invert across the full width
                     ' including the wings.
                     EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) - 0.333 * SiFeetFactor)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
-                    sData = sData & " L " & EndX & "," & EndY
-                    sData = sData & " L " & CurrentX & "," & CurrentY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     Pth1.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Pth1)
                 End If
@@ -1923,9 +1924,9 @@ Partial Public Class MainWindow
                             End If
                             Pipe.Fill = Brushes.White
                             Pipe.StrokeThickness = 5
-                            sData = " M " & XCanvas3(OpenCh(0) + XZero) & "," & YCanvas3(OpenCHPnt(0) + YZero)
+                            sData = " M " & Convert.ToString(XCanvas3(OpenCh(0) + XZero), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(0) + YZero), CultureInfo.InvariantCulture)
                             For CursorX = 1 To Cnt
-                                sData = sData & " L " & XCanvas3(OpenCh(CursorX) + XZero) & "," & YCanvas3(OpenCHPnt(CursorX) + YZero)
+                                sData = sData & " L " & Convert.ToString(XCanvas3(OpenCh(CursorX) + XZero), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(CursorX) + YZero), CultureInfo.InvariantCulture)
                             Next
                             Pipe.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(Pipe)
@@ -1957,9 +1958,9 @@ Partial Public Class MainWindow
                             ' Arithmetic binds tighter than &, so the 2.5 px is subtracted from
                             ' the canvas x before it is turned into text. That is half the 5 px
                             ' stroke, which makes the closing corner meet cleanly.
-                            sData = " M " & XCanvas3(OpenCh(0) + XZero) - 2.5 & "," & YCanvas3(OpenCHPnt(0) + YZero)
+                            sData = " M " & Convert.ToString(XCanvas3(OpenCh(0) + XZero) - 2.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(0) + YZero), CultureInfo.InvariantCulture)
                             For CursorX = 1 To Cnt
-                                sData = sData & " L " & XCanvas3(OpenCh(CursorX) + XZero) & "," & YCanvas3(OpenCHPnt(CursorX) + YZero)
+                                sData = sData & " L " & Convert.ToString(XCanvas3(OpenCh(CursorX) + XZero), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(CursorX) + YZero), CultureInfo.InvariantCulture)
                             Next
                             Pipe.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(Pipe)
@@ -1990,9 +1991,9 @@ Partial Public Class MainWindow
                             End If
                             Pipe.Fill = Brushes.White
                             Pipe.StrokeThickness = 5
-                            sData = " M " & XCanvas3(OpenCh(0) + XZero) & "," & YCanvas3(OpenCHPnt(0) + YZero)
+                            sData = " M " & Convert.ToString(XCanvas3(OpenCh(0) + XZero), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(0) + YZero), CultureInfo.InvariantCulture)
                             For CursorX = 1 To Cnt
-                                sData = sData & " L " & XCanvas3(OpenCh(CursorX) + XZero) & "," & YCanvas3(OpenCHPnt(CursorX) + YZero)
+                                sData = sData & " L " & Convert.ToString(XCanvas3(OpenCh(CursorX) + XZero), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(CursorX) + YZero), CultureInfo.InvariantCulture)
                             Next
                             Pipe.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(Pipe)
@@ -2027,11 +2028,11 @@ Partial Public Class MainWindow
                             End If
                             Pipe.Fill = Brushes.White
                             Pipe.StrokeThickness = 5
-                            sData = " M " & XCanvas3(OpenCh(0) + XZero) & "," & YCanvas3(OpenCHPnt(0) + YZero - PRise(LineNo)) - 2.5
+                            sData = " M " & Convert.ToString(XCanvas3(OpenCh(0) + XZero), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(0) + YZero - PRise(LineNo)) - 2.5, CultureInfo.InvariantCulture)
                             For CursorX = 1 To Cnt
-                                sData = sData & " L " & XCanvas3(OpenCh(CursorX) + XZero) & "," & YCanvas3(OpenCHPnt(CursorX) + YZero - PRise(LineNo)) - 2.5
+                                sData = sData & " L " & Convert.ToString(XCanvas3(OpenCh(CursorX) + XZero), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(CursorX) + YZero - PRise(LineNo)) - 2.5, CultureInfo.InvariantCulture)
                             Next
-                            sData = sData & " L " & XCanvas3(OpenCh(0) + XZero) + 2.5 & "," & YCanvas3(OpenCHPnt(0) + YZero - PRise(LineNo)) - 2.5
+                            sData = sData & " L " & Convert.ToString(XCanvas3(OpenCh(0) + XZero) + 2.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas3(OpenCHPnt(0) + YZero - PRise(LineNo)) - 2.5, CultureInfo.InvariantCulture)
                             Pipe.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(Pipe)
                     End Select
@@ -2081,41 +2082,41 @@ Partial Public Class MainWindow
                         Dim HeightX As Single = PSpan(JJ) + InSx(JJ) * ExitSpd * 2
                         CurrentX = XCanvas3(XZero - PSpan(JJ) * 0.5 - InSx(JJ) * InvDiff)
                         CurrentY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)))
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         ' Above the crest, the water fills to the crest height across the channel,
                         ' then rises only across the weir length.
                         If ExitSpd > WSLE Then
                             EndX = XCanvas3(XZero - PSpan(JJ) * 0.5 - InSx(JJ) * InvDiff - InSx(JJ) * WSLE)
                             EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + WSLE)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero - WeirLen(LineNo) * 0.5)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + ExitSpd)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + WeirLen(LineNo) * 0.5)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             LblPnt.X = EndX
                             LblPnt.Y = EndY
                             EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + WSLE)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + PSpan(JJ) * 0.5 + InSx(JJ) * InvDiff + InSx(JJ) * WSLE)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + PSpan(JJ) * 0.5 + InSx(JJ) * InvDiff)
                             EndY = CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
-                            sData = sData & " L " & CurrentX & "," & CurrentY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         Else
                             EndX = XCanvas3(XZero - PSpan(JJ) * 0.5 - InSx(JJ) * InvDiff - InSx(JJ) * ExitSpd)
                             EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + ExitSpd)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + PSpan(JJ) * 0.5 + InSx(JJ) * InvDiff + InSx(JJ) * ExitSpd)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             LblPnt.X = EndX
                             LblPnt.Y = EndY
                             EndX = XCanvas3(XZero + PSpan(JJ) * 0.5 + InSx(JJ) * InvDiff)
                             EndY = CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
-                            sData = sData & " L " & CurrentX & "," & CurrentY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         End If
 
                         Pth.Data = Windows.Media.Geometry.Parse(sData)
@@ -2136,41 +2137,41 @@ Partial Public Class MainWindow
                         Else
                             CurrentY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)))
                         End If
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
                         If ExitSpd > WSLE Then
                             'Draw water on edge of overflow
                             EndX = XCanvas3(XZero - WeirHeight)
                             EndY = YCanvas3(YZero)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero - WeirLen(LineNo) * 0.5)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + ExitSpd)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + WeirLen(LineNo) * 0.5)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas3(YZero)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + WeirHeight)
                             EndY = YCanvas3(YZero)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Else
                             ' Below the crest, the water climbs the wing's sloped edge only when
                             ' it rises past the wing top corner.
                             If ExitSpd > EGLE Then
                                 EndX = XCanvas3(XZero - WeirHeight - WeirLength)
                                 EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + EGLE)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             End If
                             EndX = XCanvas3(XZero - WeirHeight - WeirLength + Extra)
                             EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + ExitSpd)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + WeirHeight + WeirLength - Extra)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             If ExitSpd > EGLE Then
                                 EndX = XCanvas3(XZero + WeirHeight + WeirLength)
                                 EndY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + EGLE)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             End If
                         End If
 
@@ -2180,8 +2181,8 @@ Partial Public Class MainWindow
                         LblPnt.Y = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)) + ExitSpd)
                         EndX = XCanvas3(XZero + WeirHeight + WeirLength)
                         EndY = CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                         Pth.Data = Windows.Media.Geometry.Parse(sData)
                         Canvas3.Children.Add(Pth)
@@ -2197,10 +2198,10 @@ Partial Public Class MainWindow
                     Ll.StrokeThickness = 1
                     CurrentX = LblPnt.X + 10
                     CurrentY = LblPnt.Y
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndY = CurrentY
                     EndX = CurrentX + LX
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     Ll.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Ll)
 
@@ -2228,10 +2229,10 @@ Partial Public Class MainWindow
                 Lp.StrokeThickness = 1
                 CurrentX = XCanvas3(XZero + WeirHeight) + 10
                 CurrentY = YCanvas3(YZero)
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndY = CurrentY
                 EndX = CurrentX + LL2
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                 TsL = New Label
                 TsL.Content = Format(EndElevations(LineNo), UnitFormat) & " " & UnitFeet
@@ -2247,10 +2248,10 @@ Partial Public Class MainWindow
                 ' The invert leader starts beyond the wing tip so it clears the wing wall.
                 CurrentX = XCanvas3(XZero + WeirHeight + WeirLength) + 10
                 CurrentY = YCanvas3(YZero - (EndElevations(LineNo) - InvU(LineNo)))
-                sData = sData & " M " & CurrentX & "," & CurrentY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndY = CurrentY
                 EndX = CurrentX + LL2
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                 TsL = New Label
                 TsL.Content = Format(InvU(LineNo), UnitFormat) & " " & UnitFeet
@@ -2305,20 +2306,20 @@ Partial Public Class MainWindow
                     Dim WD1 As Single = GutterDepth(LineNo)
                     CurrentX = XCanvas3(XZero - WeirLen(LineNo) * 0.5)
                     CurrentY = YCanvas3(YZero + WD1) - 8
-                    sData = " M " & CurrentX & "," & CurrentY
+                    sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     EndY = CurrentY - 40
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(XZero + WeirLen(LineNo) * 0.5)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(XZero - WeirLen(LineNo) * 0.5) + 6
                     CurrentY = EndY + 6
                     EndX = XCanvas3(XZero + WeirLen(LineNo) * 0.5) - 6
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
                     DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                     Pth.Data = Windows.Media.Geometry.Parse(sData)
@@ -2382,16 +2383,16 @@ Partial Public Class MainWindow
                             ' the PSpn bottom.
                             CurrentX = XCanvas3(XZero - (PSpn * 0.5) - (WLElev * InSx(LineNo)))
                             CurrentY = YCanvas3(YZero - PRise(LineNo) + WLElev)
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + (PSpn * 0.5) + (WLElev * InSx(LineNo)))
                             EndY = CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero + (PSpn * 0.5))
                             EndY = YCanvas3(YZero - PRise(LineNo))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(XZero - (PSpn * 0.5))
-                            sData = sData & " L " & EndX & "," & EndY
-                            sData = sData & " L " & CurrentX & "," & CurrentY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             Pth.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(Pth)
 
@@ -2400,10 +2401,10 @@ Partial Public Class MainWindow
                             Ll2.StrokeThickness = 1
                             CurrentX = XCanvas3(XZero + PSpn * 0.5 + WLElev * InSx(LineNo)) + 20
                             CurrentY = YCanvas3(YZero - PRise(LineNo) + WLElev)
-                            sData = " M " & CurrentX & "," & CurrentY
+                            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             EndY = CurrentY
                             EndX = XCanvas3(XZero + PSpn * 0.5 + WLElev * InSx(LineNo)) + PRse
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Ll2.Data = Windows.Media.Geometry.Parse(sData)
                             Canvas3.Children.Add(Ll2)
 
@@ -2441,15 +2442,15 @@ Partial Public Class MainWindow
                         End If
                         CurrentX = XCanvas3(XZero - (PSpn * 0.5) - RiserCt)
                         CurrentY = YCanvas3(YZero) + StreetSag
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = XCanvas3(XZero - (PSpn * 0.5))
                         EndY = YCanvas3(YZero - PRise(LineNo)) + StreetSag
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = XCanvas3(XZero + (PSpn * 0.5))
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = XCanvas3(XZero + (PSpn * 0.5) + RiserCt)
                         EndY = CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         PipeR.Data = Windows.Media.Geometry.Parse(sData)
                         Canvas3.Children.Add(PipeR)
 
@@ -2458,10 +2459,10 @@ Partial Public Class MainWindow
                         Ll.StrokeThickness = 1
                         CurrentX = XCanvas3(XZero + PSpn * 0.5 + RiserCt) + 20
                         CurrentY = YCanvas3(YZero)
-                        sData = " M " & CurrentX & "," & CurrentY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndY = CurrentY
                         EndX = XCanvas3(XZero + PSpn * 0.5 + RiserCt) + PRse
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                         TsL = New Label
                         If UpstreamView = True Then
@@ -2482,10 +2483,10 @@ Partial Public Class MainWindow
 
                         CurrentX = XCanvas3(XZero + PSpn * 0.5) + 20
                         CurrentY = YCanvas3(YZero - PRise(LineNo))
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndY = CurrentY
                         EndX = XCanvas3(XZero + PSpn * 0.5) + PRse
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                         TsL = New Label
                         If UpstreamView = True Then
