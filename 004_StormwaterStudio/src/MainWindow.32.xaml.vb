@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -165,8 +166,8 @@ Partial Public Class MainWindow
             For ColumnIndex = 1 To subLines
                 gridLine += 1 / gridDivisions
                 CurrentY = YCanvas3(yBottom + gridLine * Scy3) : EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             Next
         Next
         Ps.Data = Geometry.Parse(sData)
@@ -185,8 +186,8 @@ Partial Public Class MainWindow
             ' Lines start 1% of canvas height below the grid to form tick marks, and each
             ' label hangs from that lower end.
             CurrentY = YCanvas3(yBottom) + 0.01 * Canvas3.Height : EndY = YCanvas3(yTop)
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             caption = New Label() : caption.IsHitTestVisible = False : caption.Content = Format(BeginX + CursorX * TickInterval - outletX, "0") : caption.Foreground = Brushes.Black : caption.FontFamily = New FontFamily("Arial") : caption.FontSize = textFontSize
             caption.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity)) : textSize = caption.DesiredSize : Canvas.SetLeft(caption, CurrentX - 0.5 * textSize.Width) : Canvas.SetTop(caption, CurrentY) : Canvas3.Children.Add(caption)
         Next
@@ -207,8 +208,8 @@ Partial Public Class MainWindow
         For tick = 0 To YTicks
             ' Lines overhang both ends by 1% of canvas width, with a label on each side.
             CurrentX = XCanvas3(BeginX) - 0.01 * Canvas3.Width : EndX = XCanvas3(BeginX + XTicks * TickInterval) + 0.01 * Canvas3.Width : CurrentY = YCanvas3(yBottom + tick * Scy3) : EndY = CurrentY
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             ' Fix(x * 100) / 100 truncates to two decimals, so 97.456 shows as 97.45 before
             ' UnitFormat applies.
             caption = New Label() : caption.Content = Format(Fix((yBottom + tick * Scy3) * 100) / 100, UnitFormat) : caption.Foreground = Brushes.Black : caption.FontFamily = New FontFamily("Arial") : caption.FontSize = textFontSize
@@ -266,30 +267,30 @@ Partial Public Class MainWindow
                 ' nappe to InvD + ScourApronWd. It runs to the right edge, drops to the invert
                 ' and returns to the outlet, then traces the lower nappe back to the invert.
                 CurrentX = XCanvas3(BeginX) : CurrentY = YCanvas3(HgDn(LineNo))
-                sData = " M " & CurrentX & "," & CurrentY
+                sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(outletX) : EndY = CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(outletX + jetTop) : EndY = InvD(LineNo) - invertOffset + ScourApronWd(LineNo) : waterBottom = EndY : EndY = YCanvas3(EndY)
                 ' A control point at the starting height makes the curve leave the outlet
                 ' horizontally.
                 ctrlX = XCanvas3(outletX + jetTop * 0.75) : ctrlY = CurrentY
-                sData = sData & " Q " & ctrlX & "," & ctrlY & "," & EndX & "," & EndY
+                sData = sData & " Q " & Convert.ToString(ctrlX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ctrlY, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(BeginX + XTicks * TickInterval)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndY = YCanvas3(InvD(LineNo) - invertOffset)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvas3(outletX)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 ' The lower edge never rises above the invert, even when the downstream
                 ' surface does.
                 If waterBottom > InvD(LineNo) Then waterBottom = InvD(LineNo)
                 EndY = YCanvas3(waterBottom)
-                sData = sData & " L " & EndX & "," & EndY
-                EndX = XCanvas3(outletX + jetBottom) : sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                EndX = XCanvas3(outletX + jetBottom) : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndY = YCanvas3(InvD(LineNo))
-                EndX = XCanvas3(outletX) : ctrlX = XCanvas3(outletX + jetBottom * 0.75) : ctrlY = EndY : sData = sData & " Q " & ctrlX & "," & ctrlY & "," & EndX & "," & EndY
-                EndX = XCanvas3(BeginX) : sData = sData & " L " & EndX & "," & EndY
-                sData = sData & " L " & CurrentX & "," & CurrentY : waterPath.Data = Geometry.Parse(sData) : Canvas3.Children.Add(waterPath)
+                EndX = XCanvas3(outletX) : ctrlX = XCanvas3(outletX + jetBottom * 0.75) : ctrlY = EndY : sData = sData & " Q " & Convert.ToString(ctrlX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ctrlY, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                EndX = XCanvas3(BeginX) : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) : waterPath.Data = Geometry.Parse(sData) : Canvas3.Children.Add(waterPath)
             End If
         End If
 
@@ -307,17 +308,17 @@ Partial Public Class MainWindow
         Else
             CurrentY = YCanvas3(InvD(LineNo) + PRise(LineNo))
         End If
-        sData = " M " & CurrentX & "," & CurrentY
+        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         EndX = CurrentX : EndY = YCanvas3(InvD(LineNo))
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndX = XCanvas3(BeginX + XTicks * TickInterval)
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndY = YCanvas3(yBottom)
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndX = XCanvas3(0)
         ' Ground slope from the downstream ground to EndElevations over the reach. Ground 105,
         ' end 107 and length 200 give 0.01, which lifts the left edge by 0.01 * outletX.
-        sData = sData & " L " & EndX & "," & EndY : backSlope = (EndElevations(LineNo) - GroundElevationDown(LineNo)) / ReachLengths(LineNo)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture) : backSlope = (EndElevations(LineNo) - GroundElevationDown(LineNo)) / ReachLengths(LineNo)
         ' Only rising or level ground with a known elevation is sloped; otherwise the left
         ' edge is level with the top.
         If backSlope >= 0 And GroundElevationDown(LineNo) > 0 Then
@@ -325,19 +326,19 @@ Partial Public Class MainWindow
         Else
             EndY = CurrentY
         End If
-        sData = sData & " L " & EndX & "," & EndY '- backslope
-        sData = sData & " L " & CurrentX & "," & CurrentY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture) '- backslope
+        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         shapePath.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(shapePath)
 
         'Ditch 
         Dim ditchPath As Path = New Path : ditchPath.Stroke = Brushes.Gray : ditchPath.StrokeThickness = 2 : ditchPath.Fill = Brushes.LightGray : CurrentX = XCanvas3(outletX) - 1 : CurrentY = YCanvas3(InvD(LineNo) - invertOffset)
-        sData = " M " & CurrentX & "," & CurrentY
-        EndX = XCanvas3(outletX + ScourApronL(LineNo)) : EndY = CurrentY : sData = sData & " L " & EndX & "," & EndY : EndY = YCanvas3(InvD(LineNo) - invertOffset - ScourApronD(LineNo) / InchesPerFt) : sData = sData & " L " & EndX & "," & EndY : EndX = CurrentX : sData = sData & " L " & EndX & "," & EndY : sData = sData & " L " & CurrentX & "," & CurrentY
+        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        EndX = XCanvas3(outletX + ScourApronL(LineNo)) : EndY = CurrentY : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture) : EndY = YCanvas3(InvD(LineNo) - invertOffset - ScourApronD(LineNo) / InchesPerFt) : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture) : EndX = CurrentX : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture) : sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         ' Dimension for the pit depth: a leader along the pit floor from 20 px past the apron
         ' end to midway toward the right edge. A vertical line sits 20 px left of its end and
         ' stops 6 px short of the floor and of the invert.
-        ditchPath.Data = Geometry.Parse(sData) : Canvas3.Children.Add(ditchPath) : shapePath = New Path() : shapePath.Stroke = Brushes.Black : shapePath.Fill = Brushes.Black : shapePath.StrokeThickness = 1 : sData = "" : CurrentY = YCanvas3(InvD(LineNo) - invertOffset - ScourApronD(LineNo) / InchesPerFt) : EndY = CurrentY : CurrentX = XCanvas3(outletX + ScourApronL(LineNo)) + 20 : rightEdge = BeginX + XTicks * TickInterval : apronEnd = outletX + ScourApronL(LineNo) : EndX = XCanvas3(apronEnd + 0.5 * (rightEdge - apronEnd)) : sData = " M " & CurrentX & "," & CurrentY : sData = sData & " L " & EndX & "," & EndY : CurrentY = CurrentY - 6 : EndY = YCanvas3(InvD(LineNo) - invertOffset) + 6 : CurrentX = EndX - 20 : EndX = CurrentX : sData = sData & " M " & CurrentX & "," & CurrentY : sData = sData & " L " & EndX & "," & EndY
+        ditchPath.Data = Geometry.Parse(sData) : Canvas3.Children.Add(ditchPath) : shapePath = New Path() : shapePath.Stroke = Brushes.Black : shapePath.Fill = Brushes.Black : shapePath.StrokeThickness = 1 : sData = "" : CurrentY = YCanvas3(InvD(LineNo) - invertOffset - ScourApronD(LineNo) / InchesPerFt) : EndY = CurrentY : CurrentX = XCanvas3(outletX + ScourApronL(LineNo)) + 20 : rightEdge = BeginX + XTicks * TickInterval : apronEnd = outletX + ScourApronL(LineNo) : EndX = XCanvas3(apronEnd + 0.5 * (rightEdge - apronEnd)) : sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture) : CurrentY = CurrentY - 6 : EndY = YCanvas3(InvD(LineNo) - invertOffset) + 6 : CurrentX = EndX - 20 : EndX = CurrentX : sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         ' Two calls with swapped ends put arrowheads at both ends.
         DrawLineArrow(CurrentX, EndX, CurrentY, EndY) : DrawLineArrow(EndX, CurrentX, EndY, CurrentY) : shapePath.Data = Geometry.Parse(sData) : Canvas3.Children.Add(shapePath)
         caption = New Label() : caption.Content = Format(ScourApronD(LineNo), "0") & " " & UnitIn : caption.Foreground = Brushes.Black : caption.FontFamily = New FontFamily("Arial") : caption.FontSize = textFontSize : caption.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity)) : textSize = caption.DesiredSize : CurrentY = EndY + (CurrentY - EndY) * 0.5 : Canvas.SetLeft(caption, CurrentX - 0.0 * textSize.Width) : Canvas.SetTop(caption, CurrentY - 0.5 * textSize.Height) : Canvas3.Children.Add(caption)
@@ -349,7 +350,7 @@ Partial Public Class MainWindow
             ' The apron velocity arrow spans the last tick interval before the apron end, at
             ' mid pipe height and inset 4 px each side.
             CurrentX = XCanvas3(outletX + ScourApronL(LineNo) - TickInterval) + 4 : EndX = XCanvas3(outletX + ScourApronL(LineNo)) - 4
-            sData = " M " & CurrentX & "," & CurrentY : sData = sData & " L " & EndX & "," & EndY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
             arrowPath.Data = Geometry.Parse(sData) : Canvas3.Children.Add(arrowPath)
             caption = New Label() : caption.Content = Format(ScourApronVel(LineNo), UnitFormat) + " " + UnitVel : caption.Foreground = arrowBrush : caption.FontFamily = New FontFamily("Arial") : caption.FontSize = textFontSize
@@ -373,13 +374,13 @@ Partial Public Class MainWindow
         ' The upstream end is raised by SLInv * outletX so the pipe follows its slope. SLInv
         ' 0.02 with outletX 10 lifts it 0.2.
         CurrentX = XCanvas3(BeginX) : CurrentY = YCanvas3(InvD(LineNo) + SLInv(LineNo) * outletX + PRise(LineNo))
-        sData = " M " & CurrentX & "," & CurrentY
+        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         EndX = CurrentX : EndY = YCanvas3(InvD(LineNo) + SLInv(LineNo) * outletX)
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndX = XCanvas3(outletX) : EndY = YCanvas3(InvD(LineNo))
-        sData = sData & " L " & EndX & "," & EndY
-        EndX = XCanvas3(outletX) : EndY = YCanvas3(InvD(LineNo) + PRise(LineNo)) : sData = sData & " L " & EndX & "," & EndY
-        sData = sData & " L " & CurrentX & "," & CurrentY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+        EndX = XCanvas3(outletX) : EndY = YCanvas3(InvD(LineNo) + PRise(LineNo)) : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         linePath.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(linePath)
         If LType(LineNo) = 0 Then
@@ -405,7 +406,7 @@ Partial Public Class MainWindow
             Dim arrowBrush As New SolidColorBrush(Color.FromRgb(48, 48, 48)) : Dim arrowPath As New Path : arrowPath.Stroke = arrowBrush : arrowPath.Fill = arrowBrush : arrowPath.StrokeThickness = 1 : sData = ""
             CurrentY = YCanvas3(InvD(LineNo) + PRise(LineNo) * 0.5) : EndY = CurrentY
             CurrentX = XCanvas3(outletX) + 4 : EndX = XCanvas3(outletX + TickInterval) - 4
-            sData = " M " & CurrentX & "," & CurrentY : sData = sData & " L " & EndX & "," & EndY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) : sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
             arrowPath.Data = Geometry.Parse(sData) : Canvas3.Children.Add(arrowPath)
             caption = New Label() : caption.Content = Format(VDn(LineNo), UnitFormat) + " " + UnitVel : caption.Foreground = arrowBrush : caption.FontFamily = New FontFamily("Arial") : caption.FontSize = textFontSize
