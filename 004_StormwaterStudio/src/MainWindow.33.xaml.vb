@@ -4,6 +4,7 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Controls
 Imports System.Windows.Input
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -208,8 +209,8 @@ Partial Public Class MainWindow
                 CurrentY = YCanvas3(llY + SpaceBetween * Scy3)
                 EndY = CurrentY
 
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             Next
         Next
 
@@ -242,8 +243,8 @@ Partial Public Class MainWindow
             CurrentY = YCanvas3(llY) + 0.01 * Canvas3.Height
             EndX = CurrentX
             EndY = YCanvas3(ulY)
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
             'Draw the X gridline values
             MyLabel = New Label()
@@ -298,8 +299,8 @@ Partial Public Class MainWindow
             EndX = XCanvas3(BeginX + XTicks * TickInterval) + 0.01 * Canvas3.Width
             CurrentY = YCanvas3(llY + i * Scy3)
             EndY = CurrentY
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
             MyLabel = New Label()
             ' The value is shown relative to the centreline and truncated to two decimals. For
@@ -426,30 +427,30 @@ Partial Public Class MainWindow
         'Rip rap apron is drawn right of where the barrels end (BasePoint)
         CurrentX = XCanvas3(BasePoint) - 2
         CurrentY = YCanvas3(YAxis + ScourApronWUp(LineNo) * 0.5)
-        sData = " M " & CurrentX & "," & CurrentY
+        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         ' ScourApronRectWidth is always 0 here, so this and the matching branches are skipped. The
         ' outline is a trapezoid from width ScourApronWUp at the outlet to ScourApronW at the far
         ' end.
         If ScourApronRectWidth > 0 Then
             EndX = XCanvas3(BasePoint + ScourApronRectWidth)
             EndY = CurrentY
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         End If
 
         EndX = XCanvas3(BasePoint + ScourApronL(LineNo))
         EndY = YCanvas3(YAxis + ScourApronW(LineNo) * 0.5)
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndY = YCanvas3(YAxis - ScourApronW(LineNo) * 0.5)
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         If ScourApronRectWidth > 0 Then
             EndX = XCanvas3(BasePoint + ScourApronRectWidth)
             EndY = YCanvas3(YAxis - ScourApronWUp(LineNo) * 0.5)
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         End If
         EndX = CurrentX
         EndY = YCanvas3(YAxis - ScourApronWUp(LineNo) * 0.5)
-        sData = sData & " L " & EndX & "," & EndY
-        sData = sData & " L " & CurrentX & "," & CurrentY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         ScourApronRect.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(ScourApronRect)
@@ -481,11 +482,11 @@ Partial Public Class MainWindow
             'Calculate uptream side
             CurrentX = XCanvas3(BasePoint)
             CurrentY = YCanvas3(YAxis + PSpan(LineNo) * 0.5 + WaterY)
-            sData = " M " & CurrentX & "," & CurrentY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
             If ScourApronRectWidth > 0 Then
                 EndX = XCanvas3(BasePoint + ScourApronRectWidth)
                 EndY = CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             End If
 
             'Calculate downstream side
@@ -493,25 +494,25 @@ Partial Public Class MainWindow
             ' The water edge sits at 45% of the apron width, inside the 50% outline, and then runs
             ' one tick past the apron end to show outflow.
             EndY = YCanvas3(YAxis + ScourApronW(LineNo) * 0.45)
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             EndX = XCanvas3(BasePoint + ScourApronL(LineNo) + TickInterval)
             EndY = YCanvas3(YAxis + ScourApronW(LineNo) * 0.45)
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             EndX = XCanvas3(BasePoint + ScourApronL(LineNo) + TickInterval)
             EndY = YCanvas3(YAxis - ScourApronW(LineNo) * 0.45)
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             EndX = XCanvas3(BasePoint + ScourApronL(LineNo))
             EndY = YCanvas3(YAxis - ScourApronW(LineNo) * 0.45)
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             If ScourApronRectWidth > 0 Then
                 EndX = XCanvas3(BasePoint + ScourApronRectWidth)
                 EndY = YCanvas3(YAxis - PSpan(LineNo) * 0.5 - WaterY)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             End If
             EndX = CurrentX
             EndY = YCanvas3(YAxis - PSpan(LineNo) * 0.5 - WaterY)
-            sData = sData & " L " & EndX & "," & EndY
-            sData = sData & " L " & CurrentX & "," & CurrentY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
             WaterRect.Data = Geometry.Parse(sData)
             Canvas3.Children.Add(WaterRect)
@@ -548,13 +549,13 @@ Partial Public Class MainWindow
             EndX = XCanvas3(BasePoint)
             CurrentY = YCanvas3(YAxis - PSpan(LineNo) * 0.5 + WidthOfBarrels)
             EndY = CurrentY
-            sData = " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & EndX & "," & EndY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             EndY = YCanvas3(YAxis + PSpan(LineNo) * 0.5 + WidthOfBarrels)
-            sData = sData & " L " & EndX & "," & EndY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             EndX = CurrentX
-            sData = sData & " L " & EndX & "," & EndY
-            sData = sData & " L " & CurrentX & "," & CurrentY
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
             BarrelRect.Data = Geometry.Parse(sData)
             Canvas3.Children.Add(BarrelRect)
@@ -615,8 +616,8 @@ Partial Public Class MainWindow
             CurrentX = XCanvas3(BasePoint + TickInterval * 0.5) + 4
             EndX = XCanvas3(BasePoint + TickInterval * 1.5) - 4
 
-            sData = " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & EndX & "," & EndY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
             LineArrow.Data = Geometry.Parse(sData)
             Canvas3.Children.Add(LineArrow)
@@ -647,8 +648,8 @@ Partial Public Class MainWindow
             CurrentX = XCanvas3(BasePoint + ScourApronL(LineNo) - TickInterval) + 4
             EndX = XCanvas3(BasePoint + ScourApronL(LineNo)) - 4
 
-            sData = " M " & CurrentX & "," & CurrentY
-            sData = sData & " L " & EndX & "," & EndY
+            sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
             LineArrow.Data = Geometry.Parse(sData)
             Canvas3.Children.Add(LineArrow)
