@@ -7,6 +7,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Ink
 Imports System.Windows.Shapes
 Imports Microsoft.Win32
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -44,19 +45,19 @@ Partial Public Class MainWindow
         ' by x = 38.
         CurrentX = XCanvas3(30)
         CurrentY = YCanvas3(19)
-        sData = " M " + CurrentX.ToString + "," + CurrentY.ToString
+        sData = " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         EndX = XCanvas3(38)
         EndY = YCanvas3(16)
         ' The control point shares the start's y, so the curve leaves the pipe level and then
         ' bends down. Its x, 34, is midway between 30 and 38.
         c = XCanvas3(34)
         e = CSng(CurrentY)
-        sData += " Q " + c.ToString + "," + e.ToString + "," + EndX.ToString + "," + EndY.ToString
+        sData += " Q " + Convert.ToString(c, CultureInfo.InvariantCulture) + "," + Convert.ToString(e, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         ' After the drop the surface runs level at y = 16 out to x = 80, past the apron's end at x
         ' = 70.
         EndX = XCanvas3(80)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         p3.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p3)
@@ -69,10 +70,10 @@ Partial Public Class MainWindow
         ' unit. It also marks the top of the depth arrow at x = 74.
         CurrentX = XCanvas3(70)
         CurrentY = YCanvas3(14) + 1
-        sData = " M " + CurrentX.ToString + "," + CurrentY.ToString
+        sData = " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         EndY = CurrentY
         EndX = XCanvas3(80)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         p4.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p4)
@@ -88,18 +89,18 @@ Partial Public Class MainWindow
         ' arrow later spans 5 units.
         CurrentX = XCanvas3(30)
         CurrentY = YCanvas3(14)
-        sData = " M " + CurrentX.ToString + "," + CurrentY.ToString
+        sData = " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         EndX = XCanvas3(70)
         EndY = CurrentY
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndY = YCanvas3(9)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndX = CurrentX
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
-        sData += " L " + CurrentX.ToString + "," + CurrentY.ToString
+        sData += " L " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         p2.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p2)
@@ -113,16 +114,16 @@ Partial Public Class MainWindow
         ' top and the start of the water surface.
         CurrentX = XCanvas3(10)
         CurrentY = YCanvas3(20.5)
-        sData = " M " + CurrentX.ToString + "," + CurrentY.ToString
+        sData = " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         EndY = CurrentY
         EndX = XCanvas3(30)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndY = YCanvas3(14)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndX = CurrentX
-        sData += " L " + EndX.ToString + "," + EndY.ToString
-        sData += " L " + CurrentX.ToString + "," + CurrentY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         p5.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p5)
@@ -138,17 +139,17 @@ Partial Public Class MainWindow
         ' 30 units wide at x = 70 (y 30 to 60).
         CurrentX = XCanvas3(30)
         CurrentY = YCanvas3(52)
-        sData = " M " + CurrentX.ToString + "," + CurrentY.ToString
+        sData = " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         EndX = XCanvas3(70)
         EndY = YCanvas3(60)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndY = YCanvas3(30)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndX = CurrentX
         EndY = YCanvas3(38)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
-        sData += " L " + CurrentX.ToString + "," + CurrentY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         p2.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p2)
@@ -160,16 +161,16 @@ Partial Public Class MainWindow
         ' Pipe in plan is 6 units wide (y 42 to 48) and ends at the apron's narrow edge.
         CurrentX = XCanvas3(10)
         CurrentY = YCanvas3(48)
-        sData = " M " + CurrentX.ToString + "," + CurrentY.ToString
+        sData = " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
         EndY = CurrentY
         EndX = XCanvas3(30)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndY = YCanvas3(42)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndX = CurrentX
-        sData += " L " + EndX.ToString + "," + EndY.ToString
-        sData += " L " + CurrentX.ToString + "," + CurrentY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         p5.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p5)
@@ -185,11 +186,11 @@ Partial Public Class MainWindow
         CurrentY = YCanvas3(57)
         EndX = CurrentX
         EndY = YCanvas3(60)
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndX = XCanvas3(58)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         p5.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p5)
 
@@ -238,21 +239,21 @@ Partial Public Class MainWindow
         CurrentY = YCanvas3(29)
         EndX = CurrentX
         EndY = YCanvas3(23)
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         CurrentX = XCanvas3(70)
         EndX = CurrentX
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         CurrentY = YCanvas3(26)
         EndY = CurrentY
         ' The dimension line is inset half a unit from the extension lines at x = 30 and 70.
         CurrentX = XCanvas3(30.5)
         EndX = XCanvas3(69.5)
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         ' DrawLineArrow is called with the ends in both orders for these dimensions. The riprap
         ' leader and the critical depth arrow use a single call.
         DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
@@ -283,15 +284,15 @@ Partial Public Class MainWindow
         CurrentY = YCanvas3(60)
         EndX = XCanvas3(75)
         EndY = CurrentY
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         CurrentX = XCanvas3(71)
         CurrentY = YCanvas3(30)
         EndX = XCanvas3(75)
         EndY = CurrentY
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         ' Width dimension at x = 74 spans the apron's wide end, from 59 to 31, inside the
         ' extension lines at 60 and 30.
@@ -299,8 +300,8 @@ Partial Public Class MainWindow
         EndY = YCanvas3(31)
         CurrentX = XCanvas3(74)
         EndX = CurrentX
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
         DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
         p5.Data = Geometry.Parse(sData)
@@ -329,16 +330,16 @@ Partial Public Class MainWindow
         CurrentY = YCanvas3(9)
         EndX = XCanvas3(75)
         EndY = CurrentY
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         ' Only the bottom extension line is drawn; the gold line near y = 14 marks the top.
         CurrentY = YCanvas3(13)
         EndY = YCanvas3(9.5)
         CurrentX = XCanvas3(74)
         EndX = CurrentX
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
         DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
         p5.Data = Geometry.Parse(sData)
@@ -369,14 +370,14 @@ Partial Public Class MainWindow
         EndY = YCanvas3(5)
         CurrentX = XCanvas3(50)
         EndX = CurrentX
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
 
         EndX = XCanvas3(50)
-        sData += " M " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         EndX = XCanvas3(53)
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         p5.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p5)
 
@@ -405,8 +406,8 @@ Partial Public Class MainWindow
         EndY = YCanvas3(17)
         CurrentX = XCanvas3(74)
         EndX = CurrentX
-        sData += " M " + CurrentX.ToString + "," + CurrentY.ToString
-        sData += " L " + EndX.ToString + "," + EndY.ToString
+        sData += " M " + Convert.ToString(CurrentX, CultureInfo.InvariantCulture) + "," + Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData += " L " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
         p5.Data = Geometry.Parse(sData)
         Canvas3.Children.Add(p5)
