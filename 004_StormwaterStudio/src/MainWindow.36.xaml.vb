@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -761,11 +762,11 @@ Partial Public Class MainWindow
                         End If
                         CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndY = YCanvas3(CenterlineY + InGw(LineNo) * 0.5) + 1
-                        sData = sData & " L " & EndX & "," & EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         CurbBase.Data = Geometry.Parse(sData)
                         Canvas3.Children.Add(CurbBase)
 
@@ -787,11 +788,11 @@ Partial Public Class MainWindow
                         End If
                         CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndY = YCanvas3(CenterlineY + InGw(LineNo) * 0.5) + 1
-                        sData = sData & " L " & EndX & "," & EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         CurbFace2.Data = Geometry.Parse(sData)
                         Canvas3.Children.Add(CurbFace2)
                     End If
@@ -813,8 +814,8 @@ Partial Public Class MainWindow
                         CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5)
                         EndX = CurrentX
                         EndY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5 - PipeWidth)
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         If Inltype(LineNo) = 1 Then
                             CurrentX = XCanvas3(CenterlineX + InLength * 0.5)
                         Else
@@ -823,8 +824,8 @@ Partial Public Class MainWindow
                         CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5)
                         EndX = CurrentX
                         EndY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5 - PipeWidth)
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     End If
                     CurbL.Data = Geometry.Parse(sData)
                     Canvas3.Children.Add(CurbL)
@@ -845,8 +846,8 @@ Partial Public Class MainWindow
                             EndX = CurrentX
                             ' The bars use GtW(LineNo) as it stands, not the defaulted GrateWidth.
                             EndY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5 + GtW(LineNo))
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
                         ' OutlineHeight is taken from the last bar's endpoints. It equals the
                         ' grate width on the canvas only when the bar loop above ran at least
@@ -862,8 +863,8 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5 + ConnectingScanIndex * GpathL)
                             EndX = XCanvas3(CenterlineX + GrateLength * 0.5)
                             EndY = CurrentY
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
                         ' After the loop, CurrentX is the grate's -x edge, and the outline below
                         ' uses it as its left.
@@ -910,8 +911,8 @@ Partial Public Class MainWindow
                             End If
                             CurrentY = YCanvas3(CenterlineY - 0.5 * InGw(LineNo) + Spread)
                             EndY = CurrentY
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Dim xC As Double = XCanvas3(CenterlineX)
                             Dim yC As Double = CurrentY
                             Dim xD As Double = xC
@@ -926,14 +927,14 @@ Partial Public Class MainWindow
 
                             EndY = yD
 
-                            sData = sData & " C " & xC & "," & yC & "," & xD & "," & yD & "," & EndX & "," & EndY
+                            sData = sData & " C " & Convert.ToString(xC, CultureInfo.InvariantCulture) & "," & Convert.ToString(yC, CultureInfo.InvariantCulture) & "," & Convert.ToString(xD, CultureInfo.InvariantCulture) & "," & Convert.ToString(yD, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(xMin3)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas3(CenterlineY - 0.5 * InGw(LineNo))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(xMax3)
-                            sData = sData & " L " & EndX & "," & EndY
-                            sData = sData & " L " & EndX & "," & CurrentY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             WL.Data = Geometry.Parse(sData)
                             Canvas3.Children.Add(WL)
                         Else
@@ -991,8 +992,8 @@ Partial Public Class MainWindow
                         End If
                         CurrentY = YCanvas3(CenterlineY - 0.5 * InGw(LineNo) + Sh * 0.5)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         ' In a sag, the -x arrow is given with its ends swapped compared with the
                         ' on-grade arrow.
                         If InlSag(LineNo) = 1 Then
@@ -1014,8 +1015,8 @@ Partial Public Class MainWindow
                     End If
                     CurrentY = YCanvas3(CenterlineY - 0.5 * InGw(LineNo) + Gw * 0.5)
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, EndY, CurrentY)
                     ' Both arrow shafts share the one FD path.
                     FD.Data = Geometry.Parse(sData)
@@ -1073,22 +1074,22 @@ Partial Public Class MainWindow
                     EndX = XCanvas3(CenterlineX + InLength / 8 + PipeWidth)
                     CurrentY = YCanvas3(CenterlineY + InLength / 8)
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentY = YCanvas3(CenterlineY - InLength / 8)
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(CenterlineX - InLength / 8)
                     EndX = CurrentX
                     CurrentY = YCanvas3(CenterlineY + InLength / 8 + PipeWidth)
                     EndY = YCanvas3(CenterlineY - InLength / 8 - PipeWidth)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = XCanvas3(CenterlineX + InLength / 8)
                     EndX = CurrentX
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     GrateOutline.Data = Geometry.Parse(sData)
 
                     ' The adding order sets the stacking. When InletDepth exceeds InTh /
@@ -1156,8 +1157,8 @@ Partial Public Class MainWindow
                             EndX = CurrentX
                             EndY = YCanvas3(CenterlineY + GrateWidth * 0.5)
 
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
 
                         GpathL = GrateWidth / 4
@@ -1167,8 +1168,8 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas3(CenterlineY - GrateWidth * 0.5 + ConnectingScanIndex * GpathL)
                             EndX = XCanvas3(CenterlineX + GrateLength * 0.5)
                             EndY = CurrentY
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
                         LongBar.Data = Geometry.Parse(sData)
                         Canvas3.Children.Add(LongBar)
@@ -1311,8 +1312,8 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas3(CenterlineY - GrateWidth * 0.5)
                             EndX = CurrentX
                             EndY = YCanvas3(CenterlineY + GrateWidth * 0.5)
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
 
                         GpathL = GrateWidth / 4
@@ -1322,8 +1323,8 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas3(CenterlineY - GrateWidth * 0.5 + ConnectingScanIndex * GpathL)
                             EndX = XCanvas3(CenterlineX + GrateLength * 0.5)
                             EndY = CurrentY
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
                         LongBar.Data = Geometry.Parse(sData)
                         Canvas3.Children.Add(LongBar)
@@ -1354,15 +1355,15 @@ Partial Public Class MainWindow
                         EndX = XCanvas3(CenterlineX + GrateLength)
                         CurrentY = YCanvas3(CenterlineY)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                         CurrentX = XCanvas3(CenterlineX - GrateLength * 2)
                         EndX = XCanvas3(CenterlineX - GrateLength)
                         CurrentY = YCanvas3(CenterlineY)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         DrawLineArrow(CurrentX, EndX, EndY, CurrentY)
                         FD.Data = Geometry.Parse(sData)
                         Canvas3.Children.Add(FD)
@@ -1404,13 +1405,13 @@ Partial Public Class MainWindow
                         EndX = CurrentX
                         CurrentY = YCanvas3(CenterlineY + InGw(LineNo) * 1.3)
                         EndY = YCanvas3(CenterlineY + InGw(LineNo) * 1)
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                         CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 1.3)
                         EndY = YCanvas3(CenterlineY - InGw(LineNo) * 1)
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                         FilPath.Data = Geometry.Parse(sData)
                         Canvas3.Children.Add(FilPath)
@@ -1432,8 +1433,8 @@ Partial Public Class MainWindow
                                 EndX = XCanvas3(CenterlineX + GrateLength * 0.5)
                                 CurrentY = YCanvas3(CenterlineY + Spread * 0.5 * ConnectingScanIndex)
                                 EndY = CurrentY
-                                sData = sData & " M " & CurrentX & "," & CurrentY
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 Dim xC As Double = XCanvas3(CenterlineX)
                                 Dim yC As Double = CurrentY
                                 Dim xD As Double = xC
@@ -1442,14 +1443,14 @@ Partial Public Class MainWindow
                                 EndX = XCanvas3(CenterlineX - GrateLength * 0.5)
                                 EndY = yD
 
-                                sData = sData & " C " & xC & "," & yC & "," & xD & "," & yD & "," & EndX & "," & EndY
+                                sData = sData & " C " & Convert.ToString(xC, CultureInfo.InvariantCulture) & "," & Convert.ToString(yC, CultureInfo.InvariantCulture) & "," & Convert.ToString(xD, CultureInfo.InvariantCulture) & "," & Convert.ToString(yD, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas3(xMin3)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndY = YCanvas3(CenterlineY)
-                                sData = sData & " L " & EndX & "," & EndY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                                 EndX = XCanvas3(xMax3)
-                                sData = sData & " L " & EndX & "," & EndY
-                                sData = sData & " L " & CurrentX & "," & CurrentY
+                                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                                 WL.Data = Geometry.Parse(sData)
                                 Canvas3.Children.Add(WL)
                             Next
@@ -1532,15 +1533,15 @@ Partial Public Class MainWindow
                     EndX = XCanvas3(CenterlineX + MyGrateLength)
                     CurrentY = YCanvas3(CenterlineY)
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(EndX, CurrentX, EndY, CurrentY)
                     CurrentX = XCanvas3(CenterlineX - MyGrateLength * 2)
                     EndX = XCanvas3(CenterlineX - MyGrateLength)
                     CurrentY = YCanvas3(CenterlineY)
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, EndY, CurrentY)
                     FD.Data = Geometry.Parse(sData)
                     Canvas3.Children.Add(FD)
@@ -1601,31 +1602,31 @@ Partial Public Class MainWindow
                     CurrentY = YCanvas3(CenterlineY)
                     EndX = XCanvas3(CenterlineX)
                     EndY = YCanvas3(CenterlineY + ymax)
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(CenterlineX + xmax * Math.Cos(Math.PI / 4))
                     EndY = YCanvas3(CenterlineY + ymax + xmax * Math.Sin(Math.PI / 4))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(CenterlineX + xmax * Math.Cos(Math.PI / 4) + PipeSpace * Math.Cos(Math.PI / 4))
                     EndY = YCanvas3(CenterlineY + ymax + xmax * Math.Sin(Math.PI / 4) - PipeSpace * Math.Sin(Math.PI / 4))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3((CenterlineX + PipeSpace))
                     EndY = YCanvas3((CenterlineY + ymax - PipeSpace * Math.Sin(Math.PI / 8)))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3((CenterlineY - ymax + PipeSpace * Math.Sin(Math.PI / 8)))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3((CenterlineX + xmax * Math.Cos(Math.PI / 4) + PipeSpace * Math.Cos(Math.PI / 4)))
                     EndY = YCanvas3((CenterlineY - ymax - xmax * Math.Sin(Math.PI / 4) + PipeSpace * Math.Sin(Math.PI / 4)))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(CenterlineX + xmax * Math.Cos(Math.PI / 4))
                     EndY = YCanvas3(CenterlineY - ymax - xmax * Math.Sin(Math.PI / 4))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(CenterlineX)
                     EndY = YCanvas3(CenterlineY - ymax)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(CenterlineX)
                     EndY = YCanvas3(CenterlineY)
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DB.Data = Geometry.Parse(sData)
 
                     ' Transform children apply in order. The shift along x comes first and is then
@@ -1660,18 +1661,18 @@ Partial Public Class MainWindow
                     CurrentY = YCanvas3((CenterlineY + ymax - PipeSpace * Math.Sin(Math.PI / 8)))
                     EndX = XCanvas3(CenterlineX + xmax * Math.Cos(Math.PI / 4) + PipeSpace * Math.Cos(Math.PI / 4))
                     EndY = YCanvas3(CenterlineY + ymax + xmax * Math.Sin(Math.PI / 4) - PipeSpace * Math.Sin(Math.PI / 4))
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3((CenterlineX + xmax * Math.Cos(Math.PI / 4) + PipeSpace * Math.Cos(Math.PI / 4)))
                     EndY = YCanvas3((CenterlineY - ymax - xmax * Math.Sin(Math.PI / 4) + PipeSpace * Math.Sin(Math.PI / 4)))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3((CenterlineX + PipeSpace))
                     EndY = YCanvas3((CenterlineY - ymax + PipeSpace * Math.Sin(Math.PI / 8)))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                     CurrentX = XCanvas3(CenterlineX + PipeSpace)
                     CurrentY = YCanvas3((CenterlineY + ymax - PipeSpace * Math.Sin(Math.PI / 8)))
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DB2.Data = Geometry.Parse(sData)
                     DB2.RenderTransform = RT
                     ' Without an entrance, the block goes on now, so the flow arrow and the water
@@ -1702,8 +1703,8 @@ Partial Public Class MainWindow
                         CurrentY = YCanvas3(CenterlineY)
                         EndX = XCanvas3(CenterlineX + xmax * Math.Cos(Math.PI / 4) + PipeSpace * Math.Cos(Math.PI / 4) + PipeSpace * 2 + pipelength)
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
 
                         Dim RT2 As New RotateTransform
@@ -1726,21 +1727,21 @@ Partial Public Class MainWindow
                             CurrentY = YCanvas3((CenterlineY + ymax - PipeSpace * Math.Sin(Math.PI / 8)))
                             EndX = XCanvas3(CenterlineX + xmax * Math.Cos(Math.PI / 4) + PipeSpace * Math.Cos(Math.PI / 4))
                             EndY = YCanvas3(CenterlineY + ymax + xmax * Math.Sin(Math.PI / 4) - PipeSpace * Math.Sin(Math.PI / 4))
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(xMax3)
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndY = YCanvas3((CenterlineY - ymax - xmax * Math.Sin(Math.PI / 4) + PipeSpace * Math.Sin(Math.PI / 4)))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3((CenterlineX + xmax * Math.Cos(Math.PI / 4) + PipeSpace * Math.Cos(Math.PI / 4)))
                             EndY = YCanvas3((CenterlineY - ymax - xmax * Math.Sin(Math.PI / 4) + PipeSpace * Math.Sin(Math.PI / 4)))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3((CenterlineX + PipeSpace))
                             EndY = YCanvas3((CenterlineY - ymax + PipeSpace * Math.Sin(Math.PI / 8)))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             CurrentX = XCanvas3(CenterlineX + PipeSpace)
                             CurrentY = YCanvas3((CenterlineY + ymax - PipeSpace * Math.Sin(Math.PI / 8)))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             DW.Data = Geometry.Parse(sData)
                             RT2 = New RotateTransform
                             RT2.CenterX = XCanvas3(CenterlineX)
