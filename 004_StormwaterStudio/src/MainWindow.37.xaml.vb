@@ -4,6 +4,7 @@ Imports C1.WPF.C1Chart
 Imports C1.WPF.C1Chart.Extended
 Imports System.Windows
 Imports System.Windows.Media
+Imports System.Globalization
 
 
 Partial Public Class MainWindow
@@ -80,7 +81,7 @@ Partial Public Class MainWindow
                 DsU = PSpan(LineNo) + InSx(LineNo) * DepU(LineNo) * 2
                 CurrentX = XCanvas3(CenterlineX - PipeLen)
                 CurrentY = YCanvas3(CenterlineY + DsD * 0.5)
-                sData = sData + " M " & CurrentX & "," & CurrentY
+                sData = sData + " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 ' JmpLoc is measured from the far end (CenterlineX - PipeLen), not from the
                 ' structure.
                 If Jump(LineNo) Then
@@ -90,37 +91,37 @@ Partial Public Class MainWindow
                     Ds = PSpan(LineNo) + InSx(LineNo) * BJ1 * 2
                     EndX = XCanvas3(CenterlineX - PipeLen + JmpLoc(LineNo))
                     EndY = YCanvas3(CenterlineY + Ds * 0.5)
-                    sData = sData + " L " & EndX & "," & EndY
+                    sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     BJ2 = HgJ1(LineNo) - InvD(LineNo) - SLInv(LineNo) * (JmpLoc(LineNo) + JmpLen(LineNo))
                     DsJ = PSpan(LineNo) + InSx(LineNo) * BJ2 * 2
                     EndX = XCanvas3(CenterlineX - PipeLen + JmpLoc(LineNo) + JmpLen(LineNo))
                     EndY = YCanvas3(CenterlineY + DsJ * 0.5)
-                    sData = sData + " L " & EndX & "," & EndY
+                    sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 End If
                 EndX = XCanvas3(CenterlineX)
                 EndY = YCanvas3(CenterlineY + DsU * 0.5)
-                sData = sData + " L " & EndX & "," & EndY
+                sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 'Arc
                 Dim x, y As Single
                 x = DsU * 0.5 * Canvas3.Width / (xMax3 - xMin3)
                 y = x
                 EndY = YCanvas3(CenterlineY - DsU * 0.5)
-                sData = sData + " A " & x & "," & y & ",90,1,1," & EndX & "," & EndY
+                sData = sData + " A " & Convert.ToString(x, CultureInfo.InvariantCulture) & "," & Convert.ToString(y, CultureInfo.InvariantCulture) & ",90,1,1," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 ' The lower edge is traced back toward the far end, so the jump points come in
                 ' reverse order (DsJ, then Ds). The outline then closes without crossing itself.
                 If Jump(LineNo) Then
                     EndX = XCanvas3(CenterlineX - PipeLen + JmpLoc(LineNo) + JmpLen(LineNo))
                     EndY = YCanvas3(CenterlineY - DsJ * 0.5)
-                    sData = sData + " L " & EndX & "," & EndY
+                    sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndX = XCanvas3(CenterlineX - PipeLen + JmpLoc(LineNo))
                     EndY = YCanvas3(CenterlineY - Ds * 0.5)
-                    sData = sData + " L " & EndX & "," & EndY
+                    sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 End If
 
                 EndX = CurrentX
                 EndY = YCanvas3(CenterlineY - DsD * 0.5)
-                sData = sData + " L " & EndX & "," & EndY
-                sData = sData + " L " & CurrentX & "," & CurrentY
+                sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
 
                 ' This uses the same center and angle as the bands, so the water stays aligned
@@ -171,13 +172,13 @@ Partial Public Class MainWindow
                 CurrentY = YCanvas3(CenterlineY + PipeSpan * 0.5 + y)
                 EndX = XCanvas3(CenterlineX)
                 EndY = CurrentY
-                sData = sData + " M " & CurrentX & "," & CurrentY
-                sData = sData + " L " & EndX & "," & EndY
+                sData = sData + " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndY = YCanvas3(CenterlineY - PipeSpan * 0.5 + y)
-                sData = sData + " L " & EndX & "," & EndY
+                sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
-                sData = sData + " L " & EndX & "," & EndY
-                sData = sData + " L " & CurrentX & "," & CurrentY
+                sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 tf = New RotateTransform
                 tf.CenterX = XCanvas3(CenterlineX)
                 tf.CenterY = YCanvas3(CenterlineY)
@@ -227,8 +228,8 @@ Partial Public Class MainWindow
         CurrentX = EndX - 50
         CurrentY = YCanvas3(CenterlineY)
         EndY = CurrentY
-        sData = sData + " M " & CurrentX & "," & CurrentY
-        sData = sData + " L " & EndX & "," & EndY
+        sData = sData + " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(CurrentX, EndX, EndY, CurrentY)
         tf = New RotateTransform
         tf.CenterX = XCanvas3(CenterlineX)
@@ -276,13 +277,13 @@ Partial Public Class MainWindow
                 CurrentY = YCanvas3(CenterlineY + PipeSpan * 0.5 + y)
                 EndX = XCanvas3(CenterlineX)
                 EndY = CurrentY
-                sData = sData + " M " & CurrentX & "," & CurrentY
-                sData = sData + " L " & EndX & "," & EndY
+                sData = sData + " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndY = YCanvas3(CenterlineY - PipeSpan * 0.5 + y)
-                sData = sData + " L " & EndX & "," & EndY
+                sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = CurrentX
-                sData = sData + " L " & EndX & "," & EndY
-                sData = sData + " L " & CurrentX & "," & CurrentY
+                sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 tf = New RotateTransform
                 tf.CenterX = XCanvas3(CenterlineX)
                 tf.CenterY = YCanvas3(CenterlineY)
@@ -325,8 +326,8 @@ Partial Public Class MainWindow
             CurrentX = EndX - 50
             CurrentY = YCanvas3(CenterlineY)
             EndY = CurrentY
-            sData = sData + " M " & CurrentX & "," & CurrentY
-            sData = sData + " L " & EndX & "," & EndY
+            sData = sData + " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             DrawLineArrow(CurrentX, EndX, EndY, CurrentY)
             tf = New RotateTransform
             tf.CenterX = XCanvas3(CenterlineX)
