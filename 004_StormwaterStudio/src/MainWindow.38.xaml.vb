@@ -11,6 +11,7 @@ Imports System.Deployment.Internal
 Imports C1.WPF.C1Chart
 Imports C1.WPF.C1Chart.Extended
 Imports C1.WPF
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -88,7 +89,7 @@ Partial Public Class MainWindow
                         Du = PSpan(ConnectingScanIndex) + InSx(ConnectingScanIndex) * DepU(ConnectingScanIndex) * 2
                         CurrentX = XCanvas3(CenterlineX)
                         CurrentY = YCanvas3(CSng(CenterlineY + Dd * 0.5))
-                        sData = sData & " M " & CurrentX & "," & CurrentY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         Dim dj1, dj2 As Single
                         ' dj1 and dj2 are set only here and reused when the bottom edge is traced
                         ' back, so both Jump blocks must stay in this order.
@@ -99,35 +100,35 @@ Partial Public Class MainWindow
                             dj2 = PSpan(ConnectingScanIndex) + InSx(ConnectingScanIndex) * hj2 * 2
                             EndX = XCanvas3(CSng(CenterlineX + JmpLoc(ConnectingScanIndex)))
                             EndY = YCanvas3(CSng(CenterlineY + dj2 * 0.5))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Dim hj1 As Single = HgJ1(ConnectingScanIndex) - InvD(ConnectingScanIndex) - SLInv(ConnectingScanIndex) * (JmpLoc(ConnectingScanIndex) + JmpLen(ConnectingScanIndex))
                             dj1 = PSpan(ConnectingScanIndex) + InSx(ConnectingScanIndex) * hj1 * 2
                             EndX = XCanvas3(CSng(CenterlineX + JmpLoc(ConnectingScanIndex) + JmpLen(ConnectingScanIndex)))
                             EndY = YCanvas3(CSng(CenterlineY + dj1 * 0.5))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         End If
                         EndX = XCanvas3(CSng(CenterlineX + PipeLen))
                         EndY = YCanvas3(CSng(CenterlineY + Du * 0.5))
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Dim rx, ry As Single
                         rx = CSng((Du * 0.5 * Canvas3.Width) / (xMax3 - xMin3))
                         ry = rx
                         EndY = YCanvas3(CSng(CenterlineY - Du * 0.5))
                         ' The arc of radius Du/2 closes the far end of the water so it matches the
                         ' round start cap of the pipe stroke.
-                        sData = sData & " A " & rx & "," & ry & ",90,1,1," & EndX & "," & EndY
+                        sData = sData & " A " & Convert.ToString(rx, CultureInfo.InvariantCulture) & "," & Convert.ToString(ry, CultureInfo.InvariantCulture) & ",90,1,1," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         If Jump(ConnectingScanIndex) Then
                             EndX = XCanvas3(CSng(CenterlineX + JmpLoc(ConnectingScanIndex) + JmpLen(ConnectingScanIndex)))
                             EndY = YCanvas3(CSng(CenterlineY - dj1 * 0.5))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             EndX = XCanvas3(CSng(CenterlineX + JmpLoc(ConnectingScanIndex)))
                             EndY = YCanvas3(CSng(CenterlineY - dj2 * 0.5))
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         End If
                         EndX = CurrentX
                         EndY = YCanvas3(CSng(CenterlineY - Dd * 0.5))
-                        sData = sData & " L " & EndX & "," & EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         rt = New RotateTransform
                         rt.CenterX = XCanvas3(CenterlineX)
                         rt.CenterY = YCanvas3(CenterlineY)
@@ -171,13 +172,13 @@ Partial Public Class MainWindow
                         CurrentY = YCanvas3(CSng(CenterlineY + PipeSpan * 0.5 + o))
                         EndX = XCanvas3(CSng(CenterlineX + PipeLen))
                         EndY = CurrentY
-                        sData = " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndY = YCanvas3(CSng(CenterlineY - PipeSpan * 0.5 + o))
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
-                        sData = sData & " L " & EndX & "," & EndY
-                        sData = sData & " L " & CurrentX & "," & CurrentY
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         rt = New RotateTransform
                         rt.CenterX = CurrentX
                         rt.CenterY = YCanvas3(CenterlineY)
@@ -228,8 +229,8 @@ Partial Public Class MainWindow
                 EndX = CurrentX + 50
                 CurrentY = YCanvas3(CenterlineY)
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(CurrentX, EndX, EndY, CurrentY)
                 rt = New RotateTransform
                 rt.CenterX = XCanvas3(CenterlineX)
