@@ -10,6 +10,7 @@ Imports Microsoft.Win32
 Imports Microsoft.VisualBasic.FileSystem
 Imports System.Windows.Markup
 Imports System.Windows.Media.Animation
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -513,33 +514,33 @@ Partial Public Class MainWindow
         CurrentY = YTop
         EndX = CurrentX
         EndY = P.Y - Buffer
-        sData = " M " & CurrentX & "," & CurrentY & " L " & EndX & "," & EndY
+        sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         CurrentY = YBottom
         EndY = P.Y + Buffer
-        sData = sData & " M " & CurrentX & "," & CurrentY & " L " & EndX & "," & EndY
+        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         'outline the horizontal lines
         CurrentY = P.Y
         CurrentX = XLeft
         EndX = P.X - Buffer
-        sData = sData & " M " & CurrentX & "," & CurrentY & " L " & EndX & "," & CurrentY
+        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         CurrentX = P.X + Buffer
         EndX = XRight
-        sData = sData & " M " & CurrentX & "," & CurrentY & " L " & EndX & "," & CurrentY
+        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         ' This draws a closed box 2 * Buffer pixels square around the point, and the arms stop at
         ' its edges.
         CurrentX = P.X - Buffer
         CurrentY = P.Y - Buffer
         EndX = P.X + Buffer
-        sData = sData & " M " & CurrentX & "," & CurrentY & " L " & EndX & "," & CurrentY
+        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture) & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         EndY = P.Y + Buffer
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
-        sData = sData & " L " & CurrentX & "," & EndY & " L " & CurrentX & "," & CurrentY
+        sData = sData & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture) & " L " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
         myPath.Data = Geometry.Parse(sData)
 
