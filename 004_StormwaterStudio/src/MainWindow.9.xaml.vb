@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -337,8 +338,8 @@ Partial Public Class MainWindow
                     ' The arc starts 0.1 above its end point and uses the large-arc flag, so it
                     ' draws an almost full circle centred on the conflict point. An arc whose
                     ' start and end coincide would draw nothing.
-                    sData = sData & " M " & EndX & "," & EndY - 0.1
-                    sData = sData & " A " & ConflictRadius & "," & ConflictRadius & ",0,1,0," & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY - 0.1, CultureInfo.InvariantCulture)
+                    sData = sData & " A " & Convert.ToString(ConflictRadius, CultureInfo.InvariantCulture) & "," & Convert.ToString(ConflictRadius, CultureInfo.InvariantCulture) & ",0,1,0," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     Ball.Data = Geometry.Parse(sData)
                     Canvas1.Children.Add(Ball)
 
