@@ -5,6 +5,7 @@ Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports Microsoft.Win32
 Imports Microsoft.Windows.Controls.Ribbon
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -458,8 +459,8 @@ Partial Public Class MainWindow
                 B = EndY - CurrentY
                 Y4 = EndY - B * A
 
-                sData = sData & " M " & X4 & "," & Y4
-                sData = sData & " L " & X3 & "," & Y3
+                sData = sData & " M " & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y4, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture)
                 'add arrowhead
                 If C > 75 Then
 
