@@ -4,6 +4,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
+Imports System.Globalization
 Partial Public Class CompositeReportWindow
 	Inherits Window
 
@@ -131,8 +132,8 @@ Partial Public Class CompositeReportWindow
 						' per composite column.
 						CurrentY = MarginT + ((8.5 + (ac * 4)) * _gridScale)
 						EndX = CurrentX + (30 * _gridScale)
-						sData = sData & " M " & CurrentX & "," & CurrentY
-						sData = sData & " H " & EndX
+						sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+						sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 						gridLines.Data = Media.Geometry.Parse(sData)
 						Canvas.Children.Add(gridLines)
 						'Shaded Box
@@ -143,19 +144,19 @@ Partial Public Class CompositeReportWindow
 						CurrentX = MarginL + (2 * _gridScale)
 						CurrentY = MarginT + ((6 + (ac * 4)) * _gridScale)
 						EndX = CurrentX + (20 * _gridScale)
-						sData = sData & " M " & CurrentX & "," & CurrentY
-						sData = sData & " H " & EndX
+						sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+						sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 						CurrentY = MarginT + ((7 + (ac * 4)) * _gridScale)
-						sData = sData & " M " & CurrentX & "," & CurrentY
-						sData = sData & " H " & EndX
+						sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+						sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 						CurrentX = MarginL
 						CurrentY = MarginT + ((8 + (ac * 4)) * _gridScale)
 						EndX = CurrentX + (30 * _gridScale)
-						sData = sData & " M " & CurrentX & "," & CurrentY
-						sData = sData & " H " & EndX
+						sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+						sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 						CurrentY = MarginT + ((9 + (ac * 4)) * _gridScale)
-						sData = sData & " M " & CurrentX & "," & CurrentY
-						sData = sData & " H " & EndX
+						sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+						sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 						gridLines.Data = Media.Geometry.Parse(sData)
 						Canvas.Children.Add(gridLines)
 						lbl = New Label()
@@ -269,11 +270,11 @@ Partial Public Class CompositeReportWindow
 				' The outer box spans 2.25 to 40 units down, so the column lines stop at 39 and
 				' the file name sits at 39.5 inside it.
 				EndY = CurrentY + (37.75 * _gridScale)
-				sData = sData & " M " & CurrentX & "," & CurrentY
-				sData = sData & " H " & EndX
-				sData = sData & " V " & EndY
-				sData = sData & " H " & CurrentX
-				sData = sData & " V " & CurrentY
+				sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+				sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+				sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+				sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+				sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 				gridLines.Data = Media.Geometry.Parse(sData)
 				Canvas.Children.Add(gridLines)
 
@@ -286,22 +287,22 @@ Partial Public Class CompositeReportWindow
 				CurrentY = MarginT + (5 * _gridScale)
 				EndX = CurrentX + (30 * _gridScale)
 				EndY = CurrentY
-				sData = sData & " M " & CurrentX & "," & CurrentY
-				sData = sData & " H " & EndX
+				sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+				sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 				CurrentX = MarginL
 				CurrentY = MarginT + (39 * _gridScale)
 				EndX = CurrentX + (30 * _gridScale)
 				EndY = CurrentY
-				sData = sData & " M " & CurrentX & "," & CurrentY
-				sData = sData & " H " & EndX
+				sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+				sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 				'Column Lines
 				Dim vX() As Integer = {2, 10, 14, 18, 22, 26}
 				For CursorX = 0 To UBound(vX)
 					CurrentX = MarginL + (vX(CursorX) * _gridScale)
 					CurrentY = MarginT + (2.25 * _gridScale)
 					EndY = MarginT + (39 * _gridScale)
-					sData = sData & " M " & CurrentX & "," & CurrentY
-					sData = sData & " V " & EndY
+					sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+					sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 				Next CursorX
 				gridLines.Data = Media.Geometry.Parse(sData)
 				Canvas.Children.Add(gridLines)
