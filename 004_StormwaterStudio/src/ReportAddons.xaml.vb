@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits Window
@@ -127,8 +128,8 @@ Partial Public Class CompositeReportWindow
                         CurrentX = MarginL
                         CurrentY = MarginT + (5.5 + CursorX) * _gridScale
                         EndX = CurrentX + 40 * _gridScale
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " H " & EndX
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                     End If
                 Next CursorX
                 gridLines.Data = Geometry.Parse(sData)
@@ -144,11 +145,11 @@ Partial Public Class CompositeReportWindow
                 CurrentY = MarginT + 2.25 * _gridScale
                 EndX = CurrentX + 40 * _gridScale
                 EndY = CurrentY + 27.75 * _gridScale
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
-                sData = sData & " V " & EndY
-                sData = sData & " H " & CurrentX
-                sData = sData & " V " & CurrentY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 cv.Children.Add(gridLines)
 
@@ -163,20 +164,20 @@ Partial Public Class CompositeReportWindow
                 CurrentY = MarginT + 6 * _gridScale
                 EndX = CurrentX + 40 * _gridScale
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 CurrentX = MarginL + 2 * _gridScale
                 CurrentY = MarginT + 4 * _gridScale
                 EndX = CurrentX + 36 * _gridScale
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 CurrentX = MarginL
                 CurrentY = MarginT + 29 * _gridScale
                 EndX = CurrentX + 40 * _gridScale
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 
                 ' Full-height rules from 2.25 to 29 separate the column groups. The vx rules start
                 ' at 4 so the group headings above them span their sub-columns.
@@ -185,16 +186,16 @@ Partial Public Class CompositeReportWindow
                     CurrentX = MarginL + vn(CursorX) * _gridScale
                     CurrentY = MarginT + 2.25 * _gridScale
                     EndY = CurrentY + 26.75 * _gridScale
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " V " & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Next CursorX
                 vx = {5, 9.5!, 11, 12.5!, 15.5!, 18.5!, 20, 23.5!, 25, 26.5!, 28, 29.5!, 31, 34.5!, 36.5!}
                 For CursorX = 0 To UBound(vx)
                     CurrentX = MarginL + vx(CursorX) * _gridScale
                     CurrentY = MarginT + 4 * _gridScale
                     EndY = CurrentY + 25 * _gridScale
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " V " & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Next CursorX
                 gridLines.Data = Geometry.Parse(sData)
                 cv.Children.Add(gridLines)
