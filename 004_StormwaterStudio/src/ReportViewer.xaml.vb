@@ -6,6 +6,7 @@ Imports System.Windows.Documents.Serialization
 Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits System.Windows.Window
@@ -22,7 +23,7 @@ Partial Public Class CompositeReportWindow
         EndX = XCanvas2(XCord(CursorX) - PRise(LNo) - 0)
         EndY = YCanvas2(HgUp(LNo) - UpSlope * PRise(LNo))
         ' The path data begins with L, so the caller must already have set a current point with M.
-        sData &= " L " & EndX & "," & EndY
+        sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         ' This looks for a higher-numbered line that drains into LNo. After Exit For,
         ' ConnectingScanIndex holds the first match, and it is read below only when InRun is set.
@@ -47,13 +48,13 @@ Partial Public Class CompositeReportWindow
             ' Both Bezier control points sit half a pipe rise back from the manhole, which forms
             ' the U bend. It ends at the connecting line's downstream grade, at the manhole
             ' radius.
-            sData &= " C " & X22 & "," & Y21 & "," & X23 & "," & Y22 & "," & EndX & "," & EndY
+            sData &= " C " & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X23, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         Else
             'Last run in
             'Draw A down slope pipe
             EndX = XCanvas2(XCord(CursorX) - MHRad - 0)
             EndY = YCanvas2(HgUp(LNo))
-            sData &= " L " & EndX & "," & EndY
+            sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         End If
     End Sub
     Private Sub UpstreamChnTransEGL(ByVal MHRad As Single, ByVal LNo As Integer)
@@ -65,7 +66,7 @@ Partial Public Class CompositeReportWindow
 
         EndX = XCanvas2(XCord(CursorX) - PRise(LNo) - 0)
         EndY = YCanvas2(EgU(LNo) - UpSlope * PRise(LNo))
-        sData &= " L " & EndX & "," & EndY
+        sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         For ConnectingScanIndex = LNo + 1 To LastLineNo
             If DnsLn(ConnectingScanIndex) = LNo Then
@@ -85,13 +86,13 @@ Partial Public Class CompositeReportWindow
 
             EndX = XCanvas2(XCord(CursorX) - MHRad - 0)
             EndY = YCanvas2(EgD(ConnectingScanIndex))
-            sData &= " C " & X22 & "," & Y21 & "," & X23 & "," & Y22 & "," & EndX & "," & EndY
+            sData &= " C " & Convert.ToString(X22, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y21, CultureInfo.InvariantCulture) & "," & Convert.ToString(X23, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y22, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         Else
             'Last run in
             'Draw A down slope pipe
             EndX = XCanvas2(XCord(CursorX) - MHRad - 0)
             EndY = YCanvas2(EgU(LNo))
-            sData &= " L " & EndX & "," & EndY
+            sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         End If
     End Sub
     Public Sub BuildLinesReport()
@@ -191,18 +192,18 @@ Partial Public Class CompositeReportWindow
                 CurrentY = MarginT + 54
                 EndX = a4.Height - MarginT
                 EndY = a4.Width - MarginL
-                sData &= " M " & CurrentX & "," & CurrentY
-                sData &= " H " & EndX
-                sData &= " V " & EndY
-                sData &= " H " & CurrentX
-                sData &= " V " & CurrentY
+                sData &= " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                 ' A footer strip 24 units high above the bottom border holds the project file
                 ' name.
                 CurrentY = a4.Width - MarginL - 24
                 EndY = CurrentY
-                sData &= " M " & CurrentX & "," & CurrentY
-                sData &= " H " & EndX
+                sData &= " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                 ' If Parse throws, the Catch below shows the message and skips the remaining
                 ' selections. Pages already added stay in the document.
                 gridLines.Data = Geometry.Parse(sData)
