@@ -6,6 +6,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
+Imports System.Globalization
 
 
 Partial Class CompositeReportWindow
@@ -126,8 +127,8 @@ Partial Class CompositeReportWindow
                         ' use. The stroke is one grid unit thick, so each line fills one row band.
                         CurrentY = MarginT + (5.5 + CursorX) * _gridScale
                         EndX = CurrentX + 40 * _gridScale
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " H " & EndX
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
                     End If
                 Next
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -145,11 +146,11 @@ Partial Class CompositeReportWindow
                 ' The frame runs from 2.25 to 30 grid units. The notes line at 29.5 sits inside
                 ' it, below the table closing at 29.
                 EndY = CurrentY + 27.75 * _gridScale
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
-                sData = sData & " V " & EndY
-                sData = sData & " H " & CurrentX
-                sData = sData & " V " & CurrentY
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                 pagecanvas.Children.Add(gridLines)
@@ -164,30 +165,30 @@ Partial Class CompositeReportWindow
                 CurrentY = MarginT + 6 * _gridScale
                 EndX = CurrentX + 40 * _gridScale
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 
                 'across upstream/downstream cells, top of title
                 CurrentX = MarginL + 5.5 * _gridScale
                 CurrentY = MarginT + 3.75 * _gridScale
                 EndX = MarginL + 17.5 * _gridScale
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 
                 CurrentX = MarginL + 19 * _gridScale
                 CurrentY = MarginT + 3.75 * _gridScale
                 EndX = MarginL + 40 * _gridScale
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 
                 CurrentX = MarginL
                 CurrentY = MarginT + 29 * _gridScale
                 EndX = CurrentX + 40 * _gridScale
                 EndY = CurrentY
-                sData = sData & " M " & CurrentX & "," & CurrentY
-                sData = sData & " H " & EndX
+                sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
 
                 Dim VertLineX() As Single = {1.5, 4, 5.5, 17.5, 19, 31, 34}
                 'vert ru
@@ -196,8 +197,8 @@ Partial Class CompositeReportWindow
                     CurrentX = MarginL + VertLineX(CursorX) * _gridScale
                     CurrentY = MarginT + 2.25 * _gridScale
                     EndY = CurrentY + 26.75 * _gridScale
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " V " & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Next
 
                 Dim NarrVertLineX() As Single = {7.5, 9, 10.5, 12.5, 14, 15.5, 21, 22.5, 24, 26, 27.5, 29, 32.5, 36, 38}
@@ -208,8 +209,8 @@ Partial Class CompositeReportWindow
                     ' Narrow dividers start below the section headings, at 3.75.
                     CurrentY = MarginT + 3.75 * _gridScale
                     EndY = MarginT + 29 * _gridScale
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " V " & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Next
 
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
