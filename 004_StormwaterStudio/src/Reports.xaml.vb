@@ -12,6 +12,7 @@ Imports System.Windows.Xps
 Imports System.IO
 Imports System.IO.Packaging
 Imports System
+Imports System.Globalization
 
 Partial Public Class CompositeReportWindow
     Inherits Window
@@ -90,11 +91,11 @@ Partial Public Class CompositeReportWindow
             CurrentY = MarginT + 2.25 * _gridScale
             EndX = CurrentX + 40 * _gridScale
             EndY = CurrentY + 27.75 * _gridScale
-            sData = sData & " M " & CurrentX & "," & CurrentY
-            sData = sData & " H " & EndX
-            sData = sData & " V " & EndY
-            sData = sData & " H " & CurrentX
-            sData = sData & " V " & CurrentY
+            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
 
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
 
@@ -132,14 +133,14 @@ Partial Public Class CompositeReportWindow
                     CurrentY = MarginT + 25.5 * _gridScale
                     EndX = CurrentX + (38) * _gridScale
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     CurrentX = MarginL + 3 * _gridScale
                     CurrentY = MarginT + 26.5 * _gridScale
                     EndX = CurrentX + (36) * _gridScale
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                     pageCanvas.Children.Add(gridLines)
 
@@ -153,17 +154,17 @@ Partial Public Class CompositeReportWindow
                     CurrentY = MarginT + 25 * _gridScale
                     EndX = CurrentX + (38) * _gridScale
                     EndY = CurrentY + (4) * _gridScale
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " H " & EndX
-                    sData = sData & " V " & EndY
-                    sData = sData & " H " & CurrentX
-                    sData = sData & " V " & CurrentY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(EndX, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(EndY, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     CurrentX = MarginL + 1 * _gridScale
                     CurrentY = MarginT + 26 * _gridScale
                     EndX = CurrentX + (38) * _gridScale
                     EndY = CurrentY
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     ' Rows 27 and 28 start at cell 3, so the Line column (cells 1 to 3) stays one
                     ' merged cell under its header.
                     For CursorX = 27 To 28
@@ -171,8 +172,8 @@ Partial Public Class CompositeReportWindow
                         CurrentY = MarginT + CursorX * _gridScale
                         EndX = CurrentX + 36 * _gridScale
                         EndY = CurrentY
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     Next
                     ' Full-height dividers at cells 3, 15 and 27, plus 21 just below, bound the
                     ' groups Q (3-15), Spread (15-21), Depth (21-27) and Inlet (27-39).
@@ -181,15 +182,15 @@ Partial Public Class CompositeReportWindow
                         CurrentY = MarginT + 25 * _gridScale
                         EndX = CurrentX
                         EndY = CurrentY + (4) * _gridScale
-                        sData = sData & " M " & CurrentX & "," & CurrentY
-                        sData = sData & " L " & EndX & "," & EndY
+                        sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     Next
                     CurrentX = MarginL + 21 * _gridScale
                     CurrentY = MarginT + 25 * _gridScale
                     EndX = CurrentX
                     EndY = CurrentY + (4) * _gridScale
-                    sData = sData & " M " & CurrentX & "," & CurrentY
-                    sData = sData & " L " & EndX & "," & EndY
+                    sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     ' Column dividers every 3 cells from 3 to 33 below the header row; skipping 30
                     ' leaves the Id cell 6 cells wide, from 27 to 33.
                     For CursorX = 3 To 33 Step 3
@@ -198,8 +199,8 @@ Partial Public Class CompositeReportWindow
                             CurrentY = MarginT + 26 * _gridScale
                             EndX = CurrentX
                             EndY = CurrentY + (3) * _gridScale
-                            sData = sData & " M " & CurrentX & "," & CurrentY
-                            sData = sData & " L " & EndX & "," & EndY
+                            sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         End If
                     Next
                     gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
