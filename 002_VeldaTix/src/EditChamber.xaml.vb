@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
@@ -133,11 +134,11 @@ Partial Public Class PondDesignWindow
             ' Canvas y grows downward, so subtracting the rise in pixels moves up.
             Y2 = Y1 - (UGRise(Rno) * CanvasUGL.Height / (yMaxC - yMinC))
 
-            sData = " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             MyPath1.Data = Geometry.Parse(sData)
             CanvasUGL.Children.Add(MyPath1)
 
@@ -156,20 +157,20 @@ Partial Public Class PondDesignWindow
             X2 = X1
             Y2 = YCanvasUGL(_H)
 
-            sData = " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             ' Capture the side and top midpoints for the dimension labels before X2/Y2 are reused.
             XmSide = X1
             YmSide = Y2 + (Y1 - Y2) * 0.5
             X2 = XCanvasUGL(W)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Xm = X1 + (X2 - X1) * 0.5
             Ym = Y2
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             X2 = X1
-            sData = sData & " L " & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             MyPath1.Data = Geometry.Parse(sData)
             CanvasUGL.Children.Add(MyPath1)
 
@@ -230,8 +231,8 @@ Partial Public Class PondDesignWindow
 
                         ' The base starts half a stroke left of X1, while the arc closes back at
                         ' X1 itself.
-                        sData = " M " & X1 - MyPath1.StrokeThickness * 0.5 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = " M " & Convert.ToString(X1 - MyPath1.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ' Arc radii in pixels are half the span across and the full rise up. The
                         ' arc runs from the right base back to X1 with sweep flag 0, so it bulges
                         ' upward on the y-down canvas. A 180° rotation leaves an ellipse
@@ -239,20 +240,20 @@ Partial Public Class PondDesignWindow
                         Dim uX As Single = UGSpan(Rno) * 0.5 / InchesPerFt * CanvasUGL.Width / (xMaxC - xMinC)
                         Dim uY As Single = UGRise(Rno) / InchesPerFt * CanvasUGL.Height / (yMaxC - yMinC)
                         Dim uA As Double = 180
-                        sData = sData & " A " & uX & "," _
-                            & uY & "," _
-                            & uA & ",0,0," _
-                            & X1 & "," & Y1
+                        sData = sData & " A " & Convert.ToString(uX, CultureInfo.InvariantCulture) & "," _
+                            & Convert.ToString(uY, CultureInfo.InvariantCulture) & "," _
+                            & Convert.ToString(uA, CultureInfo.InvariantCulture) & ",0,0," _
+                            & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     Case "Box"
                         Y1 = YCanvasUGL(UGBelow(Rno) / InchesPerFt)
                         Y2 = Y1 - (UGRise(Rno) / InchesPerFt * CanvasUGL.Height / (yMaxC - yMinC))
 
-                        sData = " M " & X1 - MyPath1.StrokeThickness * 0.5 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y2
-                        sData = sData & " L " & X1 & "," & Y2
-                        sData = sData & " L " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1 - MyPath1.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     Case Else
                         ' Shapes other than Arch and Box draw nothing here. This also skips the
@@ -295,15 +296,15 @@ Partial Public Class PondDesignWindow
                         End If
                         Y2 = Y1
 
-                        sData = " M " & X1 - MyPath1.StrokeThickness * 0.5 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = " M " & Convert.ToString(X1 - MyPath1.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Dim uX As Single = UGSpan(Rno) * 0.5 * CanvasUGL.Width / (xMaxC - xMinC)
                         Dim uY As Single = UGRise(Rno) * CanvasUGL.Height / (yMaxC - yMinC)
                         Dim uA As Double = 180
-                        sData = sData & " A " & uX & "," _
-                            & uY & "," _
-                            & uA & ",0,0," _
-                            & X1 & "," & Y1
+                        sData = sData & " A " & Convert.ToString(uX, CultureInfo.InvariantCulture) & "," _
+                            & Convert.ToString(uY, CultureInfo.InvariantCulture) & "," _
+                            & Convert.ToString(uA, CultureInfo.InvariantCulture) & ",0,0," _
+                            & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         If UGEncasement(Rno) Then
                             ' Center the next chamber in encasement cell X, which is the
@@ -354,11 +355,11 @@ Partial Public Class PondDesignWindow
                         End If
                         Y2 = Y1 - (UGRise(Rno) * CanvasUGL.Height / (yMaxC - yMinC))
 
-                        sData = " M " & X1 - MyPath1.StrokeThickness * 0.5 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y2
-                        sData = sData & " L " & X1 & "," & Y2
-                        sData = sData & " L " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1 - MyPath1.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         If UGEncasement(Rno) Then
                             X1 = XCanvasUGL(UGEncWidth(Rno) * (X + 0.5) - UGSpan(Rno) * 0.5)
