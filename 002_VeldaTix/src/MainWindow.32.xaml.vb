@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Math
 Imports System.Windows
 Imports System.Windows.Controls
@@ -269,8 +270,8 @@ Partial Public Class MainWindow
                 YFrac = YFrac + 1 / Points
                 Y1 = YCanvasPlPr(yLow + YFrac * yyNum)
                 Y2 = Y1
-                sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-                sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next Y
         Next X
         ThePath.Data = Geometry.Parse(sData)
@@ -290,8 +291,8 @@ Partial Public Class MainWindow
             Y1 = CSng(YCanvasPlPr(yLow) + 0.01 * CanvasPlPr.Height)
             X2 = X1
             Y2 = YCanvasPlPr(yHigh)
-            sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-            sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             TextFix = New Label
             ' Labels give the offset from the centerline, so the center reads 0 and the left side
             ' is negative.
@@ -336,8 +337,8 @@ Partial Public Class MainWindow
             X2 = CSng(XCanvasPlPr(xLow + (xMajorPts * Xtick)) + 0.01 * CanvasPlPr.Width)
             Y1 = YCanvasPlPr(yLow + YNdx * yyNum)
             Y2 = Y1
-            sData = sData & " M " & CStr(X1) & "," & CStr(Y1)
-            sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             'Draw Vertical Labels
             TextFix = New Label
             ' The left axis shows elevation, the first shape row's elevation plus stage. The right
@@ -548,16 +549,16 @@ Partial Public Class MainWindow
             Myp.Cursor = System.Windows.Input.Cursors.Hand
             'Draw outline
             sData = " M " &
-                    CStr(XCanvasPlPr(Prxa(OutNo, 0) + Xpix)) & "," &
-                    CStr(YCanvasPlPr(Prya(OutNo, 0) - Ele(0, PNo)))
+                    Convert.ToString(XCanvasPlPr(Prxa(OutNo, 0) + Xpix), CultureInfo.InvariantCulture) & "," &
+                    Convert.ToString(YCanvasPlPr(Prya(OutNo, 0) - Ele(0, PNo)), CultureInfo.InvariantCulture)
             For X = 1 To PrMax
                 sData = sData & " L " &
-                    CStr(XCanvasPlPr(Prxa(OutNo, X) + Xpix)) & "," &
-                    CStr(YCanvasPlPr(Prya(OutNo, X) - Ele(0, PNo)))
+                    Convert.ToString(XCanvasPlPr(Prxa(OutNo, X) + Xpix), CultureInfo.InvariantCulture) & "," &
+                    Convert.ToString(YCanvasPlPr(Prya(OutNo, X) - Ele(0, PNo)), CultureInfo.InvariantCulture)
             Next
             sData = sData & " L " &
-                CStr(XCanvasPlPr(Prxa(OutNo, 0) + Xpix)) & "," &
-                CStr(YCanvasPlPr(Prya(OutNo, 0) - Ele(0, PNo)))
+                Convert.ToString(XCanvasPlPr(Prxa(OutNo, 0) + Xpix), CultureInfo.InvariantCulture) & "," &
+                Convert.ToString(YCanvasPlPr(Prya(OutNo, 0) - Ele(0, PNo)), CultureInfo.InvariantCulture)
             Myp.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(Myp)
 
@@ -570,12 +571,12 @@ Partial Public Class MainWindow
             Myp.StrokeEndLineCap = PenLineCap.Round
 
             sData = " M " &
-                        CStr(XCanvasPlPr(Prxa(OutNo, 0) + Xpix)) & "," &
-                        CStr(YCanvasPlPr(Prya(OutNo, 0) - Ele(0, PNo)) - 1.5)
+                        Convert.ToString(XCanvasPlPr(Prxa(OutNo, 0) + Xpix), CultureInfo.InvariantCulture) & "," &
+                        Convert.ToString(YCanvasPlPr(Prya(OutNo, 0) - Ele(0, PNo)) - 1.5, CultureInfo.InvariantCulture)
             For X = 1 To PrMax
                 sData = sData & " L " &
-                        CStr(XCanvasPlPr(Prxa(OutNo, X) + Xpix)) & "," &
-                        CStr(YCanvasPlPr(Prya(OutNo, X) - Ele(0, PNo)) - 1.5)
+                        Convert.ToString(XCanvasPlPr(Prxa(OutNo, X) + Xpix), CultureInfo.InvariantCulture) & "," &
+                        Convert.ToString(YCanvasPlPr(Prya(OutNo, X) - Ele(0, PNo)) - 1.5, CultureInfo.InvariantCulture)
             Next
             Myp.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(Myp)
@@ -651,12 +652,12 @@ Partial Public Class MainWindow
             ' The culvert rectangle runs from the bank toe to the right end of the grid, from the
             ' invert up one rise. CSR is in inches, so it is divided by InchesPerFt.
             sData = sData & " M " &
-                CStr(XCanvasPlPr(SlottedPipes + CenterX)) & "," &
-                CStr(YCanvasPlPr((CSI(OutNo, PNo) - Ele(0, PNo)) + (CSR(OutNo, PNo) / InchesPerFt)))
-            sData = sData & " H " & CStr(XCanvasPlPr(xLow + xMajorPts * Xtick))
-            sData = sData & " V " & CStr(YCanvasPlPr(CSI(OutNo, PNo) - Ele(0, PNo)))
-            sData = sData & " H " & CStr(XCanvasPlPr(SlottedPipes + CenterX))
-            sData = sData & " V " & CStr(YCanvasPlPr((CSI(OutNo, PNo) - Ele(0, PNo)) + (CSR(OutNo, PNo) / InchesPerFt)))
+                Convert.ToString(XCanvasPlPr(SlottedPipes + CenterX), CultureInfo.InvariantCulture) & "," &
+                Convert.ToString(YCanvasPlPr((CSI(OutNo, PNo) - Ele(0, PNo)) + (CSR(OutNo, PNo) / InchesPerFt)), CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(XCanvasPlPr(xLow + xMajorPts * Xtick), CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(YCanvasPlPr(CSI(OutNo, PNo) - Ele(0, PNo)), CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(XCanvasPlPr(SlottedPipes + CenterX), CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(YCanvasPlPr((CSI(OutNo, PNo) - Ele(0, PNo)) + (CSR(OutNo, PNo) / InchesPerFt)), CultureInfo.InvariantCulture)
 
             Myp.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(Myp)
@@ -765,12 +766,12 @@ Partial Public Class MainWindow
                 ' SlottedPipes exactly. The left wall lands at SlottedPipes - BxWidth -
                 ' 2*StrokeWid.
                 sData = " M " &
-                    CStr(XCanvasPlPr(SlottedPipes + Prxa(OutNo, 0) + CenterX - BxWidth * 0.5 - StrokeWid)) & "," &
-                    CStr(YCanvasPlPr(Prya(OutNo, 0) - Ele(0, PNo)))
+                    Convert.ToString(XCanvasPlPr(SlottedPipes + Prxa(OutNo, 0) + CenterX - BxWidth * 0.5 - StrokeWid), CultureInfo.InvariantCulture) & "," &
+                    Convert.ToString(YCanvasPlPr(Prya(OutNo, 0) - Ele(0, PNo)), CultureInfo.InvariantCulture)
                 For X = 1 To myp1
                     sData = sData & " L " &
-                    CStr(XCanvasPlPr(SlottedPipes + Prxa(OutNo, X) + CenterX - BxWidth * 0.5 - StrokeWid)) & "," &
-                    CStr(YCanvasPlPr(Prya(OutNo, X) - Ele(0, PNo)))
+                    Convert.ToString(XCanvasPlPr(SlottedPipes + Prxa(OutNo, X) + CenterX - BxWidth * 0.5 - StrokeWid), CultureInfo.InvariantCulture) & "," &
+                    Convert.ToString(YCanvasPlPr(Prya(OutNo, X) - Ele(0, PNo)), CultureInfo.InvariantCulture)
                 Next
 
                 Myp.Data = Geometry.Parse(sData)
@@ -797,8 +798,8 @@ Partial Public Class MainWindow
                         X2 = X1
                         Y2 = YCanvasPlPr(WSEL(1, PNo) - Ele(0, PNo))
 
-                        sData = " M " & CStr(X1) & "," & CStr(Y1)
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         weirPath.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(weirPath)
                     End If
@@ -818,8 +819,8 @@ Partial Public Class MainWindow
                         X2 = X1
                         Y2 = YCanvasPlPr(CSI(OutNo, PNo) + CSR(OutNo, PNo) / InchesPerFt - Ele(0, PNo))
 
-                        sData = " M " & CStr(X1) & "," & CStr(Y1)
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         orificePath.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(orificePath)
                     End If
@@ -845,11 +846,11 @@ Partial Public Class MainWindow
                     StrokeWid = 1 * SIFeetFactor
                     X1 = XCanvasPlPr(SlottedPipes + CenterX - StrokeWid)
                     X2 = XCanvasPlPr(SlottedPipes + CenterX)
-                    HdwlData = " M " & CStr(X1) & "," & CStr(Y1)
-                    HdwlData = HdwlData & " L " & CStr(X1) & "," & CStr(Y2)
-                    HdwlData = HdwlData & " L " & CStr(X2) & "," & CStr(Y2)
-                    HdwlData = HdwlData & " L " & CStr(X2) & "," & CStr(Y1)
-                    HdwlData = HdwlData & " L " & CStr(X1) & "," & CStr(Y1)
+                    HdwlData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    HdwlData = HdwlData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                    HdwlData = HdwlData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                    HdwlData = HdwlData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    HdwlData = HdwlData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     Myp.Data = Geometry.Parse(HdwlData)
                     CanvasPlPr.Children.Add(Myp)
@@ -881,8 +882,8 @@ Partial Public Class MainWindow
                         ' so it sits on the entrance face.
                         X1 = CSng(XCanvasPlPr(SlottedPipes + CenterX) - Myp.StrokeThickness * 0.5)
                         X2 = X1
-                        sData = " M " & CStr(X1) & "," & CStr(Y1)
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Myp.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(Myp)
                     End If
@@ -903,8 +904,8 @@ Partial Public Class MainWindow
 
                     X1 = CSng(XCanvasPlPr(SlottedPipes + CenterX) - Myp.StrokeThickness * 0.5)
                     X2 = X1
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Myp.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(Myp)
 
@@ -922,8 +923,8 @@ Partial Public Class MainWindow
 
                     X1 = CSng(XCanvasPlPr(SlottedPipes + CenterX) - Myp.StrokeThickness * 0.5)
                     X2 = X1
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     Myp.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(Myp)
             End Select
@@ -947,8 +948,8 @@ Partial Public Class MainWindow
                     ' outer left wall, the same x the riser outline starts from. It runs from its
                     ' invert for length RL.
                     X1 = XCanvasPlPr(CSng(SlottedPipes + Prxa(1, 0) + CenterX - BxWidth * 0.5 - StrokeWid))
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
-                    sData = sData & " L " & CStr(X1) & "," & CStr(Y2)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     orificePath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(orificePath)
 
@@ -990,12 +991,12 @@ Partial Public Class MainWindow
                     ' The perf riser's left edge sits at SlottedPipes - BxWidth and its right edge
                     ' at SlottedPipes, which is the culvert entrance.
                     sData = " M " &
-                             CStr(XCanvasPlPr(Prxarp(0) + CenterX + SlottedPipes - BxWidth * 0.5)) & "," &
-                             CStr(YCanvasPlPr(Prvarp(0) - Ele(0, PNo)))
+                             Convert.ToString(XCanvasPlPr(Prxarp(0) + CenterX + SlottedPipes - BxWidth * 0.5), CultureInfo.InvariantCulture) & "," &
+                             Convert.ToString(YCanvasPlPr(Prvarp(0) - Ele(0, PNo)), CultureInfo.InvariantCulture)
                     For X = 1 To myp1
                         sData = sData & " L " &
-                                 CStr(XCanvasPlPr(Prxarp(X) + CenterX + SlottedPipes - BxWidth * 0.5)) & "," &
-                                 CStr(YCanvasPlPr(Prvarp(X) - Ele(0, PNo)))
+                                 Convert.ToString(XCanvasPlPr(Prxarp(X) + CenterX + SlottedPipes - BxWidth * 0.5), CultureInfo.InvariantCulture) & "," &
+                                 Convert.ToString(YCanvasPlPr(Prvarp(X) - Ele(0, PNo)), CultureInfo.InvariantCulture)
                     Next
                     orificePath.Data = Geometry.Parse(sData)
 
@@ -1017,11 +1018,11 @@ Partial Public Class MainWindow
                         orificePath1.Stroke = Brushes.Gray
                         orificePath1.StrokeThickness = 6
                         sData = sData & " M " &
-                            CStr(XCanvasPlPr(Prxarp(X) + CenterX + SlottedPipes - BxWidth * 0.5)) & "," &
-                            CStr(YCanvasPlPr(Prvarp(X) - Ele(0, PNo)))
+                            Convert.ToString(XCanvasPlPr(Prxarp(X) + CenterX + SlottedPipes - BxWidth * 0.5), CultureInfo.InvariantCulture) & "," &
+                            Convert.ToString(YCanvasPlPr(Prvarp(X) - Ele(0, PNo)), CultureInfo.InvariantCulture)
                         sData = sData & " L " &
-                            CStr(XCanvasPlPr(Prxarp(X + 1) + CenterX + SlottedPipes - BxWidth * 0.5)) & "," &
-                            CStr(YCanvasPlPr(Prvarp(X + 1) - Ele(0, PNo)))
+                            Convert.ToString(XCanvasPlPr(Prxarp(X + 1) + CenterX + SlottedPipes - BxWidth * 0.5), CultureInfo.InvariantCulture) & "," &
+                            Convert.ToString(YCanvasPlPr(Prvarp(X + 1) - Ele(0, PNo)), CultureInfo.InvariantCulture)
                         orificePath1.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(orificePath1)
                     Next
@@ -1063,16 +1064,16 @@ Partial Public Class MainWindow
                     Next X
                     X1 = XCanvasPlPr(CSng(CenterX + LblYBase * 0.5))
                     Y1 = YCanvasPlPr(CurrentDepth)
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     X2 = XCanvasPlPr(xLow + xMajorPts * Xtick)
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y1)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Case 1
                     X1 = BtmLength(PNo) + 2 * CurrentDepth * BtmSS(PNo)
                     X1 = XCanvasPlPr(CSng(CenterX + X1 * 0.5))
                     Y1 = YCanvasPlPr(CurrentDepth)
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     X2 = XCanvasPlPr(xLow + xMajorPts * Xtick)
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y1)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             End Select
             ThePath1.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(ThePath1)
@@ -1085,8 +1086,8 @@ Partial Public Class MainWindow
             X1 = CSng(XCanvasPlPr(xLow) - 0.01 * CanvasPlPr.Width + TailSiftX)
             Y1 = CSng((CanvasPlPr.Height) * 0.92)
             X2 = X1 + 20
-            sData = " M " & CStr(X1) & "," & CStr(Y1)
-            sData = sData & " L " & CStr(X2) & "," & CStr(Y1)
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             LegendPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(LegendPath)
 
@@ -1135,14 +1136,14 @@ Partial Public Class MainWindow
                         Next X
                         X1 = XCanvasPlPr(CSng(CenterX - LblYBase * 0.5))
                         Y1 = YCanvasPlPr(LblCor)
-                        sData = " M " & CStr(X1) & "," & CStr(Y1)
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         wTailXL = XCanvasPlPr(CSng(CenterX + LblYBase * 0.5))
                         wTailYL = Y1
                     Case 1
                         wTailXL = BtmLength(PNo) + 2 * LblCor * BtmSS(PNo)
                         X1 = XCanvasPlPr(CSng(CenterX - wTailXL * 0.5))
                         Y1 = YCanvasPlPr(LblCor)
-                        sData = " M " & CStr(X1) & "," & CStr(Y1)
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         wTailXL = XCanvasPlPr(CSng(CenterX + wTailXL * 0.5))
                         wTailYL = Y1
                 End Select
@@ -1154,25 +1155,25 @@ Partial Public Class MainWindow
                     If StgPts(X) < LblCor And StgPts(X) > 0 Then
                         X2 = XCanvasPlPr(CSng(CenterX - YBase(X) * 0.5))
                         Y2 = YCanvasPlPr(StgPts(X))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next X
                 X2 = XCanvasPlPr(CSng(CenterX - YBase(0) * 0.5))
                 Y2 = YCanvasPlPr(StgPts(0))
-                sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 X2 = XCanvasPlPr(CSng(CenterX + YBase(0) * 0.5))
                 Y2 = YCanvasPlPr(StgPts(0))
-                sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 For X = 1 To Grows
                     If StgPts(X) < LblCor And StgPts(X) > 0 Then
                         X2 = XCanvasPlPr(CSng(CenterX + YBase(X) * 0.5))
                         Y2 = YCanvasPlPr(StgPts(X))
-                        sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next X
-                sData = sData & " L " & CStr(wTailXL) & "," & CStr(wTailYL)
+                sData = sData & " L " & Convert.ToString(wTailXL, CultureInfo.InvariantCulture) & "," & Convert.ToString(wTailYL, CultureInfo.InvariantCulture)
                 ThePath1.Data = Geometry.Parse(sData)
                 CanvasPlPr.Children.Add(ThePath1)
 
@@ -1184,8 +1185,8 @@ Partial Public Class MainWindow
                 X1 = CSng(XCanvasPlPr(xLow) - 0.01 * CanvasPlPr.Width + TailSiftX)
                 Y1 = CSng((CanvasPlPr.Height) * 0.92)
                 X2 = X1 + 20
-                sData = " M " & CStr(X1) & "," & CStr(Y1)
-                sData = sData & " L " & CStr(X2) & "," & CStr(Y1)
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 ThePath1.Data = Geometry.Parse(sData)
                 CanvasPlPr.Children.Add(ThePath1)
 
@@ -1243,14 +1244,14 @@ Partial Public Class MainWindow
 
                             X1 = XCanvasPlPr(CSng(CenterX - LblYBase * 0.5))
                             Y1 = YCanvasPlPr(HGLStg)
-                            sData = " M " & CStr(X1) & "," & CStr(Y1)
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             wTailXL = XCanvasPlPr(CSng(CenterX + LblYBase * 0.5))
                             wTailYL = Y1
                         Case 1
                             wTailXL = BtmLength(PNo) + 2 * HGLStg * BtmSS(PNo)
                             X1 = XCanvasPlPr(CSng(CenterX - wTailXL * 0.5))
                             Y1 = YCanvasPlPr(HGLStg)
-                            sData = " M " & CStr(X1) & "," & CStr(Y1)
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             wTailXL = XCanvasPlPr(CSng(CenterX + wTailXL * 0.5))
                             wTailYL = Y1
                     End Select
@@ -1258,25 +1259,25 @@ Partial Public Class MainWindow
                         If StgPts(X) < HGLStg And StgPts(X) > 0 Then
                             X2 = XCanvasPlPr(CSng(CenterX - YBase(X) * 0.5))
                             Y2 = YCanvasPlPr(StgPts(X))
-                            sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next X
                     X2 = XCanvasPlPr(CSng(CenterX - YBase(0) * 0.5))
                     Y2 = YCanvasPlPr(StgPts(0))
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X2 = XCanvasPlPr(CSng(CenterX + YBase(0) * 0.5))
                     Y2 = YCanvasPlPr(StgPts(0))
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     For X = 1 To Grows
                         If StgPts(X) < HGLStg And StgPts(X) > 0 Then
                             X2 = XCanvasPlPr(CSng(CenterX + YBase(X) * 0.5))
                             Y2 = YCanvasPlPr(StgPts(X))
-                            sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next X
-                    sData = sData & " L " & CStr(wTailXL) & "," & CStr(wTailYL)
+                    sData = sData & " L " & Convert.ToString(wTailXL, CultureInfo.InvariantCulture) & "," & Convert.ToString(wTailYL, CultureInfo.InvariantCulture)
                     ThePath1.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(ThePath1)
 
@@ -1289,8 +1290,8 @@ Partial Public Class MainWindow
                     X1 = CSng(XCanvasPlPr(xLow) - 0.01 * CanvasPlPr.Width + TailSiftX)
                     Y1 = CSng((CanvasPlPr.Height) * 0.92)
                     X2 = X1 + 20
-                    sData = " M " & CStr(X1) & "," & CStr(Y1)
-                    sData = sData & " L " & CStr(X2) & "," & CStr(Y1)
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     ThePath1.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(ThePath1)
 
@@ -1322,7 +1323,7 @@ Partial Public Class MainWindow
             sData = ""
             X1 = XCanvasPlPr(CSng(CenterX - YBase(Ndx) * 0.5))
             Y1 = YCanvasPlPr(StgPts(Ndx))
-            sData = " M " & CStr(X1) & "," & CStr(Y1)
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For X = Ndx - 1 To 0 Step -1
                 X2 = XCanvasPlPr(CSng(CenterX - YBase(X) * 0.5))
                 ' Rows at stage 0 are lifted by half the 6 px stroke so the line sits on the
@@ -1332,22 +1333,22 @@ Partial Public Class MainWindow
                 Else
                     Y2 = YCanvasPlPr(StgPts(X))
                 End If
-                sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
             X2 = XCanvasPlPr(CSng(CenterX + YBase(0) * 0.5))
             Y2 = CSng(YCanvasPlPr(StgPts(0)) - ThePath1.StrokeThickness * 0.5)
-            sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             For X = 1 To Ndx
                 X2 = XCanvasPlPr(CSng(CenterX + YBase(X) * 0.5))
                 Y2 = YCanvasPlPr(StgPts(X))
-                sData = sData & " L " & CStr(X2) & "," & CStr(Y2)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
             ' The top line runs back only to the weir's right edge, then moves without drawing to
             ' its left edge, so the notch stays open. When no weir was found, PrXmin and PrXmax
             ' are both 0 and the line is unbroken through the center.
-            sData = sData & " L " & CStr(XCanvasPlPr(PrXmax + CenterX)) & "," & CStr(Y1)
-            sData = sData & " M " & CStr(XCanvasPlPr(PrXmin + CenterX)) & "," & CStr(Y1)
-            sData = sData & " L " & CStr(X1 - ThePath1.StrokeThickness * 0.25) & "," & CStr(Y1)
+            sData = sData & " L " & Convert.ToString(XCanvasPlPr(PrXmax + CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " M " & Convert.ToString(XCanvasPlPr(PrXmin + CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1 - ThePath1.StrokeThickness * 0.25, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             ThePath1.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(ThePath1)
         End If
