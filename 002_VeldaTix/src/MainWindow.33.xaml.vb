@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -101,8 +102,8 @@ Partial Public Class MainWindow
         ' Path to the canvas.
         For X = 0 To gridsteps
             X1 = gridW + X * gridsize
-            sData = sData & " M " & (X1) & "," & (Y1)
-            sData = sData & " L " & (X1) & "," & (Y2)
+            sData = sData & " M " & Convert.ToString((X1), CultureInfo.InvariantCulture) & "," & Convert.ToString((Y1), CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString((X1), CultureInfo.InvariantCulture) & "," & Convert.ToString((Y2), CultureInfo.InvariantCulture)
         Next
 
         myPath.Data = Geometry.Parse(sData)
@@ -120,8 +121,8 @@ Partial Public Class MainWindow
         X2 = gridW + gridsteps * gridsize
         For Y As Integer = 0 To gridstepD
             Y1 = top + Y * gridsize
-            sData = sData & " M " & (X1) & "," & (Y1)
-            sData = sData & " L " & (X2) & "," & (Y1)
+            sData = sData & " M " & Convert.ToString((X1), CultureInfo.InvariantCulture) & "," & Convert.ToString((Y1), CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString((X2), CultureInfo.InvariantCulture) & "," & Convert.ToString((Y1), CultureInfo.InvariantCulture)
         Next
 
         mypath2.Data = Geometry.Parse(sData)
