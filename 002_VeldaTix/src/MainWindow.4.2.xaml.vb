@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports Microsoft.Win32
 
 Imports System.Math
@@ -32,8 +33,8 @@ Partial Public Class PondDesignWindow
         VhandleRt.IsHitTestVisible = False
         sData = ""
         ' Draw vertical bar
-        sData = " M " & XCanvas(HxR) & "," & YCanvas(Hy) - 0.01 * Mult * SchematicDiagram.Width
-        sData &= " L " & XCanvas(HxR) & "," & YCanvas(Hy) - 0.05 * Mult * SchematicDiagram.Width
+        sData = " M " & Convert.ToString(XCanvas(HxR), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Hy) - 0.01 * Mult * SchematicDiagram.Width, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(XCanvas(HxR), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Hy) - 0.05 * Mult * SchematicDiagram.Width, CultureInfo.InvariantCulture)
         VhandleRt.Data = Geometry.Parse(sData)
         SchematicDiagram.Children.Add(VhandleRt)
         Canvas.SetZIndex(VhandleRt, 99)
@@ -64,8 +65,8 @@ Partial Public Class PondDesignWindow
             VhandleLt.IsHitTestVisible = False
             sData = ""
             ' Draw vertical bar
-            sData = " M " & XCanvas(HxL) & "," & YCanvas(Hy) - 0.01 * Mult * SchematicDiagram.Width
-            sData &= " L " & XCanvas(HxL) & "," & YCanvas(Hy) - 0.05 * Mult * SchematicDiagram.Width
+            sData = " M " & Convert.ToString(XCanvas(HxL), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Hy) - 0.01 * Mult * SchematicDiagram.Width, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(XCanvas(HxL), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Hy) - 0.05 * Mult * SchematicDiagram.Width, CultureInfo.InvariantCulture)
             VhandleLt.Data = Geometry.Parse(sData)
             SchematicDiagram.Children.Add(VhandleLt)
             Canvas.SetZIndex(VhandleLt, 99)
