@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.ComponentModel    'for BackgroundWorker
 Imports System.Windows
 Imports System.Windows.Controls
@@ -214,11 +215,11 @@ Partial Public Class PondDesignWindow
 
         'Ground at the pond bottom and the top of pond
         p = New Path : p.Stroke = Brushes.SaddleBrown : p.StrokeThickness = 3
-        p.Data = Geometry.Parse(" M 0," & YCanvas(Ele(0, Rno)) & " L " & SchematicDiagram.Width & "," & YCanvas(Ele(0, Rno)))
+        p.Data = Geometry.Parse(" M 0," & Convert.ToString(YCanvas(Ele(0, Rno)), CultureInfo.InvariantCulture) & " L " & Convert.ToString(SchematicDiagram.Width, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Ele(0, Rno)), CultureInfo.InvariantCulture))
         SchematicDiagram.Children.Add(p)
         p = New Path : p.Stroke = Brushes.DarkGreen : p.StrokeThickness = 1 : p.StrokeDashArray = New DoubleCollection({4, 4})
         p.ToolTip = "Top of Pond " & Format(CurrentTopOfPond(Rno), UnitFormat) & " " & UnitFeet
-        p.Data = Geometry.Parse(" M 0," & YCanvas(CurrentTopOfPond(Rno)) & " L " & SchematicDiagram.Width & "," & YCanvas(CurrentTopOfPond(Rno)))
+        p.Data = Geometry.Parse(" M 0," & Convert.ToString(YCanvas(CurrentTopOfPond(Rno)), CultureInfo.InvariantCulture) & " L " & Convert.ToString(SchematicDiagram.Width, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(CurrentTopOfPond(Rno)), CultureInfo.InvariantCulture))
         SchematicDiagram.Children.Add(p)
 
         'Water surface of the return period picked in the trial route table
@@ -245,7 +246,7 @@ Partial Public Class PondDesignWindow
             X1 = XCanvas(-0.5 * RiserWid) : X2 = XCanvas(0.5 * RiserWid)
             Y1 = YCanvas(Top) : Y2 = YCanvas(Bottom)
             If RiserOnly And RiserShape(Rno) = "Sloped" And SideView Then Y1 = YCanvas(WSELUp(1, Rno))
-            p.Data = Geometry.Parse(" M " & X1 & "," & YCanvas(Top) & " L " & X2 & "," & Y1 & " L " & X2 & "," & Y2 & " L " & X1 & "," & Y2 & " Z")
+            p.Data = Geometry.Parse(" M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Top), CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) & " Z")
             SchematicDiagram.Children.Add(p)
         End If
 
@@ -258,12 +259,12 @@ Partial Public Class PondDesignWindow
                 Y1 = YCanvas(WSEL(z, Rno)) : Y2 = YCanvas(CurrentTopOfPond(Rno))
                 If SideView Then
                     X1 = XCanvas(-0.5 * RiserWid - 0.33 * SIFeetFactor) : X2 = XCanvas(-0.5 * RiserWid)
-                    sData = " M " & X1 & "," & Y2 & " L " & X2 & "," & Y2 & " L " & X2 & "," & Y1 & " L " & X1 & "," & Y1 & " Z"
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) & " Z"
                 ElseIf WType(z, Rno) = "V-notch" Then
                     Wid = (CurrentTopOfPond(Rno) - WSEL(z, Rno)) * Math.Tan(WSL(z, Rno) * 0.5 * Math.PI / 180)
-                    sData = " M " & XCanvas(-Wid) & "," & Y2 & " L " & XCanvas(Wid) & "," & Y2 & " L " & XCanvas(0) & "," & Y1 & " Z"
+                    sData = " M " & Convert.ToString(XCanvas(-Wid), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(Wid), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(0), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) & " Z"
                 Else
-                    sData = " M " & XCanvas(-0.5 * WSL(z, Rno)) & "," & Y2 & " L " & XCanvas(0.5 * WSL(z, Rno)) & "," & Y2 & " L " & XCanvas(0.5 * WSL(z, Rno)) & "," & Y1 & " L " & XCanvas(-0.5 * WSL(z, Rno)) & "," & Y1 & " Z"
+                    sData = " M " & Convert.ToString(XCanvas(-0.5 * WSL(z, Rno)), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(0.5 * WSL(z, Rno)), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(0.5 * WSL(z, Rno)), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(-0.5 * WSL(z, Rno)), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) & " Z"
                 End If
                 p.Data = Geometry.Parse(sData)
                 SchematicDiagram.Children.Add(p)
@@ -284,7 +285,7 @@ Partial Public Class PondDesignWindow
                     p.ToolTip = "Perforated Riser"
                     Dim Ht As Single = If(RL(z, Rno) > 0, RL(z, Rno), Rise)
                     X1 = XCanvas(0.25 * RiserWid - 0.5 * Rise) : X2 = XCanvas(0.25 * RiserWid + 0.5 * Rise)
-                    p.Data = Geometry.Parse(" M " & X1 & "," & YCanvas(Inv + Ht) & " L " & X2 & "," & YCanvas(Inv + Ht) & " L " & X2 & "," & YCanvas(Inv) & " L " & X1 & "," & YCanvas(Inv) & " Z")
+                    p.Data = Geometry.Parse(" M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv + Ht), CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv + Ht), CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv), CultureInfo.InvariantCulture) & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv), CultureInfo.InvariantCulture) & " Z")
                     SchematicDiagram.Children.Add(p)
                     If Resize And DeeCount = z Then AddHResizeHandle(0.25 * RiserWid - 0.5 * Rise, 0.25 * RiserWid + 0.5 * Rise, Inv + Ht)
                     Continue For
@@ -298,11 +299,11 @@ Partial Public Class PondDesignWindow
                         'Barrel seen from the side, leaving the structure to the right
                         X1 = XCanvas(0.5 * RiserWid) : X2 = XCanvas(1.4 * RiserWid)
                         If z > 1 Then X2 = XCanvas(0.5 * RiserWid + 0.33 * SIFeetFactor)
-                        p.Data = Geometry.Parse(" M " & X1 & "," & YCanvas(Inv + Rise) & " L " & X2 & "," & YCanvas(Inv + Rise) & " L " & X2 & "," & YCanvas(Inv) & " L " & X1 & "," & YCanvas(Inv) & " Z")
+                        p.Data = Geometry.Parse(" M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv + Rise), CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv + Rise), CultureInfo.InvariantCulture) & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv), CultureInfo.InvariantCulture) & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv), CultureInfo.InvariantCulture) & " Z")
                     Else
                         Left = -0.5 * (CSN(z, Rno) * 1.5 - 0.5) * Span + (r - 1) * 1.5 * Span
                         If CulvShape(z, Rno) = 1 Then
-                            p.Data = Geometry.Parse(" M " & XCanvas(Left) & "," & YCanvas(Inv + Rise) & " L " & XCanvas(Left + Span) & "," & YCanvas(Inv + Rise) & " L " & XCanvas(Left + Span) & "," & YCanvas(Inv) & " L " & XCanvas(Left) & "," & YCanvas(Inv) & " Z")
+                            p.Data = Geometry.Parse(" M " & Convert.ToString(XCanvas(Left), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv + Rise), CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(Left + Span), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv + Rise), CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(Left + Span), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv), CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvas(Left), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Inv), CultureInfo.InvariantCulture) & " Z")
                         Else
                             p.Data = New EllipseGeometry(New Point((XCanvas(Left) + XCanvas(Left + Span)) * 0.5, (YCanvas(Inv) + YCanvas(Inv + Rise)) * 0.5), (XCanvas(Left + Span) - XCanvas(Left)) * 0.5, (YCanvas(Inv) - YCanvas(Inv + Rise)) * 0.5)
                         End If
