@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -425,8 +426,8 @@ Partial Public Class PondDesignWindow
                 TickY += (1 / MajorTicks)
                 Y1 = YCanvas(YStart + (TickY * yMajorScaling))
                 Y2 = Y1
-                sData += " M " & X1 & "," & Y1
-                sData += " L " & X2 & "," & Y2
+                sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
 
         Next
@@ -451,8 +452,8 @@ Partial Public Class PondDesignWindow
             X2 = X1
             Y2 = YCanvas(YEnd)
 
-            sData += " M " & X1 & "," & Y1
-            sData += " L " & X2 & "," & Y2
+            sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Lbl = New Label
             ' Shows up to two decimals with no trailing zeros. Example: -7.5 shows as "-7.5"
@@ -490,8 +491,8 @@ Partial Public Class PondDesignWindow
             Y1 = YCanvas(YStart + (m * yMajorScaling))
             Y2 = Y1
 
-            sData += " M " & X1 & "," & Y1
-            sData += " L " & X2 & "," & Y2
+            sData += " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Lbl = New Label
             Lbl.Content = Format(((YStart + (m * yMajorScaling)) - CenterY), "0.##")
@@ -625,11 +626,11 @@ Partial Public Class PondDesignWindow
                             Y2 = CenterY - (RiserWid * 0.5) - ChamberWall
                             X1 = MidX - (ExtW * 0.5) - ChamberWall
                             X2 = MidX + (ExtW * 0.5) + ChamberWall
-                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                            sData += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                            sData += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                             RdIdxp4rrow.Data = Media.Geometry.Parse(sData)
                             SchematicDiagram.Children.Add(RdIdxp4rrow)
 
@@ -643,11 +644,11 @@ Partial Public Class PondDesignWindow
                             Y2 = CenterY - (RiserWid * 0.5)
                             X1 = MidX - (ExtW * 0.5)
                             X2 = MidX + (ExtW * 0.5)
-                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                            sData += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                            sData += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                             RdIdxp4rrow.Data = Media.Geometry.Parse(sData)
                             SchematicDiagram.Children.Add(RdIdxp4rrow)
 
@@ -694,11 +695,11 @@ Partial Public Class PondDesignWindow
                                 Y1 = YCanvas(CenterY + (RiserWid * 0.5))
                                 X2 = XCanvas(MidX + (0.5 * ChamberWall))
                                 Y2 = YCanvas(CenterY - (RiserWid * 0.5))
-                                sData = " M " & X1 & "," & Y1
-                                sData += " L " & X2 & "," & Y1
-                                sData += " L " & X2 & "," & Y2
-                                sData += " L " & X1 & "," & Y2
-                                sData += " L " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                                sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                                sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                                sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                                sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 RdIdxp4rrow.Data = Media.Geometry.Parse(sData)
                                 SchematicDiagram.Children.Add(RdIdxp4rrow)
 
@@ -721,10 +722,10 @@ Partial Public Class PondDesignWindow
                                         X1 = MidX - (0.5 * ChamberWall)
                                         Y2 = CenterY - (CSS(Y, Rno) / InchesPerFt * 0.5) - ((CSN(Y, Rno) - 1.0F) * CSS(Y, Rno) / InchesPerFt * 0.5)
                                         X2 = MidX + (0.5 * ChamberWall)
-                                        sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                        sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                         KinkOrifice.Data = Media.Geometry.Parse(sData)
                                         SchematicDiagram.Children.Add(KinkOrifice)
 
@@ -745,8 +746,8 @@ Partial Public Class PondDesignWindow
                                         Y1 = CenterY + (CSS(1, Rno) * 0.5 / InchesPerFt)
                                         Y2 = CenterY - (CSS(1, Rno) * 0.5 / InchesPerFt)
                                         X2 = X1
-                                        sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                        sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                         PerfRiser.Data = Media.Geometry.Parse(sData)
                                         SchematicDiagram.Children.Add(PerfRiser)
                                     End If
@@ -770,16 +771,16 @@ Partial Public Class PondDesignWindow
                                                 X1 = MidX - (0.5 * ChamberWall)
                                                 X2 = MidX + (0.5 * ChamberWall)
                                                 Y1 = CenterY 'IN FT
-                                                sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
+                                                sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
 
                                                 Y1 = CenterY + WeirWid 'IN FT
                                                 Y2 = CenterY - WeirWid 'IN FT
 
-                                                sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                 X = IdfIndex
                                                 ' Water shows only when Mel(0, X) is above this
@@ -799,11 +800,11 @@ Partial Public Class PondDesignWindow
                                                     X2 = MidX + (0.5 * ChamberWall)
                                                     Y1 = CenterY + WeirWid 'IN FT
                                                     Y2 = CenterY - WeirWid 'IN FT
-                                                    WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                    WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                    WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                    WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                    WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                    WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                    WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                     UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                     SchematicDiagram.Children.Add(UseWeirPath)
                                                 End If
@@ -814,10 +815,10 @@ Partial Public Class PondDesignWindow
                                                 X2 = MidX + (0.5 * ChamberWall)
                                                 ' Starts a fresh sData; the marks are the crest
                                                 ' edges at +/- WSL/2.
-                                                sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                 X = IdfIndex
                                                 ' Only Rectangular weirs get a water box at the
@@ -830,11 +831,11 @@ Partial Public Class PondDesignWindow
                                                     UseWeirPath.IsHitTestVisible = True
                                                     UseWeirPath.Fill = BrownBrush
                                                     UseWeirPath.Opacity = 0.8
-                                                    WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                    WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                    WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                    WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                    WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                    WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                    WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                     UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                     SchematicDiagram.Children.Add(UseWeirPath)
                                                 End If
@@ -857,10 +858,10 @@ Partial Public Class PondDesignWindow
                                                     Y2 = CenterY - (WSL(Y, Rno) * 0.5) - WeirDelta
                                                     X1 = MidX - (0.5 * ChamberWall)
                                                     X2 = MidX + (0.5 * ChamberWall)
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                     X = IdfIndex
                                                     If (Mel(0, X) > WSEL(Y, Rno) And HGLOn And StructHGCheck.IsChecked) And ActiveP(X) Then
@@ -882,11 +883,11 @@ Partial Public Class PondDesignWindow
 
                                                         Y1 = CenterY + (WSL(Y, Rno) * 0.5) + WeirDelta
                                                         Y2 = CenterY - (WSL(Y, Rno) * 0.5) - WeirDelta
-                                                        WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                        WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                        WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                        WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                        WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                         UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                         SchematicDiagram.Children.Add(UseWeirPath)
                                                     End If
@@ -896,10 +897,10 @@ Partial Public Class PondDesignWindow
                                                     Y2 = CenterY - (WSEX(Y, Rno) * 0.5)
                                                     X1 = MidX - (0.5 * ChamberWall)
                                                     X2 = MidX + (0.5 * ChamberWall)
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                     X = IdfIndex
                                                     If (Mel(0, X) > WSEL(Y, Rno) And HGLOn And StructHGCheck.IsChecked) And ActiveP(X) Then
@@ -916,11 +917,11 @@ Partial Public Class PondDesignWindow
                                                         UseWeirPath.IsHitTestVisible = True
                                                         UseWeirPath.Fill = BrownBrush
                                                         UseWeirPath.Opacity = 0.8
-                                                        WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                        WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                        WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                        WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                        WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                         UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                         SchematicDiagram.Children.Add(UseWeirPath)
                                                     End If
@@ -964,12 +965,12 @@ Partial Public Class PondDesignWindow
                             RdIdxpRrow.Opacity = 0.75
 
                             RdIdxpRrow.Fill = ChamberBrush
-                            sData = " M " & X1 & "," & Y1 'in ft
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) 'in ft
 
-                            sData += " L " & X2 & "," & Y1
-                            sData += " L " & X2 & "," & Y2
-                            sData += " L " & X1 & "," & Y2
-                            sData += " L " & X1 & "," & Y1 'back in ft
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) 'back in ft
 
                             RdIdxpRrow.Data = Media.Geometry.Parse(sData)
                             SchematicDiagram.Children.Add(RdIdxpRrow)
@@ -992,12 +993,12 @@ Partial Public Class PondDesignWindow
                             RdIdxpRrow.Fill = BarBrush
                             RdIdxpRrow.StrokeThickness = 0
                             RdIdxpRrow.Opacity = 0.75
-                            sData = " M " & X1 & "," & Y1 'in ft
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) 'in ft
 
-                            sData += " L " & X2 & "," & Y1
-                            sData += " L " & X2 & "," & Y2
-                            sData += " L " & X1 & "," & Y2
-                            sData += " L " & X1 & "," & Y1 'back in ft
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) 'back in ft
 
                             RdIdxpRrow.Data = Media.Geometry.Parse(sData)
                             SchematicDiagram.Children.Add(RdIdxpRrow)
@@ -1023,11 +1024,11 @@ Partial Public Class PondDesignWindow
                                     Y2 = CenterY - (RiserWid * 0.5) - RiserWall
                                     X1 = MidX - (ExtW * 0.5) - RiserWall
                                     X2 = MidX + (ExtW * 0.5) + RiserWall
-                                    sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                    sData += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                    sData += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                    sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
 
                                     OuterPath = sData
                                     KinkRiser.Data = Media.Geometry.Parse(sData)
@@ -1043,11 +1044,11 @@ Partial Public Class PondDesignWindow
                                     Y2 = CenterY - (RiserWid * 0.5)
                                     X1 = MidX - (ExtW * 0.5)
                                     X2 = MidX + (ExtW * 0.5)
-                                    sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                    sData += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                    sData += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                    sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
 
                                     KinkRiser.Data = Media.Geometry.Parse(sData)
                                     SchematicDiagram.Children.Add(KinkRiser)
@@ -1060,8 +1061,8 @@ Partial Public Class PondDesignWindow
                                     ' inset 4 px at each end so the arrowheads meet the inner
                                     ' faces.
                                     Y1 = CenterY + (RiserWid * 0.333)
-                                    aData = " M " & XCanvas(X1) + 4 & "," & YCanvas(Y1)
-                                    aData += " L " & XCanvas(X2) - 4 & "," & YCanvas(Y1)
+                                    aData = " M " & Convert.ToString(XCanvas(X1) + 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                    aData += " L " & Convert.ToString(XCanvas(X2) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                     DrawLineArrow(XCanvas(X1) + 4, XCanvas(X2) - 4, YCanvas(Y1), YCanvas(Y1))
                                     DrawLineArrow(XCanvas(X2) - 4, XCanvas(X1) + 4, YCanvas(Y1), YCanvas(Y1))
 
@@ -1091,8 +1092,8 @@ Partial Public Class PondDesignWindow
                                     X1 = MidX + (RiserWid * 0.33)
                                     Y1 = CenterY + (RiserWid * 0.5)
                                     Y2 = CenterY - (RiserWid * 0.5)
-                                    aData = " M " & XCanvas(X1) & "," & YCanvas(Y1) + 4
-                                    aData += " L " & XCanvas(X1) & "," & YCanvas(Y2) - 4
+                                    aData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 4, CultureInfo.InvariantCulture)
+                                    aData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) - 4, CultureInfo.InvariantCulture)
                                     DrawLineArrow(XCanvas(X1), XCanvas(X1), YCanvas(Y1) + 4, YCanvas(Y2) - 4)
                                     DrawLineArrow(XCanvas(X1), XCanvas(X1), YCanvas(Y2) - 4, YCanvas(Y1) + 4)
 
@@ -1157,10 +1158,10 @@ Partial Public Class PondDesignWindow
                                             X1 = MidX - (ExtW * 0.5) - RiserWall
                                             Y2 = CenterY - (CSS(Y, Rno) / InchesPerFt * 0.5) - ((CSN(Y, Rno) - 1.0F) * CSS(Y, Rno) / InchesPerFt * 0.5)
                                             X2 = MidX - (ExtW * 0.5)
-                                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                            sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                            sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                             KinkOrifice.Data = Media.Geometry.Parse(sData)
                                             SchematicDiagram.Children.Add(KinkOrifice)
                                         End If
@@ -1180,8 +1181,8 @@ Partial Public Class PondDesignWindow
                                             X2 = X1
                                             ' The plate is drawn on the outer face, 4 px to the
                                             ' left.
-                                            sData = " M " & XCanvas(X1) - 4 & "," & YCanvas(Y1)
-                                            sData += " L " & XCanvas(X2) - 4 & "," & YCanvas(Y2)
+                                            sData = " M " & Convert.ToString(XCanvas(X1) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                            sData += " L " & Convert.ToString(XCanvas(X2) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                             PerfRiser.Data = Media.Geometry.Parse(sData)
                                             SchematicDiagram.Children.Add(PerfRiser)
                                         End If
@@ -1200,14 +1201,14 @@ Partial Public Class PondDesignWindow
                                                     X1 = MidX - (ExtW * 0.5) - RiserWall
                                                     X2 = MidX - (ExtW * 0.5)
                                                     Y1 = CenterY 'IN FT
-                                                    sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
+                                                    sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                     Y1 = CenterY + WeirWid 'IN FT
                                                     Y2 = CenterY - WeirWid 'IN FT
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                     X = IdfIndex
                                                     If (Mel(0, X) > WSEL(Y, Rno) And OuterPath = "" And HGLOn And StructHGCheck.IsChecked) And ActiveP(X) Then
@@ -1224,11 +1225,11 @@ Partial Public Class PondDesignWindow
                                                         Y1 = CenterY + WeirWid 'IN FT
                                                         Y2 = CenterY - WeirWid 'IN FT
 
-                                                        WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                        WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                        WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                        WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                        WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
 
                                                         UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                         SchematicDiagram.Children.Add(UseWeirPath)
@@ -1241,10 +1242,10 @@ Partial Public Class PondDesignWindow
                                                         Y2 = CenterY - (WSL(Y, Rno) * 0.5) 'IN FT
                                                         X1 = MidX - (ExtW * 0.5) - RiserWall
                                                         X2 = MidX - (ExtW * 0.5)
-                                                        sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                         X = IdfIndex
                                                         If (Mel(0, X) > WSEL(Y, Rno) And OuterPath = "" And WType(Y, Rno) = "Rectangular" And HGLOn And StructHGCheck.IsChecked) And ActiveP(X) Then
@@ -1254,11 +1255,11 @@ Partial Public Class PondDesignWindow
                                                             UseWeirPath.IsHitTestVisible = True
                                                             UseWeirPath.Fill = BrownBrush
                                                             UseWeirPath.Opacity = 0.8
-                                                            WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                            WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                            WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                            WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                             UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                             SchematicDiagram.Children.Add(UseWeirPath)
                                                         End If
@@ -1271,13 +1272,13 @@ Partial Public Class PondDesignWindow
                                                         Y1 = CenterY + (RiserWid * 0.5) + RiserWall
                                                         Y2 = CenterY + (RiserWid * 0.5)
                                                         X1 = MidX - (ExtW * 0.5) + ((WSL(Y, Rno) - RiserWid) * 0.5)
-                                                        sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X1) & "," & YCanvas(Y2)
+                                                        sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                         Y1 = CenterY - (RiserWid * 0.5) - RiserWall
                                                         Y2 = CenterY - (RiserWid * 0.5)
 
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X1) & "," & YCanvas(Y2)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                         'Rectangular only
                                                         X = IdfIndex
@@ -1293,25 +1294,25 @@ Partial Public Class PondDesignWindow
                                                             ' along the inner face.
                                                             Y1 = CenterY + (RiserWid * 0.5) + RiserWall
                                                             X1 = MidX - (ExtW * 0.5) - RiserWall
-                                                            WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                            WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                             Y2 = Y1
 
                                                             X2 = MidX - (ExtW * 0.5) + ((WSL(Y, Rno) - RiserWid) * 0.5)
 
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                             Y2 = CenterY + (RiserWid * 0.5)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                             X2 = MidX - (ExtW * 0.5)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                             Y2 = CenterY - (RiserWid * 0.5)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                             X2 = MidX - (ExtW * 0.5) + ((WSL(Y, Rno) - RiserWid) * 0.5)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                             Y2 = CenterY - (RiserWid * 0.5) - RiserWall
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                             X2 = X1
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                            WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                             UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                             SchematicDiagram.Children.Add(UseWeirPath)
                                                         End If
@@ -1334,10 +1335,10 @@ Partial Public Class PondDesignWindow
                                                         Y2 = CenterY - (WSL(Y, Rno) * 0.5) - WeirDelta
                                                         X1 = MidX - (ExtW * 0.5) - RiserWall
                                                         X2 = MidX - (ExtW * 0.5)
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                         X = IdfIndex
                                                         If (Mel(0, X) > WSEL(Y, Rno) And OuterPath = "" And HGLOn And StructHGCheck.IsChecked) And ActiveP(X) Then
@@ -1357,11 +1358,11 @@ Partial Public Class PondDesignWindow
                                                             Y1 = CenterY + (WSL(Y, Rno) * 0.5) + WeirDelta
                                                             Y2 = CenterY - (WSL(Y, Rno) * 0.5) - WeirDelta
 
-                                                            WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                            WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                            WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                            WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                             UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                             SchematicDiagram.Children.Add(UseWeirPath)
                                                         End If
@@ -1371,10 +1372,10 @@ Partial Public Class PondDesignWindow
                                                         Y2 = CenterY - (WSEX(Y, Rno) * 0.5)
                                                         X1 = MidX - (ExtW * 0.5) - RiserWall
                                                         X2 = MidX - (ExtW * 0.5)
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                         X = IdfIndex
                                                         If (Mel(0, X) > WSEL(Y, Rno) And OuterPath = "" And HGLOn And StructHGCheck.IsChecked) And ActiveP(X) Then
@@ -1388,11 +1389,11 @@ Partial Public Class PondDesignWindow
                                                             UseWeirPath.IsHitTestVisible = True
                                                             UseWeirPath.Fill = BrownBrush
                                                             UseWeirPath.Opacity = 0.8
-                                                            WsPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y1)
-                                                            WsPath += " L " & XCanvas(X2) & "," & YCanvas(Y2)
-                                                            WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y2)
-                                                            WsPath += " L " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                            WsPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
+                                                            WsPath += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                             UseWeirPath.Data = Media.Geometry.Parse(WsPath)
                                                             SchematicDiagram.Children.Add(UseWeirPath)
                                                         End If
@@ -1466,8 +1467,8 @@ Partial Public Class PondDesignWindow
                                     Y1 = CenterY - (RadBra * Math.Sin(AngRadBra))
                                     X2 = MidX + (RadBra * Math.Cos(AngRadBra))
                                     Y2 = CenterY + (RadBra * Math.Sin(AngRadBra))
-                                    aData = " M " & XCanvas(X1) & "," & YCanvas(Y1) + 4
-                                    aData += " L " & XCanvas(X2) & "," & YCanvas(Y2) - 4
+                                    aData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 4, CultureInfo.InvariantCulture)
+                                    aData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) - 4, CultureInfo.InvariantCulture)
                                     DrawLineArrow(XCanvas(X1), XCanvas(X2), YCanvas(Y1) + 4, YCanvas(Y2) - 4)
                                     DrawLineArrow(XCanvas(X2), XCanvas(X1), YCanvas(Y2) - 4, YCanvas(Y1) + 4)
 
@@ -1550,14 +1551,14 @@ Partial Public Class PondDesignWindow
                                             X2 = MidX - (RForm * Math.Cos(mDelta))
                                             Y2 = CenterY + (RForm * Math.Sin(mDelta))
 
-                                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                             RForm = (RiserWid * 0.5) + RiserWall
                                             Y1 = CenterY - (RForm * Math.Sin(mDelta))
                                             RForm = (RiserWid * 0.5)
                                             Y2 = CenterY - (RForm * Math.Sin(mDelta))
-                                            sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                            sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                             KinkOrifice.Data = Media.Geometry.Parse(sData)
                                             SchematicDiagram.Children.Add(KinkOrifice)
                                         End If
@@ -1584,7 +1585,7 @@ Partial Public Class PondDesignWindow
                                             X2 = X1
                                             Y2 = CenterY - (RForm * Math.Sin(GammZ))
 
-                                            sData = " M " & XCanvas(X1) - 4 & "," & YCanvas(Y1)
+                                            sData = " M " & Convert.ToString(XCanvas(X1) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                             'angle of line
                                             Dim ThickRad As Double = GammZ * 360 / (2 * Math.PI)
                                             ' Arc radii are converted to pixels separately for
@@ -1593,7 +1594,7 @@ Partial Public Class PondDesignWindow
                                             Dim LengthY As Single = RForm * SchematicDiagram.Height / (yMax - yMin)
                                             ' The arc runs along the outer wall from the upper
                                             ' end to the lower end, 4 px to the left.
-                                            sData += " A " & LengthX & "," & LengthY & "," & ThickRad & ",0,0," & XCanvas(X2) - 4 & "," & YCanvas(Y2)
+                                            sData += " A " & Convert.ToString(LengthX, CultureInfo.InvariantCulture) & "," & Convert.ToString(LengthY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ThickRad, CultureInfo.InvariantCulture) & ",0,0," & Convert.ToString(XCanvas(X2) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                             PerfRiser.Data = Media.Geometry.Parse(sData)
                                             SchematicDiagram.Children.Add(PerfRiser)
                                         End If
@@ -1617,24 +1618,24 @@ Partial Public Class PondDesignWindow
                                                     X1 = MidX - (ExtW * 0.5) - RiserWall
                                                     X2 = MidX - (ExtW * 0.5)
                                                     Y1 = CenterY
-                                                    sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y1)
+                                                    sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                     X1 = MidX - (RForm * Math.Cos(ArcAngle))
                                                     Y1 = CenterY + (RForm * Math.Sin(ArcAngle))
                                                     RForm = (RiserWid * 0.5)
                                                     X2 = MidX - (RForm * Math.Cos(ArcAngle))
                                                     Y2 = CenterY + (RForm * Math.Sin(ArcAngle))
 
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                     RForm = (RiserWid * 0.5) + RiserWall
                                                     Y1 = CenterY - (RForm * Math.Sin(ArcAngle))
                                                     RForm = (RiserWid * 0.5)
                                                     Y2 = CenterY - (RForm * Math.Sin(ArcAngle))
 
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                     KinkWeir.Data = Media.Geometry.Parse(sData)
                                                     SchematicDiagram.Children.Add(KinkWeir)
 
@@ -1661,11 +1662,11 @@ Partial Public Class PondDesignWindow
                                                         X2 = X1
                                                         Y2 = CenterY - (RForm * Math.Sin(ArcAngle))
 
-                                                        ArcPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                        ArcPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                         Dim ThickRad As Double = ArcAngle * 360 / (2 * Math.PI)
                                                         Dim LengthX As Single = RForm * SchematicDiagram.Width / (xMax - xMin)
                                                         Dim LengthY As Single = RForm * SchematicDiagram.Height / (yMax - yMin)
-                                                        ArcPath += " A " & LengthX & "," & LengthY & "," & ThickRad & ",0,0," & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        ArcPath += " A " & Convert.ToString(LengthX, CultureInfo.InvariantCulture) & "," & Convert.ToString(LengthY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ThickRad, CultureInfo.InvariantCulture) & ",0,0," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                         UseWeirPath.Data = Media.Geometry.Parse(ArcPath)
                                                         SchematicDiagram.Children.Add(UseWeirPath)
@@ -1684,15 +1685,15 @@ Partial Public Class PondDesignWindow
                                                     X2 = MidX - (RForm * Math.Cos(ArcAngle))
                                                     Y2 = CenterY + (RForm * Math.Sin(ArcAngle))
 
-                                                    sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                    sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                     RForm = (RiserWid * 0.5) + RiserWall
                                                     Y1 = CenterY - (RForm * Math.Sin(ArcAngle))
                                                     RForm = (RiserWid * 0.5)
                                                     Y2 = CenterY - (RForm * Math.Sin(ArcAngle))
 
-                                                    sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                    sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                     If WType(Y, Rno) = "Broad Crested" Or WType(Y, Rno) = "Cipoletti" Then
                                                         'how set at crit depth if velocity is picked
@@ -1717,15 +1718,15 @@ Partial Public Class PondDesignWindow
                                                         X2 = MidX - (RForm * Math.Cos(ArcAngle))
                                                         Y2 = CenterY + (RForm * Math.Sin(ArcAngle))
 
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                         RForm = (RiserWid * 0.5) + RiserWall
                                                         Y1 = CenterY - (RForm * Math.Sin(ArcAngle))
                                                         RForm = (RiserWid * 0.5)
                                                         Y2 = CenterY - (RForm * Math.Sin(ArcAngle))
 
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                         ' X still holds IdfIndex here, so this is the
                                                         ' widening at level Mel(0, X).
@@ -1745,15 +1746,15 @@ Partial Public Class PondDesignWindow
                                                         X2 = MidX - (RForm * Math.Cos(ArcAngle))
                                                         Y2 = CenterY + (RForm * Math.Sin(ArcAngle))
 
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                                         RForm = (RiserWid * 0.5) + RiserWall
                                                         Y1 = CenterY - (RForm * Math.Sin(ArcAngle))
                                                         RForm = (RiserWid * 0.5)
                                                         Y2 = CenterY - (RForm * Math.Sin(ArcAngle))
 
-                                                        sData += " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                                        sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        sData += " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                                        sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                         ' Compound arc: none up to WSEL, WSEX/2 between WSEL
                                                         ' and WSELUp, and WSL/2 above WSELUp.
@@ -1785,11 +1786,11 @@ Partial Public Class PondDesignWindow
                                                         X2 = X1
                                                         Y2 = CenterY - (RForm * Math.Sin(ArcAngle))
 
-                                                        ArcPath = " M " & XCanvas(X1) & "," & YCanvas(Y1)
+                                                        ArcPath = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                                         Dim ThickRad As Double = ArcAngle * 360 / (2 * Math.PI)
                                                         Dim LengthX As Single = RForm * SchematicDiagram.Width / (xMax - xMin)
                                                         Dim LengthY As Single = RForm * SchematicDiagram.Height / (yMax - yMin)
-                                                        ArcPath += " A " & LengthX & "," & LengthY & "," & ThickRad & ",0,0," & XCanvas(X2) & "," & YCanvas(Y2)
+                                                        ArcPath += " A " & Convert.ToString(LengthX, CultureInfo.InvariantCulture) & "," & Convert.ToString(LengthY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ThickRad, CultureInfo.InvariantCulture) & ",0,0," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
 
                                                         UseWeirPath.Data = Media.Geometry.Parse(ArcPath)
                                                         SchematicDiagram.Children.Add(UseWeirPath)
@@ -1819,11 +1820,11 @@ Partial Public Class PondDesignWindow
                                     ' 12 px outline with its top and bottom edges offset 6 px
                                     ' in y. The last segment ends 6 px past the start point,
                                     ' half the stroke, so the unclosed corner is covered.
-                                    sData = " M " & XCanvas(X1) & "," & YCanvas(Y1) - 6
-                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y1) - 6
-                                    sData += " L " & XCanvas(X2) & "," & YCanvas(Y2) + 6
-                                    sData += " L " & XCanvas(X1) & "," & YCanvas(Y2) + 6
-                                    sData += " L " & XCanvas(X1) & "," & YCanvas(Y1) - 12
+                                    sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 6, CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 6, CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 6, CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 6, CultureInfo.InvariantCulture)
+                                    sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 12, CultureInfo.InvariantCulture)
 
                                     RdIdxp4rrow.Data = Media.Geometry.Parse(sData)
                                     SchematicDiagram.Children.Add(RdIdxp4rrow)
@@ -1838,11 +1839,11 @@ Partial Public Class PondDesignWindow
 
                                         ' Water is inset 6 px at left and right to sit inside
                                         ' the thick outline.
-                                        sData = " M " & XCanvas(X1) + 6 & "," & YCanvas(Y1) - 0
-                                        sData += " L " & XCanvas(X2) - 6 & "," & YCanvas(Y1) - 0
-                                        sData += " L " & XCanvas(X2) - 6 & "," & YCanvas(Y2) + 0
-                                        sData += " L " & XCanvas(X1) + 6 & "," & YCanvas(Y2) + 0
-                                        sData += " L " & XCanvas(X1) + 6 & "," & YCanvas(Y1) - 0
+                                        sData = " M " & Convert.ToString(XCanvas(X1) + 6, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 0, CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X2) - 6, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 0, CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X2) - 6, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 0, CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X1) + 6, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 0, CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X1) + 6, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 0, CultureInfo.InvariantCulture)
 
                                         UseWeirPath.Data = Media.Geometry.Parse(sData)
 
@@ -1860,8 +1861,8 @@ Partial Public Class PondDesignWindow
                                             X1 = MidX - (ExtW * 0.5)
                                             Y2 = CenterY - (CSS(Y, Rno) / InchesPerFt * 0.5)
                                             X2 = X1
-                                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1)
-                                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                             KinkOrifice.Data = Media.Geometry.Parse(sData)
                                             SchematicDiagram.Children.Add(KinkOrifice)
                                         End If
@@ -1881,8 +1882,8 @@ Partial Public Class PondDesignWindow
                                             Y1 = CenterY + (CSS(1, Rno) * 0.5 / InchesPerFt)
                                             Y2 = CenterY - (CSS(1, Rno) * 0.5 / InchesPerFt)
                                             X2 = X1
-                                            sData = " M " & XCanvas(X1) - 4 & "," & YCanvas(Y1)
-                                            sData += " L " & XCanvas(X2) - 4 & "," & YCanvas(Y2)
+                                            sData = " M " & Convert.ToString(XCanvas(X1) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                            sData += " L " & Convert.ToString(XCanvas(X2) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                             PerfRiser.Data = Media.Geometry.Parse(sData)
                                             SchematicDiagram.Children.Add(PerfRiser)
                                         End If
@@ -1913,9 +1914,9 @@ Partial Public Class PondDesignWindow
                                             ' Bar stroke equals 2 inches at plot scale.
                                             KinkRep.StrokeThickness = 2.0F / InchesPerFt * SchematicDiagram.Width / (xMax - xMin)
                                             ' Bars are shifted 11 px to the right on the canvas.
-                                            sData = " M " & XCanvas(KinkArrayX(X)) + 6 + 5 & "," & YCanvas(KinkArrayY(X))
+                                            sData = " M " & Convert.ToString(XCanvas(KinkArrayX(X)) + 6 + 5, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(KinkArrayY(X)), CultureInfo.InvariantCulture)
 
-                                            sData += " L " & XCanvas(KinkArrayX(X + 1)) + 6 + 5 & "," & YCanvas(KinkArrayY(X + 1))
+                                            sData += " L " & Convert.ToString(XCanvas(KinkArrayX(X + 1)) + 6 + 5, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(KinkArrayY(X + 1)), CultureInfo.InvariantCulture)
                                             KinkRep.Data = Media.Geometry.Parse(sData)
 
                                             SchematicDiagram.Children.Add(KinkRep)
@@ -1960,11 +1961,11 @@ Partial Public Class PondDesignWindow
                                         ' The water box reaches 12 px past the top and bottom
                                         ' edges and 6 px past the left, covering the thick
                                         ' outline.
-                                        sData = " M " & XCanvas(X1) - 6 & "," & YCanvas(Y1) - 12
-                                        sData += " L " & XCanvas(X2) + moreX & "," & YCanvas(Y1) - 12
-                                        sData += " L " & XCanvas(X2) + moreX & "," & YCanvas(Y2) + 12
-                                        sData += " L " & XCanvas(X1) - 6 & "," & YCanvas(Y2) + 12
-                                        sData += " L " & XCanvas(X1) - 6 & "," & YCanvas(Y1) - 12
+                                        sData = " M " & Convert.ToString(XCanvas(X1) - 6, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 12, CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X2) + moreX, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 12, CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X2) + moreX, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 12, CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X1) - 6, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 12, CultureInfo.InvariantCulture)
+                                        sData += " L " & Convert.ToString(XCanvas(X1) - 6, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 12, CultureInfo.InvariantCulture)
 
                                         UseWeirPath.Data = Media.Geometry.Parse(sData)
                                         SchematicDiagram.Children.Add(UseWeirPath)
@@ -2000,13 +2001,13 @@ Partial Public Class PondDesignWindow
                                     X2 = X1
                                     Y2 = CenterY - (RadOrif * Math.Sin(AngRadian))
 
-                                    sData = " M " & XCanvas(X1) - 4 & "," & YCanvas(Y1)
+                                    sData = " M " & Convert.ToString(XCanvas(X1) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                     Dim ThickRad As Double = AngRadian * 360 / (2 * Math.PI)
                                     Dim LengthX As Single = RadOrif * SchematicDiagram.Width / (xMax - xMin)
                                     Dim LengthY As Single = RadOrif * SchematicDiagram.Height / (yMax - yMin)
                                     ' Arc on the right side of the inner wall, sweep flag 1, 4
                                     ' px to the left.
-                                    sData += " A " & LengthX & "," & LengthY & "," & ThickRad & ",0,1," & XCanvas(X2) - 4 & "," & YCanvas(Y2)
+                                    sData += " A " & Convert.ToString(LengthX, CultureInfo.InvariantCulture) & "," & Convert.ToString(LengthY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ThickRad, CultureInfo.InvariantCulture) & ",0,1," & Convert.ToString(XCanvas(X2) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                     'lowerarc
                                     restOrifice.Data = Media.Geometry.Parse(sData)
                                     SchematicDiagram.Children.Add(restOrifice)
@@ -2026,11 +2027,11 @@ Partial Public Class PondDesignWindow
                                         Y1 = CenterY + (RadOrif * Math.Sin(AngRadian))
                                         X2 = X1
                                         Y2 = CenterY - (RadOrif * Math.Sin(AngRadian))
-                                        sData = " M " & XCanvas(X1) - 4 & "," & YCanvas(Y1)
+                                        sData = " M " & Convert.ToString(XCanvas(X1) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
                                         ThickRad = AngRadian * 360 / (2 * Math.PI)
                                         LengthX = RadOrif * SchematicDiagram.Width / (xMax - xMin)
                                         LengthY = RadOrif * SchematicDiagram.Height / (yMax - yMin)
-                                        sData += " A " & LengthX & "," & LengthY & "," & ThickRad & ",0,1," & XCanvas(X2) - 4 & "," & YCanvas(Y2)
+                                        sData += " A " & Convert.ToString(LengthX, CultureInfo.InvariantCulture) & "," & Convert.ToString(LengthY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ThickRad, CultureInfo.InvariantCulture) & ",0,1," & Convert.ToString(XCanvas(X2) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                         'lowerarc
                                         restOrificeM.Data = Media.Geometry.Parse(sData)
                                         SchematicDiagram.Children.Add(restOrificeM)
@@ -2057,8 +2058,8 @@ Partial Public Class PondDesignWindow
                             Y2 = CenterY - ((CSN(1, Rno) * 0.5) + 0.2) * CSS(1, Rno) / InchesPerFt
                             X2 = X1
 
-                            sData = " M " & XCanvas(X1) - 4 & "," & YCanvas(Y1)
-                            sData += " L " & XCanvas(X2) - 4 & "," & YCanvas(Y2)
+                            sData = " M " & Convert.ToString(XCanvas(X1) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X2) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                             restOrifice.Data = Media.Geometry.Parse(sData)
                             SchematicDiagram.Children.Add(restOrifice)
                             If CSRPType(1, Rno) = 2 Then 'orifice
@@ -2070,8 +2071,8 @@ Partial Public Class PondDesignWindow
                                 ' The gap is CSRPDia(1) tall, converted from inches.
                                 Y1 = CenterY + (0.5 * CSRPDia(1, Rno) / InchesPerFt)
                                 Y2 = CenterY - (0.5 * CSRPDia(1, Rno) / InchesPerFt)
-                                sData = " M " & XCanvas(X1) - 4 & "," & YCanvas(Y1)
-                                sData += " L " & XCanvas(X2) - 4 & "," & YCanvas(Y2)
+                                sData = " M " & Convert.ToString(XCanvas(X1) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
+                                sData += " L " & Convert.ToString(XCanvas(X2) - 4, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                                 restOrificeM.Data = Media.Geometry.Parse(sData)
                                 SchematicDiagram.Children.Add(restOrificeM)
 
@@ -2355,8 +2356,8 @@ Partial Public Class PondDesignWindow
                 X2 = XCanvas(MidX)
                 RiserX1 = X2
                 RiserY1 = Y1
-                sData = " M " & X1 & "," & Y1
-                sData += " L " & X2 & "," & Y2
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 ' Then a cubic bend, with both control points a quarter of ExtW right of MidX:
                 ' the first at CenterY, the second at the row's height. It ends half of ExtW
@@ -2368,9 +2369,9 @@ Partial Public Class PondDesignWindow
                 RiserX1 = XCanvas(MidX + (ExtW * 0.25))
                 RiserY2 = Y2
                 RiserX2 = RiserX1
-                sData += " C " & RiserX1 & "," & RiserY1 & "," & RiserX2 & "," & RiserY2 & "," & X2 & "," & Y2
+                sData += " C " & Convert.ToString(RiserX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(RiserY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(RiserX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(RiserY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvas(MidX + (xMaxTicks * xMajorScaling * 0.5))
-                sData += " L " & X2 & "," & Y2
+                sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Dim RiserPath2 As New Windows.Shapes.Path
                 RiserPath2.Stroke = row5
                 RiserPath2.Opacity = 0.5
@@ -2418,8 +2419,8 @@ Partial Public Class PondDesignWindow
                             RForm = (RiserWid * 0.5) - (0.25 * RiserWall)
                             X2 = MidX - (RForm * Math.Cos(p))
                             Y2 = CenterY + (RForm * Math.Sin(p))
-                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1) 'IN FT
-                            sData += " L " & XCanvas(X2) & "," & YCanvas(Y2)
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture) 'IN FT
+                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
@@ -2457,8 +2458,8 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvas(CenterY + (RiserWid * 0.5) + RiserWall)
                             X2 = X1
                             Y2 = YCanvas(CenterY + (RiserWid * 0.5)) + 10
-                            sData = " M " & X1 & "," & Y1
-                            sData += " L " & X2 & "," & Y2
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
@@ -2491,8 +2492,8 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvas(CenterY - (RiserWid * 0.5) - RiserWall)
                             X2 = X1
                             Y2 = YCanvas(CenterY - (RiserWid * 0.5)) - 10
-                            sData = " M " & X1 & "," & Y1
-                            sData += " L " & X2 & "," & Y2
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
@@ -2525,8 +2526,8 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvas(CenterY + (RiserWid * Frac))
                             X2 = XCanvas(MidX + (RiserWid * 0.5)) - 10
                             Y2 = Y1
-                            sData = " M " & X1 & "," & Y1
-                            sData += " L " & X2 & "," & Y2
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
@@ -2559,8 +2560,8 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvas(CenterY + (RiserWid * Frac))
                             X2 = XCanvas(MidX - (RiserWid * 0.5)) + 10
                             Y2 = Y1
-                            sData = " M " & X1 & "," & Y1
-                            sData += " L " & X2 & "," & Y2
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
@@ -2607,8 +2608,8 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvas(CenterY + (RiserWid * 0.5) + RiserWall)
                             X2 = X1
                             Y2 = YCanvas(CenterY + (RiserWid * 0.5)) + 10
-                            sData = " M " & XCanvas(X1) & "," & Y1
-                            sData += " L " & XCanvas(X2) & "," & Y2
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
@@ -2642,8 +2643,8 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvas(CenterY - (RiserWid * 0.5) - RiserWall)
                             X2 = X1
                             Y2 = YCanvas(CenterY - (RiserWid * 0.5)) - 10
-                            sData = " M " & XCanvas(X1) & "," & Y1
-                            sData += " L " & XCanvas(X2) & "," & Y2
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
@@ -2680,8 +2681,8 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvas(MidX + (ExtW * 0.5)) - 10
                             X1 = XCanvas(X1)
                             Y2 = Y1
-                            sData = " M " & X1 & "," & Y1
-                            sData += " L " & X2 & "," & Y2
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
@@ -2715,8 +2716,8 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvas(CenterY + (RiserWid * Frac))
                             X2 = XCanvas(MidX - (ExtW * 0.5)) + 10
                             Y2 = Y1
-                            sData = " M " & X1 & "," & Y1
-                            sData += " L " & X2 & "," & Y2
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                            sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Dim PumpPath As New Windows.Shapes.Path
                             PumpPath.Stroke = row5
                             PumpPath.Opacity = 0.5
