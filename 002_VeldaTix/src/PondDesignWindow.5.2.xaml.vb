@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -222,7 +223,7 @@ Partial Public Class PondDesignWindow
                 yT = yT + 1 / xMaj
                 Y1 = YCanvasSch(yMn + yT * TicSize)
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1 : sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next Y
         Next X
 
@@ -248,7 +249,7 @@ Partial Public Class PondDesignWindow
             ' the base, where its label sits.
             Y1 = YCanvasSch(yMn) + 1 / 100 * CanvasSch.Height
             Y2 = YCanvasSch(yMx)
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             lbl = New System.Windows.Controls.Label
             lbl.Content = Format(xMn + (X * sv) - DistOff, "0.##")
@@ -298,7 +299,7 @@ Partial Public Class PondDesignWindow
             X2 = XCanvasSch(xMn + xPix * sv) + 1 / 100 * Me.CanvasSch.Width
             Y1 = YCanvasSch(yMn + yLine * TicSize)
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             lbl = New System.Windows.Controls.Label
             ' The left axis shows elevation, which is the row-0 elevation plus the stage. The
@@ -410,7 +411,7 @@ Partial Public Class PondDesignWindow
                             ' side. The fill closes it back to the start.
                             X1 = XCanvasSch(DistOff - XEq * 1 / 2)
                             Y1 = YCanvasSch(StageTarget(Y, Rno))
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             X3 = XCanvasSch(DistOff + XEq * 1 / 2)
                             Y3 = Y1
 
@@ -420,7 +421,7 @@ Partial Public Class PondDesignWindow
                             X3 = BtmLength(Rno) + 2 * StageTarget(Y, Rno) * BtmSS(Rno)
                             X1 = XCanvasSch(DistOff - X3 * 1 / 2)
                             Y1 = YCanvasSch(StageTarget(Y, Rno))
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             X3 = XCanvasSch(DistOff + X3 * 1 / 2)
                             Y3 = Y1
                     End Select
@@ -431,27 +432,27 @@ Partial Public Class PondDesignWindow
                         If Ys(X) < StageTarget(Y, Rno) And Ys(X) > 0 Then
                             X2 = XCanvasSch(DistOff - Xs(X) * 1 / 2)
                             Y2 = YCanvasSch(Ys(X))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next X
 
                     X2 = XCanvasSch(DistOff - Xs(0) * 1 / 2)
                     Y2 = YCanvasSch(Ys(0))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X2 = XCanvasSch(DistOff + Xs(0) * 1 / 2)
                     Y2 = YCanvasSch(Ys(0))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     For X = 1 To Grows
                         If Ys(X) < StageTarget(Y, Rno) And Ys(X) > 0 Then
                             X2 = XCanvasSch(DistOff + Xs(X) * 1 / 2)
                             Y2 = YCanvasSch(Ys(X))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next X
 
-                    sData = sData & " L " & X3 & "," & Y3
+                    sData = sData & " L " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture)
 
                     shp9.Data = Geometry.Parse(sData)
                     CanvasSch.Children.Add(shp9)
@@ -469,8 +470,8 @@ Partial Public Class PondDesignWindow
                         X1 = XCanvasSch(xMn) - 1 / 100 * Me.CanvasSch.Width + XLgd
                         Y1 = Me.CanvasSch.Height * 0.925
                         X2 = X1 + 20
-                        sData = " M " & X1 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         shp10.Data = Geometry.Parse(sData)
                         Me.CanvasSch.Children.Add(shp10)
                     Next X
@@ -551,14 +552,14 @@ Partial Public Class PondDesignWindow
 
                             X1 = XCanvasSch(DistOff - XEq * 1 / 2)
                             Y1 = YCanvasSch(Rval)
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             X3 = XCanvasSch(DistOff + XEq * 1 / 2)
                             Y3 = Y1
                         Case 1
                             X3 = BtmLength(Rno) + 2 * Rval * BtmSS(Rno)
                             X1 = XCanvasSch(DistOff - X3 * 1 / 2)
                             Y1 = YCanvasSch(Rval)
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             X3 = XCanvasSch(DistOff + X3 * 1 / 2)
                             Y3 = Y1
                     End Select
@@ -567,27 +568,27 @@ Partial Public Class PondDesignWindow
                         If Ys(X) < Rval And Ys(X) > 0 Then
                             X2 = XCanvasSch(DistOff - Xs(X) * 1 / 2)
                             Y2 = YCanvasSch(Ys(X))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next X
 
                     X2 = XCanvasSch(DistOff - Xs(0) * 1 / 2)
                     Y2 = YCanvasSch(Ys(0))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X2 = XCanvasSch(DistOff + Xs(0) * 1 / 2)
                     Y2 = YCanvasSch(Ys(0))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     For X = 1 To Grows
                         If Ys(X) < Rval And Ys(X) > 0 Then
                             X2 = XCanvasSch(DistOff + Xs(X) * 1 / 2)
                             Y2 = YCanvasSch(Ys(X))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next X
 
-                    sData = sData & " L " & X3 & "," & Y3
+                    sData = sData & " L " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture)
 
                     shp5.Data = Geometry.Parse(sData)
                     CanvasSch.Children.Add(shp5)
@@ -602,8 +603,8 @@ Partial Public Class PondDesignWindow
                     X1 = XCanvasSch(xMn) - 1 / 100 * Me.CanvasSch.Width + XLgd
                     Y1 = Me.CanvasSch.Height * 0.925
                     X2 = X1 + 20
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     shp7.Data = Geometry.Parse(sData)
                     Me.CanvasSch.Children.Add(shp7)
 
@@ -636,7 +637,7 @@ Partial Public Class PondDesignWindow
             sData = ""
             X1 = XCanvasSch(DistOff - Xs(nCnt) * 1 / 2)
             Y1 = YCanvasSch(Ys(nCnt))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             ' Walks from the top left down to the base, across, and up to the top right, giving an
             ' open U outline.
@@ -649,17 +650,17 @@ Partial Public Class PondDesignWindow
                 Else
                     Y2 = YCanvasSch(Ys(X))
                 End If
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
             X2 = XCanvasSch(DistOff + Xs(0) * 1 / 2)
             Y2 = YCanvasSch(Ys(0)) - shp5.StrokeThickness * 1 / 2
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             For X = 1 To nCnt
                 X2 = XCanvasSch(DistOff + Xs(X) * 1 / 2)
                 Y2 = YCanvasSch(Ys(X))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
             shp5.Data = Geometry.Parse(sData)
@@ -686,15 +687,15 @@ Partial Public Class PondDesignWindow
                 ' The Integer is tested as a Boolean, so odd counts are True.
                 If dx6 Mod 2 Then
                     Y2 = Y1 - 1 / 50 * Me.CanvasSch.Height
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = X2 + 4
                     Y2 = Y2 - 1 / 100 * Me.CanvasSch.Height
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Else
                     Y2 = Y1 - 3 / 100 * Me.CanvasSch.Height
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
 
             Next xPos
