@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -131,15 +132,15 @@ Partial Public Class PondDesignWindow
             Y1 = YCanvasUGL(0)
             X2 = X1
             Y2 = YCanvasUGL(H)
-            sData = " M " & X1 & "," & Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Left edge and vertical midpoint, used as the anchor for the height label.
             Br = X1     'Save
             Bt = Y2 + (Y1 - Y2) * 0.5 'Save
 
             X2 = XCanvasUGL(len)
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
             ' Top edge midpoint, used as the anchor for the width label. Canvas y grows downward,
@@ -148,10 +149,10 @@ Partial Public Class PondDesignWindow
             Bb = Y2 'Save
 
             Y2 = Y1
-            sData = sData + " L " & X2 & "," & Y2
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             X2 = X1
-            sData = sData + " L " & X2 & "," & Y2
-            sData = sData + " L " & X1 & "," & Y1
+            sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             tPath.Data = Geometry.Parse(sData)
             CanvasUGL.Children.Add(tPath)
@@ -222,8 +223,8 @@ Partial Public Class PondDesignWindow
                         Y2 = Y1
                         ' The start is shifted left by half the stroke so the thick base line
                         ' reaches the outer edge of the arch stroke.
-                        sData = " M " & X1 - tPath.StrokeThickness * 0.5 & "," & Y1
-                        sData = sData + " L " & X2 & "," & Y2
+                        sData = " M " & Convert.ToString(X1 - tPath.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ' Half the span and the rise are converted from inches to pixels, because
                         ' an arc radius is a size rather than a point and cannot go through
                         ' XCanvasUGL or YCanvasUGL.
@@ -232,7 +233,7 @@ Partial Public Class PondDesignWindow
                         Dim AngArch As Double = 180
                         ' A half ellipse from the right springline back to the left, with sweep 0
                         ' so it bulges upward to the rise.
-                        sData = sData + " A " & rx & "," & ry & "," & AngArch & ",0,0," & X1 & "," & Y1
+                        sData = sData + " A " & Convert.ToString(rx, CultureInfo.InvariantCulture) & "," & Convert.ToString(ry, CultureInfo.InvariantCulture) & "," & Convert.ToString(AngArch, CultureInfo.InvariantCulture) & ",0,0," & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         tPath.Data = Geometry.Parse(sData)
                         CanvasUGL.Children.Add(tPath)
                         ' The next row is advanced in canvas pixels from X2, so this scale has to
@@ -244,11 +245,11 @@ Partial Public Class PondDesignWindow
                         'Box shape assumed
                         Y1 = YCanvasUGL(UGBelow(Rno) / InchesPerFt)
                         Y2 = Y1 - UGRise(Rno) / InchesPerFt * CanvasUGL.Height / (yMaxC - yMinC)
-                        sData = " M " & X1 - tPath.StrokeThickness * 0.5 & "," & Y1
-                        sData = sData + " L " & X2 & "," & Y1
-                        sData = sData + " L " & X2 & "," & Y2
-                        sData = sData + " L " & X1 & "," & Y2
-                        sData = sData + " L " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1 - tPath.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         tPath.Data = Geometry.Parse(sData)
                         CanvasUGL.Children.Add(tPath)
                         X1 = X2 + UGSpacing(Rno) / InchesPerFt * CanvasUGL.Width / (xMaxC - xMinC)
@@ -293,12 +294,12 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvasUGL(0)
                         End If
                         Y2 = Y1
-                        sData = " M " & X1 - tPath.StrokeThickness * 0.5 & "," & Y1
-                        sData = sData + " L " & X2 & "," & Y2
+                        sData = " M " & Convert.ToString(X1 - tPath.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Dim rx As Single = UGSpan(Rno) * 0.5 * CanvasUGL.Width / (xMaxC - xMinC)
                         Dim ry As Single = UGRise(Rno) * CanvasUGL.Height / (yMaxC - yMinC)
                         Dim AngArch As Double = 180
-                        sData = sData + " A " & rx & "," & ry & "," & AngArch & ",0,0," & X1 & "," & Y1
+                        sData = sData + " A " & Convert.ToString(rx, CultureInfo.InvariantCulture) & "," & Convert.ToString(ry, CultureInfo.InvariantCulture) & "," & Convert.ToString(AngArch, CultureInfo.InvariantCulture) & ",0,0," & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         If UGEncasement(Rno) Then
                             ' X is the 1-based row just drawn, so EncWidth*(X+0.5) is the centre
                             ' of the next encasement cell. Example: EncWidth 6 and Span 4 after
@@ -349,11 +350,11 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvasUGL(0)
                         End If
                         Y2 = Y1 - UGRise(Rno) * CanvasUGL.Height / (yMaxC - yMinC)
-                        sData = " M " & X1 - tPath.StrokeThickness * 0.5 & "," & Y1
-                        sData = sData + " L " & X2 & "," & Y1
-                        sData = sData + " L " & X2 & "," & Y2
-                        sData = sData + " L " & X1 & "," & Y2
-                        sData = sData + " L " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1 - tPath.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         'Set X1, X2 for next pass
                         If UGEncasement(Rno) Then
                             X1 = XCanvasUGL(UGEncWidth(Rno) * (X + 0.5) - UGSpan(Rno) * 0.5)
