@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -258,8 +259,8 @@ Partial Public Class PondDesignWindow
 
             ' All grid lines go into one path string that is parsed once after the loop, giving
             ' one shape instead of one per line.
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             L1 = New System.Windows.Controls.Label
             ' For example, the line at 20 with CenterX 60 is labeled -40.
@@ -299,8 +300,8 @@ Partial Public Class PondDesignWindow
             Y1 = YCanvasPlPr(YStart + YLine * YInc)
             Y2 = Y1
 
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             L1 = New System.Windows.Controls.Label
             L1.Content = Format(YStart + YLine * YInc - CenterY, "0.##")
@@ -390,36 +391,36 @@ Partial Public Class PondDesignWindow
         ' for every contour, water surface and target below.
         X1 = XCanvasPlPr(CenterX - PlanX(X) * 0.5 + HW)
         Y1 = YCanvasPlPr(CenterY - PlanY(X) * 0.5)
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         Dim c1X As Single = XCanvasPlPr(CenterX - PlanX(X) * 0.5)
         Dim c1Y As Single = Y1
         X2 = c1X
         Y2 = YCanvasPlPr(CenterY - PlanY(X) * 0.5 + HW)
-        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         Y2 = YCanvasPlPr(CenterY + PlanY(X) * 0.5 - HW)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         c1Y = YCanvasPlPr(CenterY + PlanY(X) * 0.5)
         c1X = XCanvasPlPr(CenterX - PlanX(X) * 0.5)
 
         Y2 = YCanvasPlPr(CenterY + PlanY(X) * 0.5)
         X2 = XCanvasPlPr(CenterX - PlanX(X) * 0.5 + HW)
-        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         X2 = XCanvasPlPr(CenterX + PlanX(X) * 0.5 - HW)
         Y2 = YCanvasPlPr(CenterY + PlanY(X) * 0.5)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         c1X = XCanvasPlPr(CenterX + PlanX(X) * 0.5)
         c1Y = YCanvasPlPr(CenterY + PlanY(X) * 0.5)
 
         X2 = XCanvasPlPr(CenterX + PlanX(X) * 0.5)
         Y2 = YCanvasPlPr(CenterY + PlanY(X) * 0.5 - HW)
-        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         Y2 = YCanvasPlPr(CenterY - PlanY(X) * 0.5 + HW)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         c1X = XCanvasPlPr(CenterX + PlanX(X) * 0.5)
         c1Y = YCanvasPlPr(CenterY - PlanY(X) * 0.5)
@@ -427,9 +428,9 @@ Partial Public Class PondDesignWindow
         X2 = XCanvasPlPr(CenterX + PlanX(X) * 0.5 - HW)
         Y2 = YCanvasPlPr(CenterY - PlanY(X) * 0.5)
 
-        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
         S5.Data = Geometry.Parse(sData)
         CanvasPlPr.Children.Add(S5)
@@ -571,11 +572,11 @@ Partial Public Class PondDesignWindow
             Y2 = YCanvasPlPr(CenterY - WallDepth * 0.5)
             X1 = XCanvasPlPr(CenterX + HalfX - dx)
             X2 = XCanvasPlPr(CenterX + HalfX)
-            sd = " M " & X1 & "," & Y1
-            sd = sd & " L " & X1 & "," & Y2
-            sd = sd & " L " & X2 & "," & Y2
-            sd = sd & " L " & X2 & "," & Y1
-            sd = sd & " L " & X1 & "," & Y1
+            sd = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sd = sd & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sd = sd & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sd = sd & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sd = sd & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             HeadPath.Data = Geometry.Parse(sd)
             CanvasPlPr.Children.Add(HeadPath)
         End If
@@ -604,45 +605,45 @@ Partial Public Class PondDesignWindow
 
             X1 = XCanvasPlPr(CenterX - PlanX(X) * 0.5 + HW)
             Y1 = YCanvasPlPr(CenterY - PlanY(X) * 0.5)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             c1X = XCanvasPlPr(CenterX - PlanX(X) * 0.5)
             c1Y = Y1
             X2 = c1X
             Y2 = YCanvasPlPr(CenterY - PlanY(X) * 0.5 + HW)
-            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y2 = YCanvasPlPr(CenterY + PlanY(X) * 0.5 - HW)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             c1Y = YCanvasPlPr(CenterY + PlanY(X) * 0.5)
             c1X = XCanvasPlPr(CenterX - PlanX(X) * 0.5)
 
             Y2 = YCanvasPlPr(CenterY + PlanY(X) * 0.5)
             X2 = XCanvasPlPr(CenterX - PlanX(X) * 0.5 + HW)
-            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasPlPr(CenterX + PlanX(X) * 0.5 - HW)
             Y2 = YCanvasPlPr(CenterY + PlanY(X) * 0.5)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             c1X = XCanvasPlPr(CenterX + PlanX(X) * 0.5)
             c1Y = YCanvasPlPr(CenterY + PlanY(X) * 0.5)
 
             X2 = XCanvasPlPr(CenterX + PlanX(X) * 0.5)
             Y2 = YCanvasPlPr(CenterY + PlanY(X) * 0.5 - HW)
-            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y2 = YCanvasPlPr(CenterY - PlanY(X) * 0.5 + HW)
 
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             c1X = XCanvasPlPr(CenterX + PlanX(X) * 0.5)
             c1Y = YCanvasPlPr(CenterY - PlanY(X) * 0.5)
             X2 = XCanvasPlPr(CenterX + PlanX(X) * 0.5 - HW)
             Y2 = YCanvasPlPr(CenterY - PlanY(X) * 0.5)
 
-            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             RPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(RPath)
         Next
@@ -867,12 +868,12 @@ Partial Public Class PondDesignWindow
             WPath.ToolTip = WType(C, Rno) & " Weir " & Format(C - 1, "0")
             WPath.Cursor = Cursors.Hand
 
-            sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+            sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
             For X = 1 To UserLines
-                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
             Next
 
-            sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+            sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
             WPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(WPath)
@@ -887,12 +888,12 @@ Partial Public Class PondDesignWindow
                 WPath.Stroke = Brushes.DimGray
             End If
 
-            sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+            sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
             For X = 1 To UserLines
-                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
             Next
 
-            sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+            sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
             WPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(WPath)
 
@@ -907,10 +908,10 @@ Partial Public Class PondDesignWindow
                     WPath.Stroke = Brushes.DimGray
                     sData = ""
 
-                    sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 4)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 4))
-                    sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 5)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 5))
-                    sData = sData & " M " & XCanvasPlPr(CenterX + UserWeirX(C, 6)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 6))
-                    sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 7)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 7))
+                    sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 4)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 4)), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 5)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 5)), CultureInfo.InvariantCulture)
+                    sData = sData & " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 6)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 6)), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 7)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 7)), CultureInfo.InvariantCulture)
                     WPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(WPath)
                 Case "Compound"
@@ -923,11 +924,11 @@ Partial Public Class PondDesignWindow
                         WPath.Stroke = Brushes.DimGray
                     End If
                     WPath.Fill = Brushes.White
-                    sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 4)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 4))
+                    sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 4)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 4)), CultureInfo.InvariantCulture)
                     For X = 5 To 7
-                        sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                        sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                     Next
-                    sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 4)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 4))
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 4)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 4)), CultureInfo.InvariantCulture)
                     WPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(WPath)
                 Case "V-notch"
@@ -935,8 +936,8 @@ Partial Public Class PondDesignWindow
                     WPath.StrokeThickness = 1
                     WPath.Stroke = Brushes.DimGray
                     sData = ""
-                    sData = " M " & XCanvasPlPr(CenterX) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
-                    sData = sData & " L " & XCanvasPlPr(CenterX) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 1))
+                    sData = " M " & Convert.ToString(XCanvasPlPr(CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 1)), CultureInfo.InvariantCulture)
                     WPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(WPath)
 
@@ -1004,36 +1005,36 @@ Partial Public Class PondDesignWindow
                         X1 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
                         Y1 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
                         c1Y = Y1
                         X2 = c1X
                         Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
                         c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
 
                         Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
                         X2 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
-                        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                         Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                         c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
 
                         X2 = XCanvasPlPr(CenterX + DX1 * 0.5)
                         Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                         c1Y = YCanvasPlPr(CenterY - DX1 * 0.5)
@@ -1041,8 +1042,8 @@ Partial Public Class PondDesignWindow
                         X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                         Y2 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                        sData = sData & " L " & X1 & "," & Y1
+                        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     ' For a custom pond the surface is the bottom grown by twice the stage times
                     ' the side slope. HalfX1 takes the width because the weirs lie along Y.
                     Case 1 ' custom
@@ -1056,17 +1057,17 @@ Partial Public Class PondDesignWindow
                         X1 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
                         Y1 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
                         c1Y = Y1
                         X2 = c1X
                         Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
 
-                        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
 
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
                         c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
@@ -1074,22 +1075,22 @@ Partial Public Class PondDesignWindow
                         Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
                         X2 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
 
-                        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                         Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
 
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                         c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
 
                         X2 = XCanvasPlPr(CenterX + Len1 * 0.5)
                         Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
-                        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                         c1Y = YCanvasPlPr(CenterY - Width1 * 0.5)
@@ -1097,8 +1098,8 @@ Partial Public Class PondDesignWindow
                         X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                         Y2 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                        sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                        sData = sData & " L " & X1 & "," & Y1
+                        sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 End Select
                 S4.Data = Geometry.Parse(sData)
@@ -1124,12 +1125,12 @@ Partial Public Class PondDesignWindow
                                 UserWeirX(C, 3) = UserWeirX(C, 2)
                                 UserWeirB(C, 3) = UserWeirB(C, 0)
 
-                                sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                                sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
                                 For X = 1 To UserLines
-                                    sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                                 Next
 
-                                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
                             Case "Broad Crested", "Cipoletti"
 
@@ -1150,12 +1151,12 @@ Partial Public Class PondDesignWindow
                                 UserWeirX(C, 3) = UserWeirX(C, 2)
                                 UserWeirB(C, 3) = UserWeirB(C, 0)
 
-                                sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                                sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
                                 For X = 1 To UserLines
-                                    sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                                 Next
 
-                                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
                             Case "Compound"
                                 ' user drawn weirs
@@ -1179,12 +1180,12 @@ Partial Public Class PondDesignWindow
                                     UserWeirB(C, 3) = UserWeirB(C, 0)
                                 End If
 
-                                sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                                sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
                                 For X = 1 To 3
-                                    sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                                 Next
 
-                                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
                             Case "V-notch"
                                 Dim Theta As Double
@@ -1200,11 +1201,11 @@ Partial Public Class PondDesignWindow
                                 UserWeirX(C, 3) = 0 + DS
                                 UserWeirB(C, 3) = HalfX1
 
-                                sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                                sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
                                 For X = 1 To 3
-                                    sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                                 Next
-                                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
                         End Select
 
@@ -1229,8 +1230,8 @@ Partial Public Class PondDesignWindow
             X1 = XCanvasPlPr(XStart) - 0.01 * CanvasPlPr.Width + SSX
             Y1 = CanvasPlPr.Height * 0.92
             X2 = X1 + 20
-            sData = " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             S6.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(S6)
@@ -1297,36 +1298,36 @@ Partial Public Class PondDesignWindow
                     X1 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
                     Y1 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
                     c1Y = Y1
                     X2 = c1X
                     Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                    sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                    sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
                     c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
 
                     Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
                     X2 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
-                    sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                    sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                     Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                     c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
 
                     X2 = XCanvasPlPr(CenterX + DX1 * 0.5)
                     Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                    sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                    sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                     c1Y = YCanvasPlPr(CenterY - DX1 * 0.5)
@@ -1334,8 +1335,8 @@ Partial Public Class PondDesignWindow
                     X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                     Y2 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                    sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                    sData = sData & " L " & X1 & "," & Y1
+                    sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Case 1 ' custom
                     Dim Len1 As Single
                     Dim Width1 As Single
@@ -1347,17 +1348,17 @@ Partial Public Class PondDesignWindow
                     X1 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
                     Y1 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
                     c1Y = Y1
                     X2 = c1X
                     Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
 
-                    sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                    sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
 
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
                     c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
@@ -1365,22 +1366,22 @@ Partial Public Class PondDesignWindow
                     Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
                     X2 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
 
-                    sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                    sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                     Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
 
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                     c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
 
                     X2 = XCanvasPlPr(CenterX + Len1 * 0.5)
                     Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
-                    sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                    sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                     c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                     c1Y = YCanvasPlPr(CenterY - Width1 * 0.5)
@@ -1388,8 +1389,8 @@ Partial Public Class PondDesignWindow
                     X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                     Y2 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                    sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                    sData = sData & " L " & X1 & "," & Y1
+                    sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             End Select
             ppath.Data = Geometry.Parse(sData)
@@ -1421,12 +1422,12 @@ Partial Public Class PondDesignWindow
                             UserWeirX(C, 3) = UserWeirX(C, 2)
                             UserWeirB(C, 3) = UserWeirB(C, 0)
 
-                            sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                            sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
                             For X = 1 To UserLines
-                                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                             Next
 
-                            sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                            sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
                         Case "Broad Crested", "Cipoletti"
 
@@ -1447,12 +1448,12 @@ Partial Public Class PondDesignWindow
                             UserWeirX(C, 3) = UserWeirX(C, 2)
                             UserWeirB(C, 3) = UserWeirB(C, 0)
 
-                            sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                            sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
                             For X = 1 To UserLines
-                                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                             Next
 
-                            sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                            sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
                         Case "Compound"
                             ' user drawn weirs
@@ -1476,12 +1477,12 @@ Partial Public Class PondDesignWindow
                                 UserWeirB(C, 3) = UserWeirB(C, 0)
                             End If
 
-                            sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                            sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
                             For X = 1 To 3
-                                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                             Next
 
-                            sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                            sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
                         Case "V-notch"
                             Dim Theta As Double
@@ -1497,11 +1498,11 @@ Partial Public Class PondDesignWindow
                             UserWeirX(C, 3) = 0 + DS
                             UserWeirB(C, 3) = HalfX1
 
-                            sData = " M " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                            sData = " M " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
                             For X = 1 To 3
-                                sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, X)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, X))
+                                sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, X)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, X)), CultureInfo.InvariantCulture)
                             Next
-                            sData = sData & " L " & XCanvasPlPr(CenterX + UserWeirX(C, 0)) & "," & YCanvasPlPr(CenterY + UserWeirB(C, 0))
+                            sData = sData & " L " & Convert.ToString(XCanvasPlPr(CenterX + UserWeirX(C, 0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CenterY + UserWeirB(C, 0)), CultureInfo.InvariantCulture)
 
                     End Select
 
@@ -1557,36 +1558,36 @@ Partial Public Class PondDesignWindow
                             X1 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
                             Y1 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
                             c1Y = Y1
                             X2 = c1X
                             Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
                             c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
 
                             Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
                             X2 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                             Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                             c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
 
                             X2 = XCanvasPlPr(CenterX + DX1 * 0.5)
                             Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                             c1Y = YCanvasPlPr(CenterY - DX1 * 0.5)
@@ -1594,8 +1595,8 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                             Y2 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Case 1 ' custom
                             Dim Len1 As Single
                             Dim Width1 As Single
@@ -1606,17 +1607,17 @@ Partial Public Class PondDesignWindow
                             X1 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
                             Y1 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
                             c1Y = Y1
                             X2 = c1X
                             Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
 
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
 
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
                             c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
@@ -1624,22 +1625,22 @@ Partial Public Class PondDesignWindow
                             Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
                             X2 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
 
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                             Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
 
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                             c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
 
                             X2 = XCanvasPlPr(CenterX + Len1 * 0.5)
                             Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                             c1Y = YCanvasPlPr(CenterY - Width1 * 0.5)
@@ -1647,8 +1648,8 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                             Y2 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     End Select
 
@@ -1694,36 +1695,36 @@ Partial Public Class PondDesignWindow
                                 X1 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
                                 Y1 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
                                 c1Y = Y1
                                 X2 = c1X
                                 Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                                sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                                sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
                                 c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
 
                                 Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
                                 X2 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
-                                sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                                sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                                 Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                                 c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
 
                                 X2 = XCanvasPlPr(CenterX + DX1 * 0.5)
                                 Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                                sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                                sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                                 c1Y = YCanvasPlPr(CenterY - DX1 * 0.5)
@@ -1731,8 +1732,8 @@ Partial Public Class PondDesignWindow
                                 X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                                 Y2 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                                sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                                sData = sData & " L " & X1 & "," & Y1
+                                sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Case 1 ' custom
                                 Dim Len1 As Single = BtmLength(Rno) + 2 * ActStg * BtmSS(Rno)
                                 Dim Width1 As Single = BtmWidth(Rno) + 2 * ActStg * BtmSS(Rno)
@@ -1740,17 +1741,17 @@ Partial Public Class PondDesignWindow
                                 X1 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
                                 Y1 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
                                 c1Y = Y1
                                 X2 = c1X
                                 Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
 
-                                sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                                sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
 
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
                                 c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
@@ -1758,22 +1759,22 @@ Partial Public Class PondDesignWindow
                                 Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
                                 X2 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
 
-                                sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                                sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                                 Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
 
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                                 c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
 
                                 X2 = XCanvasPlPr(CenterX + Len1 * 0.5)
                                 Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
-                                sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                                sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
-                                sData = sData & " L " & X2 & "," & Y2
+                                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                                 c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                                 c1Y = YCanvasPlPr(CenterY - Width1 * 0.5)
@@ -1781,8 +1782,8 @@ Partial Public Class PondDesignWindow
                                 X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                                 Y2 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                                sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                                sData = sData & " L " & X1 & "," & Y1
+                                sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         End Select
                         APath.Data = Geometry.Parse(sData)
@@ -1799,8 +1800,8 @@ Partial Public Class PondDesignWindow
                         Y1 = CanvasPlPr.Height * 0.92
                         X2 = X1 + 20
 
-                        sData = " M " & X1 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         A4.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(A4)
@@ -1838,8 +1839,8 @@ Partial Public Class PondDesignWindow
                     Y1 = CanvasPlPr.Height * 0.92
                     X2 = X1 + 20
 
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X4.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(X4)
@@ -1908,36 +1909,36 @@ Partial Public Class PondDesignWindow
                             X1 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
                             Y1 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
                             c1Y = Y1
                             X2 = c1X
                             Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
                             c1X = XCanvasPlPr(CenterX - DX1 * 0.5)
 
                             Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
                             X2 = XCanvasPlPr(CenterX - DX1 * 0.5 + HW)
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                             Y2 = YCanvasPlPr(CenterY + DX1 * 0.5)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                             c1Y = YCanvasPlPr(CenterY + DX1 * 0.5)
 
                             X2 = XCanvasPlPr(CenterX + DX1 * 0.5)
                             Y2 = YCanvasPlPr(CenterY + DX1 * 0.5 - HW)
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasPlPr(CenterY - DX1 * 0.5 + HW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1X = XCanvasPlPr(CenterX + DX1 * 0.5)
                             c1Y = YCanvasPlPr(CenterY - DX1 * 0.5)
@@ -1945,8 +1946,8 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasPlPr(CenterX + DX1 * 0.5 - HW)
                             Y2 = YCanvasPlPr(CenterY - DX1 * 0.5)
 
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Case 1 ' custom
                             Dim Len1 As Single = BtmLength(Rno) + 2 * FSPStg * BtmSS(Rno)
                             Dim Width1 As Single = BtmWidth(Rno) + 2 * FSPStg * BtmSS(Rno)
@@ -1954,17 +1955,17 @@ Partial Public Class PondDesignWindow
                             X1 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
                             Y1 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
                             c1Y = Y1
                             X2 = c1X
                             Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
 
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
 
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
                             c1X = XCanvasPlPr(CenterX - Len1 * 0.5)
@@ -1972,22 +1973,22 @@ Partial Public Class PondDesignWindow
                             Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
                             X2 = XCanvasPlPr(CenterX - Len1 * 0.5 + HW)
 
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                             Y2 = YCanvasPlPr(CenterY + Width1 * 0.5)
 
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                             c1Y = YCanvasPlPr(CenterY + Width1 * 0.5)
 
                             X2 = XCanvasPlPr(CenterX + Len1 * 0.5)
                             Y2 = YCanvasPlPr(CenterY + Width1 * 0.5 - HW)
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasPlPr(CenterY - Width1 * 0.5 + HW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             c1X = XCanvasPlPr(CenterX + Len1 * 0.5)
                             c1Y = YCanvasPlPr(CenterY - Width1 * 0.5)
@@ -1995,8 +1996,8 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasPlPr(CenterX + Len1 * 0.5 - HW)
                             Y2 = YCanvasPlPr(CenterY - Width1 * 0.5)
 
-                            sData = sData & " Q " & c1X & "," & c1Y & "," & X2 & "," & Y2
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " Q " & Convert.ToString(c1X, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1Y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     End Select
 
@@ -2013,8 +2014,8 @@ Partial Public Class PondDesignWindow
                     Y1 = CanvasPlPr.Height * 0.92
                     X2 = X1 + 20
 
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     X4.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(X4)
@@ -2075,11 +2076,11 @@ Partial Public Class PondDesignWindow
                     Y2 = CenterY - RiserWid * 0.5 - WallThk
                     X1 = CenterX + HalfX - RiserLen - WallThk * 2
                     X2 = CenterX + HalfX
-                    sData = " M " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
-                    sData = sData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y1)
-                    sData = sData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y2)
-                    sData = sData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y2)
-                    sData = sData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
+                    sData = " M " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y2), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y2), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
                     ' The outer outline is kept in RData so the box water surface can reuse it
                     ' unchanged.
                     RData = sData
@@ -2097,11 +2098,11 @@ Partial Public Class PondDesignWindow
                     Y2 = CenterY - RiserWid * 0.5
                     X1 = CenterX + HalfX - RiserLen - WallThk
                     X2 = CenterX + HalfX - WallThk
-                    sData = " M " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
-                    sData = sData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y1)
-                    sData = sData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y2)
-                    sData = sData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y2)
-                    sData = sData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
+                    sData = " M " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y2), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y2), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
                     RPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(RPath)
 
@@ -2134,11 +2135,11 @@ Partial Public Class PondDesignWindow
                                 Y2 = CenterY - RiserWid * 0.5 - WallThk
                                 X1 = CenterX + HalfX - RiserLen - WallThk * 2
                                 X2 = X1 + WetLen
-                                RData = " M " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
-                                RData = RData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y1)
-                                RData = RData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y2)
-                                RData = RData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y2)
-                                RData = RData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
+                                RData = " M " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
+                                RData = RData & " L " & Convert.ToString(XCanvasPlPr(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
+                                RData = RData & " L " & Convert.ToString(XCanvasPlPr(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y2), CultureInfo.InvariantCulture)
+                                RData = RData & " L " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y2), CultureInfo.InvariantCulture)
+                                RData = RData & " L " & Convert.ToString(XCanvasPlPr(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(Y1), CultureInfo.InvariantCulture)
                                 WSPath.Data = Geometry.Parse(RData)
                                 CanvasPlPr.Children.Add(WSPath)
                             Else
