@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports C1.WPF.FlexGrid
 Imports C1.WPF.C1Chart
 Imports System.Windows
@@ -65,12 +66,12 @@ Partial Public Class PondDesignWindow
         X2 = XCanvas(0 + Adj + (Xt * 0.5))
 
 
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
-        sData &= " L " & X1 & "," & Y2
-        sData &= " L " & X2 & "," & Y2
-        sData &= " L " & X2 & "," & Y1
-        sData &= " L " & X1 & "," & Y1
+        sData &= " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
         P.Data = Geometry.Parse(sData)
         SchematicDiagram.Children.Add(P)
@@ -90,9 +91,9 @@ Partial Public Class PondDesignWindow
                 X2 = XCanvas(bX + XTick * scx)
                 Y2 = YCanvas(Ele(0, Rno) + (CurrentTopOfPond(Rno) - Ele(0, Rno)) * 0.75)
 
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
-                sData &= " L " & X1 & "," & Y3
+                sData &= " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture)
 
                 ' Run left for the outslope is half the tick span minus the headwall width, since
                 ' bX cancels; negative runs are clamped to zero just below.
@@ -109,10 +110,10 @@ Partial Public Class PondDesignWindow
                 ' A smaller canvas Y is higher, so this keeps the embankment from rising above the
                 ' top of the pond.
                 If Y2 < YCanvas(CurrentTopOfPond(Rno)) Then Y2 = YCanvas(CurrentTopOfPond(Rno))
-                sData &= " L " & X2 & "," & Y2
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
-                sData &= " L " & X2 & "," & Y1
-                sData &= " L " & X1 & "," & Y1
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 P1.Data = Geometry.Parse(sData)
                 SchematicDiagram.Children.Add(P1)
@@ -127,9 +128,9 @@ Partial Public Class PondDesignWindow
                 ' rather than above it.
                 Y3 += 3
                 Y2 += 3
-                sData = " M " & X1 & "," & Y3
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture)
 
-                sData &= " L " & X2 & "," & Y2
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
 
                 P1.Data = Geometry.Parse(sData)
@@ -157,11 +158,11 @@ Partial Public Class PondDesignWindow
                 X1 = XCanvas(0 + Adj - (Xt * 0.5))
                 X2 = XCanvas(0 + Adj + (Xt * 0.5))
 
-                sData = " M " & X1 & "," & Y1
-                sData &= " L " & X2 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
-                sData &= " M " & X1 & "," & Y2
-                sData &= " L " & X2 & "," & Y2
+                sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 P2.Data = Geometry.Parse(sData)
                 SchematicDiagram.Children.Add(P2)
