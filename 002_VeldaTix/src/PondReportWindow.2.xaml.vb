@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.ComponentModel
 Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
@@ -111,8 +112,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + (1.5 * _gridScale)
             X2 = X1 + (30 * _gridScale)
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             'Set the data string as the path data
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
             'Add the line to canvas
@@ -162,14 +163,14 @@ Partial Public Class PondReportWindow
             X1 = MarginL + (8 * _gridScale)
             Y1 = MarginT + (9.5 * _gridScale)
             X2 = X1 + (22 * _gridScale)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             Y1 = MarginT + (18.5 * _gridScale)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             Y1 = MarginT + (26.5 * _gridScale)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             'Set the data string as the path data
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
             'Add the line to canvas
@@ -183,8 +184,8 @@ Partial Public Class PondReportWindow
             X1 = MarginL
             Y1 = MarginT + (7 * _gridScale)
             X2 = X1 + myCanvas.Width - MarginL - MarginR
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             'Set the data string as the path data
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
             'Add the line to canvas
@@ -198,8 +199,8 @@ Partial Public Class PondReportWindow
             X1 = MarginL + (7 * _gridScale)
             Y1 = MarginT + (6.5 * _gridScale)
             X2 = X1 + (19 * _gridScale)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             'Set the data string as the path data
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
             'Add the line to canvas
@@ -214,8 +215,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + (6 * _gridScale)
             X2 = X1
             Y2 = Y1 + (31 * _gridScale)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " V " & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             'Set the data string as the path data
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
             'Add the line to canvas
@@ -237,8 +238,8 @@ Partial Public Class PondReportWindow
                     Y2 = Y1 + (30 * _gridScale)
                 End If
                 X1 = MarginL + (8 * _gridScale) + (X * 6 * _gridScale)
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
             'Set the data string as the path data
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -256,15 +257,15 @@ Partial Public Class PondReportWindow
             ' "Description" heading cell spans rows 6 to 8 unbroken.
             For X = 1 To 30
                 Y1 = MarginT + ((7 + X) * _gridScale)
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             Next X
             X1 = MarginL + (8 * _gridScale)
             X2 = X1 + (22 * _gridScale)
             Y1 = MarginT + (7 * _gridScale)
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             'Set the data string as the path data
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
             'Add the line to canvas
@@ -280,11 +281,11 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + (6 * _gridScale)
             X2 = X1 + (30 * _gridScale)
             Y2 = Y1 + (31 * _gridScale)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X1
-            sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             'Set the data string as the path data
             gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
             'Add the line to canvas
