@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Documents
@@ -112,8 +113,8 @@ Partial Public Class PondReportWindow
 
             ' M moves to an absolute point and H draws horizontally to an absolute X. The
             ' coordinates are written into path markup and parsed once.
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " H " + CStr(X2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -152,8 +153,8 @@ Partial Public Class PondReportWindow
             X1 = MarginL : Y1 = MarginT + 6 * _gridScale
             X2 = X1 + 30 * _gridScale
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " H " + CStr(X2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -170,8 +171,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 5.5 * _gridScale
             X2 = X1 + 9 * _gridScale
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " H " + CStr(X2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -188,8 +189,8 @@ Partial Public Class PondReportWindow
             X2 = X1
             Y2 = Y1 + 17 * _gridScale
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " V " + CStr(Y2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -206,8 +207,8 @@ Partial Public Class PondReportWindow
             X2 = X1
             Y2 = Y1 + 17 * _gridScale
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " V " + CStr(Y2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -223,8 +224,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 16 * _gridScale
             X2 = X1 + 30 * _gridScale
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " H " + CStr(X2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -238,8 +239,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 15.5 * _gridScale
             X2 = X1 + 9 * _gridScale
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " H " + CStr(X2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -261,8 +262,8 @@ Partial Public Class PondReportWindow
                 End If
                 Y1 = MarginT + X * _gridScale
 
-                sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-                sData = sData + " H " + CStr(X2)
+                sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " H " + Convert.ToString(X2, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -280,13 +281,13 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 5 * _gridScale
             Y2 = Y1 + 17 * _gridScale
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " V " + CStr(Y2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             '-------------------------------------
             X1 = MarginL + 12 * _gridScale
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " V " + CStr(Y2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Dividers at columns 15, 18 and 21 for rows 6–15.
             For X = 1 To 3
@@ -294,8 +295,8 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 6 * _gridScale
                 Y2 = Y1 + 9 * _gridScale
 
-                sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-                sData = sData + " V " + CStr(Y2)
+                sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
             ' Column 27 divides the right-hand field names from their values, which are centred at
             ' 28.5.
@@ -303,22 +304,22 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 7 * _gridScale
             Y2 = Y1 + 8 * _gridScale
             X2 = X1
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " V " + CStr(Y2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X1 = MarginL + 27 * _gridScale
             Y1 = MarginT + 17 * _gridScale
             Y2 = Y1 + 5 * _gridScale
             X2 = X1
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " V " + CStr(Y2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             For X = 1 To 3
                 X1 = MarginL + 12 * _gridScale + 3 * X * _gridScale
                 Y1 = MarginT + 17 * _gridScale
                 Y2 = Y1 + 5 * _gridScale
-                sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-                sData = sData + " V " + CStr(Y2)
+                sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
 
             gridLines.Data = Geometry.Parse(sData)
@@ -334,8 +335,8 @@ Partial Public Class PondReportWindow
             X1 = MarginL + 21 * _gridScale
             Y1 = MarginT + 5 * _gridScale
             Y2 = Y1 + 17 * _gridScale
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " V " + CStr(Y2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -351,11 +352,11 @@ Partial Public Class PondReportWindow
             ' Outer box runs down to row 40, so it also encloses the chart area.
             Y2 = MarginT + 40 * _gridScale
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " H " + CStr(X2)
-            sData = sData + " V " + CStr(Y2)
-            sData = sData + " H " + CStr(X1)
-            sData = sData + " V " + CStr(Y1)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(X1, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
@@ -369,8 +370,8 @@ Partial Public Class PondReportWindow
             X1 = MarginL : Y1 = MarginT + 22 * _gridScale
             X2 = X1 + 30 * _gridScale : Y2 = Y1
 
-            sData = sData + " M " + CStr(X1) + "," + CStr(Y1)
-            sData = sData + " H " + CStr(X2)
+            sData = sData + " M " + Convert.ToString(X1, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(gridLines)
