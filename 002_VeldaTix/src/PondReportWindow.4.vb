@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Documents
 Imports System.Windows.Media
@@ -118,8 +119,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 1.5 * _gridScale
             X2 = X1 + 30 * _gridScale
             Y2 = Y1
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " H " & X2
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Media.Geometry.Parse(sData)
             MyCanvas.Children.Add(gridLines)
 
@@ -150,8 +151,8 @@ Partial Public Class PondReportWindow
             sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(235, 235, 235))
             X1 = MarginL : Y1 = MarginT + 6 * _gridScale : X2 = X1 + 30 * _gridScale
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " H " & X2
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Media.Geometry.Parse(sData)
             MyCanvas.Children.Add(gridLines)
 
@@ -163,11 +164,11 @@ Partial Public Class PondReportWindow
             ' the group titles sit on white and their numbered sub-headers on grey. It only works
             ' because it is drawn after the grey band.
             X1 = MarginL + 8 * _gridScale : Y1 = MarginT + 5.5 * _gridScale : X2 = X1 + 6 * _gridScale
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " H " & X2
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             X1 = MarginL + 16 * _gridScale : Y1 = MarginT + 5.5 * _gridScale : X2 = X1 + 6 * _gridScale
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " H " & X2
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Media.Geometry.Parse(sData)
             MyCanvas.Children.Add(gridLines)
 
@@ -188,8 +189,8 @@ Partial Public Class PondReportWindow
                 ' Only odd rows are shaded. The band is centred on the same Y that the row's text
                 ' uses.
                 X1 = MarginL : Y1 = MarginT + 7 * _gridScale + 0.5 * GridLineThickness + X * GridLineThickness : X2 = X1 + 30 * _gridScale
-                sData = sData + " M " & X1 & "," & Y1
-                sData = sData + " H " & X2
+                sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 gridLines.Data = Media.Geometry.Parse(sData)
                 MyCanvas.Children.Add(gridLines)
 
@@ -203,11 +204,11 @@ Partial Public Class PondReportWindow
             sData = ""
             ' The table box always ends at unit 40, whatever the number of rows.
             X1 = MarginL : Y1 = MarginT + 5 * _gridScale : X2 = X1 + 30 * _gridScale : Y2 = MarginT + 40 * _gridScale
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " H " & X2
-            sData = sData + " V " & Y2
-            sData = sData + " H " & X1
-            sData = sData + " V " & Y1
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData + " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+            sData = sData + " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             gridLines.Data = Media.Geometry.Parse(sData)
             MyCanvas.Children.Add(gridLines)
 
@@ -219,8 +220,8 @@ Partial Public Class PondReportWindow
                 ' Rules at unit 6 under the two grouped headers separate the group title from its
                 ' numbered sub-columns.
                 X1 = MarginL + X * _gridScale : Y1 = MarginT + 6 * _gridScale : X2 = X1 + 6 * _gridScale
-                sData = sData + " M " & X1 & "," & Y1
-                sData = sData + " H " & X2
+                sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 gridLines.Data = Media.Geometry.Parse(sData)
                 MyCanvas.Children.Add(gridLines)
             Next X
@@ -230,8 +231,8 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = 1
             sData = ""
             X1 = MarginL : Y1 = MarginT + 7 * _gridScale : X2 = X1 + 30 * _gridScale
-            sData = sData + " M " & X1 & "," & Y1
-            sData = sData + " H " & X2
+            sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData + " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Media.Geometry.Parse(sData)
             MyCanvas.Children.Add(gridLines)
 
@@ -248,8 +249,8 @@ Partial Public Class PondReportWindow
                     Case Else : Y1 = MarginT + 5 * _gridScale
                 End Select
                 X2 = X1 : Y2 = MarginT + 40 * _gridScale
-                sData = sData + " M " & X1 & "," & Y1
-                sData = sData + " V " & Y2
+                sData = sData + " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData + " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
             gridLines.Data = Media.Geometry.Parse(sData)
             MyCanvas.Children.Add(gridLines)
