@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Printing
 Imports System.Windows
 Imports System.Windows.Controls
@@ -214,8 +215,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 1.5 * _gridScale
             X2 = X1 + 30 * _gridScale
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             reportCanvas.Children.Add(gridLines)
 
@@ -255,11 +256,11 @@ Partial Public Class PondReportWindow
             ' The frame spans 5 to 40 grid units down and 30 across; the chart and page number are
             ' placed relative to it.
             Y2 = MarginT + 40 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X1
-            sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             reportCanvas.Children.Add(gridLines)
 
