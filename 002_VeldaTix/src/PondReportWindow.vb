@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.IO.Path
 Imports System.Printing
@@ -107,8 +108,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + _gridScale * 1.5
             X2 = X1 + 30 * _gridScale
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             container.Children.Add(gridLines)
 
@@ -133,18 +134,18 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + _gridScale * 5
             X2 = X1 + 30 * _gridScale
             Y2 = Y1 + _gridScale * 3
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X1
-            sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             Y1 = Y2 + _gridScale * 1
             Y2 = container.Height - MarginB
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             ' Divider between the Storm/Duration column and the return-period columns, from row 5
             ' to row 8.
@@ -152,8 +153,8 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + _gridScale * 5
             Y2 = Y1 + _gridScale * 3
 
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " V " & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y1 = MarginT + _gridScale * 6
             Y2 = Y1 + _gridScale * 2
@@ -162,21 +163,21 @@ Partial Public Class PondReportWindow
             ' Idf above 9, the extra labels land past the right border.
             For X = 6 To 27 Step 3
                 X1 = MarginL + X * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
 
             X1 = MarginL + _gridScale * 3
             Y1 = MarginT + _gridScale * 6
             X2 = X1 + 27 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             X1 = MarginL
             Y1 = MarginT + _gridScale * 7
             X2 = X1 + 30 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             container.Children.Add(gridLines)
 
@@ -274,8 +275,8 @@ Partial Public Class PondReportWindow
                 X1 = MarginL
                 Y1 = MarginT + (12.75 + X) * _gridScale
                 X2 = X1 + 30 * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             Next
 
             gridLines.Data = Geometry.Parse(sData)
@@ -290,29 +291,29 @@ Partial Public Class PondReportWindow
             X2 = X1 + 30 * _gridScale
             Y1 = MarginT + 9 * _gridScale
             Y2 = container.Height - MarginB
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             X1 = MarginL
             Y1 = MarginT + 9 * _gridScale
             X2 = X1 + 30 * _gridScale
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             Y1 = MarginT + 10 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             Y1 = MarginT + 12 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             Y1 = MarginT + 23.5 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             ' Thin lines at 3, 9, 15, 21 and 27 cells split Time from Precip in each pair. The
             ' thick lines at 6, 12, 18 and 24 separate the pairs.
@@ -320,8 +321,8 @@ Partial Public Class PondReportWindow
                 X1 = MarginL + _gridScale * 3 * X
                 Y1 = MarginT + 10 * _gridScale
                 Y2 = Y1 + _gridScale * 13.5
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
 
             gridLines.Data = Geometry.Parse(sData)
@@ -336,8 +337,8 @@ Partial Public Class PondReportWindow
                 X1 = MarginL + _gridScale * 3 * X
                 Y1 = MarginT + 10 * _gridScale
                 Y2 = Y1 + _gridScale * 13.5
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
 
             gridLines.Data = Geometry.Parse(sData)
