@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Markup
 Imports System.Windows.Documents
@@ -101,16 +102,16 @@ Partial Public Class PondReportWindow
             X1 = MarginL
             Y1 = MarginT + 5.5 * _gridScale
             X2 = X1 + 27 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             ' FHA has three coefficients, so the fourth row is blank and gets no band. Poly shades
             ' both the second and the fourth coefficient rows.
             If IdfType = "Poly" Then
                 'Row 2
                 Y1 = MarginT + 7.5 * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             End If
 
             gridLines.Data = Geometry.Parse(sData)
@@ -129,17 +130,17 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 2 * _gridScale
             X2 = X1 + 30 * _gridScale
             Y2 = Y1 + 6 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X1
-            sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             X1 = MarginL + 3 * _gridScale
             Y1 = MarginT + 2 * _gridScale
             Y2 = Y1 + 6 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " V " & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y1 = MarginT + 3 * _gridScale
             Y2 = Y1 + 5 * _gridScale
@@ -147,22 +148,22 @@ Partial Public Class PondReportWindow
             ' equation heading therefore spans all the columns.
             For X = 6 To 27 Step 3
                 X1 = MarginL + X * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
             'Horizontal lines
             X1 = MarginL + 3 * _gridScale
             Y1 = MarginT + 3 * _gridScale
             X2 = X1 + 27 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             X1 = MarginL
             Y1 = MarginT + 4 * _gridScale
             X2 = X1 + 30 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             Wpc.Children.Add(gridLines)
@@ -291,8 +292,8 @@ Partial Public Class PondReportWindow
                 X1 = MarginL
                 Y1 = MarginT + (12.5 + X) * _gridScale
                 X2 = X1 + 27 * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             Next X
 
             gridLines.Data = Geometry.Parse(sData)
@@ -309,47 +310,47 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 9 * _gridScale
             X2 = X1 + 30 * _gridScale
             Y2 = Y1 + 15 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X1
-            sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             ' X1 and X2 still hold the full table width. This second box runs from the bottom of
             ' the intensity table to the bottom margin and frames the chart.
             Y1 = Y2
             Y2 = Wpc.Height - MarginB
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             X1 = MarginL + 3 * _gridScale
             Y1 = MarginT + 9 * _gridScale
             Y2 = Y1 + 15 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " V " & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y1 = MarginT + 10 * _gridScale
             Y2 = Y1 + (14) * _gridScale
             For X = 6 To 27 Step 3
                 X1 = MarginL + X * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next X
 
             'Horizontal lines
             X1 = MarginL + 3 * _gridScale
             Y1 = MarginT + 10 * _gridScale
             X2 = X1 + 27 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             X1 = MarginL
             Y1 = MarginT + 11 * _gridScale
             X2 = X1 + 30 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             Wpc.Children.Add(gridLines)
