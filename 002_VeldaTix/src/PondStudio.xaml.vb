@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Windows
 Imports System.Windows.Controls
@@ -263,8 +264,8 @@ Partial Public Class PondDesignWindow
 
             X2 = X1
             Y2 = CSng(YCanvasSch(yMx))
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Create a Label.
             Lbl = New Label
@@ -313,8 +314,8 @@ Partial Public Class PondDesignWindow
             X2 = CSng(XCanvasSch(Xmn + nXtics * XIntvl) + 0.01 * CanvasSch.Width)
             Y1 = CSng(YCanvasSch(Ymn + iTic * Ystp))
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Create a Label.
             Lbl = New Label
@@ -436,26 +437,26 @@ Partial Public Class PondDesignWindow
             sData = ""
             X1 = XCanvasSch(CSng(CenterX - 0.5 * TempT(X) + Kr))
             Y1 = YCanvasSch(CSng(CenterY - 0.5 * TempW(X)))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * TempT(X)))
             Kprf = CSng(Y1)
             X2 = Dtmp
             Y2 = YCanvasSch(CSng(CenterY - 0.5 * TempW(X) + Kr))
-            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y2 = YCanvasSch(CSng(CenterY + 0.5 * TempW(X) - Kr))
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Kprf = YCanvasSch(CSng(CenterY + 0.5 * TempW(X)))
             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * TempT(X)))
 
             Y2 = YCanvasSch(CSng(CenterY + 0.5 * TempW(X)))
             X2 = XCanvasSch(CSng(CenterX - 0.5 * TempT(X) + Kr))
-            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = XCanvasSch(CSng(CenterX + 0.5 * TempT(X) - Kr))
             Y2 = YCanvasSch(CSng(CenterY + 0.5 * TempW(X)))
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * TempT(X)))
             Kprf = YCanvasSch(CSng(CenterY + 0.5 * TempW(X)))
@@ -463,10 +464,10 @@ Partial Public Class PondDesignWindow
             X2 = XCanvasSch(CSng(CenterX + 0.5 * TempT(X)))
             Y2 = YCanvasSch(CSng(CenterY + 0.5 * TempW(X) - Kr))
 
-            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y2 = YCanvasSch(CSng(CenterY - 0.5 * TempW(X) + Kr))
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * TempT(X)))
             Kprf = YCanvasSch(CSng(CenterY - 0.5 * TempW(X)))
@@ -474,8 +475,8 @@ Partial Public Class PondDesignWindow
             X2 = XCanvasSch(CSng(CenterX + 0.5 * TempT(X) - Kr))
             Y2 = YCanvasSch(CSng(CenterY - 0.5 * TempW(X)))
 
-            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             PathCanvas4.Data = Geometry.Parse(sData)
             CanvasSch.Children.Add(PathCanvas4)
 
@@ -555,26 +556,26 @@ Partial Public Class PondDesignWindow
                             X1 = XCanvasSch(CSng(CenterX - 0.5 * WingL + Kr))
                             Y1 = YCanvasSch(CSng(CenterY - 0.5 * WingL))
 
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WingL))
                             Kprf = CSng(Y1)
                             X2 = Dtmp
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WingL + Kr))
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WingL - Kr))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Kprf = YCanvasSch(CSng(CenterY + 0.5 * WingL))
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WingL))
 
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WingL))
                             X2 = XCanvasSch(CSng(CenterX - 0.5 * WingL + Kr))
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WingL - Kr))
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WingL))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * WingL))
                             Kprf = YCanvasSch(CSng(CenterY + 0.5 * WingL))
@@ -582,10 +583,10 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WingL))
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WingL - Kr))
 
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WingL + Kr))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * WingL))
                             Kprf = YCanvasSch(CSng(CenterY - 0.5 * WingL))
@@ -593,8 +594,8 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WingL - Kr))
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WingL))
 
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         Case 1 'Prism
                             Dim WL As Single
@@ -607,26 +608,26 @@ Partial Public Class PondDesignWindow
                             X1 = XCanvasSch(CSng(CenterX - 0.5 * WL + Kr))
                             Y1 = YCanvasSch(CSng(CenterY - 0.5 * WW))
 
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WL))
                             Kprf = CSng(Y1)
                             X2 = Dtmp
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WW + Kr))
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WW - Kr))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Kprf = YCanvasSch(CSng(CenterY + 0.5 * WW))
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WL))
 
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WW))
                             X2 = XCanvasSch(CSng(CenterX - 0.5 * WL + Kr))
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WL - Kr))
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WW))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * WL))
                             Kprf = YCanvasSch(CSng(CenterY + 0.5 * WW))
@@ -634,10 +635,10 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WL))
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WW - Kr))
 
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WW + Kr))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * WL))
                             Kprf = YCanvasSch(CSng(CenterY - 0.5 * WW))
@@ -645,9 +646,9 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WL - Kr))
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WW))
 
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     End Select
 
@@ -671,8 +672,8 @@ Partial Public Class PondDesignWindow
                         ' Plan/Profile toggles at 95%.
                         Y1 = CSng(CanvasSch.Height * 0.925)
                         X2 = X1 + 20
-                        sData = " M " & X1 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         PathCan.Data = Geometry.Parse(sData)
                         CanvasSch.Children.Add(PathCan)
                     Next
@@ -772,26 +773,26 @@ Partial Public Class PondDesignWindow
                             X1 = XCanvasSch(CSng(CenterX - 0.5 * WingL + Kr))
                             Y1 = YCanvasSch(CSng(CenterY - 0.5 * WingL))
 
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WingL))
                             Kprf = CSng(Y1)
                             X2 = Dtmp
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WingL + Kr))
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WingL - Kr))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Kprf = YCanvasSch(CSng(CenterY + 0.5 * WingL))
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WingL))
 
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WingL))
                             X2 = XCanvasSch(CSng(CenterX - 0.5 * WingL + Kr))
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WingL - Kr))
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WingL))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * WingL))
                             Kprf = YCanvasSch(CSng(CenterY + 0.5 * WingL))
@@ -799,10 +800,10 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WingL))
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WingL - Kr))
 
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WingL + Kr))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * WingL))
                             Kprf = YCanvasSch(CSng(CenterY - 0.5 * WingL))
@@ -810,9 +811,9 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WingL - Kr))
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WingL))
 
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         Case 1 'Prism
                             Dim WL As Single
@@ -824,26 +825,26 @@ Partial Public Class PondDesignWindow
                             X1 = XCanvasSch(CSng(CenterX - 0.5 * WL + Kr))
                             Y1 = YCanvasSch(CSng(CenterY - 0.5 * WW))
 
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WL))
                             Kprf = CSng(Y1)
                             X2 = Dtmp
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WW + Kr))
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WW - Kr))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Kprf = YCanvasSch(CSng(CenterY + 0.5 * WW))
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WL))
 
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WW))
                             X2 = XCanvasSch(CSng(CenterX - 0.5 * WL + Kr))
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WL - Kr))
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WW))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * WL))
                             Kprf = YCanvasSch(CSng(CenterY + 0.5 * WW))
@@ -851,10 +852,10 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WL))
                             Y2 = YCanvasSch(CSng(CenterY + 0.5 * WW - Kr))
 
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WW + Kr))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                             Dtmp = XCanvasSch(CSng(CenterX + 0.5 * WL))
                             Kprf = YCanvasSch(CSng(CenterY - 0.5 * WW))
@@ -862,9 +863,9 @@ Partial Public Class PondDesignWindow
                             X2 = XCanvasSch(CSng(CenterX + 0.5 * WL - Kr))
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WW))
 
-                            sData = sData & " Q " & Dtmp & "," & Kprf & "," & X2 & "," & Y2
+                            sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                     End Select
 
@@ -880,8 +881,8 @@ Partial Public Class PondDesignWindow
                     X1 = CSng(XCanvasSch(Xmn) - 0.01 * CanvasSch.Width + XstorTargets)
                     Y1 = CSng(CanvasSch.Height * 0.925)
                     X2 = X1 + 20
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     PathCan.Data = Geometry.Parse(sData)
                     CanvasSch.Children.Add(PathCan)
 
