@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports C1.WPF.FlexGrid
 Imports System.IO
 Imports Microsoft.Win32
@@ -56,11 +57,11 @@ Partial Public Class PondDesignWindow
         X2 = XCanvasPlPr(0 + Adj + BW * 0.5)
 
         'create the path that follows counterclockwise from the beginning (X1,Y1)
-        pData = " M " & X1 & "," & Y1 '                               start
-        pData = pData & " L " & X1 & "," & Y2 '                       up Y Axis
-        pData = pData & " L " & X2 & "," & Y2 '                       up Y Axis
-        pData = pData & " L " & X2 & "," & Y1 '                       back to X axis
-        pData = pData & " L " & X1 & "," & Y1 '                       back to start
+        pData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) '                               start
+        pData = pData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) '                       up Y Axis
+        pData = pData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture) '                       up Y Axis
+        pData = pData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) '                       back to X axis
+        pData = pData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) '                       back to start
         HW.Data() = Geometry.Parse(pData)
         CanvasPlPr.Children.Add(HW)
 
@@ -120,9 +121,9 @@ Partial Public Class PondDesignWindow
         ArwHdAngle2 = DnXcrd - ArwLng * Math.Cos(Ang2)
         Dim PtRhsX As Single = ArwHdAngle1
         Dim PtLhsX As Single = ArwHdAngle2
-        aData = aData & " M " & PtRhsX & "," & PtRhsY
-        aData = aData & " L " & DnXcrd & "," & DnYcrd
-        aData = aData & " L " & PtLhsX & "," & PtLhsY & " Z"
+        aData = aData & " M " & Convert.ToString(PtRhsX, CultureInfo.InvariantCulture) & "," & Convert.ToString(PtRhsY, CultureInfo.InvariantCulture)
+        aData = aData & " L " & Convert.ToString(DnXcrd, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnYcrd, CultureInfo.InvariantCulture)
+        aData = aData & " L " & Convert.ToString(PtLhsX, CultureInfo.InvariantCulture) & "," & Convert.ToString(PtLhsY, CultureInfo.InvariantCulture) & " Z"
 
     End Sub
 
