@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Documents
@@ -119,7 +120,7 @@ Partial Public Class PondReportWindow
             ' This rule under the title is 30 grid units wide, the same width as the table box
             ' drawn later.
             X1 = MarginL : Y1 = MarginT + 1.5 * _gridScale : X2 = X1 + 30.0 * _gridScale : Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -132,12 +133,12 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = RowHeight : sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(235, Byte), CType(235, Byte), CType(235, Byte)))
             X1 = MarginL + 6.0 * _gridScale : Y1 = MarginT + 5.5 * RowHeight : X2 = X1 + 24.0 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
-            Y1 = MarginT + 12.5 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
-            Y1 = MarginT + 19.5 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
-            Y1 = MarginT + 24.5 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
-            Y1 = MarginT + 27.5 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
-            Y1 = MarginT + 30.5 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            Y1 = MarginT + 12.5 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            Y1 = MarginT + 19.5 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            Y1 = MarginT + 24.5 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            Y1 = MarginT + 27.5 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            Y1 = MarginT + 30.5 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -148,7 +149,7 @@ Partial Public Class PondReportWindow
             ' This darker band covers row 3, the column heading row. It runs from margin to
             ' margin, wider than the 30-unit table box.
             X1 = MarginL : Y1 = MarginT + 3.5 * RowHeight : X2 = X1 + vCnv.Width - MarginL - MarginR
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -161,7 +162,7 @@ Partial Public Class PondReportWindow
             ' The table spans 38 rows, from row 3 to row 41. On this page the last custom storm
             ' fills row 40, so no spare row is left.
             X1 = MarginL + 3.0 * _gridScale : Y1 = MarginT + 3 * RowHeight : X2 = X1 : Y2 = Y1 + 38.0 * RowHeight
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " V " & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -175,7 +176,7 @@ Partial Public Class PondReportWindow
             ' left edge; for example, x = 2 is centred at 160.08.
             For x = 0 To 8
                 X1 = MarginL + 6.0 * _gridScale + x * ColWidth
-                sData = sData & " M " & X1 & "," & Y1 : sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
@@ -191,7 +192,7 @@ Partial Public Class PondReportWindow
             ' rows 3 and 41 form the top and bottom edges of the box.
             For x = 1 To 36
                 Y1 = MarginT + (4 + x) * RowHeight
-                sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
@@ -202,7 +203,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = 1 : sData = ""
             ' This rule separates the column heading row from the Active row, using the X1 and X2
             ' left by the block above.
-            Y1 = MarginT + 4 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            Y1 = MarginT + 4 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -212,7 +213,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = 1 : sData = ""
             X1 = MarginL : Y1 = MarginT + 3 * RowHeight : X2 = X1 + 30.0 * _gridScale : Y2 = Y1 + 38.0 * RowHeight
             ' A closed rectangle traced clockwise from the top-left corner.
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2 : sData = sData & " V " & Y2 : sData = sData & " H " & X1 : sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -697,7 +698,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = 1
             sData = ""
             X1 = MarginL : Y1 = MarginT + 1.5 * _gridScale : X2 = X1 + 30.0 * _gridScale : Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -706,12 +707,12 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = RowHeight : sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(235, Byte), CType(235, Byte), CType(235, Byte)))
             X1 = MarginL + 6.0 * _gridScale : Y1 = MarginT + 5.5 * RowHeight : X2 = X1 + 24.0 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             ' The bands at 5.5, 13.5, 21.5 and 29.5 match the vPos of the four Indiana city
             ' headings below. Each block is a heading plus seven rows, hence the steps of 8.
-            Y1 = MarginT + 13.5 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
-            Y1 = MarginT + 21.5 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
-            Y1 = MarginT + 29.5 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            Y1 = MarginT + 13.5 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            Y1 = MarginT + 21.5 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+            Y1 = MarginT + 29.5 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -720,7 +721,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = RowHeight : sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(200, Byte), CType(200, Byte), CType(200, Byte)))
             X1 = MarginL : Y1 = MarginT + 3.5 * RowHeight : X2 = X1 + vCnv.Width - MarginL - MarginR
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -729,7 +730,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = _gridScale * 6 : sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(200, Byte), CType(200, Byte), CType(200, Byte)))
             X1 = MarginL + 3.0 * _gridScale : Y1 = MarginT + 3 * RowHeight : X2 = X1 : Y2 = Y1 + 38.0 * RowHeight
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " V " & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -740,7 +741,7 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 3 * RowHeight : Y2 = Y1 + 38.0 * RowHeight
             For x = 0 To 8
                 X1 = MarginL + 6.0 * _gridScale + x * ColWidth
-                sData = sData & " M " & X1 & "," & Y1 : sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
@@ -752,7 +753,7 @@ Partial Public Class PondReportWindow
             X1 = MarginL : X2 = X1 + 30.0 * _gridScale : Y1 = MarginT + 3 * RowHeight : Y2 = Y1 + 38.0 * RowHeight
             For x = 1 To 36
                 Y1 = MarginT + (4 + x) * RowHeight
-                sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
@@ -761,7 +762,7 @@ Partial Public Class PondReportWindow
             gridLines = New Path
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(235, Byte), CType(235, Byte), CType(235, Byte)))
             gridLines.StrokeThickness = 1 : sData = ""
-            Y1 = MarginT + 4 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            Y1 = MarginT + 4 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -770,7 +771,7 @@ Partial Public Class PondReportWindow
             gridLines.Stroke = Brushes.DarkGray
             gridLines.StrokeThickness = 1 : sData = ""
             X1 = MarginL : Y1 = MarginT + 3 * RowHeight : X2 = X1 + 30.0 * _gridScale : Y2 = Y1 + 38.0 * RowHeight
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2 : sData = sData & " V " & Y2 : sData = sData & " H " & X1 : sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -975,7 +976,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = 1
             sData = ""
             X1 = MarginL : Y1 = MarginT + 1.5 * _gridScale : X2 = X1 + 30.0 * _gridScale : Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -986,7 +987,7 @@ Partial Public Class PondReportWindow
             ' Only one section band is drawn here. The FDOT and Austin bands come further down,
             ' after the NRCS rows and before their own labels.
             X1 = MarginL + 6.0 * _gridScale : Y1 = MarginT + 5.5 * RowHeight : X2 = X1 + 24.0 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -995,7 +996,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = RowHeight : sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(200, Byte), CType(200, Byte), CType(200, Byte)))
             X1 = MarginL : Y1 = MarginT + 3.5 * RowHeight : X2 = X1 + vCnv.Width - MarginL - MarginR
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -1004,7 +1005,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = _gridScale * 6 : sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(200, Byte), CType(200, Byte), CType(200, Byte)))
             X1 = MarginL + 3.0 * _gridScale : Y1 = MarginT + 3 * RowHeight : X2 = X1 : Y2 = Y1 + 38.0 * RowHeight
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " V " & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -1015,7 +1016,7 @@ Partial Public Class PondReportWindow
             Y1 = MarginT + 3 * RowHeight : Y2 = Y1 + 38.0 * RowHeight
             For x = 0 To 8
                 X1 = MarginL + 6.0 * _gridScale + x * ColWidth
-                sData = sData & " M " & X1 & "," & Y1 : sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
@@ -1027,7 +1028,7 @@ Partial Public Class PondReportWindow
             X1 = MarginL : X2 = X1 + 30.0 * _gridScale : Y1 = MarginT + 3 * RowHeight : Y2 = Y1 + 38.0 * RowHeight
             For x = 1 To 36
                 Y1 = MarginT + (4 + x) * RowHeight
-                sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
@@ -1036,7 +1037,7 @@ Partial Public Class PondReportWindow
             gridLines = New Path
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(235, Byte), CType(235, Byte), CType(235, Byte)))
             gridLines.StrokeThickness = 1 : sData = ""
-            Y1 = MarginT + 4 * RowHeight : sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            Y1 = MarginT + 4 * RowHeight : sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -1045,7 +1046,7 @@ Partial Public Class PondReportWindow
             gridLines.Stroke = Brushes.DarkGray
             gridLines.StrokeThickness = 1 : sData = ""
             X1 = MarginL : Y1 = MarginT + 3 * RowHeight : X2 = X1 + 30.0 * _gridScale : Y2 = Y1 + 38.0 * RowHeight
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2 : sData = sData & " V " & Y2 : sData = sData & " H " & X1 : sData = sData & " V " & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -1152,7 +1153,7 @@ Partial Public Class PondReportWindow
             gridLines.StrokeThickness = RowHeight : sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(235, Byte), CType(235, Byte), CType(235, Byte)))
             X1 = MarginL + 6.0 * _gridScale : Y1 = MarginT + 26.5 * RowHeight : X2 = X1 + 24.0 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
@@ -1217,7 +1218,7 @@ Partial Public Class PondReportWindow
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(CType(235, Byte), CType(235, Byte), CType(235, Byte)))
             ' The Austin heading band is row 34, right after the seventh FDOT row.
             X1 = MarginL + 6.0 * _gridScale : Y1 = MarginT + 34.5 * RowHeight : X2 = X1 + 24.0 * _gridScale
-            sData = sData & " M " & X1 & "," & Y1 : sData = sData & " H " & X2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             vCnv.Children.Add(gridLines)
 
