@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows.Media.Animation
 Imports System.Security
 Imports System.Security.Permissions
@@ -77,9 +78,9 @@ Partial Public Class PondDesignWindow
                             ' In VB, + binds tighter than &, so the 1.5 is added to the canvas
                             ' y before the number is turned into text. The 1.5 is half the 3
                             ' px stroke.
-                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1) + 1.5
-                            sData = sData & " L " & XCanvas(X1) & "," & YCanvas(Y1) + 1.5
-                            sData = sData & " C " & XCanvas(PWall1) & "," & YCanvas(PInner1) & "," & XCanvas(YPT) & "," & YCanvas(PInner2) & "," & XCanvas(X2) & "," & YCanvas(Y2) + 1.5
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                            sData = sData & " C " & Convert.ToString(XCanvas(PWall1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner1), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(YPT), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 1.5, CultureInfo.InvariantCulture)
                             DrawnGen = True
                             Exit For
                         End If
@@ -102,9 +103,9 @@ Partial Public Class PondDesignWindow
 
                             X2 = 0 + RiserWid * 0.5 + adj
 
-                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1) + 1.5
-                            sData = sData & " L " & XCanvas(X1 + wallthick) & "," & YCanvas(Y1) + 1.5
-                            sData = sData & " C " & XCanvas(PWall2) & "," & YCanvas(PInner1) & "," & XCanvas(YPT) & "," & YCanvas(PInner2) & "," & XCanvas(X2) & "," & YCanvas(Y2) + 1.5
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(XCanvas(X1 + wallthick), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                            sData = sData & " C " & Convert.ToString(XCanvas(PWall2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner1), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(YPT), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 1.5, CultureInfo.InvariantCulture)
                             DrawnGen = True
                             Exit For
                         ElseIf SideView = True And i1 > 1 And CSM(i1, Rno) = True And CSI(i1, Rno) > 0 And ActiveCulv(i1, Rno) = True And CSI(i1, Rno) < PlotElev Then
@@ -125,9 +126,9 @@ Partial Public Class PondDesignWindow
 
                             X2 = 0 + RiserWid * 0.5 + adj
 
-                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1) + 1.5
-                            sData = sData & " L " & XCanvas(X1 + wallthick) & "," & YCanvas(Y1) + 1.5
-                            sData = sData & " C " & XCanvas(PWall2) & "," & YCanvas(PInner1) & "," & XCanvas(YPT) & "," & YCanvas(PInner2) & "," & XCanvas(X2) & "," & YCanvas(Y2) + 1.5
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                            sData = sData & " L " & Convert.ToString(XCanvas(X1 + wallthick), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                            sData = sData & " C " & Convert.ToString(XCanvas(PWall2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner1), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(YPT), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 1.5, CultureInfo.InvariantCulture)
                             DrawnGen = True
                             Exit For
                         ElseIf i1 = 1 And WSEL(i1, Rno) > 0 And ActiveWeir(i1, Rno) = True And WSEL(i1, Rno) < PlotElev Then
@@ -145,11 +146,11 @@ Partial Public Class PondDesignWindow
 
                             X2 = X1 + RiserWid * 0.4
 
-                            sData = " M " & XCanvas(X1) & "," & YCanvas(Y1) + 1.5
-                            sData = sData & " C " & XCanvas(PWall1) & "," & YCanvas(PInner1) & "," & XCanvas(PConst) & "," & YCanvas(PInner2) & "," & XCanvas(X2) & "," & YCanvas(Y2) + 1.5
+                            sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                            sData = sData & " C " & Convert.ToString(XCanvas(PWall1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner1), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(PConst), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 1.5, CultureInfo.InvariantCulture)
 
                             X2 = X1 + RiserWid * 0.6
-                            sData = sData & " L " & XCanvas(X2) & "," & YCanvas(Y2) + 1.5
+                            sData = sData & " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 1.5, CultureInfo.InvariantCulture)
                             Y1 = RiserElev
                             PInner1 = Y1
                             X1 = X2
@@ -158,7 +159,7 @@ Partial Public Class PondDesignWindow
                             X2 = 0 + RiserWid * 0.5 + adj
                             Y2 = PlotElev
                             PInner2 = Y2
-                            sData = sData & " C " & XCanvas(PWall1) & "," & YCanvas(PInner1) & "," & XCanvas(PConst) & "," & YCanvas(PInner2) & "," & XCanvas(X2) & "," & YCanvas(Y2) + 1.5
+                            sData = sData & " C " & Convert.ToString(XCanvas(PWall1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner1), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(PConst), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 1.5, CultureInfo.InvariantCulture)
                             DrawnGen = True
                             Exit For
                         End If
@@ -169,9 +170,9 @@ Partial Public Class PondDesignWindow
             DrawnGen = False
 
             If DrawnGen = False Then
-                sData = sData & " M " & XCanvas(RiserX(0) + adj) & "," & YCanvas(RiserY(0)) + 1.5
+                sData = sData & " M " & Convert.ToString(XCanvas(RiserX(0) + adj), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(RiserY(0)) + 1.5, CultureInfo.InvariantCulture)
                 For Y = 1 To npts
-                    sData = sData & " L " & XCanvas(RiserX(Y) + adj) & "," & YCanvas(RiserY(Y)) + 1.5
+                    sData = sData & " L " & Convert.ToString(XCanvas(RiserX(Y) + adj), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(RiserY(Y)) + 1.5, CultureInfo.InvariantCulture)
                 Next Y
             End If
 
@@ -208,9 +209,9 @@ Partial Public Class PondDesignWindow
                         YPT = PWall2
                         X2 = 0 + RiserWid * 0.5 + adj
 
-                        sData = " M " & XCanvas(X1) & "," & YCanvas(Y1) + 1.5
-                        sData = sData & " L " & XCanvas(X1 + 0.25 * SIFeetFactor) & "," & YCanvas(Y1) + 1.5
-                        sData = sData & " C " & XCanvas(PWall2) & "," & YCanvas(PInner1) & "," & XCanvas(YPT) & "," & YCanvas(PInner2) & "," & XCanvas(X2) & "," & YCanvas(Y2) + 1.5
+                        sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvas(X1 + 0.25 * SIFeetFactor), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                        sData = sData & " C " & Convert.ToString(XCanvas(PWall2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner1), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(YPT), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 1.5, CultureInfo.InvariantCulture)
                         DrawnGen = True
                         Exit For
                     ElseIf CSM(i1, Rno) = True And CSI(i1, Rno) > 0 And ActiveCulv(i1, Rno) = True And CSI(i1, Rno) < PlotElev Then
@@ -226,9 +227,9 @@ Partial Public Class PondDesignWindow
                         YPT = PWall2
                         X2 = 0 + RiserWid * 0.5 + adj
 
-                        sData = " M " & XCanvas(X1) & "," & YCanvas(Y1) + 1.5
-                        sData = sData & " L " & XCanvas(X1 + 0.25 * SIFeetFactor) & "," & YCanvas(Y1) + 1.5
-                        sData = sData & " C " & XCanvas(PWall2) & "," & YCanvas(PInner1) & "," & XCanvas(YPT) & "," & YCanvas(PInner2) & "," & XCanvas(X2) & "," & YCanvas(Y2) + 1.5
+                        sData = " M " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvas(X1 + 0.25 * SIFeetFactor), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) + 1.5, CultureInfo.InvariantCulture)
+                        sData = sData & " C " & Convert.ToString(XCanvas(PWall2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner1), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(YPT), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(PInner2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 1.5, CultureInfo.InvariantCulture)
                         DrawnGen = True
                         Exit For
                     End If
@@ -244,8 +245,8 @@ Partial Public Class PondDesignWindow
                     Y1 = YCanvas(RiserElev) + 1.5
                     X2 = XCanvas(0 + RiserWid * 0.5 + adj)
                     Y2 = Y1
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End If
             Else
                 ' In plan view the crest spans the full riser width.
@@ -253,8 +254,8 @@ Partial Public Class PondDesignWindow
                 Y1 = YCanvas(RiserElev) + 1.5
                 X2 = XCanvas(0 + RiserWid * 0.5 + adj)
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             End If
             p.Data = Media.Geometry.Parse(sData)
             SchematicDiagram.Children.Add(p)  ' riser outline   
@@ -278,8 +279,8 @@ Partial Public Class PondDesignWindow
                 Y1 = YCanvas(PlotElev) + 1.5
                 Y2 = Y1
 
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 p.Data = Media.Geometry.Parse(sData)
                 SchematicDiagram.Children.Add(p)  ' riser outline  
             End If
@@ -306,8 +307,8 @@ Partial Public Class PondDesignWindow
                 X2 = XCanvas(0 + RiserWid * 0.5 + adj)
                 Y2 = Y1
 
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 p.Data = Media.Geometry.Parse(sData)
                 SchematicDiagram.Children.Add(p)  ' riser outline  
