@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Documents
@@ -147,8 +148,8 @@ Partial Public Class PondReportWindow
                     X1 = MarginL
                     Y1 = MarginT + (3.5 + X) * _gridScale
                     X2 = X1 + 30 * _gridScale
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " H " & X2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 Next
                 gridLines.Data = Geometry.Parse(sData)
                 can.Children.Add(gridLines)
@@ -165,25 +166,25 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 2 * _gridScale
                 X2 = X1 + 30 * _gridScale
                 Y2 = Y1 + 2 * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
-                sData = sData & " V " & Y2
-                sData = sData & " H " & X1
-                sData = sData & " V " & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 X1 = MarginL + 2 * _gridScale
                 Y1 = MarginT + 2 * _gridScale
                 ' All column dividers run 38 units, from 2 down to 40, to match the outer border
                 ' drawn after the headings.
                 Y2 = Y1 + 38 * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 X1 = MarginL + 6 * _gridScale
                 Y1 = MarginT + 2 * _gridScale
                 Y2 = Y1 + 38 * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                 ' These dividers fall at 12, 15, 18, 21, 24 and 27 grid units. With the lines at 2
                 ' and 6, they bound the eight columns. Heading and data lefts sit 0.2 units inside
@@ -192,8 +193,8 @@ Partial Public Class PondReportWindow
                     X1 = MarginL + X * _gridScale
                     Y1 = MarginT + 2 * _gridScale
                     Y2 = Y1 + 38 * _gridScale
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " V " & Y2
+                    sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
                 gridLines.Data = Geometry.Parse(sData)
                 can.Children.Add(gridLines)
@@ -482,11 +483,11 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 2 * _gridScale
                 X2 = X1 + 30 * _gridScale
                 Y2 = Y1 + 38 * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
-                sData = sData & " V " & Y2
-                sData = sData & " H " & X1
-                sData = sData & " V " & Y1
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 can.Children.Add(gridLines)
 
