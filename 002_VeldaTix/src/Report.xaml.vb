@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
@@ -122,8 +123,8 @@ Partial Public Class PondReportWindow
                     X1 = MarginL
                     Y1 = MarginT + (3.5 + X) * _gridScale
                     X2 = X1 + 30 * _gridScale
-                    sData &= " M " & X1 & "," & Y1
-                    sData &= " H " & X2
+                    sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData &= " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 Next
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                 myCanvas.Children.Add(gridLines)
@@ -138,43 +139,43 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 2 * _gridScale
                 X2 = X1 + 30 * _gridScale
                 Y2 = Y1 + 2 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
-                sData &= " V " & Y2
-                sData &= " H " & X1
-                sData &= " V " & Y1
+                sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 'vert. lines
                 X1 = MarginL + 2 * _gridScale
                 Y1 = MarginT + 2 * _gridScale
                 Y2 = Y1 + 38 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X1 = MarginL + 6 * _gridScale
                 Y1 = MarginT + 2 * _gridScale
                 Y2 = Y1 + 38 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X1 = MarginL + 14 * _gridScale
                 Y1 = MarginT + 2 * _gridScale
                 Y2 = Y1 + 38 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " V " & Y2
+                sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 ' The return-period dividers start at 3, below the "Peak Outflow" caption that
                 ' spans them.
                 Y1 = MarginT + 3 * _gridScale
                 Y2 = Y1 + 37 * _gridScale
                 For X = 14 To 28 Step 2
                     X1 = MarginL + X * _gridScale
-                    sData &= " M " & X1 & "," & Y1
-                    sData &= " V " & Y2
+                    sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData &= " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Next
                 'horiz. lines part2
                 X1 = MarginL + 14 * _gridScale
                 ' Closes the caption cell over the return-period columns, 14 to 30.
                 Y1 = MarginT + 3 * _gridScale
                 X2 = X1 + 16 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
+                sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                 myCanvas.Children.Add(gridLines)
                 ' add headings
@@ -268,11 +269,11 @@ Partial Public Class PondReportWindow
                 Y1 = MarginT + 2 * _gridScale
                 X2 = X1 + 30 * _gridScale
                 Y2 = Y1 + 38 * _gridScale
-                sData &= " M " & X1 & "," & Y1
-                sData &= " H " & X2
-                sData &= " V " & Y2
-                sData &= " H " & X1
-                sData &= " V " & Y1
+                sData &= " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(X1, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                 myCanvas.Children.Add(gridLines)
                 '-----------------------
