@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Documents
@@ -134,8 +135,8 @@ Partial Public Class PondReportWindow
                 Y2 = Y1
                 ' This draws a horizontal rule 30 grid units long at 1.5 grid units below the top
                 ' margin.
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(X2, CultureInfo.InvariantCulture)
                 gridLines.Data = System.Windows.Media.Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
 
