@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Shapes
@@ -534,11 +535,11 @@ Partial Public Class PondDesignWindow
         X1 = XCanvas(0 + Adj - Width * 0.5)
         X2 = XCanvas(0 + Adj + Width * 0.5)
 
-        Pd = " M " & X1 & "," & Y1
-        Pd = Pd & " L " & X1 & "," & Y2
-        Pd = Pd & " L " & X2 & "," & Y2
-        Pd = Pd & " L " & X2 & "," & Y1
-        Pd = Pd & " L " & X1 & "," & Y1
+        Pd = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        Pd = Pd & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        Pd = Pd & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        Pd = Pd & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        Pd = Pd & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
         P.Data = Geometry.Parse(Pd)
         SchematicDiagram.Children.Add(P)
