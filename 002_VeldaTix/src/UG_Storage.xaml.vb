@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows.Threading
 Imports System.Windows
 Imports System.Windows.Controls
@@ -98,21 +99,21 @@ Partial Public Class PondDesignWindow
         X2 = X1
         Y2 = YCanvasUGL(TotWidth)
 
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ' The midpoint of the x = 0 edge anchors the rotated width label below.
         X = X1 : Yside = Y2 + (Y1 - Y2) * 0.5
 
         X2 = XCanvasUGL(TotLength)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         ' The midpoint of the TotWidth edge anchors the length label below.
         Xmid = X1 + (X2 - X1) * 0.5 : Ymid = Y2
 
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
         myPath.Data = Geometry.Parse(sData)
 
@@ -167,15 +168,15 @@ Partial Public Class PondDesignWindow
             ' + 2 = 23 down to 3 - 2 = 1.
             Y1 = YCanvasUGL(TotWidth - ChX1 * 0.5 + 0.5 * UGSpan(Rno))
             X1 = XCanvasUGL(UGEnds(Rno))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
             X2 = XCanvasUGL(UGEnds(Rno) + ChHeaderSpan)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Y2 = YCanvasUGL(0 + ChX1 * 0.5 - 0.5 * UGSpan(Rno))
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             X2 = X1
-            sData = sData & " L " & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             myPath.Data = Geometry.Parse(sData)
             CanvasUGL.Children.Add(myPath)
@@ -194,15 +195,15 @@ Partial Public Class PondDesignWindow
             Y1 = YCanvasUGL(TotWidth - ChX1 * 0.5 + 0.5 * UGSpan(Rno))
             ' The outflow header begins where the chamber rows end.
             X1 = XCanvasUGL(UGEnds(Rno) + ChHeaderSpan + UGLength(Rno))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Y2 = Y1
             X2 = XCanvasUGL(UGEnds(Rno) + ChHeaderSpan + UGLength(Rno) + ChHeaderSpan)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Y2 = YCanvasUGL(0 + ChX1 * 0.5 - 0.5 * UGSpan(Rno))
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             X2 = X1
-            sData = sData & " L " & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             myPath.Data = Geometry.Parse(sData)
             CanvasUGL.Children.Add(myPath)
@@ -275,19 +276,19 @@ Partial Public Class PondDesignWindow
             ' at 23 and 19.
             Y1 = YCanvasUGL(TotWidth - ChX1 * 0.5 - Y * ChX1 + 0.5 * UGSpan(Rno))
             X1 = XCanvasUGL(UGEnds(Rno) + ChHeaderSpan)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             Y2 = Y1
             X2 = XCanvasUGL(UGEnds(Rno) + UGLength(Rno) + ChHeaderSpan)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             Y2 = YCanvasUGL(TotWidth - ChX1 * 0.5 - Y * ChX1 - 0.5 * UGSpan(Rno))
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             X2 = X1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             myPath.Data = Geometry.Parse(sData)
             CanvasUGL.Children.Add(myPath)
