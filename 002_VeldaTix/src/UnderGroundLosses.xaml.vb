@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
@@ -30,10 +31,10 @@ Partial Public Class PondDesignWindow
         X1 = XCanvas(-1.0 * RiserWid * 0.5 + Adj)
         Y1 = YCanvas(CurrentTopOfPond(Rno))
 
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         X2 = XCanvas(1.0 * RiserWid * 0.5 + Adj)
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Dim Hstr As Single
         ' The chamber bottom stops at the first culvert's invert only when that culvert is active,
         ' has a positive rise and its invert lies above zero and below Ele(0); otherwise it goes
@@ -44,10 +45,10 @@ Partial Public Class PondDesignWindow
             Hstr = YCanvas(Ele(0, Rno))
         End If
         Y2 = Hstr
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = X1
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         r.Data = Geometry.Parse(sData)
         SchematicDiagram.Children.Add(r)
 
@@ -60,30 +61,30 @@ Partial Public Class PondDesignWindow
         'From left corner of structure 
         X1 = XCanvas(-1.0 * RiserWid * 0.5 - (0.33 * SIFeetFactor) + Adj)
         Y1 = YCanvas(CurrentTopOfPond(Rno))
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         X2 = XCanvas(-1.0 * RiserWid * 0.5 + Adj)
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         ' Hstr is reused so the outside walls end at the same bottom as the chamber; it must be
         ' set before this point.
         Y2 = Hstr
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = X1
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         'From right corner of structure 
         X1 = XCanvas(1.0 * RiserWid * 0.5 + Adj)
         Y1 = YCanvas(CurrentTopOfPond(Rno))
         ' A second M starts a separate figure, so both walls live in one Path.
-        sData = sData & " M " & X1 & "," & Y1
+        sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         X2 = XCanvas(1.0 * RiserWid * 0.5 + (0.33 * SIFeetFactor) + Adj)
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Y2 = Hstr
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         X2 = X1
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         r.Data = Geometry.Parse(sData)
         SchematicDiagram.Children.Add(r)
 
@@ -114,15 +115,15 @@ Partial Public Class PondDesignWindow
             ' The inside wall is 0.25*SIFeetFactor thick, centred on Adj.
             X1 = XCanvas(-1.0 * 0.125 * SIFeetFactor + Adj)
             Y1 = YCanvas(CurrentTopOfPond(Rno))
-            sData = sData & " M " & X1 & "," & Y1
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             X2 = XCanvas(1.0 * 0.125 * SIFeetFactor + Adj)
             Y2 = Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Y2 = Hstr
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             X2 = X1
-            sData = sData & " L " & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             r.Data = Geometry.Parse(sData)
             SchematicDiagram.Children.Add(r)
         End If
@@ -139,8 +140,8 @@ Partial Public Class PondDesignWindow
         sData = ""
         ' Offsets scale with canvas width, not height: with Width=600 the line runs 6 to 30 px
         ' right of HxR and the dot is 9 px across.
-        sData = " M " & XCanvas(HxR) + (0.01 * SchematicDiagram.Width) & "," & YCanvas(Hy)
-        sData = sData & " L " & XCanvas(HxR) + (0.05 * SchematicDiagram.Width) & "," & YCanvas(Hy)
+        sData = " M " & Convert.ToString(XCanvas(HxR) + (0.01 * SchematicDiagram.Width), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Hy), CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(XCanvas(HxR) + (0.05 * SchematicDiagram.Width), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Hy), CultureInfo.InvariantCulture)
         ' The path is built and stored in HhandleRt even when HxR is not positive, but it is only
         ' added to the canvas when HxR > 0.
         If HxR > 0 Then
@@ -178,8 +179,8 @@ Partial Public Class PondDesignWindow
             HhandleLt.Opacity = 0.75
             HhandleLt.IsHitTestVisible = False
             sData = ""
-            sData = " M " & XCanvas(HxL) - (0.01 * SchematicDiagram.Width) & "," & YCanvas(Hy)
-            sData = sData & " L " & XCanvas(HxL) - (0.05 * SchematicDiagram.Width) & "," & YCanvas(Hy)
+            sData = " M " & Convert.ToString(XCanvas(HxL) - (0.01 * SchematicDiagram.Width), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Hy), CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(XCanvas(HxL) - (0.05 * SchematicDiagram.Width), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Hy), CultureInfo.InvariantCulture)
 
             HhandleLt.Data = Geometry.Parse(sData)
             SchematicDiagram.Children.Add(HhandleLt)
