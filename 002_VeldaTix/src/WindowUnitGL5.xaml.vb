@@ -1,4 +1,5 @@
 Option Explicit On
+Imports System.Globalization
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Shapes
 Imports System.Windows.Documents
@@ -120,27 +121,27 @@ Partial Public Class PondDesignWindow
         Y1 = YCanvasUGL(0.0)
         X2 = X1
         Y2 = YCanvasUGL(Yo)
-        sData = " M " & X1 & "," & Y1
-        sData = sData & " L " & X2 & "," & Y2
+        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Xv = X1
         Yv = Y2 + (Y1 - Y2) * 0.5
 
         ' The outline steps in from ULength to UWidth below the top band. When F1 is 0, UTop
         ' equals Yo and the step collapses to a plain rectangle.
         X2 = XCanvasUGL(ULength)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
         Dim ttx As Single = X1 + (X2 - X1) * 0.5
 
         Dim tty As Single = Y2
         Y2 = YCanvasUGL(Yo - UTop)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         X2 = XCanvasUGL(UWidth)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
         Y2 = Y1
-        sData = sData & " L " & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
 
         CanvasUGL.Children.Add(p)
@@ -220,15 +221,15 @@ Partial Public Class PondDesignWindow
                 ' Shifted by Ys so each chamber starts at the centre of its cap.
                 X1 = XCanvasUGL(Xe + UGEnds(Rno) / InchesPerFt + X * UGLength(Rno) + Ys)
 
-                sData = " M " & X1 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Y2 = YCanvasUGL(Yo - UGSides(Rno) / InchesPerFt - Y * (UGSpan(Rno) + UGSpacing(Rno)) / InchesPerFt - UGSpan(Rno) / InchesPerFt)
                 X2 = X1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasUGL(Xe + UGEnds(Rno) / InchesPerFt + (X + 1) * UGLength(Rno) + 1.0F * Ys)
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 Y2 = Y1
-                sData = sData & " L " & X2 & "," & Y2
-                sData = sData & " L " & X1 & "," & Y1
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 p.Data = Geometry.Parse(sData)
                 CanvasUGL.Children.Add(p)
 
