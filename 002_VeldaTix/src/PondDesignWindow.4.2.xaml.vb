@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -78,7 +79,7 @@ Partial Public Class PondDesignWindow
         ' T0 drops the y-axis below the pond bottom when an active culvert inlet sits under it.
         ' Fix truncates toward zero before 1 is taken off. An invert 2.4 below the bottom gives
         ' Fix(-2.4) - 1 = -3.
-        If CSR(1, Rno) > 0 And ActiveCulv(1, Rno) And CSI(1, Rno) < Ele(0, Rno) And CSI(1, Rno) < Ele(0, Rno) Then T0 = Fix(CSI(1, Rno) - Ele(0, Rno)) - 1
+        If CSR(1, Rno) > 0 And ActiveCulv(1, Rno) And CSI(1, Rno) < Ele(0, Rno) And CSI(1, Rno) > 0 Then T0 = Fix(CSI(1, Rno) - Ele(0, Rno)) - 1
 
         ' Now X0 is 0
         Dim X0 As Single = 0
@@ -224,8 +225,8 @@ Partial Public Class PondDesignWindow
                 YFrac += 1 / BigMi
                 Y1 = YCanvasPlPr(T0 + (YFrac * BigMajor))
                 Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
         Next
         myPath.Data = Geometry.Parse(sData)
@@ -249,8 +250,8 @@ Partial Public Class PondDesignWindow
             Y1 = YCanvasPlPr(T0) + 0.01 * CanvasPlPr.Height
             X2 = X1
             Y2 = YCanvasPlPr(YTop)
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' *** add X-axis labels below the X-axis
             Dim Lbl As New Label()
@@ -299,8 +300,8 @@ Partial Public Class PondDesignWindow
             X2 = XCanvasPlPr(X0 + xRng * BigMajorX) + 0.01 * CanvasPlPr.Width
             Y1 = YCanvasPlPr(T0 + (ce * BigMajor))
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' Add the y-axis text to the left side of the canvas
             Dim YAxLab As New Label()
@@ -530,12 +531,12 @@ Partial Public Class PondDesignWindow
             ' keeps the slot number.
             myPath.ToolTip = WType(W, Rno) & " Weir " & Format(W - 1, "0")
             myPath.Cursor = Cursors.Hand
-            sData = " M " & XCanvasPlPr(TwoPts(W, 0) + WeirX) & "," & YCanvasPlPr(TwoStage(W, 0) - Ele(0, Rno))  ' (pixels)
+            sData = " M " & Convert.ToString(XCanvasPlPr(TwoPts(W, 0) + WeirX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(TwoStage(W, 0) - Ele(0, Rno)), CultureInfo.InvariantCulture)  ' (pixels)
             For X = 1 To RowPrs
-                sData = sData & " L " & XCanvasPlPr(TwoPts(W, X) + WeirX) _
-                    & "," & YCanvasPlPr(TwoStage(W, X) - Ele(0, Rno))  ' (pixels)
+                sData = sData & " L " & Convert.ToString(XCanvasPlPr(TwoPts(W, X) + WeirX), CultureInfo.InvariantCulture) _
+                    & "," & Convert.ToString(YCanvasPlPr(TwoStage(W, X) - Ele(0, Rno)), CultureInfo.InvariantCulture)  ' (pixels)
             Next
-            sData = sData & " L " & XCanvasPlPr(TwoPts(W, 0) + WeirX) & "," & YCanvasPlPr(TwoStage(W, 0) - Ele(0, Rno))   ' (pixels)
+            sData = sData & " L " & Convert.ToString(XCanvasPlPr(TwoPts(W, 0) + WeirX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(TwoStage(W, 0) - Ele(0, Rno)), CultureInfo.InvariantCulture)   ' (pixels)
 
             myPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(myPath)
@@ -551,10 +552,10 @@ Partial Public Class PondDesignWindow
             ' The outline stops at the last point without closing, so the top of the opening has
             ' no edge. The & operator binds after the subtraction, so each y is raised 1.5 px,
             ' which is half the 3 px stroke.
-            sData = " M " & XCanvasPlPr(TwoPts(W, 0) + WeirX) & "," & YCanvasPlPr(TwoStage(W, 0) - Ele(0, Rno)) - 1.5    ' (pixels)
+            sData = " M " & Convert.ToString(XCanvasPlPr(TwoPts(W, 0) + WeirX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(TwoStage(W, 0) - Ele(0, Rno)) - 1.5, CultureInfo.InvariantCulture)    ' (pixels)
             For X = 1 To RowPrs
-                sData = sData & " L " & XCanvasPlPr(TwoPts(W, X) + WeirX) _
-                    & "," & YCanvasPlPr(TwoStage(W, X) - Ele(0, Rno)) - 1.5
+                sData = sData & " L " & Convert.ToString(XCanvasPlPr(TwoPts(W, X) + WeirX), CultureInfo.InvariantCulture) _
+                    & "," & Convert.ToString(YCanvasPlPr(TwoStage(W, X) - Ele(0, Rno)) - 1.5, CultureInfo.InvariantCulture)
             Next
             myPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(myPath)
@@ -627,13 +628,13 @@ Partial Public Class PondDesignWindow
             End If
 
             ' The culvert is plotted from the pond to the right of the plotted section, creating a side view of the pipe
-            sData = sData & " M " & XCanvasPlPr(CulvDelta + TextX) & "," & YCanvasPlPr(CSI(W, Rno) - Ele(0, Rno) + CSR(W, Rno) / InchesPerFt)       ' draws up from culvert, not down
+            sData = sData & " M " & Convert.ToString(XCanvasPlPr(CulvDelta + TextX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(CSI(W, Rno) - Ele(0, Rno) + CSR(W, Rno) / InchesPerFt), CultureInfo.InvariantCulture)       ' draws up from culvert, not down
             ' The pipe is drawn as a side view, from the pond wall to the right end of the grid,
             ' one rise CSR / InchesPerFt tall above the invert.
-            sData = sData & " H " & XCanvasPlPr(X0 + xRng * BigMajorX)
-            sData = sData & " V " & YCanvasPlPr(CSI(W, Rno) - Ele(0, Rno))
-            sData = sData & " H " & XCanvasPlPr(CulvDelta + TextX)
-            sData = sData & " V " & YCanvasPlPr(CSI(W, Rno) - Ele(0, Rno) + CSR(W, Rno) / InchesPerFt)
+            sData = sData & " H " & Convert.ToString(XCanvasPlPr(X0 + xRng * BigMajorX), CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(YCanvasPlPr(CSI(W, Rno) - Ele(0, Rno)), CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(XCanvasPlPr(CulvDelta + TextX), CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(YCanvasPlPr(CSI(W, Rno) - Ele(0, Rno) + CSR(W, Rno) / InchesPerFt), CultureInfo.InvariantCulture)
 
             myPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(myPath)
@@ -739,10 +740,10 @@ Partial Public Class PondDesignWindow
                 ' The shift of -RiserWid/2 - RiserVert puts the riser's outer right edge on the
                 ' culvert's left end. With RiserWid 4 and RiserVert 0.5, the box runs from 5 units
                 ' left of CulvDelta + TextX up to that point.
-                sData = " M " & XCanvasPlPr(CulvDelta + TwoPts(W, 0) + TextX - (RiserWid * 0.5) - RiserVert) & "," & YCanvasPlPr(TwoStage(W, 0) - Ele(0, Rno))
+                sData = " M " & Convert.ToString(XCanvasPlPr(CulvDelta + TwoPts(W, 0) + TextX - (RiserWid * 0.5) - RiserVert), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(TwoStage(W, 0) - Ele(0, Rno)), CultureInfo.InvariantCulture)
                 For X = 1 To RSLen
-                    sData = sData & " L " & XCanvasPlPr(CulvDelta + TwoPts(W, X) + TextX - (RiserWid * 0.5) - RiserVert) _
-                        & "," & YCanvasPlPr(TwoStage(W, X) - Ele(0, Rno))
+                    sData = sData & " L " & Convert.ToString(XCanvasPlPr(CulvDelta + TwoPts(W, X) + TextX - (RiserWid * 0.5) - RiserVert), CultureInfo.InvariantCulture) _
+                        & "," & Convert.ToString(YCanvasPlPr(TwoStage(W, X) - Ele(0, Rno)), CultureInfo.InvariantCulture)
                 Next
                 myPath.Data = Geometry.Parse(sData)
                 CanvasPlPr.Children.Add(myPath)
@@ -765,8 +766,8 @@ Partial Public Class PondDesignWindow
                         X1 = XCanvasPlPr(CulvDelta + TwoPts(W, 0) + TextX - RiserWid - RiserVert * 2) + 2
                         X2 = X1
                         Y2 = YCanvasPlPr(WSEL(1, Rno) - Ele(0, Rno))
-                        sData = " M " & X1 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         myPath.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(myPath)
                     End If
@@ -787,8 +788,8 @@ Partial Public Class PondDesignWindow
                         X1 = XCanvasPlPr(CulvDelta + TextX - RiserWid - RiserVert * 2) + 2
                         X2 = X1
                         Y2 = YCanvasPlPr(CSI(W, Rno) + CSR(W, Rno) / InchesPerFt - Ele(0, Rno))
-                        sData = " M " & X1 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         myPath.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(myPath)
                     End If
@@ -815,11 +816,11 @@ Partial Public Class PondDesignWindow
                 Dim HdWlThick As Single = 1 * SIFeetFactor
                 X1 = XCanvasPlPr(CulvDelta + TextX - HdWlThick)
                 X2 = XCanvasPlPr(CulvDelta + TextX)
-                HdWlTists = " M " & X1 & "," & Y1
-                HdWlTists = HdWlTists & " L " & X1 & "," & Y2
-                HdWlTists = HdWlTists & " L " & X2 & "," & Y2
-                HdWlTists = HdWlTists & " L " & X2 & "," & Y1
-                HdWlTists = HdWlTists & " L " & X1 & "," & Y1
+                HdWlTists = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                HdWlTists = HdWlTists & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                HdWlTists = HdWlTists & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                HdWlTists = HdWlTists & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                HdWlTists = HdWlTists & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                 HdWl.Data = Geometry.Parse(HdWlTists)
                 CanvasPlPr.Children.Add(HdWl)
@@ -849,8 +850,8 @@ Partial Public Class PondDesignWindow
                         ' culvert end.
                         X1 = XCanvasPlPr(CulvDelta + TextX) - CulvRestrictor.StrokeThickness * 0.5
                         X2 = X1
-                        sData = " M " & X1 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         CulvRestrictor.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(CulvRestrictor)
                     End If
@@ -871,8 +872,8 @@ Partial Public Class PondDesignWindow
                     End If
                     X1 = XCanvasPlPr(CulvDelta + TextX) - CulvRestrictor.StrokeThickness * 0.5
                     X2 = X1
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     CulvRestrictor.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(CulvRestrictor)
 
@@ -889,8 +890,8 @@ Partial Public Class PondDesignWindow
                     Y2 = YCanvasPlPr(CSRP(1, Rno) - Ele(0, Rno) + CSRPDia(1, Rno) / InchesPerFt)
                     X1 = XCanvasPlPr(CulvDelta + TextX) - CulvRestrictor.StrokeThickness * 0.5
                     X2 = X1
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     CulvRestrictor.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(CulvRestrictor)
             End Select
@@ -916,8 +917,8 @@ Partial Public Class PondDesignWindow
                     ' This is the riser's outer left wall, because TwoPts(1, 0) is the riser box's
                     ' left point. RL is added without dividing by InchesPerFt.
                     X1 = XCanvasPlPr(CulvDelta + TwoPts(1, 0) + TextX - (RiserWid * 0.5) - RiserVert)
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X1 & "," & Y2
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     RiserCircle2.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(RiserCircle2)
                 Else
@@ -951,10 +952,10 @@ Partial Public Class PondDesignWindow
                     RiserCircle2.StrokeThickness = 2
                     ' The shift of -RiserWid/2 puts the box's right edge on the culvert end,
                     ' matching the riser placement.
-                    sData = " M " & XCanvasPlPr(PerfPts(0) + TextX + CulvDelta - (RiserWid * 0.5)) & "," & YCanvasPlPr(PerfStage(0) - Ele(0, Rno))
+                    sData = " M " & Convert.ToString(XCanvasPlPr(PerfPts(0) + TextX + CulvDelta - (RiserWid * 0.5)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasPlPr(PerfStage(0) - Ele(0, Rno)), CultureInfo.InvariantCulture)
                     For X = 1 To PerfLen
-                        sData = sData & " L " & XCanvasPlPr(PerfPts(X) + TextX + CulvDelta - (RiserWid * 0.5)) _
-                            & "," & YCanvasPlPr(PerfStage(X) - Ele(0, Rno))
+                        sData = sData & " L " & Convert.ToString(XCanvasPlPr(PerfPts(X) + TextX + CulvDelta - (RiserWid * 0.5)), CultureInfo.InvariantCulture) _
+                            & "," & Convert.ToString(YCanvasPlPr(PerfStage(X) - Ele(0, Rno)), CultureInfo.InvariantCulture)
                     Next
                     RiserCircle2.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(RiserCircle2)
@@ -974,10 +975,10 @@ Partial Public Class PondDesignWindow
                         sData = ""
                         myPath.Stroke = Brushes.Gray
                         myPath.StrokeThickness = 6
-                        sData = sData & " M " & XCanvasPlPr(BarPts(X) + TextX + CulvDelta - (RiserWid * 0.5)) _
-                            & "," & YCanvasPlPr(BarStage(X) - Ele(0, Rno))
-                        sData = sData & " L " & XCanvasPlPr(BarPts(X + 1) + TextX + CulvDelta - (RiserWid * 0.5)) _
-                            & "," & YCanvasPlPr(BarStage(X + 1) - Ele(0, Rno))
+                        sData = sData & " M " & Convert.ToString(XCanvasPlPr(BarPts(X) + TextX + CulvDelta - (RiserWid * 0.5)), CultureInfo.InvariantCulture) _
+                            & "," & Convert.ToString(YCanvasPlPr(BarStage(X) - Ele(0, Rno)), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvasPlPr(BarPts(X + 1) + TextX + CulvDelta - (RiserWid * 0.5)), CultureInfo.InvariantCulture) _
+                            & "," & Convert.ToString(YCanvasPlPr(BarStage(X + 1) - Ele(0, Rno)), CultureInfo.InvariantCulture)
                         myPath.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(myPath)
                     Next
@@ -1014,18 +1015,18 @@ Partial Public Class PondDesignWindow
                     Next
                     X1 = XCanvasPlPr(TextX + PDist * 0.5)
                     Y1 = YCanvasPlPr(TwStg)
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     X2 = XCanvasPlPr((X0 + (xRng * BigMajorX)))
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 Case Is = 1
                     ' This is the trapezoid width at the tailwater stage; the line starts at half
                     ' of it.
                     X1 = BtmLength(Rno) + 2 * TwStg * BtmSS(Rno)    ' Width of the pond at the tailwater stage
                     X1 = XCanvasPlPr(TextX + X1 * 0.5)
                     Y1 = YCanvasPlPr(TwStg)
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     X2 = XCanvasPlPr((X0 + (xRng * BigMajorX)))
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             End Select
 
@@ -1080,14 +1081,14 @@ Partial Public Class PondDesignWindow
                         ' the polygon closes.
                         X1 = XCanvasPlPr(TextX - PDist * 0.5)
                         Y1 = YCanvasPlPr(WsElev)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         midPt = XCanvasPlPr(TextX + PDist * 0.5)
                         lblWid = Y1
                     Case Is = 1
                         midPt = BtmLength(Rno) + 2 * WsElev * BtmSS(Rno)    ' Width of the pond at the water surface
                         X1 = XCanvasPlPr(TextX - midPt * 0.5)
                         Y1 = YCanvasPlPr(WsElev)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         midPt = XCanvasPlPr(TextX + midPt * 0.5)
                         lblWid = Y1
 
@@ -1101,24 +1102,24 @@ Partial Public Class PondDesignWindow
                     If StageArr(X) < WsElev And StageArr(X) > 0 Then
                         X2 = XCanvasPlPr(TextX - DistArr(X) * 0.5)
                         Y2 = YCanvasPlPr(StageArr(X))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next
                 X2 = XCanvasPlPr(TextX - DistArr(0) * 0.5)
                 Y2 = YCanvasPlPr(StageArr(0))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasPlPr(TextX + DistArr(0) * 0.5)
                 Y2 = YCanvasPlPr(StageArr(0))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 For X = 1 To Grows
                     If StageArr(X) < WsElev And StageArr(X) > 0 Then
                         X2 = XCanvasPlPr(TextX + DistArr(X) * 0.5)
                         Y2 = YCanvasPlPr(StageArr(X))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next
                 ' *** Close the line at the water surface
-                sData = sData & " L " & midPt & "," & lblWid
+                sData = sData & " L " & Convert.ToString(midPt, CultureInfo.InvariantCulture) & "," & Convert.ToString(lblWid, CultureInfo.InvariantCulture)
                 myOtlPath.Data = Geometry.Parse(sData)
                 CanvasPlPr.Children.Add(myOtlPath)
 
@@ -1131,8 +1132,8 @@ Partial Public Class PondDesignWindow
                 X1 = XCanvasPlPr(X0) - 0.01 * CanvasPlPr.Width
                 Y1 = CanvasPlPr.Height * 0.92
                 X2 = X1 + 20
-                sData = " M " & X1 & "," & Y1
-                sData = sData & " L " & X2 & "," & Y1
+                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 myOtlPath.Data = Geometry.Parse(sData)
                 CanvasPlPr.Children.Add(myOtlPath)
                 Dim RPLabel As New Label()
@@ -1186,14 +1187,14 @@ Partial Public Class PondDesignWindow
                     X1 = XCanvasPlPr(TextX - PDist * 0.5)
                     ' The 2 px drop keeps this line off a water surface line at the same stage.
                     Y1 = YCanvasPlPr(WsElev) + 2
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     midPt = XCanvasPlPr(TextX + PDist * 0.5)
                     lblWid = Y1
                 Case Is = 1
                     midPt = BtmLength(Rno) + 2 * WsElev * BtmSS(Rno)    ' Width of the pond at the action stage
                     X1 = XCanvasPlPr(TextX - midPt * 0.5)
                     Y1 = YCanvasPlPr(WsElev) + 2
-                    sData = " M " & X1 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     midPt = XCanvasPlPr(TextX + midPt * 0.5)
                     lblWid = Y1
 
@@ -1203,25 +1204,25 @@ Partial Public Class PondDesignWindow
                     If StageArr(X) < WsElev And StageArr(X) > 0 Then
                         X2 = XCanvasPlPr(TextX - DistArr(X) * 0.5)
                         Y2 = YCanvasPlPr(StageArr(X))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next
                 X2 = XCanvasPlPr(TextX - DistArr(0) * 0.5)
                 Y2 = YCanvasPlPr(StageArr(0))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasPlPr(TextX + DistArr(0) * 0.5)
                 Y2 = YCanvasPlPr(StageArr(0))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 For X = 1 To Grows
                     If StageArr(X) < WsElev And StageArr(X) > 0 Then
                         X2 = XCanvasPlPr(TextX + DistArr(X) * 0.5)
                         Y2 = YCanvasPlPr(StageArr(X))
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     End If
                 Next
             End If
             ' *** Close the line at the water surface
-            sData = sData & " L " & midPt & "," & lblWid
+            sData = sData & " L " & Convert.ToString(midPt, CultureInfo.InvariantCulture) & "," & Convert.ToString(lblWid, CultureInfo.InvariantCulture)
             myOA1.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(myOA1)
         End If
@@ -1269,18 +1270,18 @@ Partial Public Class PondDesignWindow
                             Next
                             X1 = XCanvasPlPr(TextX - PDist * 0.5)
                             Y1 = YCanvasPlPr(StageTarget(Y, Rno))
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             midPt = XCanvasPlPr(TextX + PDist * 0.5)
                             lblWid = Y1
                         Case Is = 1
                             midPt = BtmLength(Rno) + 2 * StageTarget(Y, Rno) * BtmSS(Rno)    ' Width of the pond at the target stage
                             X1 = XCanvasPlPr(TextX - midPt * 0.5)
                             Y1 = YCanvasPlPr(StageTarget(Y, Rno))
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             midPt = XCanvasPlPr(TextX + midPt * 0.5)
                             lblWid = Y1
                     End Select
-                    sData = sData & " L " & midPt & "," & lblWid
+                    sData = sData & " L " & Convert.ToString(midPt, CultureInfo.InvariantCulture) & "," & Convert.ToString(lblWid, CultureInfo.InvariantCulture)
                     myOTPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(myOTPath)
 
@@ -1320,18 +1321,18 @@ Partial Public Class PondDesignWindow
                                 Next
                                 X1 = XCanvasPlPr(TextX - PDist * 0.5)
                                 Y1 = YCanvasPlPr(DepthOfEleTargetQ)
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 midPt = XCanvasPlPr(TextX + PDist * 0.5)
                                 lblWid = Y1
                             Case Is = 1
                                 midPt = BtmLength(Rno) + 2 * DepthOfEleTargetQ * BtmSS(Rno)    ' Width of the pond at the actual stage
                                 X1 = XCanvasPlPr(TextX - midPt * 0.5)
                                 Y1 = YCanvasPlPr(DepthOfEleTargetQ)
-                                sData = " M " & X1 & "," & Y1
+                                sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                                 midPt = XCanvasPlPr(TextX + midPt * 0.5)
                                 lblWid = Y1
                         End Select
-                        sData = sData & " L " & midPt & "," & lblWid
+                        sData = sData & " L " & Convert.ToString(midPt, CultureInfo.InvariantCulture) & "," & Convert.ToString(lblWid, CultureInfo.InvariantCulture)
                         myOAPath.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(myOAPath)
 
@@ -1344,8 +1345,8 @@ Partial Public Class PondDesignWindow
                         X1 = XCanvasPlPr(X0) - 0.01 * CanvasPlPr.Width + ptlOff
                         Y1 = CanvasPlPr.Height * 0.92
                         X2 = X1 + 20
-                        sData = " M " & X1 & "," & Y1
-                        sData = sData & " L " & X2 & "," & Y1
+                        sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         myOAPath10.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(myOAPath10)
 
@@ -1379,8 +1380,8 @@ Partial Public Class PondDesignWindow
                     X1 = XCanvasPlPr(X0) - 0.01 * CanvasPlPr.Width + ptlOff
                     Y1 = CanvasPlPr.Height * 0.92
                     X2 = X1 + 20
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     myTargetLine.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(myTargetLine)
 
@@ -1438,14 +1439,14 @@ Partial Public Class PondDesignWindow
                             Next
                             X1 = XCanvasPlPr(TextX - PDist * 0.5)
                             Y1 = YCanvasPlPr(EDLines)
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             midPt = XCanvasPlPr(TextX + PDist * 0.5)
                             lblWid = Y1
                         Case Is = 1
                             midPt = BtmLength(Rno) + 2 * EDLines * BtmSS(Rno)
                             X1 = XCanvasPlPr(TextX - midPt * 0.5)
                             Y1 = YCanvasPlPr(EDLines)
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             midPt = XCanvasPlPr(TextX + midPt * 0.5)
                             lblWid = Y1
 
@@ -1455,25 +1456,25 @@ Partial Public Class PondDesignWindow
                         If StageArr(X) < EDLines And StageArr(X) > 0 Then
                             X2 = XCanvasPlPr(TextX - DistArr(X) * 0.5)
                             Y2 = YCanvasPlPr(StageArr(X))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next
                     ' Then for 0, then the right
                     X2 = XCanvasPlPr(TextX - DistArr(0) * 0.5)
                     Y2 = YCanvasPlPr(StageArr(0))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     X2 = XCanvasPlPr(TextX + DistArr(0) * 0.5)
                     Y2 = YCanvasPlPr(StageArr(0))
-                    sData = sData & " L " & X2 & "," & Y2
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     For X = 1 To Grows
                         If StageArr(X) < EDLines And StageArr(X) > 0 Then
                             X2 = XCanvasPlPr(TextX + DistArr(X) * 0.5)
                             Y2 = YCanvasPlPr(StageArr(X))
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If
                     Next
                     ' *** Close the line at the pool level
-                    sData = sData & " L " & midPt & "," & lblWid
+                    sData = sData & " L " & Convert.ToString(midPt, CultureInfo.InvariantCulture) & "," & Convert.ToString(lblWid, CultureInfo.InvariantCulture)
                     myEDPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(myEDPath)
 
@@ -1486,8 +1487,8 @@ Partial Public Class PondDesignWindow
                     X1 = XCanvasPlPr(X0) - 0.01 * CanvasPlPr.Width + ptlOff
                     Y1 = CanvasPlPr.Height * 0.92
                     X2 = X1 + 20
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                     myEDPath10.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(myEDPath10)
 
@@ -1520,7 +1521,7 @@ Partial Public Class PondDesignWindow
             sData = ""
             X1 = XCanvasPlPr(TextX - DistArr(Seg) * 0.5)
             Y1 = YCanvasPlPr(StageArr(Seg))
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For X = Seg - 1 To 0 Step -1
                 X2 = XCanvasPlPr(TextX - DistArr(X) * 0.5)
                 ' Rows at stage 0 are raised by half the 6 px stroke, so the line sits on the
@@ -1531,11 +1532,11 @@ Partial Public Class PondDesignWindow
                 Else
                     Y2 = YCanvasPlPr(StageArr(X))
                 End If
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
             X2 = XCanvasPlPr(TextX + DistArr(0) * 0.5)
             Y2 = YCanvasPlPr(StageArr(0)) - EDPath.StrokeThickness * 0.5
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
             ' After the right wall, the path runs along the top stage (Y1 from the first outline
             ' point) to pLeft. It then starts a new figure at pRight and goes back to the top-left
@@ -1544,14 +1545,14 @@ Partial Public Class PondDesignWindow
             For X = 1 To Seg
                 X2 = XCanvasPlPr(TextX + DistArr(X) * 0.5)
                 Y2 = YCanvasPlPr(StageArr(X))
-                sData = sData & " L " & X2 & "," & Y2
+                sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
             Next
             ' *** Run the line across the top of the pond to the weir
-            sData = sData & " L " & XCanvasPlPr(pLeft + TextX) & "," & Y1
+            sData = sData & " L " & Convert.ToString(XCanvasPlPr(pLeft + TextX), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             ' ** Continue from the other side of the weir to the start
-            sData = sData & " M " & XCanvasPlPr(pRight + TextX) & "," & Y1
+            sData = sData & " M " & Convert.ToString(XCanvasPlPr(pRight + TextX), CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             ' The last segment runs 1.5 px past the starting corner so the corner is covered.
-            sData = sData & " L " & X1 - EDPath.StrokeThickness * 0.25 & "," & Y1
+            sData = sData & " L " & Convert.ToString(X1 - EDPath.StrokeThickness * 0.25, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
             EDPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(EDPath)
