@@ -1741,10 +1741,7 @@ Partial Public Class PondDesignWindow
                                     End If
 
                                     X = IdfIndex
-                                    ' The sloped fill depends only on HydraulicGradeLineOn,
-                                    ' ActiveP and Mel(0, X) being above WSEL(1, Rno).
-                                    ' StructHGCheck and MaxRiser are not consulted here.
-                                    If HydraulicGradeLineOn And Mel(0, X) > WSEL(1, Rno) And ActiveP(X) Then
+                                    If HydraulicGradeLineOn And StructHGCheck.IsChecked And Mel(0, X) > WSEL(1, Rno) And ActiveP(X) Then
                                         R1 = New Windows.Shapes.Path
                                         R1.ToolTip = GetReturnPeriod(X) + "-yr ws"
                                         R1.IsHitTestVisible = True
@@ -1787,9 +1784,9 @@ Partial Public Class PondDesignWindow
 
                         'This is a restrictor plate
                         If CSRP(1, Rno) > CSI(1, Rno) And
-                        CSRP(1, Rno) < (CSI(1, Rno) + CSR(1, Rno)) Then
+                        CSRP(1, Rno) < (CSI(1, Rno) + CSR(1, Rno) / InchesPerFt) Then
                             ' The plate is drawn only when CSRP(1, Rno) lies strictly between
-                            ' CSI(1, Rno) and CSI(1, Rno) + CSR(1, Rno).
+                            ' CSI(1, Rno) and CSI(1, Rno) + CSR(1, Rno) / InchesPerFt.
                             sData = ""
                             Dim C3 As New Windows.Shapes.Path
                             C3.StrokeThickness = 8
