@@ -189,7 +189,7 @@ Partial Public Class MainWindow
 
     ''' <summary>
     ''' Gridname must be the x:Name of a C1FlexGrid that PrimaryGrid can find by name. The format
-    ''' follows the extension of the chosen file with a case-sensitive match, and any other name is
+    ''' follows the extension of the chosen file in any letter case, and any other name is
     ''' saved as HTML. A cancelled dialog writes nothing.
     ''' </summary>
     Public Sub ExportGrid(Gridname As String)
@@ -199,9 +199,9 @@ Partial Public Class MainWindow
         If fileDialog.ShowDialog() = True Then
             ' Using closes the stream even when Save throws.
             Using stream = fileDialog.OpenFile
-                If fileDialog.SafeFileName.EndsWith(".csv") Then
+                If fileDialog.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
                     FlexGridToExport.Save(stream, FileFormat.Csv)
-                ElseIf fileDialog.SafeFileName.EndsWith(".txt") Then
+                ElseIf fileDialog.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then
                     FlexGridToExport.Save(stream, FileFormat.Text)
                 Else
                     FlexGridToExport.Save(stream, FileFormat.Html)
