@@ -20,10 +20,10 @@ Partial Public Class PondDesignWindow
         If dlg.ShowDialog = True Then
 
             Using stream = dlg.OpenFile()
-                ' The match is case-sensitive here too, and any other ending is saved as HTML.
-                If (dlg.SafeFileName.EndsWith(".csv")) Then
+                ' Any ending other than .csv or .txt is saved as HTML.
+                If (dlg.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase)) Then
                     grid.Save(stream, C1.WPF.FlexGrid.FileFormat.Csv)
-                ElseIf (dlg.SafeFileName.EndsWith(".txt")) Then
+                ElseIf (dlg.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase)) Then
                     grid.Save(stream, C1.WPF.FlexGrid.FileFormat.Text)
                 Else
                     grid.Save(stream, C1.WPF.FlexGrid.FileFormat.Html)
