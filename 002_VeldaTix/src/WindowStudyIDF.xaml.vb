@@ -199,9 +199,9 @@ Partial Public Class WindowIDF
             Using file = dlg.OpenFile()
                 ' The table format follows the file name ending, and any name that is not .csv or
                 ' .txt is written as HTML.
-                If dlg.SafeFileName.EndsWith(".csv") Then
+                If dlg.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
                     tGrid.Save(file, FileFormat.Csv)
-                ElseIf dlg.SafeFileName.EndsWith(".txt") Then
+                ElseIf dlg.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then
                     tGrid.Save(file, FileFormat.Text)
                 Else
                     tGrid.Save(file, FileFormat.Html)
