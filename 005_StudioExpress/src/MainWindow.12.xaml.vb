@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -40,8 +41,8 @@ Partial Public Class MainWindow
         EndY = YCanvasHy(13)
         ' Both axes share one path. Each M starts a separate figure, so the two lines are not
         ' joined.
-        sData &= " M " & StartX & "," & StartY
-        sData &= " L " & EndX & "," & EndY
+        sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         ' Arguments go as two x values, then two y values.
         DrawLineArrow(StartX, EndX, StartY, EndY)
 
@@ -49,8 +50,8 @@ Partial Public Class MainWindow
         StartY = YCanvasHy(15)
         EndX = XCanvasHy(90)
         EndY = StartY
-        sData &= " M " & StartX & "," & StartY
-        sData &= " L " & EndX & "," & EndY
+        sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(EndX, StartX, EndY, StartY)
 
         p.Data = Geometry.Parse(sData)
@@ -100,16 +101,16 @@ Partial Public Class MainWindow
                 StartY = YCanvasHy(16)
                 EndX = XCanvasHy(60.5)
                 EndY = YCanvasHy(35)
-                sData = " M " & StartX & "," & StartY
-                sData &= " L " & EndX & "," & EndY
+                sData = " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
             Case 2 ' Modified triangular hydrograph
                 StartX = XCanvasHy(11)
                 StartY = YCanvasHy(16)
                 EndX = XCanvasHy(65)
                 EndY = YCanvasHy(33.5)
-                sData = " M " & StartX & "," & StartY
-                sData &= " L " & EndX & "," & EndY
+                sData = " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
             Case 3 ' Curvilinear hydrograph NRCS hydrograph
 
@@ -117,11 +118,11 @@ Partial Public Class MainWindow
                 StartY = YCanvasHy(16)
                 EndX = XCanvasHy(40)
                 EndY = YCanvasHy(30)
-                sData = " M " & StartX & "," & StartY
+                sData = " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
                 x6 = XCanvasHy(38) : y6 = YCanvasHy(15.75)
                 ' Q takes a control point and then an end point, continuing from the current
                 ' point. Three such segments make up the curve.
-                sData &= " Q " & x6 & "," & y6 & "," & EndX & "," & EndY
+                sData &= " Q " & Convert.ToString(x6, CultureInfo.InvariantCulture) & "," & Convert.ToString(y6, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                 EndX = XCanvasHy(55)
                 EndY = YCanvasHy(32)
@@ -129,11 +130,11 @@ Partial Public Class MainWindow
                 ' 2*control + end)/4, here y = (30 + 150 + 32)/4 = 53, so a control point above
                 ' yMax still keeps the peak below it.
                 x6 = XCanvasHy(46.25) : y6 = YCanvasHy(75)
-                sData &= " Q " & x6 & "," & y6 & "," & EndX & "," & EndY
+                sData &= " Q " & Convert.ToString(x6, CultureInfo.InvariantCulture) & "," & Convert.ToString(y6, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                 EndX = XCanvasHy(78) : EndY = YCanvasHy(17)
                 x6 = XCanvasHy(58.1) : y6 = YCanvasHy(16)
-                sData &= " Q " & x6 & "," & y6 & "," & EndX & "," & EndY
+                sData &= " Q " & Convert.ToString(x6, CultureInfo.InvariantCulture) & "," & Convert.ToString(y6, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
 
         End Select
@@ -153,42 +154,42 @@ Partial Public Class MainWindow
                 StartY = YCanvasHy(16)
                 EndX = XCanvasHy(45)
                 EndY = YCanvasHy(50)
-                sData = " M " & StartX & "," & StartY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvasHy(80)
                 EndY = StartY
-                sData &= " L " & EndX & "," & EndY
+                sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
             Case 2 ' Modified triangular hydrograph
                 StartX = XCanvasHy(11)
                 StartY = YCanvasHy(16)
                 EndX = XCanvasHy(35)
                 EndY = YCanvasHy(45)
-                sData = " M " & StartX & "," & StartY
-                sData = sData & " L " & EndX & "," & EndY
+                sData = " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvasHy(55)
-                sData = sData & " L " & EndX & "," & EndY
+                sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 EndX = XCanvasHy(80)
                 EndY = StartY
-                sData &= " L " & EndX & "," & EndY
+                sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
             Case 3 ' Curvilinear hydrograph NRCS hydrograph
 
                 StartX = XCanvasHy(11) : StartY = YCanvasHy(16)
                 EndX = XCanvasHy(37) : EndY = YCanvasHy(35)
-                sData = " M " & StartX & "," & StartY
+                sData = " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
                 x6 = XCanvasHy(34.5) : y6 = YCanvasHy(15.75)
-                sData &= " Q " & x6 & "," & y6 & "," & EndX & "," & EndY
+                sData &= " Q " & Convert.ToString(x6, CultureInfo.InvariantCulture) & "," & Convert.ToString(y6, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                 EndX = XCanvasHy(50) : EndY = YCanvasHy(32)
                 ' The peak here comes out near (35 + 2*90 + 32)/4 = 61.75, just under yMax of 65.
                 ' Raising this control point much further pushes the peak above yMax.
                 x6 = XCanvasHy(43.5) : y6 = YCanvasHy(90)
-                sData &= " Q " & x6 & "," & y6 & "," & EndX & "," & EndY
+                sData &= " Q " & Convert.ToString(x6, CultureInfo.InvariantCulture) & "," & Convert.ToString(y6, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
                 EndX = XCanvasHy(80) : EndY = YCanvasHy(16)
                 x6 = XCanvasHy(52.5) : y6 = YCanvasHy(15)
-                sData &= " Q " & x6 & "," & y6 & "," & EndX & "," & EndY
+                sData &= " Q " & Convert.ToString(x6, CultureInfo.InvariantCulture) & "," & Convert.ToString(y6, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         End Select
         p.Data = Geometry.Parse(sData)
@@ -218,8 +219,8 @@ Partial Public Class MainWindow
                 EndX = XCanvasHy(57.0) : EndY = StartY
         End Select
 
-        sData &= " M " & StartX & "," & StartY
-        sData &= " L " & EndX & "," & EndY
+        sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(StartX, EndX, StartY, EndY)
 
         p.Data = Geometry.Parse(sData)
@@ -257,12 +258,12 @@ Partial Public Class MainWindow
                     ' below runs from the hydrograph start at 11 to one unit short of it.
                     StartX = XCanvasHy(45) : StartY = YCanvasHy(51)
                     EndX = StartX : EndY = YCanvasHy(56)
-                    sData &= " M " & StartX & "," & StartY
-                    sData &= " L " & EndX & "," & EndY
+                    sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                    sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     StartX = XCanvasHy(11) : StartY = YCanvasHy(54)
                     EndX = XCanvasHy(44) : EndY = StartY
-                    sData &= " M " & StartX & "," & StartY
-                    sData &= " L " & EndX & "," & EndY
+                    sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                    sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(StartX, EndX, StartY, EndY)
                     ' The second call swaps the ends of the same segment.
                     DrawLineArrow(EndX, StartX, EndY, StartY)
@@ -271,12 +272,12 @@ Partial Public Class MainWindow
                     ' (35, 45).
                     StartX = XCanvasHy(35) : StartY = YCanvasHy(46)
                     EndX = StartX : EndY = YCanvasHy(51)
-                    sData &= " M " & StartX & "," & StartY
-                    sData &= " L " & EndX & "," & EndY
+                    sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                    sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     StartX = XCanvasHy(11) : StartY = YCanvasHy(49)
                     EndX = XCanvasHy(34) : EndY = StartY
-                    sData &= " M " & StartX & "," & StartY
-                    sData &= " L " & EndX & "," & EndY
+                    sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                    sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(StartX, EndX, StartY, EndY)
                     DrawLineArrow(EndX, StartX, EndY, StartY)
             End Select
@@ -312,12 +313,12 @@ Partial Public Class MainWindow
                 ' and the plateau.
                 StartX = XCanvasHy(55) : StartY = YCanvasHy(46)
                 EndX = StartX : EndY = YCanvasHy(56)
-                sData &= " M " & StartX & "," & StartY
-                sData &= " L " & EndX & "," & EndY
+                sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 StartX = XCanvasHy(11) : StartY = YCanvasHy(55)
                 EndX = XCanvasHy(54) : EndY = StartY
-                sData &= " M " & StartX & "," & StartY
-                sData &= " L " & EndX & "," & EndY
+                sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(StartX, EndX, StartY, EndY)
                 DrawLineArrow(EndX, StartX, EndY, StartY)
                 p.Data = Geometry.Parse(sData)
@@ -347,8 +348,8 @@ Partial Public Class MainWindow
             p.Fill = Brushes.DimGray
             StartX = XCanvasHy(30) : StartY = YCanvasHy(45)
             EndX = XCanvasHy(40) : EndY = StartY
-            sData &= " M " & StartX & "," & StartY
-            sData &= " L " & EndX & "," & EndY
+            sData &= " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
             ' The ends are passed in reverse order of the segment, as with the horizontal axis.
             DrawLineArrow(EndX, StartX, EndY, StartY)
 
