@@ -7,6 +7,7 @@ Imports System.Windows.Media
 Imports C1.WPF.C1FlexGrid
 Imports C1.WPF.C1Chart
 Imports System.ComponentModel.TypeDescriptor
+Imports System.Globalization
 
 
 Partial Public Class MainWindow
@@ -58,16 +59,16 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(10)
             SpanEndX = XCanvasIn(90)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanStartY = YCanvasIn(25)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanStartY = YCanvasIn(30)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             Path.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(Path)
@@ -85,13 +86,13 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(12.5)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(35)
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanEndX = XCanvasIn(65) + 1
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
-            sData &= " L " & SpanStartX & "," & SpanStartY
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             Path.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(Path)
 
@@ -105,15 +106,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(12.5)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(25)
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanEndX = XCanvasIn(65)
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' Closes 2 canvas units left of the starting corner instead of at it, so the closing
             ' edge runs past the left side drawn with the 4-unit stroke.
-            sData &= " L " & SpanStartX - 2 & "," & SpanStartY
+            sData &= " L " & Convert.ToString(SpanStartX - 2, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             Path.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(Path)
 
@@ -131,16 +132,16 @@ Partial Public Class MainWindow
             For Xv As Single = 37.5 To 62.5 Step 2.5
                 SpanStartX = XCanvasIn(Xv)
                 SpanEndX = SpanStartX
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
             SpanStartX = XCanvasIn(35)
             SpanEndX = XCanvasIn(65)
             For Yv As Single = 15 To 22.5 Step 2.5
                 SpanStartY = YCanvasIn(Yv)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
             Path.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(Path)
@@ -177,8 +178,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(12.5)
             SpanEndX = XCanvasIn(71)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' The dimension runs from 13.5 to 24, one unit inside the extension line at 12.5 and
             ' the road line at 25. The road line doubles as the lower extension line, so moving it
@@ -187,8 +188,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(13.5)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(24)
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' DrawLineArrow takes both x values first, then both y values. The second call swaps
             ' start and end, making a two-way dimension arrow. Path.Data is parsed only after
             ' these calls, so anything they append to sData becomes part of this path.
@@ -223,8 +224,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(28)
             SpanEndX = XCanvasIn(64.5)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
             Path.Data = Geometry.Parse(sData)
@@ -256,8 +257,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(10.5)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(24)
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
             Path.Data = Geometry.Parse(sData)
@@ -289,8 +290,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(25)
             SpanEndX = XCanvasIn(9)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' Only the end-to-start call is made here, unlike the two-way dimension arrows, so
             ' this leader is marked toward x 7, where its label is right-aligned.
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -322,13 +323,13 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(43)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(46)
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanEndX = XCanvasIn(90)
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
-            sData &= " L " & SpanStartX & "," & SpanStartY
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             Path.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(Path)
 
@@ -342,27 +343,27 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(43)
             SpanEndX = XCanvasIn(90)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanStartY = YCanvasIn(46)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanStartY = YCanvasIn(59)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             'curb face
             SpanStartX = XCanvasIn(35)
             SpanStartY = YCanvasIn(46)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(56)
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanEndX = XCanvasIn(65)
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Path.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(Path)
 
@@ -379,14 +380,14 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(56)
             SpanEndX = XCanvasIn(71)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             SpanStartX = XCanvasIn(70)
             SpanStartY = YCanvasIn(47)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(55)
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
             Path.Data = Geometry.Parse(sData)
@@ -417,8 +418,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(51)
             SpanEndX = XCanvasIn(64.5)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
             Path.Data = Geometry.Parse(sData)
@@ -447,8 +448,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(59)
             SpanEndX = XCanvasIn(9)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
             Path.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(Path)
@@ -476,8 +477,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(46)
             SpanEndX = XCanvasIn(9)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
             Path.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(Path)
@@ -525,8 +526,8 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(48)
                 SpanEndX = XCanvasIn(84)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -556,14 +557,14 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(47)
                 SpanEndX = XCanvasIn(65)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(57)
                 SpanStartY = YCanvasIn(46)
                 SpanEndX = XCanvasIn(63)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -577,21 +578,21 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(52.5)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(57.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(84)
                 SpanStartY = YCanvasIn(49)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(57.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 SpanStartX = XCanvasIn(41)
                 SpanStartY = YCanvasIn(55)
                 SpanEndX = XCanvasIn(83)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                 Path.Data = Geometry.Parse(sData)
@@ -623,18 +624,18 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(45)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(10)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(40)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndY = YCanvasIn(30)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(60)
                 SpanEndY = YCanvasIn(40)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(90)
                 SpanEndY = YCanvasIn(50)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -648,20 +649,20 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(52.5)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(45)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(40)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndY = YCanvasIn(50)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 ' The corner below the curb face is rounded with a quadratic curve whose control
                 ' point is the square corner (x 40, y 52.5), ending at x 37.5 on the bottom edge.
                 Dim curveX As Single = SpanEndX
                 Dim curveY As Single = SpanStartY
                 SpanEndX = XCanvasIn(37.5)
                 SpanEndY = SpanStartY
-                sData &= " Q " & curveX & "," & curveY & "," & SpanEndX & "," & SpanEndY
-                sData &= " L " & SpanStartX & "," & SpanStartY
+                sData &= " Q " & Convert.ToString(curveX, CultureInfo.InvariantCulture) & "," & Convert.ToString(curveY, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -678,8 +679,8 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(33.33)
                 SpanEndX = XCanvasIn(60)
                 SpanEndY = YCanvasIn(40)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -695,8 +696,8 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(27.5)
                 SpanEndX = XCanvasIn(60)
                 SpanEndY = YCanvasIn(40)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -712,14 +713,14 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(20)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(39)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(41)
                 SpanStartY = YCanvasIn(22.5)
                 SpanEndX = XCanvasIn(59)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                 Path.Data = Geometry.Parse(sData)
@@ -749,14 +750,14 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(33.33)
                 SpanEndX = XCanvasIn(39)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(31)
                 SpanStartY = YCanvasIn(34.25)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(44)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                 Path.Data = Geometry.Parse(sData)
@@ -788,14 +789,14 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(27.5)
                 SpanEndX = XCanvasIn(39)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(31)
                 SpanStartY = YCanvasIn(28.25)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(32.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                 Path.Data = Geometry.Parse(sData)
@@ -837,8 +838,8 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(33.25)
                 SpanEndX = XCanvasIn(44)
                 SpanEndY = YCanvasIn(39)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
@@ -880,8 +881,8 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(50)
                 SpanEndX = XCanvasIn(89)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -907,14 +908,14 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(49)
                 SpanEndX = XCanvasIn(65)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(57)
                 SpanStartY = YCanvasIn(48)
                 SpanEndX = XCanvasIn(63)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -930,21 +931,21 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(53.5)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(57.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(89)
                 SpanStartY = YCanvasIn(51)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(57.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 SpanStartX = XCanvasIn(46)
                 SpanStartY = YCanvasIn(56)
                 SpanEndX = XCanvasIn(88)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                 Path.Data = Geometry.Parse(sData)
@@ -975,21 +976,21 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(42.5)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(10)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(40)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndY = YCanvasIn(30)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(47.5)
                 SpanEndY = YCanvasIn(37.5)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(70)
                 SpanEndY = YCanvasIn(47.5)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(92)
                 SpanEndY = YCanvasIn(50.3)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -1003,16 +1004,16 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(52.5)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(42.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(37.5)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(45)
                 SpanEndY = YCanvasIn(50)
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndY = YCanvasIn(52.5)
-                sData &= " L " & SpanEndX & "," & SpanEndY
-                sData &= " L " & SpanStartX & "," & SpanStartY
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(Path)
 
@@ -1027,22 +1028,22 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(30)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(36.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(70)
                 SpanStartY = YCanvasIn(30)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(46.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
 
                 SpanStartX = XCanvasIn(48.25)
                 SpanStartY = YCanvasIn(31)
                 SpanEndX = XCanvasIn(69)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                 Path.Data = Geometry.Parse(sData)
@@ -1072,8 +1073,8 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasIn(35)
                 SpanEndX = XCanvasIn(40.25)
                 SpanEndY = YCanvasIn(44.5)
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                 Path.Data = Geometry.Parse(sData)
