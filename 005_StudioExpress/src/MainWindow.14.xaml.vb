@@ -12,6 +12,7 @@ Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Media.Media3D
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -56,15 +57,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(15)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(20)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(35)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
-            sData = sData + " L " + SpanStartX.ToString + "," + SpanStartY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -79,15 +80,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(50)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(55)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(35)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
-            sData = sData + " L " + SpanStartX.ToString + "," + SpanStartY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -102,15 +103,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(50)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(55)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(68)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
-            sData = sData + " L " + SpanStartX.ToString + "," + SpanStartY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -125,15 +126,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(15)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(20)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(68)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
-            sData = sData + " L " + SpanStartX.ToString + "," + SpanStartY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -148,17 +149,17 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(15)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(55)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(68)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' The outline is left open, not closed with Z. The last segment runs 1.5 past the
             ' start, half the 3.0 stroke, so it covers the gap at that corner.
-            sData = sData + " L " + (SpanStartX - 1.5).ToString + "," + SpanStartY.ToString
+            sData = sData + " L " + Convert.ToString(SpanStartX - 1.5, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -175,30 +176,30 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(20)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(50)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(65)
             SpanStartY = YCanvasIn(20)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(50)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(35)
             SpanStartY = YCanvasIn(20)
             SpanEndX = XCanvasIn(65)
             SpanEndY = SpanStartY
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
 
             SpanStartX = XCanvasIn(35)
             SpanStartY = YCanvasIn(50)
             SpanEndX = XCanvasIn(65)
             SpanEndY = SpanStartY
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -213,8 +214,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(22)
             SpanEndX = XCanvasIn(36)
             SpanEndY = SpanStartY
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' Arguments go as both X values, then both Y values, not point by point as in the path
             ' string. The arrow runs from 45 to 36, leaving 45 to 55 clear for the label centered
             ' at 50.
@@ -234,14 +235,14 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(22)
             SpanEndX = XCanvasIn(36)
             SpanEndY = YCanvasIn(48)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(64)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -257,8 +258,8 @@ Partial Public Class MainWindow
             SpanStartX = SpanEndX
             SpanStartY = SpanEndY
             SpanEndX = XCanvasIn(55)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
             aPath.Data = Media.Geometry.Parse(sData)
@@ -294,8 +295,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(35)
             SpanEndX = XCanvasIn(30)
             SpanEndY = SpanStartY
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' The pairs are passed end-first here, the reverse of the path's own direction, as in
             ' the other two cross-slope arrows.
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -331,8 +332,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(35)
             SpanEndX = XCanvasIn(70)
             SpanEndY = SpanStartY
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
             aPath.Data = Media.Geometry.Parse(sData)
@@ -365,8 +366,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(63)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(57)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
             aPath.Data = Media.Geometry.Parse(sData)
@@ -413,28 +414,28 @@ Partial Public Class MainWindow
             SpanEndX = XCanvasIn(30)
             SpanEndY = YCanvasIn(32.5)
 
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             Dim ControlX As Single = SpanEndX
             Dim ControlY As Single = YCanvasIn(35)
             SpanEndY = ControlY
             SpanEndX = XCanvasIn(32.5)
-            sData = sData + " Q " + ControlX.ToString + "," + ControlY.ToString + "," + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " Q " + Convert.ToString(ControlX, CultureInfo.InvariantCulture) + "," + Convert.ToString(ControlY, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(67.5)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ControlX = XCanvasIn(70)
             SpanEndX = ControlX
             SpanEndY = YCanvasIn(32.5)
             ' ControlY still holds YCanvasIn(35) from the first curve, so both rounded corners
             ' share one control height. Set it again here if the first curve changes.
-            sData = sData + " Q " + ControlX.ToString + "," + ControlY.ToString + "," + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " Q " + Convert.ToString(ControlX, CultureInfo.InvariantCulture) + "," + Convert.ToString(ControlY, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
-            sData = sData + " L " + SpanStartX.ToString + "," + SpanStartY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -449,15 +450,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(20)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(27.5)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(35)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
-            sData = sData + " L " + SpanStartX.ToString + "," + SpanStartY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -472,15 +473,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(20)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(27.5)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(70)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
-            sData = sData + " L " + SpanStartX.ToString + "," + SpanStartY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
@@ -498,8 +499,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(20.5)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(27)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -534,13 +535,13 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(36)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(42.5)
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(65)
             SpanEndX = SpanStartX
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(35.5)
             SpanStartY = YCanvasIn(40)
@@ -549,8 +550,8 @@ Partial Public Class MainWindow
 
             SpanEndY = SpanStartY
 
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -614,15 +615,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(30) + YOffset
             SpanEndX = XCanvasIn(30)
             SpanEndY = YCanvasIn(20) + YOffset
-            sData = sData + " M " + SpanStartX.ToString + "," + SpanStartY.ToString
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(70)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY
             SpanEndX = XCanvasIn(90)
-            sData = sData + " L " + SpanEndX.ToString + "," + SpanEndY.ToString
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             aPath.Data = Media.Geometry.Parse(sData)
             CanvasIn.Children.Add(aPath)
