@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -58,19 +59,19 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(15)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(56)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(68) 'bottom
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY 'right line
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' The figure is left open instead of closed with Z, so the last segment runs past its
             ' start to cover the corner. The 1.5 is in canvas pixels because it is added after
             ' XCanvasIn, and it is half the 3-pixel stroke.
-            sData = sData & " L " & SpanStartX - 1.5 & "," & SpanStartY 'top back
+            sData = sData & " L " & Convert.ToString(SpanStartX - 1.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) 'top back
 
             tmpPath.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(tmpPath)
@@ -89,19 +90,19 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(20)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(50)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(60) 'bottom
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = YCanvasIn(20) 'right line
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = SpanStartX
             ' This overshoots the start by 2 pixels, half the 4-pixel stroke, for the same
             ' open-figure corner. The fill still shades the whole shape.
-            sData = sData & " L " & SpanStartX - 2 & "," & SpanStartY 'top back
+            sData = sData & " L " & Convert.ToString(SpanStartX - 2, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) 'top back
 
             tmpPath.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(tmpPath)
@@ -120,8 +121,8 @@ Partial Public Class MainWindow
             For tmpDbl = 42.5 To 57.5 Step 2.5
                 SpanStartX = XCanvasIn(tmpDbl)
                 SpanEndX = SpanStartX
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " L " & SpanEndX & "," & SpanEndY
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
 
             SpanStartX = XCanvasIn(40)
@@ -131,8 +132,8 @@ Partial Public Class MainWindow
             For tmpDbl = 22.5 To 47.5 Step 2.5
                 SpanStartY = YCanvasIn(tmpDbl)
                 SpanEndY = SpanStartY
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " L " & SpanEndX & "," & SpanEndY
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
 
             tmpPath.Data = Geometry.Parse(sData)
@@ -151,8 +152,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(35)
             SpanEndX = XCanvasIn(30)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' The arguments are both X values followed by both Y values, not two points. Swapping
             ' each pair together reverses the call.
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -191,8 +192,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(35)
             SpanEndX = XCanvasIn(70)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
             tmpPath.Data = Geometry.Parse(sData)
@@ -227,8 +228,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(63)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(58)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' Index 0 draws the arrow one way and labels it longitudinal slope. Any other index
             ' reverses the arrow and labels it cross slope, so this branch and the label choice
             ' below must stay in step.
@@ -274,13 +275,13 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(9)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(14)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(68)
             SpanEndX = SpanStartX
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' The dimension line starts and ends half a unit inside the extension lines at 32 and
             ' 68.
@@ -288,8 +289,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(10)
             SpanEndX = XCanvasIn(67.5)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -323,13 +324,13 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(51)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(54)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(60)
             SpanEndX = SpanStartX
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' The dimension line is split into two halves, 40.5–46 and 54–59.5. This leaves an
             ' 8-unit gap for the Grate Width label centred at 50.
@@ -337,16 +338,16 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(53)
             SpanEndX = XCanvasIn(46)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
 
             SpanStartX = XCanvasIn(54)
             SpanStartY = YCanvasIn(53)
             SpanEndX = XCanvasIn(59.5)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
             tmpPath.Data = Geometry.Parse(sData)
@@ -379,20 +380,20 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(20)
             SpanEndX = XCanvasIn(39)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartY = YCanvasIn(50)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(36)
             SpanStartY = YCanvasIn(20.5)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(49.5)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -437,13 +438,13 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(31)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(36)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(90)
             SpanEndX = SpanStartX
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' This line is inset half a unit from the extension lines at 10 and 90. It spans the
             ' same 10–90 width as the ground line.
@@ -451,8 +452,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(35)
             SpanEndX = XCanvasIn(89.5)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -518,8 +519,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(30) + 1.5
             SpanEndX = XCanvasIn(90)
             SpanEndY = YCanvasIn(30) + 1.5
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             tmpPath.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(tmpPath)
@@ -554,15 +555,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(28.5)
             SpanEndX = XCanvasIn(80)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(72)
             SpanStartY = YCanvasIn(27.5)
             SpanEndX = XCanvasIn(78)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             tmpPath.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(tmpPath)
@@ -581,15 +582,15 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(32.5) + 3
             SpanEndX = XCanvasIn(30)
             SpanEndY = YCanvasIn(20) + 3 'bottom left
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndX = XCanvasIn(70) 'bottom right
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanEndY = SpanStartY 'top right
             SpanEndX = XCanvasIn(95)
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             tmpPath.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(tmpPath)
@@ -607,8 +608,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(20) + 5
             SpanEndX = XCanvasIn(60)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             tmpPath.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(tmpPath)
@@ -625,13 +626,13 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(13)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(18)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(60)
             SpanEndX = SpanStartX
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' This line is inset half a unit from the extension lines at 40 and 60, which match
             ' the ends of the channel bar.
@@ -639,8 +640,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(14)
             SpanEndX = XCanvasIn(59.5)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -673,13 +674,13 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(21)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasIn(26)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartX = XCanvasIn(70)
             SpanEndX = SpanStartX
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' This line is inset half a unit from the extension lines at 30 and 70, which match
             ' the bottom corners of the outline.
@@ -687,8 +688,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasIn(25)
             SpanEndX = XCanvasIn(69.5)
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
