@@ -5,6 +5,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -48,8 +49,8 @@ Partial Public Class MainWindow
         SpanEndY = YCanvasIn(13)
         ' Both axis segments go into one path string, each opened by its own M, so a single Path
         ' draws both.
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
 
         ' The horizontal axis starts at x=9, one unit left of the vertical axis at x=10. The
@@ -58,8 +59,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasIn(15)
         SpanEndX = XCanvasIn(90)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
         P.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -106,7 +107,7 @@ Partial Public Class MainWindow
         SpanEndX = XCanvasIn(80)
         SpanEndY = YCanvasIn(53)
 
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
         Dim a1, b1, c1 As Single
         a1 = XCanvasIn(50)
         b1 = SpanEndY
@@ -114,7 +115,7 @@ Partial Public Class MainWindow
         Dim d1 As Single = YCanvasIn(50)
 
         ' Cubic Bezier from (11,16) to (80,53), with control points (50,53) and (45,50).
-        sData = sData & " C " & a1 & "," & b1 & "," & c1 & "," & d1 & "," & SpanEndX & "," & SpanEndY
+        sData = sData & " C " & Convert.ToString(a1, CultureInfo.InvariantCulture) & "," & Convert.ToString(b1, CultureInfo.InvariantCulture) & "," & Convert.ToString(c1, CultureInfo.InvariantCulture) & "," & Convert.ToString(d1, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         P.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasIn.Children.Add(P)
