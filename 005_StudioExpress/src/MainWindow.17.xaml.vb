@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
+Imports System.Globalization
 
 
 Partial Public Class MainWindow
@@ -30,8 +31,8 @@ Partial Public Class MainWindow
         pth.StrokeThickness = 2
         ' The grade line ends at x = 49, the upstream face of the orifice walls.
         SpanStartX = XCanvasOr(18) : SpanStartY = YCanvasOr(38) : SpanEndX = XCanvasOr(49) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pth.Data = Geometry.Parse(sData)
         Me.CanvasOr.Children.Add(pth)
 
@@ -52,11 +53,11 @@ Partial Public Class MainWindow
         pth.StrokeThickness = 1
         ' Two short lines of decreasing width, at 37 and 36, sit just below the grade line at 38.
         SpanStartX = XCanvasOr(20) : SpanStartY = YCanvasOr(37) : SpanEndX = XCanvasOr(30) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasOr(22) : SpanStartY = YCanvasOr(36) : SpanEndX = XCanvasOr(28) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pth.Data = Geometry.Parse(sData)
         Me.CanvasOr.Children.Add(pth)
 
@@ -67,31 +68,31 @@ Partial Public Class MainWindow
         pth.StrokeThickness = 2
         pth.Fill = System.Windows.Media.Brushes.LightGray
         SpanStartX = XCanvasOr(49) : SpanStartY = YCanvasOr(15) : SpanEndX = SpanStartX : SpanEndY = YCanvasOr(23)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasOr(51)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndY = SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
-        sData = sData & " L " & SpanStartX & "," & SpanStartY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
         ' The upper wall runs from 28 to 50 and the lower one from 15 to 23, so the gap from 23 to
         ' 28 is the opening. The rise ticks at 23 and 28 and the centroid line at 25.5, midway
         ' between them, depend on these edges.
         SpanStartX = XCanvasOr(49) : SpanStartY = YCanvasOr(28) : SpanEndX = SpanStartX : SpanEndY = YCanvasOr(50)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasOr(51)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndY = SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
-        sData = sData & " L " & SpanStartX & "," & SpanStartY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
         ' The bed line shares y = 15 with the lower wall's base and the datum marker. It is an
         ' open segment, so the LightGray fill only paints the two closed wall rectangles.
         SpanStartX = XCanvasOr(18) : SpanStartY = YCanvasOr(15) : SpanEndX = XCanvasOr(82) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         pth.Data = Geometry.Parse(sData)
         Me.CanvasOr.Children.Add(pth)
@@ -104,13 +105,13 @@ Partial Public Class MainWindow
         ' A separate cross-section box spans x 70–80 and y 45–50. The "Rise" label sits at its
         ' right side at mid-height 47.5, and "Span" sits below it, centred on 75.
         SpanStartX = XCanvasOr(70) : SpanStartY = YCanvasOr(45) : SpanEndX = SpanStartX : SpanEndY = YCanvasOr(50)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasOr(80)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndY = SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
-        sData = sData & " L " & SpanStartX & "," & SpanStartY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
         pth.Data = Geometry.Parse(sData)
         Me.CanvasOr.Children.Add(pth)
@@ -165,8 +166,8 @@ Partial Public Class MainWindow
         pth.Fill = System.Windows.Media.Brushes.DimGray
         ' The line ends at 49.75, a quarter unit into the wall, which spans 49 to 51.
         SpanStartX = XCanvasOr(35) : SpanStartY = YCanvasOr(25.5) : SpanEndX = XCanvasOr(49.75) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pth.Data = Geometry.Parse(sData)
         Me.CanvasOr.Children.Add(pth)
 
@@ -189,8 +190,8 @@ Partial Public Class MainWindow
         pth.StrokeThickness = 1
         pth.Fill = System.Windows.Media.Brushes.DimGray
         SpanStartX = XCanvasOr(12) : SpanStartY = YCanvasOr(15) : SpanEndX = XCanvasOr(17) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' The start and end points are passed reversed compared with the jump arrow.
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         pth.Data = Geometry.Parse(sData)
@@ -215,16 +216,16 @@ Partial Public Class MainWindow
         pth.StrokeThickness = 1
         pth.Fill = System.Windows.Media.Brushes.DimGray
         SpanStartX = XCanvasOr(52) : SpanStartY = YCanvasOr(23) : SpanEndX = XCanvasOr(55) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasOr(52) : SpanStartY = YCanvasOr(28) : SpanEndX = XCanvasOr(55) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' The arrow runs 23.5 to 27.5, inset 0.5 from each tick so the heads stay between the tick
         ' lines. Move these values with the wall edges.
         SpanStartX = XCanvasOr(54) : SpanStartY = YCanvasOr(27.5) : SpanEndX = SpanStartX : SpanEndY = YCanvasOr(23.5)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' There is one call for each direction along the same segment.
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -250,14 +251,14 @@ Partial Public Class MainWindow
         pth.StrokeThickness = 1
         pth.Fill = System.Windows.Media.Brushes.DimGray
         SpanStartX = XCanvasOr(44) : SpanStartY = YCanvasOr(50) : SpanEndX = XCanvasOr(48) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' The arrow runs from 49, just under the headwater tick at 50, which is the top of the
         ' upper wall, down to 26.5. The head arrow ends at the same 26.5, so both dimensions share
         ' one lower end.
         SpanStartX = XCanvasOr(45) : SpanStartY = YCanvasOr(49) : SpanEndX = SpanStartX : SpanEndY = YCanvasOr(26.5)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         pth.Data = Geometry.Parse(sData)
@@ -284,8 +285,8 @@ Partial Public Class MainWindow
         ' The head arrow starts at 37, the upper of the two short marks under the grade line, not
         ' at the grade line itself at 38.
         SpanStartX = XCanvasOr(40) : SpanStartY = YCanvasOr(37) : SpanEndX = SpanStartX : SpanEndY = YCanvasOr(26.5)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         pth.Data = Geometry.Parse(sData)
