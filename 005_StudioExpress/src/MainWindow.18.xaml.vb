@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -31,8 +32,8 @@ Partial Public Class MainWindow
         ' above the crest at y=25.
         SpanStartX = XCanvasWr(30) : SpanStartY = YCanvasWr(35)
         SpanEndX = XCanvasWr(70) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         linePath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasWr.Children.Add(linePath)
@@ -59,12 +60,12 @@ Partial Public Class MainWindow
         ' Two shorter strokes under the water line, 10 and 6 units wide, both centred on x=50.
         SpanStartX = XCanvasWr(45) : SpanStartY = YCanvasWr(34)
         SpanEndX = XCanvasWr(55) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasWr(47) : SpanStartY = YCanvasWr(33)
         SpanEndX = XCanvasWr(53) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         linePath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasWr.Children.Add(linePath)
@@ -77,14 +78,14 @@ Partial Public Class MainWindow
         ' back up to 40 and out to 80. This gives an opening 40 wide and 15 deep.
         SpanStartX = XCanvasWr(20) : SpanStartY = YCanvasWr(40)
         SpanEndX = XCanvasWr(30) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasWr(30) : SpanEndY = YCanvasWr(25)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
-        SpanEndX = XCanvasWr(70) : sData = sData & " L " & SpanEndX & "," & SpanEndY
-        SpanEndX = XCanvasWr(70) : SpanEndY = YCanvasWr(40) : sData = sData & " L " & SpanEndX & "," & SpanEndY
-        SpanEndX = XCanvasWr(80) : sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        SpanEndX = XCanvasWr(70) : sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        SpanEndX = XCanvasWr(70) : SpanEndY = YCanvasWr(40) : sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        SpanEndX = XCanvasWr(80) : sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
 
         linePath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -97,8 +98,8 @@ Partial Public Class MainWindow
         linePath.Fill = Brushes.DimGray
         SpanStartX = XCanvasWr(20) : SpanStartY = YCanvasWr(25)
         SpanEndX = XCanvasWr(29) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' Start and end are passed in reverse order compared with the line just drawn.
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -131,13 +132,13 @@ Partial Public Class MainWindow
         ' crest (25) and the bank top (40).
         SpanStartX = XCanvasWr(72) : SpanStartY = YCanvasWr(25)
         SpanEndX = XCanvasWr(80) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasWr(79) : SpanStartY = YCanvasWr(26)
         SpanEndX = SpanStartX : SpanEndY = YCanvasWr(39)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' One call in each direction so the dimension line gets a head at both ends.
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
@@ -169,17 +170,17 @@ Partial Public Class MainWindow
         ' from 31 to 69, one unit inside each tick.
         SpanStartX = XCanvasWr(30) : SpanStartY = YCanvasWr(20)
         SpanEndX = SpanStartX : SpanEndY = YCanvasWr(24)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasWr(70) : SpanStartY = YCanvasWr(20)
         SpanEndX = SpanStartX : SpanEndY = YCanvasWr(24)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasWr(31) : SpanStartY = YCanvasWr(21)
         SpanEndX = XCanvasWr(69) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
