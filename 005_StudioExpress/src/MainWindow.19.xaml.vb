@@ -8,6 +8,7 @@ Imports System.Windows.Markup
 Imports C1.WPF.FlexGrid
 Imports C1.WPF.C1Chart
 Imports Microsoft.Win32
+Imports System.Globalization
 
 
 Partial Public Class MainWindow
@@ -50,8 +51,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasWr(35)
         SpanEndX = XCanvasWr(70)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         LoopPath.Data = Geometry.Parse(sData)
         CanvasWr.Children.Add(LoopPath)
 
@@ -82,8 +83,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasWr(34)
         SpanEndX = XCanvasWr(55)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasWr(47)
         SpanStartY = YCanvasWr(33)
@@ -92,8 +93,8 @@ Partial Public Class MainWindow
         ' A second M starts a separate figure, so both ticks share one Path with no stroke joining
         ' them. They are centred on x 50 like the water line, each narrower than the one before
         ' (10 units, then 6).
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         LoopPath.Data = Geometry.Parse(sData)
         CanvasWr.Children.Add(LoopPath)
@@ -111,30 +112,30 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasWr(40)
         SpanEndX = XCanvasWr(30)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasWr(30)
         SpanEndY = YCanvasWr(25)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasWr(40)
         SpanEndY = YCanvasWr(25)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasWr(40)
         SpanEndY = YCanvasWr(17)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasWr(60)
         SpanEndY = YCanvasWr(17)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasWr(60)
         SpanEndY = YCanvasWr(25)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasWr(70)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasWr(70)
         SpanEndY = YCanvasWr(40)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasWr(80)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         LoopPath.Data = Geometry.Parse(sData)
         CanvasWr.Children.Add(LoopPath)
 
@@ -151,8 +152,8 @@ Partial Public Class MainWindow
         ' the dimension and the outline.
         SpanEndX = XCanvasWr(29)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' The end point is passed before the start point, the reverse of the order used for the
         ' water marker.
@@ -193,8 +194,8 @@ Partial Public Class MainWindow
         ' The leader stops at x 39, one unit short of the wall at 40.
         SpanEndX = XCanvasWr(39)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         LoopPath.Data = Geometry.Parse(sData)
@@ -230,16 +231,16 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasWr(25)
         SpanEndX = XCanvasWr(80)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' The vertical runs from 26 to 39, one unit inside the step at 25 and the bank at 40, so
         ' it spans that 15-unit step.
         SpanStartX = XCanvasWr(79)
         SpanStartY = YCanvasWr(26)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasWr(39)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' SpanStart and SpanEnd still hold the last segment added, the vertical from 26 to 39.
         ' These calls therefore mark that segment and not the horizontal leader before it, so keep
@@ -283,21 +284,21 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasWr(41)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasWr(45)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasWr(70)
         SpanStartY = YCanvasWr(41)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasWr(45)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasWr(31)
         SpanStartY = YCanvasWr(44)
         SpanEndX = XCanvasWr(69)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
 
         ' Here the Span variables hold the dimension line from 31 to 69, not either extension
@@ -338,21 +339,21 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasWr(26)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasWr(30)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasWr(60)
         SpanStartY = YCanvasWr(26)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasWr(30)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasWr(41)
         SpanStartY = YCanvasWr(29)
         SpanEndX = XCanvasWr(59)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' The Span variables hold the dimension line from 41 to 59 here; the ticks at 40 and 60
         ' are not passed on.
