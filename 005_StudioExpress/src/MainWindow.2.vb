@@ -4,6 +4,7 @@ Imports System.Windows.Media
 Imports System.Windows.Media.Effects
 Imports System.Windows.Shapes
 Imports C1.WPF.FlexGrid
+Imports System.Globalization
 
 Partial Public Class MainWindow
 
@@ -48,8 +49,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(38.0)
         SpanEndX = XCanvasOr(49.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         Point.Data = Geometry.Parse(sData)
         CanvasOr.Children.Add(Point)
 
@@ -79,14 +80,14 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(37.0)
         SpanEndX = XCanvasOr(30.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasOr(22.0)
         SpanStartY = YCanvasOr(36.0)
         SpanEndX = XCanvasOr(28.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         Point.Data = Geometry.Parse(sData)
         CanvasOr.Children.Add(Point)
 
@@ -103,21 +104,21 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(15.0)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasOr(50.0)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasOr(51.0)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndY = SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
-        sData = sData & " L " & SpanStartX & "," & SpanStartY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
         ' This is a separate open figure: the ground line from 18 to 82 at the datum level of 15,
         ' in the same path as the plate.
         SpanStartX = XCanvasOr(18.0)
         SpanStartY = YCanvasOr(15.0)
         SpanEndX = XCanvasOr(82.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         Point.Data = Geometry.Parse(sData)
         CanvasOr.Children.Add(Point)
 
@@ -133,13 +134,13 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(23.0)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasOr(42.0)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasOr(50.4)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndY = SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
-        sData = sData & " L " & SpanStartX & "," & SpanStartY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
         Point.Data = Geometry.Parse(sData)
         CanvasOr.Children.Add(Point)
 
@@ -154,8 +155,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(23.0)
         SpanEndX = XCanvasOr(48.5)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         Point.Data = Geometry.Parse(sData)
         CanvasOr.Children.Add(Point)
@@ -189,8 +190,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(15.0)
         SpanEndX = XCanvasOr(17.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         Point.Data = Geometry.Parse(sData)
         CanvasOr.Children.Add(Point)
@@ -221,20 +222,20 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(23.0)
         SpanEndX = XCanvasOr(55.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasOr(52.0)
         SpanStartY = YCanvasOr(42.0)
         SpanEndX = XCanvasOr(55.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasOr(54.0)
         SpanStartY = YCanvasOr(41.5)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasOr(23.5)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' The same span is passed once in each direction, so both ends of the dimension are
         ' handled.
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
@@ -270,14 +271,14 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(50.0)
         SpanEndX = XCanvasOr(48.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasOr(45.0)
         SpanStartY = YCanvasOr(49.5)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasOr(23.5)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         Point.Data = Geometry.Parse(sData)
@@ -309,8 +310,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(37.0)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasOr(23.5)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         Point.Data = Geometry.Parse(sData)
@@ -384,15 +385,15 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(60.0)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasOr(13.0)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         SpanStartX = XCanvasOr(9.0)
         SpanStartY = YCanvasOr(15.0)
         SpanEndX = XCanvasOr(90.0)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         Point.Data = Geometry.Parse(sData)
         CanvasOr.Children.Add(Point)
@@ -437,10 +438,10 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasOr(16.0)
         SpanEndX = XCanvasOr(80.0)
         SpanEndY = YCanvasOr(53.0)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
         ' This is a cubic Bézier with control points (50, 53) and (45, 50), ending at (80, 53).
         ' Its start at (11, 16) sits one unit inside both axes.
-        sData = sData & " C " & CSng(XCanvasOr(50.0)) & "," & SpanEndY & "," & CSng(XCanvasOr(45.0)) & "," & CSng(YCanvasOr(50.0)) & "," & SpanEndX & "," & SpanEndY
+        sData = sData & " C " & Convert.ToString(CSng(XCanvasOr(50.0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) & "," & Convert.ToString(CSng(XCanvasOr(45.0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(CSng(YCanvasOr(50.0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         Point.Data = Geometry.Parse(sData)
         CanvasOr.Children.Add(Point)
 
