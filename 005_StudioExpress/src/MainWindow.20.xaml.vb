@@ -12,6 +12,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Shapes
 Imports C1.WPF.C1Chart
 Imports System.Windows.Threading
+Imports System.Globalization
 
 Partial Public Class MainWindow
 	Inherits System.Windows.Window
@@ -38,8 +39,8 @@ Partial Public Class MainWindow
 		MyPath.StrokeThickness = 3.0
 		SpanStartX = XCanvasWr(26) : SpanStartY = YCanvasWr(41)
 		SpanEndX = XCanvasWr(74) : SpanEndY = SpanStartY
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		MyPath.Data = Geometry.Parse(sData)
 		CanvasWr.Children.Add(MyPath)
 
@@ -64,12 +65,12 @@ Partial Public Class MainWindow
 		MyPath.StrokeThickness = 1.0
 		SpanStartX = XCanvasWr(45) : SpanStartY = YCanvasWr(40)
 		SpanEndX = XCanvasWr(55) : SpanEndY = SpanStartY
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanStartX = XCanvasWr(47) : SpanStartY = YCanvasWr(39)
 		SpanEndX = XCanvasWr(53) : SpanEndY = SpanStartY
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		MyPath.Data = Geometry.Parse(sData)
 		CanvasWr.Children.Add(MyPath)
 
@@ -81,16 +82,16 @@ Partial Public Class MainWindow
 		' at x 80 and out to 90. Each side drops 30 over a run of 20.
 		SpanStartX = XCanvasWr(10) : SpanStartY = YCanvasWr(50)
 		SpanEndX = XCanvasWr(20) : SpanEndY = SpanStartY
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanEndX = XCanvasWr(40) : SpanEndY = YCanvasWr(20)
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanEndX = XCanvasWr(60)
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanEndX = XCanvasWr(80) : SpanEndY = YCanvasWr(50)
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanEndX = XCanvasWr(90)
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		MyPath.Data = Geometry.Parse(sData)
 		CanvasWr.Children.Add(MyPath)
 
@@ -101,8 +102,8 @@ Partial Public Class MainWindow
 		MyPath.Fill = Brushes.DimGray
 		SpanStartX = XCanvasWr(20) : SpanStartY = YCanvasWr(20)
 		SpanEndX = XCanvasWr(38) : SpanEndY = SpanStartY
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		' A single call with end and start swapped; the two-headed dimensions below call it once
 		' in each direction.
 		DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -132,14 +133,14 @@ Partial Public Class MainWindow
 		MyPath.Fill = Brushes.DimGray
 		SpanStartX = XCanvasWr(63) : SpanStartY = YCanvasWr(20)
 		SpanEndX = XCanvasWr(90) : SpanEndY = SpanStartY
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		' Runs from y 21 to 49, just inside the bed at 20 and the bank top at 50 drawn by the
 		' shore path.
 		SpanStartX = XCanvasWr(89) : SpanStartY = YCanvasWr(21)
 		SpanEndX = SpanStartX : SpanEndY = YCanvasWr(49)
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
 		DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 		MyPath.Data = Geometry.Parse(sData)
@@ -169,16 +170,16 @@ Partial Public Class MainWindow
 		' Ticks at x 40 and 60 line up with the ends of the bed in the shore path.
 		SpanStartX = XCanvasWr(40) : SpanStartY = YCanvasWr(15)
 		SpanEndX = SpanStartX : SpanEndY = YCanvasWr(19)
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanStartX = XCanvasWr(60) : SpanStartY = YCanvasWr(15)
 		SpanEndX = SpanStartX : SpanEndY = YCanvasWr(19)
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanStartX = XCanvasWr(41) : SpanStartY = YCanvasWr(16)
 		SpanEndX = XCanvasWr(59) : SpanEndY = SpanStartY
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
 		DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 		MyPath.Data = Geometry.Parse(sData)
@@ -204,16 +205,16 @@ Partial Public Class MainWindow
 		' The right triangle mirrors it between x 68 and 72.
 		SpanStartX = XCanvasWr(28) : SpanStartY = YCanvasWr(36)
 		SpanEndX = SpanStartX : SpanEndY = YCanvasWr(30)
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanEndX = XCanvasWr(32)
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanStartX = XCanvasWr(68) : SpanStartY = YCanvasWr(30)
 		SpanEndX = XCanvasWr(72) : SpanEndY = SpanStartY
-		sData = sData & " M " & SpanStartX & "," & SpanStartY
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		SpanEndX = XCanvasWr(72) : SpanEndY = YCanvasWr(36)
-		sData = sData & " L " & SpanEndX & "," & SpanEndY
+		sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 		MyPath.Data = Geometry.Parse(sData)
 		CanvasWr.Children.Add(MyPath)
 		' Sloping trapezoidal sides - label
