@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -34,8 +35,8 @@ Partial Public Class MainWindow
         ' (20,50) to (40,20), so at y=41 x = 20 + (50-41)/30*20 = 26, and the right side mirrors
         ' it at 74.
         SpanStartX = XCanvasCh(26) : SpanStartY = YCanvasCh(41) : SpanEndX = XCanvasCh(74) : SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
 
@@ -65,12 +66,12 @@ Partial Public Class MainWindow
         ' Two bars centred on x=50, 10 wide and then 6 wide, mark the water surface just below the
         ' centreline.
         SpanStartX = XCanvasCh(45) : SpanStartY = YCanvasCh(40) : SpanEndX = XCanvasCh(55) : SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(47) : SpanStartY = YCanvasCh(39) : SpanEndX = XCanvasCh(53) : SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
@@ -85,16 +86,16 @@ Partial Public Class MainWindow
         ' The outline runs left bank 10 to 20 at y=50, down to the bottom 40 to 60 at y=20, then
         ' up to the right bank 80 to 90.
         SpanStartX = XCanvasCh(10) : SpanStartY = YCanvasCh(50) : SpanEndX = XCanvasCh(20) : SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
-        SpanEndX = XCanvasCh(40) : SpanEndY = YCanvasCh(20) : sData = sData + " L " & SpanEndX & "," & SpanEndY
+        SpanEndX = XCanvasCh(40) : SpanEndY = YCanvasCh(20) : sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
-        SpanEndX = XCanvasCh(60) : sData = sData + " L " & SpanEndX & "," & SpanEndY
+        SpanEndX = XCanvasCh(60) : sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
-        SpanEndX = XCanvasCh(80) : SpanEndY = YCanvasCh(50) : sData = sData + " L " & SpanEndX & "," & SpanEndY
+        SpanEndX = XCanvasCh(80) : SpanEndY = YCanvasCh(50) : sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
-        SpanEndX = XCanvasCh(90) : sData = sData + " L " & SpanEndX & "," & SpanEndY
+        SpanEndX = XCanvasCh(90) : sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
@@ -110,8 +111,8 @@ Partial Public Class MainWindow
         ' The dimension line stops at 38, two short of the bottom corner at 40, so the arrowhead
         ' does not overlap the outline.
         SpanStartX = XCanvasCh(20) : SpanStartY = YCanvasCh(20) : SpanEndX = XCanvasCh(38) : SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
         myPath.Data = Geometry.Parse(sData)
@@ -141,14 +142,14 @@ Partial Public Class MainWindow
         myPath.Fill = Brushes.DimGray
 
         SpanStartX = XCanvasCh(63) : SpanStartY = YCanvasCh(20) : SpanEndX = XCanvasCh(90) : SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' The vertical line stops one unit short of the bottom (20) and the bank top (50), which
         ' leaves room for an arrow at each end.
         SpanStartX = XCanvasCh(89) : SpanStartY = YCanvasCh(21) : SpanEndX = SpanStartX : SpanEndY = YCanvasCh(49)
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -183,16 +184,16 @@ Partial Public Class MainWindow
         ' The ticks end at 19, just clear of the channel bottom at 20, so they do not merge with
         ' it.
         SpanStartX = XCanvasCh(40) : SpanStartY = YCanvasCh(15) : SpanEndX = SpanStartX : SpanEndY = YCanvasCh(19)
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(60) : SpanStartY = YCanvasCh(15) : SpanEndX = SpanStartX : SpanEndY = YCanvasCh(19)
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(41) : SpanStartY = YCanvasCh(16) : SpanEndX = XCanvasCh(59) : SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -224,16 +225,16 @@ Partial Public Class MainWindow
         ' slopes (20 across per 30 down), so its hypotenuse parallels the bank. Move the bank
         ' points and these must follow.
         SpanStartX = XCanvasCh(28) : SpanStartY = YCanvasCh(36) : SpanEndX = SpanStartX : SpanEndY = YCanvasCh(30)
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
-        SpanEndX = XCanvasCh(32) : sData = sData + " L " & SpanEndX & "," & SpanEndY
+        SpanEndX = XCanvasCh(32) : sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(68) : SpanStartY = YCanvasCh(30) : SpanEndX = XCanvasCh(72) : SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
-        SpanEndX = XCanvasCh(72) : SpanEndY = YCanvasCh(36) : sData = sData + " L " & SpanEndX & "," & SpanEndY
+        SpanEndX = XCanvasCh(72) : SpanEndY = YCanvasCh(36) : sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         myPath.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(myPath)
