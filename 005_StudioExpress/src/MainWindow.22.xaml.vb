@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -40,8 +41,8 @@ Partial Public Class MainWindow
         StartY = CSng(YCanvasWr(41))
         EndX = CSng(XCanvasWr(64))
         EndY = StartY
-        sData = sData & " M " & StartX & "," & StartY
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         canvasPath.Data = Geometry.Parse(sData)
         CanvasWr.Children.Add(canvasPath)
 
@@ -68,15 +69,15 @@ Partial Public Class MainWindow
         StartY = CSng(YCanvasWr(40))
         EndX = CSng(XCanvasWr(55))
         EndY = StartY
-        sData = sData & " M " & StartX & "," & StartY
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         StartX = CSng(XCanvasWr(47))
         StartY = CSng(YCanvasWr(39))
         EndX = CSng(XCanvasWr(53))
         EndY = StartY
-        sData = sData & " M " & StartX & "," & StartY
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         canvasPath.Data = Geometry.Parse(sData)
         CanvasWr.Children.Add(canvasPath)
 
@@ -91,19 +92,19 @@ Partial Public Class MainWindow
         StartY = CSng(YCanvasWr(50))
         EndX = CSng(XCanvasWr(30))
         EndY = StartY
-        sData = sData & " M " & StartX & "," & StartY
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndX = CSng(XCanvasWr(50))
         EndY = CSng(YCanvasWr(20))
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndX = CSng(XCanvasWr(70))
         EndY = CSng(YCanvasWr(50))
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
         EndX = CSng(XCanvasWr(80))
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         canvasPath.Data = Geometry.Parse(sData)
         CanvasWr.Children.Add(canvasPath)
 
@@ -116,12 +117,12 @@ Partial Public Class MainWindow
         ' at 34.
         StartX = CSng(XCanvasWr(44))
         StartY = CSng(YCanvasWr(30))
-        sData = " M " & StartX & "," & StartY
+        sData = " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
         Dim xC1 As Single = CSng(XCanvasWr(50))
         Dim yC1 As Single = CSng(YCanvasWr(35))
         EndX = CSng(XCanvasWr(56))
         EndY = StartY
-        sData = sData & " Q " & xC1 & "," & yC1 & "," & EndX & "," & EndY
+        sData = sData & " Q " & Convert.ToString(xC1, CultureInfo.InvariantCulture) & "," & Convert.ToString(yC1, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(StartX, xC1, StartY, yC1)
         DrawLineArrow(EndX, xC1, EndY, yC1)
         canvasPath.Data = Geometry.Parse(sData)
@@ -164,8 +165,8 @@ Partial Public Class MainWindow
         StartY = CSng(YCanvasWr(20))
         EndX = CSng(XCanvasWr(48))
         EndY = StartY
-        sData = sData & " M " & StartX & "," & StartY
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(EndX, StartX, EndY, StartY)
         canvasPath.Data = Geometry.Parse(sData)
         CanvasWr.Children.Add(canvasPath)
@@ -194,8 +195,8 @@ Partial Public Class MainWindow
         StartY = CSng(YCanvasWr(20))
         EndX = CSng(XCanvasWr(80))
         EndY = StartY
-        sData = sData & " M " & StartX & "," & StartY
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
 
 
         ' The depth arrow spans 21 to 49, one unit inside the crest (20) and the notch top (50),
@@ -204,8 +205,8 @@ Partial Public Class MainWindow
         StartY = CSng(YCanvasWr(21))
         EndX = StartX
         EndY = CSng(YCanvasWr(49))
-        sData = sData & " M " & StartX & "," & StartY
-        sData = sData & " L " & EndX & "," & EndY
+        sData = sData & " M " & Convert.ToString(StartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(StartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
         DrawLineArrow(StartX, EndX, StartY, EndY)
         DrawLineArrow(EndX, StartX, EndY, StartY)
         canvasPath.Data = Geometry.Parse(sData)
