@@ -5,6 +5,7 @@ Imports System.Windows.Media
 Imports System.Windows.Media.Effects
 Imports System.Windows.Shapes
 Imports System.Math
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -40,8 +41,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(41)
         SpanEndX = XCanvasCh(64)
         SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         oPth.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(oPth)
 
@@ -70,14 +71,14 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(40)
         SpanEndX = XCanvasCh(55)
         SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasCh(47)
         SpanStartY = YCanvasCh(39)
         SpanEndX = XCanvasCh(53)
         SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         oPth.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(oPth)
 
@@ -91,16 +92,16 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(50)
         SpanEndX = XCanvasCh(30)
         SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasCh(50)
         SpanEndY = YCanvasCh(20)
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasCh(70)
         SpanEndY = YCanvasCh(50)
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasCh(80)
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         oPth.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(oPth)
 
@@ -115,8 +116,8 @@ Partial Public Class MainWindow
         ' The leader stops at x 48, 2 units short of the bottom vertex.
         SpanEndX = XCanvasCh(48)
         SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         oPth.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(oPth)
@@ -148,16 +149,16 @@ Partial Public Class MainWindow
         ' Extends the invert level out to x 80 as the lower reference for the depth dimension.
         SpanEndX = XCanvasCh(80)
         SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' The dimension line runs 1 unit inside both references (y 21 to 49) so its arrowheads
         ' meet them instead of overlapping.
         SpanStartX = XCanvasCh(79)
         SpanStartY = YCanvasCh(21)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasCh(49)
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         oPth.Data = Geometry.Parse(sData)
@@ -190,19 +191,19 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(36)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasCh(30)
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasCh(42)
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasCh(58)
         SpanStartY = YCanvasCh(30)
         SpanEndX = XCanvasCh(62)
         SpanEndY = SpanStartY
-        sData = sData + " M " & SpanStartX & "," & SpanStartY
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanEndX = XCanvasCh(62)
         SpanEndY = YCanvasCh(36)
-        sData = sData + " L " & SpanEndX & "," & SpanEndY
+        sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         oPth.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(oPth)
         ' The three arrays are read by the same index and must stay the same length; each label is
