@@ -14,6 +14,7 @@ Imports Microsoft.Office
 Imports RibbonControlsLibrary
 Imports Microsoft.Win32
 Imports C1.WPF.C1Chart
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -107,8 +108,8 @@ Partial Public Class MainWindow
         constructionPath.Stroke = HGLBrush
         constructionPath.StrokeThickness = 3
 
-        sData = " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' The string uses path markup, where M starts a figure and L draws a straight segment to
         ' the next point.
@@ -145,15 +146,15 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(40)
         SpanEndX = XCanvasCh(55)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(47)
         SpanStartY = YCanvasCh(39)
         SpanEndX = XCanvasCh(53)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         constructionPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(constructionPath)
@@ -170,8 +171,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(45)
         SpanEndX = XCanvasCh(30)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         'Code below is an extract from above, addapted here to draw out the sloped parabolic surface
         'Duplicated, so as to not remove  essential elements within for the active channel surface.
@@ -201,7 +202,7 @@ Partial Public Class MainWindow
 
             'CALL LINE TO CREATE CHANNEL LINING
 
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         Next
 
@@ -209,13 +210,13 @@ Partial Public Class MainWindow
 
         SpanEndX = XCanvasCh(70)
         SpanEndY = YCanvasCh(45)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         'vertical sides
         SpanEndX = XCanvasCh(80)
         ' SpanEndY is still 45 from above, so this is a level bank from 70 to 80, mirroring the
         ' one from 20 to 30.
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         constructionPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(constructionPath)
@@ -233,8 +234,8 @@ Partial Public Class MainWindow
         SpanEndX = XCanvasCh(45)
         SpanEndY = SpanStartY
 
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         constructionPath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -271,15 +272,15 @@ Partial Public Class MainWindow
         SpanStartX = XCanvasCh(55) : SpanStartY = YCanvasCh(15)
         SpanEndX = XCanvasCh(80) : SpanEndY = SpanStartY
 
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' The depth line runs from 16 to 44, one unit inside the invert at 15 and the bank at 45.
         SpanStartX = XCanvasCh(79) : SpanStartY = YCanvasCh(16)
         SpanEndX = SpanStartX : SpanEndY = YCanvasCh(44)
 
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         ' The ends are swapped on the second call, so both ends of the depth line are marked.
@@ -321,21 +322,21 @@ Partial Public Class MainWindow
         SpanStartX = XCanvasCh(30) : SpanStartY = YCanvasCh(48)
         SpanEndX = SpanStartX : SpanEndY = YCanvasCh(52)
 
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(70) : SpanStartY = YCanvasCh(48)
         SpanEndX = SpanStartX : SpanEndY = YCanvasCh(52)
 
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(31) : SpanStartY = YCanvasCh(51)
         ' The dimension line stops one unit inside each extension line.
         SpanEndX = XCanvasCh(69) : SpanEndY = SpanStartY
 
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
