@@ -5,6 +5,7 @@ Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports C1.WPF
 Imports C1.WPF.FlexGrid
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -141,14 +142,14 @@ Partial Public Class MainWindow
                 ' Grey floor strip between y 30 and 29 spanning the outer width, closing the arch
                 ' at its base.
                 SpanStartX = XCanvasCh(50.1) - 0.5 * CWidth - 1 : SpanStartY = YCanvasCh(30) : SpanEndX = SpanStartX : SpanEndY = YCanvasCh(29)
-                sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasCh(49.95) + 0.5 * CWidth
-                sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndY = YCanvasCh(30)
-                sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasCh(50.1) - 0.5 * CWidth
-                sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Ch.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(Ch)
 
@@ -159,11 +160,11 @@ Partial Public Class MainWindow
                 Ch.StrokeThickness = 1.5
                 ' Short ticks at each springline, drawn over the floor strip's ends.
                 SpanStartX = XCanvasCh(50.1) - 0.5 * CWidth : SpanStartY = YCanvasCh(30) : SpanEndX = XCanvasCh(51.05) - 0.5 * CWidth : SpanEndY = SpanStartY
-                sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasCh(49) + 0.5 * CWidth : SpanStartY = YCanvasCh(30) : SpanEndX = XCanvasCh(49.9) + 0.5 * CWidth : SpanEndY = SpanStartY
-                sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Ch.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(Ch)
 
@@ -193,8 +194,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(35) : SpanEndY = SpanStartY
 
 
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ChH.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ChH)
 
@@ -221,12 +222,12 @@ Partial Public Class MainWindow
         ' Two shorter lines under the water line, the second narrower than the first, form the
         ' water-surface mark.
         SpanStartX = XCanvasCh(46) : SpanStartY = YCanvasCh(34) : SpanEndX = XCanvasCh(54) : SpanEndY = SpanStartY
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(48) : SpanStartY = YCanvasCh(33) : SpanEndX = XCanvasCh(52) : SpanEndY = SpanStartY
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ChH.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ChH)
@@ -247,13 +248,13 @@ Partial Public Class MainWindow
         ChH.StrokeThickness = 1
         ChH.Fill = Brushes.DimGray
         SpanStartX = XCanvasCh(48) - 0.5 * CWidth : SpanStartY = YCanvasCh(YWS) + 0.5 * CHeight : SpanEndX = XCanvasCh(44) - 0.5 * CWidth : SpanEndY = SpanStartY
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartY = YCanvasCh(YWS) - 0.5 * CHeight : SpanEndY = SpanStartY
 
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
 
         ' The dimension line reaches one unit past each extension line's level.
@@ -261,8 +262,8 @@ Partial Public Class MainWindow
         SpanStartX = XCanvasCh(45) - 0.5 * CWidth : SpanEndX = SpanStartX
 
 
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' Calling DrawLineArrow with the ends swapped puts a head at both ends.
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
@@ -306,19 +307,19 @@ Partial Public Class MainWindow
         ' Extension lines run from 33 to 29, and the span line with its arrows sits between them
         ' at 31.
         SpanStartX = XCanvasCh(50) - 0.5 * CWidth : SpanStartY = YCanvasCh(33) + 0.5 * CHeight : SpanEndX = SpanStartX : SpanEndY = YCanvasCh(29) + 0.5 * CHeight
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(50) + 0.5 * CWidth : SpanEndX = SpanStartX
 
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
 
         SpanStartY = YCanvasCh(31) + 0.5 * CHeight : SpanEndY = SpanStartY
         SpanStartX = XCanvasCh(51) - 0.5 * CWidth : SpanEndX = XCanvasCh(49) + 0.5 * CWidth
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -390,8 +391,8 @@ Partial Public Class MainWindow
         SpanEndX = SpanStartX : SpanEndY = YCanvasCh(13)
 
 
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
 
@@ -400,8 +401,8 @@ Partial Public Class MainWindow
         SpanEndX = XCanvasCh(90) : SpanEndY = SpanStartY
 
 
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' Ends are swapped so the arrowhead lands at the opposite end from the order the line was
         ' written.
@@ -450,14 +451,14 @@ Partial Public Class MainWindow
         SpanStartX = XCanvasCh(11) : SpanStartY = YCanvasCh(16)
         SpanEndX = XCanvasCh(80) : SpanEndY = YCanvasCh(53)
 
-        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
         Dim BX1, BY1, BX2, BY2 As Single
         ' Cubic Bézier from (11, 16) to (80, 53) with controls (50, 53) and (45, 50). The first
         ' control sits at the end's height, so the curve bends toward the top of the sketch well
         ' before it reaches x 80.
         BX1 = XCanvasCh(50) : BY1 = SpanEndY
         BX2 = XCanvasCh(45) : BY2 = YCanvasCh(50)
-        sData = sData & " C " & CStr(BX1) & "," & CStr(BY1) & "," & CStr(BX2) & "," & CStr(BY2) & "," & CStr(SpanEndX) & "," & CStr(SpanEndY)
+        sData = sData & " C " & Convert.ToString(BX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(BY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(BX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(BY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ChP.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ChP)
 
