@@ -12,6 +12,7 @@ Imports System.IO
 Imports System.Windows.FrameworkElement
 Imports System.Windows.Media.TransformGroup
 Imports System.Windows.Window
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -42,13 +43,13 @@ Partial Public Class MainWindow
         SpanStartX = XCanvasWr(10) : SpanStartY = YCanvasWr(60)
         SpanEndX = SpanStartX : SpanEndY = YCanvasWr(13)
 
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         SpanStartX = XCanvasWr(9) : SpanStartY = YCanvasWr(15)
         SpanEndX = XCanvasWr(90) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' Start and end are swapped here so the flow axis gets its arrowhead at the right end.
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         Ptth.Data = Geometry.Parse(sData)
@@ -90,13 +91,13 @@ Partial Public Class MainWindow
         Ptth.StrokeThickness = 3
         SpanStartX = XCanvasWr(11) : SpanStartY = YCanvasWr(16)
         SpanEndX = XCanvasWr(80) : SpanEndY = YCanvasWr(53)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
         Dim Cx1, Cy1, Cx2, Cy2 As Single
         ' The first control point is at the end height, so the curve rises steeply at first and
         ' then flattens toward the end point.
         Cx1 = XCanvasWr(50) : Cy1 = SpanEndY
         Cx2 = XCanvasWr(45) : Cy2 = YCanvasWr(50)
-        sData = sData & " C " & Cx1 & "," & Cy1 & "," & Cx2 & "," & Cy2 & "," & SpanEndX & "," & SpanEndY
+        sData = sData & " C " & Convert.ToString(Cx1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Cy1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Cx2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Cy2, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         Ptth.Data = Geometry.Parse(sData)
         CanvasWr.Children.Add(Ptth)
 
@@ -154,10 +155,10 @@ Partial Public Class MainWindow
         Y1r = DnYcrd - Size * Math.Sin(Rad2)
         X1l = DnXcrd - Size * Math.Cos(Rad1)
         X1r = DnXcrd - Size * Math.Cos(Rad2)
-        sData = sData & " M " & X1l & "," & Y1l
-        sData = sData & " L " & DnXcrd & "," & DnYcrd
+        sData = sData & " M " & Convert.ToString(X1l, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1l, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(DnXcrd, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnYcrd, CultureInfo.InvariantCulture)
         ' Z closes the barb-tip-barb triangle.
-        sData = sData & " L " & X1r & "," & Y1r & " Z"
+        sData = sData & " L " & Convert.ToString(X1r, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1r, CultureInfo.InvariantCulture) & " Z"
 
     End Sub
 
