@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -335,8 +336,8 @@ Partial Public Class MainWindow
                 Depth2 += 1.0F / MinorTicksPerScy
                 SpanStartY = YCanvasWr(BottomY + Depth2 * _scaleY)
                 SpanEndY = SpanStartY
-                sData = sData + " M " & SpanStartX & "," & SpanStartY
-                sData = sData + " L " & SpanEndX & "," & SpanEndY
+                sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
 
         Next SharedIndex
@@ -361,8 +362,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasWr(BottomY) + 0.01 * CanvasWr.Height
             SpanEndX = SpanStartX : SpanEndY = YCanvasWr(TopY)
 
-            sData = sData + " M " & SpanStartX & "," & SpanStartY
-            sData = sData + " L " & SpanEndX & "," & SpanEndY
+            sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             lab = New Label
             lab.IsHitTestVisible = False
@@ -441,8 +442,8 @@ Partial Public Class MainWindow
             SpanEndX = XCanvasWr(BeginX + XTicks * _scaleX) + 0.01 * CanvasWr.Width
             SpanStartY = YCanvasWr(BottomY + (Y * _scaleY))
             SpanEndY = SpanStartY
-            sData = sData + " M " & SpanStartX & "," & SpanStartY
-            sData = sData + " L " & SpanEndX & "," & SpanEndY
+            sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             lab = New Label
 
             Select Case WeirView
@@ -551,38 +552,38 @@ Partial Public Class MainWindow
 
                                 'Upstream HGL
                                 SpanStartX = 0.0F + _scaleX : SpanStartY = WrCrestEl(WrNo) + WrDepth(WrNo, 0)
-                                sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 PathX1 = SpanStartX
                                 SpanEndY = WrCrestEl(WrNo)
                                 SpanEndX = SpanStartX
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Weir Section thickness representation
                                 SpanEndX = WrCrestLen(WrNo) + _scaleX
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 PathX2 = SpanEndX
-                                sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                             Case 3  'Trapezoidal weir section
                                 'Upstream HGL
                                 SpanStartX = 0.0F + _scaleX + WrSideSlope(WrNo) * WrDepthDia(WrNo) - WrSideSlope(WrNo) * WrDepth(WrNo, 0)
                                 SpanStartY = WrCrestEl(WrNo) + WrDepth(WrNo, 0)
-                                sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 PathX1 = SpanStartX
                                 SpanEndX = 0.0F + _scaleX + WrSideSlope(WrNo) * WrDepthDia(WrNo)
                                 SpanEndY = WrCrestEl(WrNo)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Weir Section thickness representation
                                 SpanEndX = 0.0F + _scaleX + WrSideSlope(WrNo) * WrDepthDia(WrNo) + WrCrestLen(WrNo)
 
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndX = SpanEndX + WrSideSlope(WrNo) * WrDepth(WrNo, 0) : SpanEndY = WrCrestEl(WrNo) + WrDepth(WrNo, 0)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 PathX2 = SpanEndX
-                                sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                             Case 4  'V-weir section
                                 ' Depth2 is reused as the x of the notch apex at the grid
@@ -592,24 +593,24 @@ Partial Public Class MainWindow
                                 'Upstream HGL
                                 SpanStartX = CSng(Depth2 - WrTopWid(WrNo, 0) * 0.5)
                                 SpanStartY = WrDepth(WrNo, 0) + WrCrestEl(WrNo)
-                                sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 PathX1 = SpanStartX
                                 SpanEndX = Depth2
                                 SpanEndY = WrCrestEl(WrNo)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Weir Section thickness representation
                                 SpanEndX = CSng(Depth2 + WrTopWid(WrNo, 0) * 0.5)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 PathX2 = SpanEndX
-                                sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                             Case 5  'Gate weir section
                                 'Upstream HGL
                                 SpanStartX = CSng(0.0F + _scaleX + WrCrestLen(WrNo) * 0.5 - WrTopWid(WrNo, 0) * 0.5)
                                 SpanStartY = WrCrestEl(WrNo) + WrDepth(WrNo, 0)
-                                sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 PathX1 = SpanStartX
                                 ' When the water rises above WrCrestElUp, the outline steps down
                                 ' through the pit to the crest. Otherwise only the WrLenX-wide pit
@@ -617,34 +618,34 @@ Partial Public Class MainWindow
                                 If WrDepth(WrNo, 0) + WrCrestEl(WrNo) > WrCrestElUp(WrNo) Then  'Above gate
                                     SpanEndX = SpanStartX
                                     SpanEndY = WrCrestElUp(WrNo)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                     'Gate Section thickness representation
                                     SpanEndX = CSng(SpanEndX + (WrCrestLen(WrNo) * 0.5 - WrLenX(WrNo) * 0.5))
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndY = WrCrestEl(WrNo)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndX = SpanEndX + WrLenX(WrNo)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndY = WrCrestElUp(WrNo)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndX = SpanStartX + WrTopWid(WrNo, 0)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndY = SpanStartY
                                     PathX2 = SpanEndX
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 Else
                                     'Weir Section thickness representation
                                     SpanEndX = SpanStartX
                                     SpanEndY = WrCrestEl(WrNo)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndX = SpanEndX + WrLenX(WrNo)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     PathX2 = SpanEndX
                                     SpanEndY = SpanStartY
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 End If
-                                sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                         End Select
                         HGLPath.Data = Windows.Media.Geometry.Parse(sData)
@@ -659,9 +660,9 @@ Partial Public Class MainWindow
                             ' WrEGL is added to the crest, so it is a height above the crest. The
                             ' line spans the water extent kept in PathX1 and PathX2.
                             SpanStartX = PathX1 : SpanStartY = WrCrestEl(WrNo) + WrEGL(WrNo, 0)
-                            sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                            sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                             SpanEndX = PathX2 : SpanEndY = SpanStartY
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             HGLPath.Data = Windows.Media.Geometry.Parse(sData)
                             CanvasWr.Children.Add(HGLPath)
                         End If
@@ -704,18 +705,18 @@ Partial Public Class MainWindow
                     Case 1, 2   'Sharp-crested weir, Broad-crested weir section
                         'Upstream weir
                         SpanStartX = 0.0! : SpanStartY = WrCrestEl(WrNo) + WrDepthDia(WrNo)
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX + _scaleX
                         SpanEndY = WrCrestEl(WrNo) + WrDepthDia(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = WrCrestEl(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Weir Section
                         SpanEndX = WrCrestLen(WrNo) + _scaleX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Downstream portion
                         SpanEndX += _scaleX
@@ -723,47 +724,47 @@ Partial Public Class MainWindow
                         If SpanEndX > BeginX + XTicks * _scaleX Then  'Not wider than canvas
                             SpanEndX = BeginX + XTicks * _scaleX
                         End If
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         ' PathX2 and PathX1 keep the outline's right and left ends, which the
                         ' tailwater shading below spans.
                         PathX2 = SpanEndX
                         SpanEndX = SpanStartX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         PathX1 = SpanEndX
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                     Case 3  'Trapezoidal weir section
                         'Upstream weir
                         SpanStartX = 0.0! : SpanStartY = WrCrestEl(WrNo) + WrDepthDia(WrNo)
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX + _scaleX
                         SpanEndY = WrCrestEl(WrNo) + WrDepthDia(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanEndX + WrSideSlope(WrNo) * WrDepthDia(WrNo)
                         SpanEndY = WrCrestEl(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Weir Section
                         SpanEndX = SpanEndX + WrCrestLen(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = SpanStartY
                         SpanEndX = SpanEndX + WrSideSlope(WrNo) * WrDepthDia(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Downstream portion
                         SpanEndX += _scaleX
                         If SpanEndX > BeginX + XTicks * _scaleX Then  'Not wider than canvas
                             SpanEndX = BeginX + XTicks * _scaleX
                         End If
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         PathX2 = SpanEndX
                         SpanEndX = SpanStartX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         PathX1 = SpanEndX
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                     Case 4  'V-weir section
                         Depth1 = WrDepthDia(WrNo) * Math.Tan(WrAngle(WrNo) * 0.5 * Math.PI / 180.0#)
                         ' The _scaleX subtracted here is added back when the first segment is
@@ -774,68 +775,68 @@ Partial Public Class MainWindow
 
                         'Upstream weir
                         SpanStartX = 0.0! : SpanStartY = WrCrestEl(WrNo) + WrDepthDia(WrNo)
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX + _scaleX + Temp1
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Weir Section
                         SpanEndX = SpanEndX + Depth1
                         SpanEndY = WrCrestEl(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanEndX + Depth1
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Downstream portion
                         SpanEndX = BeginX + XTicks * _scaleX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         PathX2 = SpanEndX
                         SpanEndX = SpanStartX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         PathX1 = SpanEndX
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                     Case 5  'Gate weir section
                         'Upstream weir
                         SpanStartX = 0.0! : SpanStartY = WrCrestElUp(WrNo) + WrDepthDia(WrNo)
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX + _scaleX
                         SpanEndY = WrCrestElUp(WrNo) + WrDepthDia(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = WrCrestElUp(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Gate pit
                         SpanEndX = CSng(SpanEndX + WrCrestLen(WrNo) * 0.5 - WrLenX(WrNo) * 0.5)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = WrCrestEl(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanEndX + WrLenX(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = WrCrestElUp(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Weir Section
                         SpanEndX = SpanStartX + _scaleX + WrCrestLen(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = WrCrestElUp(WrNo) + WrDepthDia(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Downstream portion
                         SpanEndX += _scaleX
                         If SpanEndX > BeginX + XTicks * _scaleX Then  'Not wider than canvas
                             SpanEndX = BeginX + XTicks * _scaleX
                         End If
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         PathX2 = SpanEndX
                         SpanEndX = SpanStartX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         PathX1 = SpanEndX
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                     Case 6  'Round weir section
                         Dim WeirRad As Single = WrDepthDia(WrNo) * 0.5
                         ' As for the V-notch, the _scaleX taken off here is added back below. The
@@ -864,28 +865,28 @@ Partial Public Class MainWindow
 
                         'Upstream weir
                         SpanStartX = 0.0! : SpanStartY = WrCrestEl(WrNo) + WrDepthDia(WrNo) * 0.5
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX + _scaleX + TempV
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Weir Section
                         SpanEndX = rArrayX(0) + _scaleX + TempV
-                        SpanEndY = rArrayY(0) : sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        SpanEndY = rArrayY(0) : sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         For SharedIndex = 1 To nCoord
                             SpanEndX = rArrayX(SharedIndex) + _scaleX + TempV
                             SpanEndY = rArrayY(SharedIndex)
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         Next
 
                         'Downstream portion
                         SpanEndX = BeginX + XTicks * _scaleX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                 End Select
                 PathW.Data = Windows.Media.Geometry.Parse(sData)
                 CanvasWr.Children.Add(PathW)
@@ -903,13 +904,13 @@ Partial Public Class MainWindow
                     PathS.Fill = HGLBrush
                     PathS.StrokeThickness = 0.0#
                     PathS.Opacity = 0.5
-                    sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(WrTw(WrNo))
-                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(WrTw(WrNo))
+                    sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(WrTw(WrNo)), CultureInfo.InvariantCulture)
+                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(WrTw(WrNo)), CultureInfo.InvariantCulture)
                     SpanEndY = BottomY
-                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
-                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                    sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                     PathS.Data = Windows.Media.Geometry.Parse(sData)
                     CanvasWr.Children.Add(PathS)
                 End If
@@ -956,18 +957,18 @@ Partial Public Class MainWindow
                             Case Else
                                 SpanStartY = WrCrestEl(WrNo) + WrDepthDia(WrNo)
                         End Select
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
                         ' Only the part from the top down to the crest is drawn now. The part
                         ' below the crest is added after the water so it sits over the water fill.
                         SpanEndY = WrCrestEl(WrNo)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         SpanEndX += HalfThick
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         WeirPath.Data = Windows.Media.Geometry.Parse(sData)
                         CanvasWr.Children.Add(WeirPath)
                         ' A stroke-only line across the plate at WrCrestElUp marks the gate top.
@@ -978,10 +979,10 @@ Partial Public Class MainWindow
                             WeirPath.StrokeThickness = 1.0#
                             SpanStartX = MiddleX - HalfThick * 0.5
                             SpanStartY = WrCrestElUp(WrNo)
-                            sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                            sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                             SpanEndX = SpanStartX + HalfThick
                             SpanEndY = SpanStartY
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             WeirPath.Data = Windows.Media.Geometry.Parse(sData)
                             CanvasWr.Children.Add(WeirPath)
                         End If
@@ -1037,10 +1038,10 @@ Partial Public Class MainWindow
                             sData = ""
                             SpanStartX = 0.0!
                             SpanStartY = WrCrestEl(WrNo) + WrDepth(WrNo, 0)
-                            sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                            sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                             SpanEndX = MiddleX
                             SpanEndY = SpanStartY
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                             ' Submerged case: a cubic runs from the upstream surface at MiddleX
                             ' down to tailwater level. Its control x is capped at a quarter of the
@@ -1060,19 +1061,19 @@ Partial Public Class MainWindow
                                 End If
                                 SpanEndY = TempWL
 
-                                sData = sData + " C " & XCanvasWr(Depth1) & "," & YCanvasWr(Depth2) & "," & XCanvasWr(TempXH) & "," & YCanvasWr(TempYH) & "," & _
-                                XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " C " & Convert.ToString(XCanvasWr(Depth1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(Depth2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasWr(TempXH), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(TempYH), CultureInfo.InvariantCulture) & "," & _
+                                Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Complete tail
                                 SpanEndX = BeginX + XTicks * _scaleX
                                 SpanEndY = TempWL
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndY = BottomY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndX = MiddleX + HalfThick * 0.5
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndY = WrCrestEl(WrNo)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             Else
                                 ' Free overflow: the upper nappe is a quadratic from the upstream
                                 ' surface down to TempWL. It reaches vHead1 past the downstream
@@ -1081,8 +1082,8 @@ Partial Public Class MainWindow
                                 Depth2 = SpanStartY
                                 SpanEndX = CSng(SpanEndX + vHead1 + HalfThick * 0.5)
                                 SpanEndY = TempWL
-                                sData = sData + " Q " & XCanvasWr(Depth1) & "," & YCanvasWr(Depth2) & "," & _
-                                XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " Q " & Convert.ToString(XCanvasWr(Depth1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(Depth2), CultureInfo.InvariantCulture) & "," & _
+                                Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             End If
 
                             ' Tailwater below the crest: outlines the downstream pool from the
@@ -1092,13 +1093,13 @@ Partial Public Class MainWindow
                                 'Second part of tailwater for timing analysis
                                 SpanEndX = BeginX + XTicks * _scaleX
                                 SpanEndY = TempWL
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndY = BottomY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndY = TempWL
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             End If
 
                             ' Traces the nappe underside from TempWL at vHead2 past the face, up
@@ -1106,25 +1107,25 @@ Partial Public Class MainWindow
                             If Higher = False Then
                                 'HGL downstream of weir
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5 + vHead2)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'HGL with curvature as there is specified Yc
                                 Depth1 = CSng(MiddleX + HalfThick * 0.5 + vHead2 * 0.75)
                                 Depth2 = WrCrestEl(WrNo)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = WrCrestEl(WrNo)
-                                sData = sData + " Q " & XCanvasWr(Depth1) & "," & YCanvasWr(Depth2) & "," & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " Q " & Convert.ToString(XCanvasWr(Depth1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(Depth2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             End If
 
                             'Complete weir
                             SpanEndX = CSng(MiddleX - HalfThick * 0.5)
                             SpanEndY = WrCrestEl(WrNo)
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndY = BottomY
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndX = 0.0!
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                            sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                             HGLPath.Data = Windows.Media.Geometry.Parse(sData)
                             CanvasWr.Children.Add(HGLPath)
                         ElseIf WrCurrentCalc(WrNo) = True And WrTw(WrNo) > BottomY And WrCrestEl(WrNo) + WrDepth(WrNo, 0) <= WrTw(WrNo) Then
@@ -1139,16 +1140,16 @@ Partial Public Class MainWindow
                             SpanStartX = 0.0!
 
                             SpanStartY = WrTw(WrNo)
-                            sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                            sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                             SpanEndX = BeginX + XTicks * _scaleX
                             SpanEndY = SpanStartY
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndY = BottomY
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndX = SpanStartX
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                            sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                             TailPath.Data = Windows.Media.Geometry.Parse(sData)
                             CanvasWr.Children.Add(TailPath)
                         End If
@@ -1166,15 +1167,15 @@ Partial Public Class MainWindow
                         WeirPath.Opacity = 1.0#
                         SpanStartX = MiddleX - HalfThick * 0.5
                         SpanStartY = WrCrestEl(WrNo)
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
                         SpanEndY = BottomY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX += HalfThick
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         WeirPath.Data = Windows.Media.Geometry.Parse(sData)
                         CanvasWr.Children.Add(WeirPath)
 
@@ -1228,23 +1229,23 @@ Partial Public Class MainWindow
                                 sData = ""
                                 SpanStartX = 0.0!
                                 SpanStartY = WrCrestEl(WrNo) + WrDepth(WrNo, 0)
-                                sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 ' The upstream level runs to one full HalfThick before MiddleX. A
                                 ' cubic then draws it down to critical depth WrYc above the crest
                                 ' at MiddleX, and it holds that level to the downstream face.
                                 SpanEndX = MiddleX - HalfThick * 1.0F 'Upstream HGL value
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 Depth1 = CSng(MiddleX - HalfThick * 0.5) : Depth2 = SpanStartY
                                 CtrlX = Depth1 : CtrlY = WrCrestEl(WrNo) + WrYc(WrNo, 0)
                                 SpanEndX = MiddleX : SpanEndY = CtrlY
-                                sData = sData + " C " & XCanvasWr(Depth1) & "," & YCanvasWr(Depth2) & "," & _
-                                XCanvasWr(CtrlX) & "," & YCanvasWr(CtrlY) & "," & _
-                                XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " C " & Convert.ToString(XCanvasWr(Depth1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(Depth2), CultureInfo.InvariantCulture) & "," & _
+                                Convert.ToString(XCanvasWr(CtrlX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(CtrlY), CultureInfo.InvariantCulture) & "," & _
+                                Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 If Higher = True Then
                                     'Differentiating Yn from EGL to produce part no change in HGL area, but a change in EGL area
@@ -1261,61 +1262,61 @@ Partial Public Class MainWindow
                                     End If
                                     SpanEndY = TempWL
 
-                                    sData = sData + " C " & XCanvasWr(Depth1) & "," & YCanvasWr(Depth2) & "," & XCanvasWr(CtrlX) & "," & YCanvasWr(CtrlY) & "," & _
-                                    XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " C " & Convert.ToString(XCanvasWr(Depth1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(Depth2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasWr(CtrlX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(CtrlY), CultureInfo.InvariantCulture) & "," & _
+                                    Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                     'Complete tail
                                     SpanEndX = BeginX + XTicks * _scaleX
                                     SpanEndY = TempWL
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndY = BottomY
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndX = MiddleX + HalfThick * 0.5
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndY = WrCrestEl(WrNo)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 Else
                                     Depth1 = CSng(MiddleX + vHead1 * 0.75 + HalfThick * 0.5)
                                     Depth2 = WrCrestEl(WrNo) + WrYc(WrNo, 0)
                                     SpanEndX = CSng(MiddleX + vHead1 + HalfThick * 0.5)
                                     SpanEndY = TempWL
-                                    sData = sData + " Q " & XCanvasWr(Depth1) & "," & YCanvasWr(Depth2) & "," & _
-                                    XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " Q " & Convert.ToString(XCanvasWr(Depth1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(Depth2), CultureInfo.InvariantCulture) & "," & _
+                                    Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 End If
 
                                 If Identical = True And Higher = False Then
                                     'Second part of tailwater for timing analysis
                                     SpanEndX = BeginX + XTicks * _scaleX
                                     SpanEndY = TempWL
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndY = BottomY
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                     SpanEndY = TempWL
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 End If
 
                                 If Higher = False Then
                                     'HGL downstream of weir
                                     SpanEndX = CSng(MiddleX + HalfThick * 0.5 + vHead2)
-                                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                     'HGL with curvature as there is specified Yc
                                     Depth1 = CSng(MiddleX + HalfThick * 0.5 + vHead2 * 0.75)
                                     Depth2 = WrCrestEl(WrNo)
                                     SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                     SpanEndY = WrCrestEl(WrNo)
-                                    sData = sData + " Q " & XCanvasWr(Depth1) & "," & YCanvasWr(Depth2) & "," & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                    sData = sData + " Q " & Convert.ToString(XCanvasWr(Depth1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(Depth2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 End If
 
                                 'Complete weir
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = BottomY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                                 SpanEndX = SpanStartX
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                                sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 HGLPath.Data = Windows.Media.Geometry.Parse(sData)
                                 CanvasWr.Children.Add(HGLPath)
                             Catch
@@ -1351,7 +1352,7 @@ Partial Public Class MainWindow
                         ' 99.
                         SpanStartX = MiddleX - HalfThick * 0.5
                         SpanStartY = BottomY
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                         SpanEndX = SpanStartX
                         If WrDepth(WrNo, 0) = 0.0! Then
@@ -1359,19 +1360,19 @@ Partial Public Class MainWindow
                         Else
                             SpanEndY = WrCrestEl(WrNo) - (WrDepth(WrNo, 0) * 0.5)
                         End If
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         Depth1 = SpanEndX
                         Depth2 = WrCrestEl(WrNo)
                         SpanEndX = SpanEndX + HalfThick * 0.25
                         SpanEndY = WrCrestEl(WrNo)
-                        sData = sData + " Q " & XCanvasWr(Depth1) & "," & YCanvasWr(Depth2) & "," & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " Q " & Convert.ToString(XCanvasWr(Depth1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(Depth2), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         WeirPath.Data = Windows.Media.Geometry.Parse(sData)
                         CanvasWr.Children.Add(WeirPath)
                 End Select
@@ -1385,14 +1386,14 @@ Partial Public Class MainWindow
                     Path.StrokeDashArray = LineDashArray
                     SpanStartX = 0.0!
                     SpanStartY = WrCrestEl(WrNo) + WrEGL(WrNo, 0)
-                    sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                    sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                     If WrType(WrNo) = 2 Then
                         SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                     Else
                         SpanEndX = CSng(MiddleX)
                     End If
                     SpanEndY = SpanStartY
-                    sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                    sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                     Path.Data = Windows.Media.Geometry.Parse(sData)
                     CanvasWr.Children.Add(Path)
                 End If
@@ -1434,15 +1435,15 @@ Partial Public Class MainWindow
                         ' area, so they show only as strokes.
                         SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                         SpanStartY = 0.0F + YTicks * _scaleY
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = 0.0F
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                         'Draw others below
                         Select Case WrType(WrNo)
@@ -1450,52 +1451,52 @@ Partial Public Class MainWindow
                                 'Upstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY + WrCrestLen(WrNo) * 0.5)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Downstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY - WrCrestLen(WrNo) * 0.5)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             Case 3      'Trapezoidal weir section
                                 'Upstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 ' Outer marks sit a further WrSideSlope × WrDepthDia beyond each
                                 ' crest end, the reach of the sloped sides at full depth.
                                 SpanStartY = CSng(MiddleY + WrCrestLen(WrNo) * 0.5 + WrSideSlope(WrNo) * WrDepthDia(WrNo))
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndY = SpanStartY
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Upstream crest edge
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY + WrCrestLen(WrNo) * 0.5)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Downstream crest edge
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY - WrCrestLen(WrNo) * 0.5)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Downstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY - WrCrestLen(WrNo) * 0.5 - WrSideSlope(WrNo) * WrDepthDia(WrNo))
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndY = SpanStartY
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             Case 4      'V-weir section
                                 ' Half the notch's top width, D·tan(θ/2). Example: a 90° notch of
                                 ' depth 2 gives 2 on each side of MiddleY.
@@ -1504,55 +1505,55 @@ Partial Public Class MainWindow
                                 'Upstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY + VDepth)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY) : SpanEndY = SpanStartY
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture) : SpanEndY = SpanStartY
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Centre portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Downstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY - VDepth)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY) : SpanEndY = SpanStartY
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture) : SpanEndY = SpanStartY
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             Case 5      'Gate weir section
                                 'Upstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY + WrCrestLen(WrNo) * 0.5)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY) : SpanEndY = SpanStartY
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture) : SpanEndY = SpanStartY
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Gate portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY + WrLenX(WrNo) * 0.5)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Downstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY - WrLenX(WrNo) * 0.5)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = SpanStartY
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Downstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                                 SpanStartY = CSng(MiddleY - WrCrestLen(WrNo) * 0.5)
-                                sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                                sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndY = SpanStartY
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                                sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                                sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         End Select
                         WeirPath.Data = Windows.Media.Geometry.Parse(sData)
                         CanvasWr.Children.Add(WeirPath)
@@ -1575,31 +1576,31 @@ Partial Public Class MainWindow
 
                         SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                         SpanStartY = 0.0F + YTicks * _scaleY
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = 0.0F
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                         'Upstream portion
                         SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                         SpanStartY = CSng(MiddleY + WrCrestLen(WrNo) * 0.5)
-                        sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Downstream portion
                         SpanStartX = CSng(MiddleX - HalfThick * 0.5)
                         SpanStartY = CSng(MiddleY - WrCrestLen(WrNo) * 0.5)
-                        sData = sData + " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                         SpanEndY = SpanStartY
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         WeirPath.Data = Windows.Media.Geometry.Parse(sData)
                         CanvasWr.Children.Add(WeirPath)
@@ -1638,15 +1639,15 @@ Partial Public Class MainWindow
                             sData = ""
                             SpanStartX = CSng(MiddleX + HalfThick * 0.5)
                             SpanStartY = MiddleY * 2
-                            sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                            sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                             SpanEndY = SpanStartY
                             SpanEndX = MiddleX * 2
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndY = 0.0F
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndX = SpanStartX
-                            sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                            sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                            sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                             TailPath.Data = Windows.Media.Geometry.Parse(sData)
                             CanvasWr.Children.Add(TailPath)
                         End If
@@ -1693,29 +1694,29 @@ Partial Public Class MainWindow
                         ' through ±WrTopWid/2 and its spread downstream. The plate, added earlier,
                         ' lies beneath it.
                         SpanStartX = 0.0! : SpanStartY = MiddleY * 2
-                        sData = " M " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                         SpanEndY = SpanStartY : SpanEndX = CSng(MiddleX - HalfThick * 0.5)
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Upstream HGL
                         SpanEndY = MiddleY + WrTopWid(WrNo, 0) * 0.5
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Upper parabola
                         CtrlY = CSng(SpanEndY - 0.1 * DepthGradualVariation)
                         CtrlX = SpanEndX
                         SpanEndY = CtrlY
                         SpanEndX = CSng(MiddleX + HalfThick * 0.5)
-                        sData = sData + " Q " & XCanvasWr(CtrlX) & "," & YCanvasWr(CtrlY) & "," & _
-                                    XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " Q " & Convert.ToString(XCanvasWr(CtrlX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(CtrlY), CultureInfo.InvariantCulture) & "," & _
+                                    Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         SpanEndX += vHead2
                         ' Clamped to the grid's right edge, MiddleX * 2.
                         If SpanEndX > MiddleX * 2 Then  'Not wider than canvas
                             SpanEndX = MiddleX * 2
                         End If
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Lower parabola
                         CtrlX = SpanEndX
@@ -1729,36 +1730,36 @@ Partial Public Class MainWindow
                         CtrlX = CtrlX + (SpanEndX - CtrlX) * 0.25
                         TopRadius = CtrlX
                         SpanEndY = MiddleY * 2
-                        sData = sData + " Q " & XCanvasWr(CtrlX) & "," & YCanvasWr(CtrlY) & "," & _
-                                    XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " Q " & Convert.ToString(XCanvasWr(CtrlX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(CtrlY), CultureInfo.InvariantCulture) & "," & _
+                                    Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         CtrlX = SpanEndX
                         SpanEndX = MiddleX * 2
-                        sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
-                        SpanEndY = 0.0F : sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        SpanEndY = 0.0F : sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
                         ' CtrlX still holds where the upper spread met the top edge. The lower
                         ' edge starts at that x on the bottom edge and curves back using the saved
                         ' TopRadius.
-                        SpanEndX = CtrlX : sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        SpanEndX = CtrlX : sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Downstream
                         SpanEndY = MiddleY - WrTopWid(WrNo, 0) * 0.5 + 0.1 * DepthGradualVariation : SpanEndX = CSng(MiddleX + HalfThick * 0.5 + vHead2)
                         CtrlY = 0.0F : CtrlX = TopRadius
-                        sData = sData + " Q " & XCanvasWr(CtrlX) & "," & YCanvasWr(CtrlY) & "," & _
-                                    XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " Q " & Convert.ToString(XCanvasWr(CtrlX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(CtrlY), CultureInfo.InvariantCulture) & "," & _
+                                    Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
-                        SpanEndX = MiddleX + HalfThick * 0.5 : sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        SpanEndX = MiddleX + HalfThick * 0.5 : sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Cross weir
                         SpanEndX = CSng(MiddleX - HalfThick * 0.5) : SpanEndY = MiddleY - WrTopWid(WrNo, 0) * 0.5
                         CtrlX = SpanEndX : CtrlY = CSng(MiddleY - WrTopWid(WrNo, 0) * 0.5 + 0.1 * DepthGradualVariation)
-                        sData = sData + " Q " & XCanvasWr(CtrlX) & "," & YCanvasWr(CtrlY) & "," & _
-                                    XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                        SpanEndY = 0.0F : sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
+                        sData = sData + " Q " & Convert.ToString(XCanvasWr(CtrlX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(CtrlY), CultureInfo.InvariantCulture) & "," & _
+                                    Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                        SpanEndY = 0.0F : sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                         'Lower HGL
-                        SpanEndX = 0.0! : sData = sData + " L " & XCanvasWr(SpanEndX) & "," & YCanvasWr(SpanEndY)
-                        sData = sData + " L " & XCanvasWr(SpanStartX) & "," & YCanvasWr(SpanStartY)
+                        SpanEndX = 0.0! : sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData + " L " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
 
                         HGLPath.Data = Windows.Media.Geometry.Parse(sData)
                         CanvasWr.Children.Add(HGLPath)
@@ -1805,9 +1806,9 @@ Partial Public Class MainWindow
             SpanStartX = SpanStartX + mSize.Width
             ' Each legend swatch is 4.5% of the canvas width.
             SpanEndX = SpanStartX + 0.045 * CanvasWr.Width
-            sData = " M " & SpanStartX & "," & SpanStartY
+            sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData = sData + " L " & SpanEndX & "," & SpanEndY
+            sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Path.Data = Windows.Media.Geometry.Parse(sData)
             CanvasWr.Children.Add(Path)
             SpanStartX = SpanEndX
@@ -1833,9 +1834,9 @@ Partial Public Class MainWindow
             Path.Opacity = 0.5
             SpanStartX = SpanStartX + mSize.Width
             SpanEndX = SpanStartX + 0.045 * CanvasWr.Width
-            sData = " M " & SpanStartX & "," & SpanStartY
+            sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData = sData + " L " & SpanEndX & "," & SpanEndY
+            sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Path.Data = Windows.Media.Geometry.Parse(sData)
             CanvasWr.Children.Add(Path)
             SpanStartX = SpanEndX
