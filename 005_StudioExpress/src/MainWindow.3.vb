@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports System.Windows.Controls
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -40,8 +41,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(55)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasCh(14)
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
 
         ' X-axis
@@ -49,8 +50,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(15)
         SpanEndX = XCanvasCh(90)
         SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
         ' The parse runs only after both DrawLineArrow calls, so the geometry uses sData as it
@@ -113,8 +114,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(35)
         SpanEndX = XCanvasCh(70)
         SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ggpth.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ggpth)
@@ -144,16 +145,16 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(34)
         SpanEndX = XCanvasCh(55)
         SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' The shorter second line (47–53, under 45–55) completes the mark below the water surface.
         SpanStartX = XCanvasCh(47)
         SpanStartY = YCanvasCh(33)
         SpanEndX = XCanvasCh(53)
         SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ggpth.Data = Geometry.Parse(sData) ' Lines below the water surface
         CanvasCh.Children.Add(ggpth)
@@ -170,33 +171,33 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(40)
         SpanEndX = XCanvasCh(30)
         SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndY = YCanvasCh(30)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(40)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(45)
         SpanEndY = YCanvasCh(20)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(60)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndY = YCanvasCh(25)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(70)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndY = YCanvasCh(40)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(80)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ggpth.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(ggpth)
