@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -250,8 +251,8 @@ Partial Public Class MainWindow
                 GridPos += 1 / j
                 SpanStartY = YCanvasOr(BottomY + (GridPos * _scaleY))
                 SpanEndY = SpanStartY
-                sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next SecondaryIndex
         Next SharedIndex
         aPath.Data = Geometry.Parse(sData)
@@ -272,8 +273,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasOr(BottomY) + (0.01 * CanvasOr.Height)
             SpanEndX = SpanStartX
             SpanEndY = YCanvasOr(TopY)
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             aLabel = New Label()
             aLabel.IsHitTestVisible = False
             Dim TempX As Single = BeginX + (XTicks * _scaleX * 0.5)
@@ -337,8 +338,8 @@ Partial Public Class MainWindow
             SpanEndX = XCanvasOr(BeginX + (XTicks * _scaleX)) + (0.01 * CanvasOr.Width)
             SpanStartY = YCanvasOr(BottomY + (Row * _scaleY))
             SpanEndY = SpanStartY
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             aLabel = New Label()
             ' Left labels give the elevation truncated to two decimals, e.g. 101.257 shows 101.25.
             ' Right labels give the head above OrElev: the centreline for types 1 and 2, the plate
@@ -461,17 +462,17 @@ Partial Public Class MainWindow
                         SpanStartX = Xcenter - (OrCheigh * 0.5)
                         SpanStartY = YTW
 
-                        sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                         XL = SpanStartX
                         SpanEndY = BottomY
                         SpanEndX = SpanStartX
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = Xcenter + (OrCheigh * 0.5)
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = SpanStartY
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         XR = SpanEndX
-                        sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
 
                         ' The perforated plate's water rectangle is kept in TWData and drawn after
                         ' the holes (see the OrQ check further down), so it lies over them instead
@@ -510,30 +511,30 @@ Partial Public Class MainWindow
                         SpanStartX = Xcenter - (OrCheigh * 0.5)
                         X1LineT = SpanStartX
                         SpanStartY = OrElev(OrNo) + OrMaxHd(OrNo)
-                        sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
                         SpanEndX = SpanStartX
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = Xcenter + (OrCheigh * 0.5)
                         X2LineT = SpanEndX
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = SpanStartY
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                        sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                     Case 3
                         SpanStartX = Xcenter - (OrCheigh * 0.5)
                         X1LineT = SpanStartX
                         SpanStartY = OrElev(OrNo) + OrMaxHd(OrNo)
-                        sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
                         SpanEndX = SpanStartX
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = Xcenter + (OrCheigh * 0.5)
                         X2LineT = SpanEndX
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = SpanStartY
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                        sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                 End Select
 
                 Sect1.Data = Geometry.Parse(sData)
@@ -572,26 +573,26 @@ Partial Public Class MainWindow
 
                         SpanStartX = EllX(0) + _scaleX + dx
                         SpanStartY = EllY(0)
-                        sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                         For SharedIndex = 1 To pts
                             SpanEndX = EllX(SharedIndex) + _scaleX + dx
                             SpanEndY = EllY(SharedIndex)
-                            sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         Next SharedIndex
                     Case 2
                         ' Rectangular opening: OrSpan in inches sets the width and the diameter
                         ' sets the rise, both centred on Xcenter and OrElev.
                         SpanStartX = Xcenter - ((OrSpan(OrNo) / InchesPerFt) * 0.5)
                         SpanStartY = OrElev(OrNo) + (RefDia * 0.5)
-                        sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX + (OrSpan(OrNo) / InchesPerFt)
                         SpanEndY = SpanStartY
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = OrElev(OrNo) - (RefDia * 0.5)
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                        sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                     Case 3
                         ' Choose the fewest columns, from 1 to 10, for which the row pitch (OrHt -
                         ' RefDia)/(rows - 1) exceeds one diameter. Example: OrHt 2, RefDia 0.25,
@@ -662,15 +663,15 @@ Partial Public Class MainWindow
                         DHead.Stroke = Brushes.DarkSlateGray
                         SpanStartX = Xcenter - (OrificeWidth * 0.5)
                         SpanStartY = OrElev(OrNo) + OrHt(OrNo)
-                        sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndY = OrElev(OrNo)
                         SpanEndX = SpanStartX
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = Xcenter + (OrificeWidth * 0.5)
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = SpanStartY
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                        sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                         DHead.Data = Geometry.Parse(sData)
                         CanvasOr.Children.Add(DHead)
                         sData = ""
@@ -750,13 +751,13 @@ Partial Public Class MainWindow
                     TWP.Fill = HGLBrush
                     TWP.StrokeThickness = 0
                     TWP.Opacity = 0.5
-                    sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(OrTw(OrNo)))
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(OrTw(OrNo)))
+                    sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(OrTw(OrNo)), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(OrTw(OrNo)), CultureInfo.InvariantCulture)
                     SpanEndY = BottomY
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                    sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                     TWP.Data = Geometry.Parse(sData)
                     CanvasOr.Children.Add(TWP)
                 End If
@@ -841,10 +842,10 @@ Partial Public Class MainWindow
                     sData = ""
                     SpanStartX = 0
                     SpanStartY = YTW
-                    sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                    sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                     SpanEndX = weirCC - (0.5 * eX)
                     SpanEndY = SpanStartY
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     If OrType(OrNo) = 3 Then
                         If YTW <= OrElev(OrNo) + OrHt(OrNo) Then
                             SpanEndY = YTW
@@ -854,7 +855,7 @@ Partial Public Class MainWindow
                     Else
                         SpanEndY = OrElev(OrNo) + (0.5 * RefDia)
                     End If
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     Dim StartX As Single
                     Dim StartY As Single
                     Dim Qeight As Single
@@ -872,41 +873,41 @@ Partial Public Class MainWindow
                             SpanEndX = BeginX + (XTicks * _scaleX)
                         End If
                         SpanEndY = YWater
-                        sData = sData & " Q " & CStr(XCanvasOr(StartX)) & "," & CStr(YCanvasOr(Qeight)) & "," & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " Q " & Convert.ToString(XCanvasOr(StartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(Qeight), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
 
                         SpanEndX = (BeginX + (XTicks * _scaleX))
                         SpanEndY = YWater
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
 
                         SpanEndY = BottomY
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = weirCC + (eX * 0.5)
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = OrElev(OrNo) - (0.5 * RefDia)
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     Else
                         ' Fully drowned: the water passes the wall straight at tailwater level,
                         ' with no jet curve.
                         If OnWeir And WSELev <= 0 Then
                             SpanEndX = weirCC + (eX * 0.5)
-                            sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndY = YWater
-                            sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndX = BeginX + (XTicks * _scaleX)
-                            sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndY = BottomY
-                            sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndX = weirCC + (eX * 0.5)
-                            sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                             SpanEndY = OrElev(OrNo) - (0.5 * RefDia)
-                            sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         Else
                             ' Free drop: the upper nappe curves from the opening top at the
                             ' downstream face and lands WeirOutFlowT further on. Its control point
                             ' is 75% of the way along, at the starting height. With no tailwater,
                             ' YWater stays at BottomY, so the jet lands on the floor.
                             SpanEndX = weirCC + (eX * 0.5)
-                            sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
 
                             StartX = SpanEndX + (WeirOutFlowT * 0.75)
                             StartY = SpanEndY
@@ -914,8 +915,8 @@ Partial Public Class MainWindow
                             SpanEndX = SpanEndX + WeirOutFlowT
                             SpanEndY = YWater
 
-                            sData = sData & " Q " & CStr(XCanvasOr(StartX)) & "," & CStr(YCanvasOr(StartY)) &
-                                "," & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                            sData = sData & " Q " & Convert.ToString(XCanvasOr(StartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(StartY), CultureInfo.InvariantCulture) &
+                                "," & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         End If
                     End If
                     ' Free drop onto a pool: fill the tailwater pool from the right edge back to
@@ -924,20 +925,20 @@ Partial Public Class MainWindow
                     If HiLiWater And (Not OnWeir) Then
                         SpanEndX = BeginX + (XTicks * _scaleX)
                         SpanEndY = YWater
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = BottomY
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = weirCC + (eX * 0.5)
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = YWater
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     End If
                     ' The lower nappe goes out to WeirOutFlowD at YWater, then curves back to the
                     ' opening bottom (the plate bottom for type 3) at the downstream face. This
                     ' closes the jet.
                     If Not OnWeir Then
                         SpanEndX = weirCC + (eX * 0.5) + WeirOutFlowD
-                        sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
 
                         StartX = weirCC + (eX * 0.5) + (WeirOutFlowD * 0.75)
                         If OrType(OrNo) = 3 Then
@@ -947,7 +948,7 @@ Partial Public Class MainWindow
                         End If
                         SpanEndX = weirCC + (eX * 0.5)
                         SpanEndY = Qeight
-                        sData = sData & " Q " & CStr(XCanvasOr(StartX)) & "," & CStr(YCanvasOr(Qeight)) & "," & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                        sData = sData & " Q " & Convert.ToString(XCanvasOr(StartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(Qeight), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     End If
                     ' Close the polygon down the upstream face to the floor and back to x = 0,
                     ' where the upstream pool began at YTW.
@@ -958,12 +959,12 @@ Partial Public Class MainWindow
                         SpanEndY = OrElev(OrNo) - (0.5 * RefDia)
 
                     End If
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     SpanEndY = BottomY
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     SpanEndX = 0
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                    sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
 
                     Sect1.Data = Geometry.Parse(sData)
                     CanvasOr.Children.Add(Sect1)
@@ -981,8 +982,8 @@ Partial Public Class MainWindow
                     ' above, up to YTW, extended 4 px at each end.
                     SpanStartY = YCanvasOr(YTW - OrHead(OrNo, 0)) - 4
                     SpanEndY = YCanvasOr(YTW) + 4
-                    sData = " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                    sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                    sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                     DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -993,15 +994,15 @@ Partial Public Class MainWindow
                     SpanStartX = XCanvasOr(weirCC + (eX * 1.5))
                     SpanStartY = YCanvasOr(YTW)
                     SpanEndY = SpanStartY
-                    sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                    sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     ' A second extension line at the reference level is drawn only when the
                     ' tailwater is below OrElev, meaning the head is measured from OrElev.
                     If OrTw(OrNo) < OrElev(OrNo) Then
                         SpanStartY = YCanvasOr(YTW - OrHead(OrNo, 0))
                         SpanEndY = SpanStartY
-                        sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                        sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+                        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     End If
                     Sect2.Data = Geometry.Parse(sData)
                     CanvasOr.Children.Add(Sect2)
@@ -1035,16 +1036,16 @@ Partial Public Class MainWindow
                     SpanStartY = OrElev(OrNo) - (0.5 * RefDia)
                 End If
 
-                sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX
                 SpanEndY = BottomY
-                sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                 SpanEndX = SpanEndX + eX
 
-                sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                 SpanEndY = SpanStartY
-                sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
 
                 OrChole.Data = Geometry.Parse(sData)
                 CanvasOr.Children.Add(OrChole)
@@ -1064,16 +1065,16 @@ Partial Public Class MainWindow
                     SpanStartY = OrElev(OrNo) + (0.5 * RefDia)
                 End If
 
-                sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX
                 SpanEndY = OrElev(OrNo) + OrMaxHd(OrNo)
-                sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                 SpanEndX = SpanEndX + eX
 
-                sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                 SpanEndY = SpanStartY
-                sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
 
                 OrChole.Data = Geometry.Parse(sData)
                 CanvasOr.Children.Add(OrChole)
@@ -1087,16 +1088,16 @@ Partial Public Class MainWindow
                     SpanStartX = weirCC - (eX * 0.5)
                     SpanStartY = OrElev(OrNo)
 
-                    sData = " M " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                    sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
                     SpanEndY = OrElev(OrNo) + OrHt(OrNo)
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     SpanEndX = SpanEndX + eX
 
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
                     SpanEndY = SpanStartY
-                    sData = sData & " L " & CStr(XCanvasOr(SpanEndX)) & "," & CStr(YCanvasOr(SpanEndY))
-                    sData = sData & " L " & CStr(XCanvasOr(SpanStartX)) & "," & CStr(YCanvasOr(SpanStartY))
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
                     OrChole.Data = Geometry.Parse(sData)
                     CanvasOr.Children.Add(OrChole)
                 End If
@@ -1125,9 +1126,9 @@ Partial Public Class MainWindow
             SpanStartX = SpanStartX + aSize.Width
             SpanEndX = SpanStartX + (0.045 * CanvasOr.Width)
 
-            sData = " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
+            sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             TWSect1.Data = Geometry.Parse(sData)
             CanvasOr.Children.Add(TWSect1)
             SpanStartX = SpanEndX
@@ -1151,9 +1152,9 @@ Partial Public Class MainWindow
             SpanStartX = SpanStartX + aSize.Width
             SpanEndX = SpanStartX + (0.045 * CanvasOr.Width)
 
-            sData = " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
+            sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData = sData & " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             TWSect1.Data = Geometry.Parse(sData)
             CanvasOr.Children.Add(TWSect1)
             SpanStartX = SpanEndX
