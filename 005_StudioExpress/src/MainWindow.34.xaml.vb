@@ -12,6 +12,7 @@ Imports C1.C1Chart
 Imports C1.WPF.C1Chart
 Imports C1.WPF.FlexGrid
 Imports System.IO.Compression
+Imports System.Globalization
 Partial Public Class MainWindow
 	Inherits Window
 
@@ -159,8 +160,8 @@ Partial Public Class MainWindow
 				pY = pY + (1 / pYincrement)
 				SpanStartY = YCanvasOr(BottomY + pY * _scaleY)
 				SpanEndY = SpanStartY
-				sData = sData + " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)     'line start 
-				sData = sData + " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)     'line end
+				sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)     'line start 
+				sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)     'line end
 			Next
 		Next
 		ptrace.Data = Geometry.Parse(sData)
@@ -182,8 +183,8 @@ Partial Public Class MainWindow
 			SpanStartY = YCanvasOr(BottomY) + 0.01 * CanvasOr.Height
 			SpanEndX = SpanStartX
 			SpanEndY = YCanvasOr(TopY)
-			sData = sData + " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-			sData = sData + " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)
+			sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+			sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 			Elmt = New Label
 			Elmt.IsHitTestVisible = False
 			' Tick spacing of 1 or more shows whole numbers. Finer spacing shows two decimals.
@@ -231,8 +232,8 @@ Partial Public Class MainWindow
 			SpanEndX = XCanvasOr(pXmin + XTicks * _scaleX) + 0.01 * CanvasOr.Width
 			SpanStartY = YCanvasOr(BottomY + I * _scaleY)
 			SpanEndY = SpanStartY
-			sData = sData + " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)     'line start 
-			sData = sData + " L " & CStr(SpanEndX) & "," & CStr(SpanEndY)     'line end 
+			sData = sData + " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)     'line start 
+			sData = sData + " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)     'line end 
 
 			'Y-Axis Label negative stage
 			Elmt = New Label
@@ -322,11 +323,11 @@ Partial Public Class MainWindow
 			' drawn below.
 			SpanStartX = OrQ(OrNo, 1)
 			SpanStartY = OrHead(OrNo, 1)
-			sData = " M " & XCanvasOr(SpanStartX) & "," & YCanvasOr(SpanStartY)
+			sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
 			For SharedIndex = 2 To NPointsOr(OrNo)
 				SpanEndX = OrQ(OrNo, SharedIndex)
 				SpanEndY = OrHead(OrNo, SharedIndex)
-				sData = sData + " L " & XCanvasOr(SpanEndX) & "," & YCanvasOr(SpanEndY)
+				sData = sData + " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
 			Next
 			curveTrace.Data = Geometry.Parse(sData)
 			CanvasOr.Children.Add(curveTrace)
@@ -344,13 +345,13 @@ Partial Public Class MainWindow
 			' down to the bottom tick. The red dot marks the corner.
 			SpanStartX = pXmin
 			SpanStartY = OrHead(OrNo, 0)
-			sData = " M " & XCanvasOr(SpanStartX) & "," & YCanvasOr(SpanStartY)
+			sData = " M " & Convert.ToString(XCanvasOr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanStartY), CultureInfo.InvariantCulture)
 			SpanEndX = OrQ(OrNo, 0)
 			SpanEndY = OrHead(OrNo, 0)
-			sData = sData + " L " & XCanvasOr(SpanEndX) & "," & YCanvasOr(SpanEndY)
+			sData = sData + " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
 			SpanEndX = OrQ(OrNo, 0)
 			SpanEndY = BottomY
-			sData = sData + " L " & XCanvasOr(SpanEndX) & "," & YCanvasOr(SpanEndY)
+			sData = sData + " L " & Convert.ToString(XCanvasOr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasOr(SpanEndY), CultureInfo.InvariantCulture)
 			minHeadTrace.Data = Geometry.Parse(sData)
 			CanvasOr.Children.Add(minHeadTrace)
 			SpanEndX = XCanvasOr(OrQ(OrNo, 0))
