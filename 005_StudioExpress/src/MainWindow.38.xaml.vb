@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports Microsoft.Windows.Controls.Ribbon
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -185,8 +186,8 @@ Partial Public Class MainWindow
             For SecondaryIndex = 1 To semiL
                 tenth = tenth + (1 / semiL)
                 SpanStartY = YCanvasIn(BottomY + (tenth * _scaleY)) : SpanEndY = SpanStartY
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " L " & SpanEndX & "," & SpanEndY
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next SecondaryIndex
         Next SharedIndex
         QPathC.Data = Geometry.Parse(sData)
@@ -205,8 +206,8 @@ Partial Public Class MainWindow
             ' as tick marks, and each flow label hangs from that point.
             SpanStartX = XCanvasIn(i + (SharedIndex * _scaleX)) : SpanStartY = YCanvasIn(BottomY) + 0.01 * CanvasIn.Height
             SpanEndX = SpanStartX : SpanEndY = YCanvasIn(TopY)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             Caption = New Label : Caption.IsHitTestVisible = False
             ' With steps below 1, whole-number labels could repeat between neighbouring ticks, so
@@ -252,8 +253,8 @@ Partial Public Class MainWindow
             SpanStartX = XCanvasIn(i) - 0.01 * CanvasIn.Width : SpanEndX = XCanvasIn(i + XTicks * _scaleX) + 0.01 * CanvasIn.Width
             SpanStartY = YCanvasIn(BottomY + (yLine * _scaleY))
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             Caption = New Label
             ' The label is truncated, not rounded, to two decimals, so 2.257 shows as 2.25.
@@ -333,10 +334,10 @@ Partial Public Class MainWindow
             PathC.StrokeThickness = 3
             PathC.IsHitTestVisible = False
             SpanStartX = QIn(InNo, 1) : SpanStartY = InletSpread(InNo, 1)
-            sData = " M " & XCanvasIn(SpanStartX) & "," & YCanvasIn(SpanStartY)
+            sData = " M " & Convert.ToString(XCanvasIn(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasIn(SpanStartY), CultureInfo.InvariantCulture)
             For SharedIndex = 2 To NPointsIn(InNo)
                 SpanEndX = QIn(InNo, SharedIndex) : SpanEndY = InletSpread(InNo, SharedIndex)
-                sData = sData & " L " & XCanvasIn(SpanEndX) & "," & YCanvasIn(SpanEndY)
+                sData = sData & " L " & Convert.ToString(XCanvasIn(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasIn(SpanEndY), CultureInfo.InvariantCulture)
             Next SharedIndex
             PathC.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(PathC)
@@ -347,10 +348,10 @@ Partial Public Class MainWindow
         PathC.StrokeThickness = 3
         PathC.IsHitTestVisible = False
         SpanStartX = QIn(InNo, 1) : SpanStartY = GutterSpread(InNo, 1)
-        sData = " M " & XCanvasIn(SpanStartX) & "," & YCanvasIn(SpanStartY)
+        sData = " M " & Convert.ToString(XCanvasIn(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasIn(SpanStartY), CultureInfo.InvariantCulture)
         For SharedIndex = 2 To NPointsIn(InNo)
             SpanEndX = QIn(InNo, SharedIndex) : SpanEndY = GutterSpread(InNo, SharedIndex)
-            sData = sData & " L " & XCanvasIn(SpanEndX) & "," & YCanvasIn(SpanEndY)
+            sData = sData & " L " & Convert.ToString(XCanvasIn(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasIn(SpanEndY), CultureInfo.InvariantCulture)
         Next SharedIndex
         PathC.Data = Geometry.Parse(sData)
         CanvasIn.Children.Add(PathC)
@@ -366,11 +367,11 @@ Partial Public Class MainWindow
         ' Index 0 holds the design point. The dashed line runs across from the left axis at its
         ' spread, then down to the bottom gridline.
         SpanStartX = i : SpanStartY = GutterSpread(InNo, 0)
-        sData = " M " & XCanvasIn(SpanStartX) & "," & YCanvasIn(SpanStartY)
+        sData = " M " & Convert.ToString(XCanvasIn(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasIn(SpanStartY), CultureInfo.InvariantCulture)
         SpanEndX = QIn(InNo, 0) : SpanEndY = GutterSpread(InNo, 0)
-        sData = sData & " L " & XCanvasIn(SpanEndX) & "," & YCanvasIn(SpanEndY)
+        sData = sData & " L " & Convert.ToString(XCanvasIn(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasIn(SpanEndY), CultureInfo.InvariantCulture)
         SpanEndX = QIn(InNo, 0) : SpanEndY = BottomY
-        sData = sData & " L " & XCanvasIn(SpanEndX) & "," & YCanvasIn(SpanEndY)
+        sData = sData & " L " & Convert.ToString(XCanvasIn(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasIn(SpanEndY), CultureInfo.InvariantCulture)
         PathC.Data = Geometry.Parse(sData)
         CanvasIn.Children.Add(PathC)
 
@@ -408,9 +409,9 @@ Partial Public Class MainWindow
         RecPathC.StrokeThickness = 3
         SpanStartX = SpanStartX + CVS.Width
         SpanEndX = SpanStartX + 0.045 * CanvasIn.Width
-        sData = " M " & SpanStartX & "," & SpanStartY
+        sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
         SpanEndY = SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         RecPathC.Data = Geometry.Parse(sData)
         CanvasIn.Children.Add(RecPathC)
 
@@ -440,9 +441,9 @@ Partial Public Class MainWindow
             RecPathC.StrokeThickness = 3
             SpanStartX = SpanStartX + CVS.Width
             SpanEndX = SpanStartX + 0.045 * CanvasIn.Width
-            sData = " M " & SpanStartX & "," & SpanStartY
+            sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             RecPathC.Data = Geometry.Parse(sData)
             CanvasIn.Children.Add(RecPathC)
             SpanStartX = SpanEndX 'Assign this new end x to the start x, just in case another label is added
