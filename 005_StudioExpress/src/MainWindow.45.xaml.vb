@@ -8,6 +8,7 @@ Imports System.Windows.Media
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -104,7 +105,7 @@ Partial Public Class MainWindow
         For SharedIndex = 0 To YTicks - 1
             Xm = SharedIndex
             For SecondaryIndex = 1 To SubTicks
-                Xm += 1 / SubTicks : SpanStartY = YCanvasGw(BottomY + Xm * _scaleY) : SpanEndY = SpanStartY : sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+                Xm += 1 / SubTicks : SpanStartY = YCanvasGw(BottomY + Xm * _scaleY) : SpanEndY = SpanStartY : sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
         Next
         ' The last minor line of each band falls on the next major line. The darker grid paths are
@@ -118,7 +119,7 @@ Partial Public Class MainWindow
             ' Starts 1% of the canvas height below the base line so each line reaches its label,
             ' which is placed at that point.
             SpanStartX = XCanvasGw((BeginX + (SharedIndex * _scaleX))) : SpanStartY = YCanvasGw(BottomY) + 0.01 * CanvasGw.Height : SpanEndX = SpanStartX : SpanEndY = YCanvasGw(TopY)
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY : valbl = New Label : valbl.IsHitTestVisible = False
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : valbl = New Label : valbl.IsHitTestVisible = False
             ' Labels are shifted one step left of their position, so with a step of 10 the first
             ' tick reads -10 and the second reads 0. Cellwidth equals _scaleX here, so it is zero
             ' only when the step is zero.
@@ -155,7 +156,7 @@ Partial Public Class MainWindow
         For YGrid = 0 To YTicks
             SpanStartX = XCanvasGw(BeginX) - (0.01 * CanvasGw.Width) : SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) + (0.01 * CanvasGw.Width) : SpanStartY = YCanvasGw(BottomY + YGrid * _scaleY) : SpanEndY = SpanStartY
             ' Truncates to two decimals, so 39.257 shows as 39.25.
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY : XDataItem = Fix(((BottomY + YGrid * _scaleY) * 100)) / 100 : valbl = New Label
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : XDataItem = Fix(((BottomY + YGrid * _scaleY) * 100)) / 100 : valbl = New Label
             Str = Format(XDataItem, UnitFormat)
             valbl.Content = Str
             valbl.Foreground = Brushes.Black : valbl.FontFamily = New FontFamily("Arial") : valbl.FontSize = LabelFontSize
@@ -204,15 +205,15 @@ Partial Public Class MainWindow
         If ImpGW Then
             Dim ImpLayer As System.Windows.Shapes.Path = New System.Windows.Shapes.Path
             sData = "" : ImpLayer.Stroke = Brushes.DarkSlateGray : ImpLayer.StrokeThickness = 1 : ImpLayer.Fill = Brushes.DarkSlateGray : ImpLayer.Opacity = 0.4
-            SpanStartX = XCanvasGw(BeginX) : SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) : SpanStartY = YCanvasGw(GwImpElev(GwNo)) : SpanEndY = SpanStartY : sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
-            SpanEndY = YCanvasGw(BottomY) : sData &= " L " & SpanEndX & "," & SpanEndY : SpanEndX = XCanvasGw(BeginX) : sData &= " L " & SpanEndX & "," & SpanEndY : sData &= " L " & SpanStartX & "," & SpanStartY
+            SpanStartX = XCanvasGw(BeginX) : SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) : SpanStartY = YCanvasGw(GwImpElev(GwNo)) : SpanEndY = SpanStartY : sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            SpanEndY = YCanvasGw(BottomY) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : SpanEndX = XCanvasGw(BeginX) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             ImpLayer.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(ImpLayer)
         End If
         Dim SHGWTable As System.Windows.Shapes.Path = New System.Windows.Shapes.Path
         sData = "" : SHGWTable.Stroke = HGLBrush : SHGWTable.StrokeThickness = 12 : SHGWTable.Opacity = 0.5
         ' Shifts the 12-pixel line by half its width so an edge of the band, not its centre, sits
         ' at the SHGW elevation.
-        SpanStartX = XCanvasGw(BeginX) : SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) : SpanStartY = YCanvasGw(GwSHGWElev(GwNo)) + SHGWTable.StrokeThickness * 0.5 : SpanEndY = SpanStartY : sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+        SpanStartX = XCanvasGw(BeginX) : SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) : SpanStartY = YCanvasGw(GwSHGWElev(GwNo)) + SHGWTable.StrokeThickness * 0.5 : SpanEndY = SpanStartY : sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SHGWTable.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(SHGWTable)
 
         PitWidth = GwPondDepth(GwNo) * GwSideSlope(GwNo) * 2 + GwBtmWid(GwNo)
@@ -230,9 +231,9 @@ Partial Public Class MainWindow
 
             SpanStartX = XCanvasGw(ROznL) : SpanStartY = YCanvasGw(GwBtmElev(GwNo) + GwPondDepth(GwNo))
             SpanEndX = XCanvasGw(XmidPoint - GwBtmWid(GwNo) * 0.5) : SpanEndY = YCanvasGw(GwBtmElev(GwNo))
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
-            SpanEndX = XCanvasGw(XmidPoint + GwBtmWid(GwNo) * 0.5) : sData &= " L " & SpanEndX & "," & SpanEndY
-            SpanEndX = XCanvasGw(ROznR) : SpanEndY = SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY : SpanEndX = SpanStartX : sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            SpanEndX = XCanvasGw(XmidPoint + GwBtmWid(GwNo) * 0.5) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            SpanEndX = XCanvasGw(ROznR) : SpanEndY = SpanStartY : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : SpanEndX = SpanStartX : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             Saturation.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(Saturation)
         End If
@@ -253,7 +254,7 @@ Partial Public Class MainWindow
             End If
             TreatmentVol.StrokeDashArray = LineDashArray
             SpanStartX = XCanvasGw(XmidPoint - rad * 0.5) : SpanEndX = XCanvasGw(XmidPoint + rad * 0.5) : SpanStartY = YCanvasGw(GwElevTreat(GwNo)) : SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             TreatmentVol.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(TreatmentVol)
         End If
 
@@ -268,8 +269,8 @@ Partial Public Class MainWindow
             Dim Unsaturated As System.Windows.Shapes.Path = New System.Windows.Shapes.Path
             sData = "" : Unsaturated.Stroke = HGLBrush : Unsaturated.StrokeThickness = 4 : Unsaturated.Opacity = 1
             SpanStartX = XCanvasGw(BeginX) : SpanStartY = YCanvasGw(GwElevUnsat(GwNo) - offsetX) : SpanEndX = XCanvasGw(fx) : SpanEndY = YCanvasGw(GwElevUnsat(GwNo))
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY : SpanEndX = XCanvasGw(p) : sData &= " L " & SpanEndX & "," & SpanEndY
-            SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) : SpanEndY = SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : SpanEndX = XCanvasGw(p) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) : SpanEndY = SpanStartY : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Unsaturated.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(Unsaturated)
         End If
 
@@ -277,11 +278,11 @@ Partial Public Class MainWindow
         sData = "" : Elevation.Stroke = Brushes.YellowGreen : Elevation.StrokeThickness = 10
         ' The +5 is half the 10-pixel stroke, which puts the line's edge on the pond outline
         ' rather than its centre.
-        SpanStartX = XCanvasGw(BeginX) : SpanStartY = YCanvasGw(GwBtmElev(GwNo) + GwPondDepth(GwNo)) + 5 : SpanEndX = XCanvasGw(ROznL) : SpanEndY = SpanStartY : sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
-        SpanEndX = XCanvasGw(XmidPoint - GwBtmWid(GwNo) * 0.5) : SpanEndY = YCanvasGw(GwBtmElev(GwNo)) + 5 : sData &= " L " & SpanEndX & "," & SpanEndY
-        SpanEndX = XCanvasGw(XmidPoint + GwBtmWid(GwNo) * 0.5) : sData &= " L " & SpanEndX & "," & SpanEndY
-        SpanEndX = XCanvasGw(ROznR) : SpanEndY = SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
-        SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) : sData &= " L " & SpanEndX & "," & SpanEndY
+        SpanStartX = XCanvasGw(BeginX) : SpanStartY = YCanvasGw(GwBtmElev(GwNo) + GwPondDepth(GwNo)) + 5 : SpanEndX = XCanvasGw(ROznL) : SpanEndY = SpanStartY : sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        SpanEndX = XCanvasGw(XmidPoint - GwBtmWid(GwNo) * 0.5) : SpanEndY = YCanvasGw(GwBtmElev(GwNo)) + 5 : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        SpanEndX = XCanvasGw(XmidPoint + GwBtmWid(GwNo) * 0.5) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        SpanEndX = XCanvasGw(ROznR) : SpanEndY = SpanStartY : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+        SpanEndX = XCanvasGw(BeginX + XTicks * _scaleX) : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         Elevation.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(Elevation)
 
         ' The legend runs left to right from 10 pixels in and 25 above the canvas bottom. Each
@@ -306,7 +307,7 @@ Partial Public Class MainWindow
             Dim HorzRetention As System.Windows.Shapes.Path = New System.Windows.Shapes.Path
             HorzRetention.Stroke = Brushes.DarkSlateGray : HorzRetention.StrokeThickness = 6 : HorzRetention.StrokeEndLineCap = PenLineCap.Round
             HorzRetention.StrokeStartLineCap = PenLineCap.Round : HorzRetention.Opacity = 0.4
-            SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & SpanStartX & "," & SpanStartY : SpanEndY = SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+            SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : SpanEndY = SpanStartY : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             HorzRetention.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(HorzRetention) : SpanStartX = SpanEndX
         End If
         If Not GwSHGWElev(GwNo) = 0 Then
@@ -318,7 +319,7 @@ Partial Public Class MainWindow
             Dim HorzRetention As System.Windows.Shapes.Path = New System.Windows.Shapes.Path
             HorzRetention.Stroke = HGLBrush : HorzRetention.StrokeThickness = 6 : HorzRetention.StrokeEndLineCap = PenLineCap.Round
             HorzRetention.StrokeStartLineCap = PenLineCap.Round : HorzRetention.Opacity = 0.5
-            SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & SpanStartX & "," & SpanStartY : SpanEndY = SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+            SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : SpanEndY = SpanStartY : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             HorzRetention.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(HorzRetention) : SpanStartX = SpanEndX
         End If
         valbl = New Label
@@ -334,7 +335,7 @@ Partial Public Class MainWindow
         Dim HorzPondVoid As System.Windows.Shapes.Path = New System.Windows.Shapes.Path
         HorzPondVoid.Stroke = Brushes.YellowGreen : HorzPondVoid.StrokeThickness = 6
         HorzPondVoid.StrokeEndLineCap = PenLineCap.Round : HorzPondVoid.StrokeStartLineCap = PenLineCap.Round
-        SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & SpanStartX & "," & SpanStartY : SpanEndY = SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+        SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : SpanEndY = SpanStartY : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         HorzPondVoid.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(HorzPondVoid) : SpanStartX = SpanEndX
         'treat
         If Not GwElevTreat(GwNo) = 0 Then
@@ -347,7 +348,7 @@ Partial Public Class MainWindow
             HorzRetention.Stroke = HGLBrush : HorzRetention.StrokeThickness = 3
             HorzRetention.StrokeEndLineCap = PenLineCap.Round : HorzRetention.StrokeStartLineCap = PenLineCap.Round
             HorzRetention.StrokeDashArray = LineDashArray : HorzRetention.Opacity = 0.7
-            SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & SpanStartX & "," & SpanStartY : SpanEndY = SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+            SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : SpanEndY = SpanStartY : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             HorzRetention.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(HorzRetention) : SpanStartX = SpanEndX
         End If
         'unsaturated
@@ -359,7 +360,7 @@ Partial Public Class MainWindow
             Dim HorzRetention As System.Windows.Shapes.Path = New System.Windows.Shapes.Path
             HorzRetention.Stroke = HGLBrush : HorzRetention.StrokeThickness = 4 : HorzRetention.StrokeEndLineCap = PenLineCap.Round
             HorzRetention.StrokeStartLineCap = PenLineCap.Round : HorzRetention.Opacity = 1
-            SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & SpanStartX & "," & SpanStartY : SpanEndY = SpanStartY : sData &= " L " & SpanEndX & "," & SpanEndY
+            SpanStartX += MySize.Width : SpanEndX = SpanStartX + 0.045 * CanvasGw.Width : sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : SpanEndY = SpanStartY : sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             HorzRetention.Data = Geometry.Parse(sData) : CanvasGw.Children.Add(HorzRetention) : SpanStartX = SpanEndX
         End If
     End Sub
