@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -192,8 +193,8 @@ Partial Public Class MainWindow
                 Binc = Binc + 1 / NN
                 SpanStartY = CSng(YCanvasGw(BottomY + Binc * _scaleY))
                 SpanEndY = SpanStartY
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " L " & SpanEndX & "," & SpanEndY
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next SecondaryIndex
         Next SharedIndex
         Pgrid.Data = Geometry.Parse(sData)
@@ -214,8 +215,8 @@ Partial Public Class MainWindow
             SpanStartY = CSng(YCanvasGw(BottomY) + 0.01 * CanvasGw.Height)
             SpanEndX = SpanStartX
             SpanEndY = CSng(YCanvasGw(TopY))
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             d = New Label
             d.IsHitTestVisible = False
@@ -266,8 +267,8 @@ Partial Public Class MainWindow
             SpanEndX = CSng(XCanvasGw(BaseX + XTicks * _scaleX) + 0.01 * CanvasGw.Width)
             SpanStartY = CSng(YCanvasGw(BottomY + I * _scaleY))
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             '           Elevations
             d = New Label
@@ -360,12 +361,12 @@ Partial Public Class MainWindow
             Pcs.IsHitTestVisible = False
             SpanStartX = BaseX
             SpanStartY = GwElevTreat(GwNo) - GwBtmElev(GwNo)
-            sData = " M " & XCanvasGw(SpanStartX) & "," & YCanvasGw(SpanStartY)
+            sData = " M " & Convert.ToString(XCanvasGw(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanStartY), CultureInfo.InvariantCulture)
             SpanEndX = GwTreatVol(GwNo)
             SpanEndY = SpanStartY
-            sData = sData & " L " & XCanvasGw(SpanEndX) & "," & YCanvasGw(SpanEndY)
+            sData = sData & " L " & Convert.ToString(XCanvasGw(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanEndY), CultureInfo.InvariantCulture)
             SpanEndY = BottomY
-            sData = sData & " L " & XCanvasGw(SpanEndX) & "," & YCanvasGw(SpanEndY)
+            sData = sData & " L " & Convert.ToString(XCanvasGw(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanEndY), CultureInfo.InvariantCulture)
             Pcs.Data = Geometry.Parse(sData)
             CanvasGw.Children.Add(Pcs)
         End If
@@ -381,12 +382,12 @@ Partial Public Class MainWindow
             Pcs.IsHitTestVisible = False
             SpanStartX = BaseX
             SpanStartY = GwElevUnsat(GwNo) - GwBtmElev(GwNo)
-            sData = " M " & XCanvasGw(SpanStartX) & "," & YCanvasGw(SpanStartY)
+            sData = " M " & Convert.ToString(XCanvasGw(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanStartY), CultureInfo.InvariantCulture)
             SpanEndX = GwVolSat(GwNo)
             SpanEndY = SpanStartY
-            sData = sData & " L " & XCanvasGw(SpanEndX) & "," & YCanvasGw(SpanEndY)
+            sData = sData & " L " & Convert.ToString(XCanvasGw(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanEndY), CultureInfo.InvariantCulture)
             SpanEndY = BottomY
-            sData = sData & " L " & XCanvasGw(SpanEndX) & "," & YCanvasGw(SpanEndY)
+            sData = sData & " L " & Convert.ToString(XCanvasGw(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanEndY), CultureInfo.InvariantCulture)
             Pcs.Data = Geometry.Parse(sData)
             CanvasGw.Children.Add(Pcs)
         End If
@@ -408,12 +409,12 @@ Partial Public Class MainWindow
             SpanStartY = GwPondDepth(GwNo)
             ' Adding 2 pixels moves the 4-pixel top segment down by half its thickness, since
             ' canvas Y grows downward. Its upper edge then sits at the pond depth.
-            sData = " M " & XCanvasGw(SpanStartX) & "," & YCanvasGw(SpanStartY) + 2
+            sData = " M " & Convert.ToString(XCanvasGw(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanStartY) + 2, CultureInfo.InvariantCulture)
             SpanEndX = GetStor(GwPondDepth(GwNo))
             SpanEndY = SpanStartY
-            sData = sData & " L " & XCanvasGw(SpanEndX) & "," & YCanvasGw(SpanEndY) + 2
+            sData = sData & " L " & Convert.ToString(XCanvasGw(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanEndY) + 2, CultureInfo.InvariantCulture)
             SpanEndY = BottomY
-            sData = sData & " L " & XCanvasGw(SpanEndX) & "," & YCanvasGw(SpanEndY)
+            sData = sData & " L " & Convert.ToString(XCanvasGw(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanEndY), CultureInfo.InvariantCulture)
             Pcs.Data = Geometry.Parse(sData)
             CanvasGw.Children.Add(Pcs)
 
@@ -433,14 +434,14 @@ Partial Public Class MainWindow
             StgStormLine.IsHitTestVisible = False
             SpanStartX = 0
             SpanStartY = 0
-            sData = " M " & XCanvasGw(SpanStartX) & "," & YCanvasGw(SpanStartY)
+            sData = " M " & Convert.ToString(XCanvasGw(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanStartY), CultureInfo.InvariantCulture)
             ' The curve is sampled at 101 stages from zero to full depth, each one hundredth of
             ' the depth apart.
             For SharedIndex = 1 To Xdim
                 Depth = SharedIndex * StageStep
                 SpanEndX = GetStor(Depth)
                 SpanEndY = Depth
-                sData = sData & " L " & XCanvasGw(SpanEndX) & "," & YCanvasGw(SpanEndY)
+                sData = sData & " L " & Convert.ToString(XCanvasGw(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(SpanEndY), CultureInfo.InvariantCulture)
             Next
             StgStormLine.Data = Geometry.Parse(sData)
             CanvasGw.Children.Add(StgStormLine)
@@ -473,9 +474,9 @@ Partial Public Class MainWindow
         vol.StrokeStartLineCap = PenLineCap.Round
         SpanStartX = SpanStartX + f.Width
         SpanEndX = SpanStartX + 0.045 * CanvasGw.Width
-        sData = " M " & SpanStartX & "," & SpanStartY
+        sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
         SpanEndY = SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         vol.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(vol)
         SpanStartX = SpanEndX
@@ -503,9 +504,9 @@ Partial Public Class MainWindow
             vol.Opacity = 0.7
             SpanStartX = SpanStartX + f.Width
             SpanEndX = SpanStartX + 0.045 * CanvasGw.Width
-            sData = " M " & SpanStartX & "," & SpanStartY
+            sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             vol.Data = Geometry.Parse(sData)
             CanvasGw.Children.Add(vol)
             SpanStartX = SpanEndX
@@ -531,9 +532,9 @@ Partial Public Class MainWindow
             vol.Opacity = 1
             SpanStartX = SpanStartX + f.Width
             SpanEndX = SpanStartX + 0.045 * CanvasGw.Width
-            sData = " M " & SpanStartX & "," & SpanStartY
+            sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             SpanEndY = SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             vol.Data = Geometry.Parse(sData)
             CanvasGw.Children.Add(vol)
             SpanStartX = SpanEndX
