@@ -8,6 +8,7 @@ Imports C1.WPF.FlexGrid
 Imports C1.WPF.C1Chart
 Imports C1.WPF.C1Chart.Extended
 Imports Microsoft.Win32
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -54,13 +55,13 @@ Partial Public Class MainWindow
         SpanEndX = SpanStartX : SpanEndY = YCanvasGw(13)
         ' Both axes go into one data string as two separate M/L figures, so a single Path draws
         ' them.
-        sData = sData & " M " & SpanStartX & "," & SpanStartY '  start point of path
-        sData = sData & " L " & SpanEndX & "," & SpanEndY '  end point of path
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) '  start point of path
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) '  end point of path
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         SpanStartX = XCanvasGw(9) : SpanStartY = YCanvasGw(15)
         SpanEndX = XCanvasGw(90) : SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY '  start point of path
-        sData = sData & " L " & SpanEndX & "," & SpanEndY '  end point of path
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) '  start point of path
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) '  end point of path
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
             '  convert data string to line geometry
             linePath.Data = Geometry.Parse(sData)
@@ -118,12 +119,12 @@ Partial Public Class MainWindow
             ' The curve starts at (11, 16), one unit inside the axis crossing, and ends at (80,
             ' 53).
             SpanEndX = XCanvasGw(80) : SpanEndY = YCanvasGw(53)
-            sData = sData & " M " & SpanStartX & "," & SpanStartY '  start point of path
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) '  start point of path
             ' The control points (35, 53) and (30, 50) shape the bend. The first shares the end
             ' point's y.
             Dim x3 As Single = XCanvasGw(35) : Dim y3 As Single = SpanEndY
             Dim x4 As Single = XCanvasGw(30) : Dim y4 As Single = YCanvasGw(50)
-            sData = sData & " C " & x3 & "," & y3 & "," & x4 & "," & y4 & "," & SpanEndX & "," & SpanEndY '  curve
+            sData = sData & " C " & Convert.ToString(x3, CultureInfo.InvariantCulture) & "," & Convert.ToString(y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(x4, CultureInfo.InvariantCulture) & "," & Convert.ToString(y4, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) '  curve
 
             '  convert data string to line geometry
             linePath.Data = Geometry.Parse(sData)
