@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -48,22 +49,22 @@ Partial Public Class MainWindow
         ' The mound is symmetric about x = 50. Each left point mirrors a right one: 5 and 95, 23
         ' and 77, 31 and 69.
         SpanStartX = XCanvasGw(5) : SpanStartY = YCanvasGw(20)
-        sData += " M " & SpanStartX & "," & SpanStartY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasGw(31) : SpanEndY = YCanvasGw(41)
         AstRadiusX = 23
         AstRadiusY = 25.25
         ' Q takes a control point and then an end point. The curve leaves (5,20) toward (23,25.25)
         ' and only bends up to (31,41) near the end.
-        sData += " Q " & XCanvasGw(AstRadiusX) & "," & YCanvasGw(AstRadiusY) & "," & SpanEndX & "," & SpanEndY
+        sData += " Q " & Convert.ToString(XCanvasGw(AstRadiusX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(AstRadiusY), CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasGw(69)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasGw(95) : SpanEndY = YCanvasGw(20)
         AstRadiusX = 77
         AstRadiusY = 25.25
-        sData += " Q " & XCanvasGw(AstRadiusX) & "," & YCanvasGw(AstRadiusY) & "," & SpanEndX & "," & SpanEndY
+        sData += " Q " & Convert.ToString(XCanvasGw(AstRadiusX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(AstRadiusY), CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pa.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(pa)
 
@@ -88,13 +89,13 @@ Partial Public Class MainWindow
         ' 39, centred under the arrow at x = 50.
         SpanStartX = XCanvasGw(45) : SpanStartY = YCanvasGw(40)
         SpanEndX = XCanvasGw(55) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasGw(47) : SpanStartY = YCanvasGw(39)
         SpanEndX = XCanvasGw(53) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pa.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(pa)
 
@@ -108,8 +109,8 @@ Partial Public Class MainWindow
         ' mirrors it at 78.5.
         SpanStartX = XCanvasGw(21.5) : SpanStartY = YCanvasGw(53)
         SpanEndX = XCanvasGw(78.5) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pa.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(pa)
 
@@ -136,8 +137,8 @@ Partial Public Class MainWindow
         pa.StrokeDashArray = LineDashArray
         SpanStartX = XCanvasGw(5) : SpanStartY = YCanvasGw(17)
         SpanEndX = XCanvasGw(95) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pa.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(pa)
 
@@ -151,8 +152,8 @@ Partial Public Class MainWindow
 
         SpanStartX = XCanvasGw(5) : SpanStartY = YCanvasGw(7)
         SpanEndX = XCanvasGw(95) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pa.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(pa)
 
@@ -165,20 +166,20 @@ Partial Public Class MainWindow
         ' the bottom at y = 30, which runs from x = 40 to 60.
         SpanStartX = XCanvasGw(5) : SpanStartY = YCanvasGw(55)
         SpanEndX = XCanvasGw(20) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasGw(40) : SpanEndY = YCanvasGw(30)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasGw(60)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasGw(80) : SpanEndY = YCanvasGw(55)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasGw(95)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         pa.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(pa)
@@ -229,16 +230,16 @@ Partial Public Class MainWindow
         ' corner at x = 60.
         SpanStartX = XCanvasGw(62) : SpanStartY = YCanvasGw(30)
         SpanEndX = XCanvasGw(86) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
 
         SpanStartX = XCanvasGw(85) : SpanStartY = YCanvasGw(31)
         ' The dimension line stops 1 unit short of the bottom (30) and the bank top (55) so its
         ' ends do not merge with those lines.
         SpanEndX = SpanStartX : SpanEndY = YCanvasGw(54)
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         ' The second call swaps start and end, so whatever DrawLineArrow adds at one end is added
         ' at the other as well.
@@ -269,19 +270,19 @@ Partial Public Class MainWindow
 
         SpanStartX = XCanvasGw(40) : SpanStartY = YCanvasGw(25)
         SpanEndX = SpanStartX : SpanEndY = YCanvasGw(29)
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasGw(60) : SpanStartY = YCanvasGw(25)
         SpanEndX = SpanStartX : SpanEndY = YCanvasGw(29)
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         ' Runs 1 unit inside the extension lines at x = 40 and 60.
         SpanStartX = XCanvasGw(41) : SpanStartY = YCanvasGw(26)
         SpanEndX = XCanvasGw(59) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         pa.Data = Geometry.Parse(sData)
@@ -307,13 +308,13 @@ Partial Public Class MainWindow
 
         SpanStartX = XCanvasGw(14) : SpanStartY = YCanvasGw(40)
         SpanEndX = XCanvasGw(20) : SpanEndY = SpanStartY
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = SpanEndX : SpanStartY = SpanEndY
         SpanEndX = XCanvasGw(24) : SpanEndY = YCanvasGw(32)
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         pa.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(pa)
@@ -339,11 +340,11 @@ Partial Public Class MainWindow
 
         SpanStartX = XCanvasGw(34) : SpanStartY = YCanvasGw(36)
         SpanEndX = SpanStartX : SpanEndY = YCanvasGw(30)
-        sData += " M " & SpanStartX & "," & SpanStartY
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasGw(38)
-        sData += " L " & SpanEndX & "," & SpanEndY
+        sData += " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         pa.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(pa)
 
