@@ -1,4 +1,5 @@
 Imports Microsoft.Win32
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -126,18 +127,18 @@ Partial Public Class MainWindow
         xMax = 100 : xMin = 0
 
         Dim Axes As New Path With {.Stroke = Brushes.DimGray, .StrokeThickness = 3}
-        sData = " M " & CStr(XCanvasGw(10)) & "," & CStr(YCanvasGw(60)) & " L " & CStr(XCanvasGw(10)) & "," & CStr(YCanvasGw(13))
+        sData = " M " & Convert.ToString(XCanvasGw(10), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(60), CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvasGw(10), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(13), CultureInfo.InvariantCulture)
         DrawLineArrow(CSng(XCanvasGw(10)), CSng(XCanvasGw(10)), CSng(YCanvasGw(60)), CSng(YCanvasGw(13)))
-        sData &= " M " & CStr(XCanvasGw(9)) & "," & CStr(YCanvasGw(15)) & " L " & CStr(XCanvasGw(90)) & "," & CStr(YCanvasGw(15))
+        sData &= " M " & Convert.ToString(XCanvasGw(9), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(15), CultureInfo.InvariantCulture) & " L " & Convert.ToString(XCanvasGw(90), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(15), CultureInfo.InvariantCulture)
         DrawLineArrow(CSng(XCanvasGw(90)), CSng(XCanvasGw(9)), CSng(YCanvasGw(15)), CSng(YCanvasGw(15)))
         Axes.Data = Geometry.Parse(sData)
         CanvasGw.Children.Add(Axes)
 
         ' Storage grows faster than stage as the side slopes widen the pond.
         Dim Curve As New Path With {.Stroke = HGLBrush, .StrokeThickness = 3}
-        Curve.Data = Geometry.Parse(" M " & CStr(XCanvasGw(11)) & "," & CStr(YCanvasGw(16)) &
-            " C " & CStr(XCanvasGw(30)) & "," & CStr(YCanvasGw(40)) & "," & CStr(XCanvasGw(50)) & "," & CStr(YCanvasGw(50)) &
-            "," & CStr(XCanvasGw(85)) & "," & CStr(YCanvasGw(55)))
+        Curve.Data = Geometry.Parse(" M " & Convert.ToString(XCanvasGw(11), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(16), CultureInfo.InvariantCulture) &
+            " C " & Convert.ToString(XCanvasGw(30), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(40), CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvasGw(50), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(50), CultureInfo.InvariantCulture) &
+            "," & Convert.ToString(XCanvasGw(85), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasGw(55), CultureInfo.InvariantCulture))
         CanvasGw.Children.Add(Curve)
 
         For Each T In {New With {.Text = "Stage", .X = 9.0F, .Y = 60.0F, .Dx = -1.0, .Dy = -0.5},
