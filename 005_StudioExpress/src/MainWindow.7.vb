@@ -3,6 +3,7 @@ Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports System.Windows.Input
 Imports System.Math
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -294,8 +295,8 @@ Partial Public Class MainWindow
                     ' below whether the water clears GutterTop, and it sets the height of the
                     ' spread dimension.
                     YWorld = CSng(YWorld3(SpanStartY))
-                    sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanEndX = XCanvasIn(XZero + Throat)
                     ' Type 1 with an inclined opening falls to the last branch and uses the
@@ -307,7 +308,7 @@ Partial Public Class MainWindow
                     Else
                         SpanEndY = YCanvasIn(YZero + InSw(InNo) * InGw(InNo))
                     End If
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanEndX = XCanvasIn(XZero)
                     If InletView Then
@@ -321,7 +322,7 @@ Partial Public Class MainWindow
                             SpanEndY = YCanvasIn(YZero)
                         End If
                     End If
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     If InletView Then
                         ' For the inclined throat the water follows the 45° throat down half a
@@ -330,22 +331,22 @@ Partial Public Class MainWindow
                         If DCurbOpening = "Inclined" And Inltype(InNo) = 1 Then
                             SpanEndX = XCanvasIn(XZero - 0.5 * SIFeetFactor)
                             SpanEndY = YCanvasIn(YZero - 0.5 * SIFeetFactor)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             SpanEndX = XCanvasIn(XZero - 0.5 * SIFeetFactor - InletDepth(InNo, 0) * 0.5)
                             SpanEndY = YCanvasIn(YZero - 1 * SIFeetFactor)
                             Qx = SpanEndX
                             Qy = YCanvasIn(YZero - 0.75 * SIFeetFactor)
-                            sData = sData + " Q " + CStr(Qx) + "," + CStr(Qy) + "," + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " Q " + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             SpanEndX = XCanvasIn(XZero - 0.5 * SIFeetFactor - InletDepth(InNo, 0) * 1.5)
                             SpanEndY = YCanvasIn(YZero - 1 * SIFeetFactor)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             Qx = SpanEndX
                             SpanEndX = SpanStartX
                             SpanEndY = SpanStartY
                             Qy = SpanStartY
-                            sData = sData + " Q " + CStr(Qx) + "," + CStr(Qy) + "," + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " Q " + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                         ElseIf Inltype(InNo) = 2 Then
-                            sData = sData + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                            sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                         Else
                             ' The curve falls a foot below YZero and reaches twice the inlet depth
                             ' behind the curb face.
@@ -353,11 +354,11 @@ Partial Public Class MainWindow
                             SpanEndY = YCanvasIn(YZero - 1 * SIFeetFactor)
                             Qx = SpanEndX
                             Qy = YCanvasIn(YZero - 0.5 * SIFeetFactor)
-                            sData = sData + " Q " + CStr(Qx) + "," + CStr(Qy) + "," + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " Q " + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                             SpanEndX = XCanvasIn(XZero - InletDepth(InNo, 0) * 2)
                             SpanEndY = YCanvasIn(YZero - 1 * SIFeetFactor)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                             ' When the water surface is at or below the top of the opening, the
                             ' fall curve closes straight back to the surface start. Otherwise a
@@ -368,7 +369,7 @@ Partial Public Class MainWindow
                                 SpanEndX = SpanStartX
                                 SpanEndY = SpanStartY
                                 Qy = SpanStartY
-                                sData = sData + " Q " + CStr(Qx) + "," + CStr(Qy) + "," + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                                sData = sData + " Q " + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             Else
                                 Qx = SpanEndX
                                 Cx2 = XCanvasIn(XZero)
@@ -378,11 +379,11 @@ Partial Public Class MainWindow
                                 SpanEndY = Cy2
 
                                 Qy = SpanStartY
-                                sData = sData + " C " + CStr(Qx) + "," + CStr(Qy) + "," + CStr(Cx2) + "," + CStr(Cy2) + "," + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                                sData = sData + " C " + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(Cx2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Cy2, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             End If
                         End If
                     Else
-                        sData = sData + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                        sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     End If
                     tPath.Data = Geometry.Parse(sData)
                     CanvasIn.Children.Add(tPath)
@@ -406,19 +407,19 @@ Partial Public Class MainWindow
                     If DCurbOpening = "Inclined" And Inltype(InNo) = 1 Then
                         SpanStartX = XCanvasIn(XZero)
                         SpanStartY = YCanvasIn(lLast + 0.25 * Gutter)
-                        sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                        sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
                         SpanEndY = YCanvasIn(lLast) + 8
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     End If
 
                     SpanStartX = XCanvasIn(XZero + Ww)
                     SpanStartY = YCanvasIn(lLast + 0.25 * Gutter)
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
                     ' The spread-edge extension line stops 10 units above the water surface.
                     SpanEndY = YCanvasIn(YWorld) - 10
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     ' Inset 5 units at each end; drawing an arrow in each direction puts heads on
                     ' both ends.
@@ -426,8 +427,8 @@ Partial Public Class MainWindow
                     SpanStartY = YCanvasIn(lLast)
                     SpanEndX = XCanvasIn(XZero + Ww) - 5
                     SpanEndY = SpanStartY
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                     DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -483,8 +484,8 @@ Partial Public Class MainWindow
                         SpanStartY = YCanvasIn(YZero - 1 * SIFeetFactor)
                         SpanEndX = SpanStartX
                         SpanEndY = YCanvasIn(YZero - 0.5 * SIFeetFactor)
-                        sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         X(0).X = SpanStartX
                         X(0).Y = SpanStartY
@@ -493,7 +494,7 @@ Partial Public Class MainWindow
 
                         SpanEndX = XCanvasIn(XZero)
                         SpanEndY = YCanvasIn(YZero)
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         X(2).X = SpanEndX
                         X(2).Y = SpanEndY
@@ -505,8 +506,8 @@ Partial Public Class MainWindow
                             SpanStartY = YCanvasIn(YZero + DepthInl)
                             SpanEndX = SpanStartX
                             SpanEndY = YCanvasIn(YZero)
-                            sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                         End If
 
                         'Curb face vertical throat lines
@@ -521,16 +522,16 @@ Partial Public Class MainWindow
                             SpanStartX = XCanvasIn(XZero + lParm * Width3)
                             ' Bars follow the gutter slope yOpening and are one inch deep.
                             SpanStartY = YCanvasIn(YZero + lParm * Width3 * yOpening)
-                            lPathStr = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                            lPathStr = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                             SpanEndX = XCanvasIn(XZero + lParm * Width3 + Width3)
                             SpanEndY = YCanvasIn(YZero + lParm * Width3 * yOpening + Width3 * yOpening)
-                            lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             SpanEndY = YCanvasIn(YZero + lParm * Width3 * yOpening + Width3 * yOpening - 1 / InchesPerFt)
-                            lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             SpanEndX = SpanStartX
                             SpanEndY = YCanvasIn(YZero + lParm * Width3 * yOpening - 1 / InchesPerFt)
-                            lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                            lPathStr = lPathStr + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                            lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                            lPathStr = lPathStr + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                             tPath.Data = Geometry.Parse(lPathStr)
                             CanvasIn.Children.Add(tPath)
                         Next
@@ -542,24 +543,24 @@ Partial Public Class MainWindow
                         'Bottom throat line
                         SpanStartX = XCanvasIn(XZero)
                         SpanStartY = YCanvasIn(YZero - 1 / InchesPerFt)
-                        lPathStr = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                        lPathStr = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                         SpanEndX = XCanvasIn(XZero + GtW(InNo))
                         SpanEndY = YCanvasIn(YZero + GtW(InNo) * yOpening - 1 / InchesPerFt)
-                        lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                         tPath.Data = Geometry.Parse(lPathStr)
                         CanvasIn.Children.Add(tPath)
                         If Inltype(InNo) = 3 Then
                             SpanStartX = XCanvasIn(XZero)
                             SpanStartY = YCanvasIn(YZero)
-                            sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                            sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                         End If
                     Else
                         SpanStartX = XCanvasIn(XZero)
                         SpanStartY = YCanvasIn(YZero - 1 * SIFeetFactor)
                         SpanEndX = SpanStartX
                         SpanEndY = YCanvasIn(YZero)
-                        sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         X(0).X = SpanStartX
                         X(0).Y = SpanStartY
@@ -579,7 +580,7 @@ Partial Public Class MainWindow
                     Else
                         SpanEndY = YCanvasIn(YZero + InSw(InNo) * Throat)
                     End If
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     X(3).X = SpanEndX
                     X(3).Y = SpanEndY
                     ' For types 2 and 3 the first three fill points collapse onto the throat edge,
@@ -606,7 +607,7 @@ Partial Public Class MainWindow
                         ' 0.16 beyond.
                         SpanEndY = YCanvasIn(YZero + InSw(InNo) * Throat + InSx(InNo) * (MaxXSurf - (XZero + Throat)))
                     End If
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     X(4).X = SpanEndX
                     X(4).Y = SpanEndY
 
@@ -644,11 +645,11 @@ Partial Public Class MainWindow
                     tPath.Stroke = Brushes.LightGray
                     tPath.Fill = Brushes.LightGray
                     tPath.StrokeThickness = 1
-                    lPathStr = " M " + CStr(X(0).X) + "," + CStr(X(0).Y)
+                    lPathStr = " M " + Convert.ToString(X(0).X, CultureInfo.InvariantCulture) + "," + Convert.ToString(X(0).Y, CultureInfo.InvariantCulture)
                     For SharedIndex = 1 To 9 Step 1
-                        lPathStr = lPathStr + " L " + CStr(X(SharedIndex).X) + "," + CStr(X(SharedIndex).Y)
+                        lPathStr = lPathStr + " L " + Convert.ToString(X(SharedIndex).X, CultureInfo.InvariantCulture) + "," + Convert.ToString(X(SharedIndex).Y, CultureInfo.InvariantCulture)
                     Next
-                    lPathStr = lPathStr + " L " + CStr(X(0).X) + "," + CStr(X(0).Y)
+                    lPathStr = lPathStr + " L " + Convert.ToString(X(0).X, CultureInfo.InvariantCulture) + "," + Convert.ToString(X(0).Y, CultureInfo.InvariantCulture)
                     tPath.Data = Geometry.Parse(lPathStr)
                     CanvasIn.Children.Add(tPath)
 
@@ -674,10 +675,10 @@ Partial Public Class MainWindow
                             SpanStartX = XCanvasIn(XZero + lParm * Width3 + Width3 * 1.5)
                             ' Arrows run from 2 to 5 inches below each gap.
                             SpanStartY = YCanvasIn(YZero + lParm * Width3 * yOpening - 2 / InchesPerFt)
-                            sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                            sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                             SpanEndX = SpanStartX
                             SpanEndY = YCanvasIn(YZero + lParm * Width3 * yOpening - 5 / InchesPerFt)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                             tPath.Data = Geometry.Parse(sData)
                             CanvasIn.Children.Add(tPath)
@@ -696,22 +697,22 @@ Partial Public Class MainWindow
                         SpanStartY = YCanvasIn(GutterTop)
                         SpanEndX = XCanvasIn(XZero - ThroatHeight * Cos(PI / 4) + Gutter * Cos(PI / 4))
                         SpanEndY = YCanvasIn(GutterTop + Gutter * Sin(PI / 4))
-                        sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         Qx = XCanvasIn(XZero - ThroatHeight * Cos(PI / 4) + Gutter)
                         Qy = YCanvasIn(GutterTop + Gutter)
                         SpanEndY = Qy
-                        sData = sData + " Q " + CStr(Qx) + "," + CStr(Qy) + "," + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " Q " + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         SpanEndX = XCanvasIn(XZero - CurbOpening)
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         SpanEndY = YCanvasIn(GutterTop)
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         SpanEndX = SpanStartX
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                         tPath.Data = Geometry.Parse(sData)
                         CanvasIn.Children.Add(tPath)
 
@@ -723,10 +724,10 @@ Partial Public Class MainWindow
                             tPath.Fill = Brushes.DodgerBlue
                             SpanStartX = XCanvasIn(XZero - ThroatHeight * Cos(PI / 4) - 0.06 * SIFeetFactor)
                             SpanStartY = YCanvasIn(GutterTop - 0.06 * SIFeetFactor)
-                            sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                            sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                             SpanEndX = XCanvasIn(XZero - ThroatHeight * Cos(PI / 4) - 0.4 * SIFeetFactor)
                             SpanEndY = YCanvasIn(GutterTop - 0.4 * SIFeetFactor)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             tPath.Data = Geometry.Parse(sData)
                             CanvasIn.Children.Add(tPath)
 
@@ -738,10 +739,10 @@ Partial Public Class MainWindow
                             ' extended 3 units past each end.
                             SpanStartX = XCanvasIn(XZero - 0.25 * SIFeetFactor) - 3
                             SpanStartY = YCanvasIn(YZero - 0.25 * SIFeetFactor) - 3
-                            sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                            sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                             SpanEndX = XCanvasIn(XZero - 0.25 * SIFeetFactor - ThroatHeight * Cos(PI / 4)) + 3
                             SpanEndY = YCanvasIn(YZero - 0.25 * SIFeetFactor + ThroatHeight * Sin(PI / 4)) + 3
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                             DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                             DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -771,12 +772,12 @@ Partial Public Class MainWindow
                         Qy = YCanvasIn(GutterTop + Gutter)
                         SpanEndX = XCanvasIn(XZero - CurbOpening)
                         SpanEndY = YCanvasIn(GutterTop + Gutter * 0.75)
-                        sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                        sData = sData + " V " + CStr(SpanEndY)
-                        sData = sData + " Q " + CStr(SpanStartX) + "," + CStr(Qy) + "," + CStr(Qx) + "," + CStr(Qy)
-                        sData = sData + " H " + CStr(SpanEndX)
-                        sData = sData + " V " + CStr(SpanStartY)
-                        sData = sData + " H " + CStr(SpanStartX)
+                        sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                        sData = sData + " V " + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                        sData = sData + " Q " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture)
+                        sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+                        sData = sData + " V " + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                        sData = sData + " H " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
                         tPath.Data = Geometry.Parse(sData)
                         CanvasIn.Children.Add(tPath)
                         ' The depression dimension is shown only without water, with a positive
@@ -792,8 +793,8 @@ Partial Public Class MainWindow
                             SpanStartY = YCanvasIn(YZero + yOpening * Throat)
                             SpanEndX = XCanvasIn(XZero)
                             SpanEndY = YCanvasIn(YZero + DepthInl)
-                            sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             tPath.Data = Geometry.Parse(sData)
                             CanvasIn.Children.Add(tPath)
 
@@ -807,20 +808,20 @@ Partial Public Class MainWindow
                             ' stops 15 units short of each end.
                             SpanStartX = XCanvasIn(XZero) - 10
                             SpanStartY = YCanvasIn(YZero)
-                            sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                            sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                             SpanEndX = SpanStartX - 40
                             SpanEndY = SpanStartY
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             SpanStartY = YCanvasIn(YZero + DepthInl)
                             SpanEndY = SpanStartY
-                            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             SpanStartX = SpanEndX + 10
                             SpanEndX = SpanStartX
                             SpanStartY = YCanvasIn(YZero) + 15
                             SpanEndY = YCanvasIn(YZero + DepthInl + ThroatHeight) - 15
-                            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                             tPath.Data = Geometry.Parse(sData)
                             CanvasIn.Children.Add(tPath)
                             ' Dots 8 units across mark the flowline, the depressed depth and the
@@ -933,18 +934,18 @@ Partial Public Class MainWindow
                     lPath.StrokeThickness = 2
                     SpanStartX = XCanvasIn(XZero - CurbOpening)
                     SpanStartY = YCanvasIn(GutterTop + Gutter)
-                    sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
                     ' The curb top runs to a quarter Gutter (scaled by Sfac) short of the face,
                     ' then rounds down onto the face.
                     SpanEndX = XCanvasIn(XZero - Gutter * 0.25 * Sfac)
                     SpanEndY = SpanStartY
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     SpanEndY = YCanvasIn(GutterTop + Gutter * 0.75)
                     Qx = XCanvasIn(XZero)
                     Qy = YCanvasIn(GutterTop + Gutter)
                     SpanEndX = XCanvasIn(XZero)
-                    sData = sData + " Q " + CStr(Qx) + "," + CStr(Qy) + "," + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " Q " + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     If DepInl(InNo) > 0 Then
                         ' The curb face stops 0.2 Gutter above the flowline, where a rounded
                         ' corner turns onto the gutter slope.
@@ -952,7 +953,7 @@ Partial Public Class MainWindow
                     Else
                         SpanEndY = YCanvasIn(YZero + Gutter * 0.2)
                     End If
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanEndX = XCanvasIn(XZero + Gutter * 0.2 * Sfac)
                     Qx = XCanvasIn(XZero)
@@ -963,7 +964,7 @@ Partial Public Class MainWindow
                         Qy = YCanvasIn(YZero)
                         SpanEndY = YCanvasIn(YZero + Sw * Gutter * 0.2 * Sfac)
                     End If
-                    sData = sData + " Q " + CStr(Qx) + "," + CStr(Qy) + "," + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " Q " + Convert.ToString(Qx, CultureInfo.InvariantCulture) + "," + Convert.ToString(Qy, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     'Line at Gutter Depression
                     If DepInl(InNo) > 0 Then
@@ -976,7 +977,7 @@ Partial Public Class MainWindow
                         SpanEndX = XCanvasIn(XZero + Throat)
                         SpanEndY = YCanvasIn(YZero + InSw(InNo) * Throat)
                     End If
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     If DepInl(InNo) > 0 Then
                         ' The section is closed by dropping half a foot below the flowline at the
@@ -985,31 +986,31 @@ Partial Public Class MainWindow
                     Else
                         SpanEndY = YCanvasIn(YZero - 0.5 * SIFeetFactor)
                     End If
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     'Line to Curb Face
                     SpanEndX = XCanvasIn(XZero - 1 * SIFeetFactor)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanEndY = YCanvasIn(GutterTop)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     'Back to Curb Face corner
                     SpanEndX = XCanvasIn(XZero - CurbOpening)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     'Up Face 
                     SpanEndY = YCanvasIn(GutterTop + Gutter)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     'Right to curb opening
                     SpanEndX = XCanvasIn(XZero - 1 * SIFeetFactor)
                     SpanEndY = YCanvasIn(GutterTop)
-                    sData = sData + " M " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " M " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     'Up curb face 
                     SpanEndY = YCanvasIn(GutterTop + Gutter)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     'Slope under Gutter Depression
                     tPath = New Path
@@ -1027,8 +1028,8 @@ Partial Public Class MainWindow
                     Else
                         SpanEndY = YCanvasIn(YZero + InSw(InNo) * Throat)
                     End If
-                    sData = sData + " M " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                    lPathStr = " M " + CStr(SpanEndX) + "," + CStr(SpanEndY + 5)
+                    sData = sData + " M " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                    lPathStr = " M " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY + 5, CultureInfo.InvariantCulture)
 
                     SpanEndX = XCanvasIn(MaxXSurf)
                     If DepInl(InNo) > 0 Then
@@ -1036,8 +1037,8 @@ Partial Public Class MainWindow
                     Else
                         SpanEndY = YCanvasIn(YZero + InSw(InNo) * Throat + InSx(InNo) * (MaxXSurf - (XZero + Throat)))
                     End If
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                    lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY + 5)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                    lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY + 5, CultureInfo.InvariantCulture)
 
                     tPath.Data = Geometry.Parse(lPathStr)
                     CanvasIn.Children.Add(tPath)
@@ -1121,15 +1122,15 @@ Partial Public Class MainWindow
                 SpanStartX = XCanvasIn(XZero - CurbOpening * 0.5)
                 ' Each wall's outer base is raised Sx × Gutter so it follows the cross slope.
                 SpanStartY = YCanvasIn(YZero + Sx * Gutter)
-                sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(YZero + ThroatHeight)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero - CurbOpening * 0.5 + Gutter)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndY = YCanvasIn(YZero)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                sData = sData + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 tPath.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(tPath)
 
@@ -1139,15 +1140,15 @@ Partial Public Class MainWindow
                 tPath.StrokeThickness = 2
                 SpanStartX = XCanvasIn(XZero + CurbOpening * 0.5)
                 SpanStartY = YCanvasIn(YZero + Sx * Gutter)
-                sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(YZero + ThroatHeight)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero + CurbOpening * 0.5 - Gutter)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndY = YCanvasIn(YZero)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                sData = sData + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 tPath.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(tPath)
 
@@ -1158,15 +1159,15 @@ Partial Public Class MainWindow
                 tPath.StrokeThickness = 2
                 SpanStartX = XCanvasIn(XZero - CurbOpening * 0.5)
                 SpanStartY = YCanvasIn(YZero + ThroatHeight)
-                sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(YZero + ThroatHeight + Gutter)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero + CurbOpening * 0.5)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndY = SpanStartY
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                sData = sData + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 tPath.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(tPath)
 
@@ -1188,20 +1189,20 @@ Partial Public Class MainWindow
                     tPath.Opacity = 0.6
                     SpanStartX = XCanvasIn(XZero - Width2 * 0.5)
                     SpanStartY = YCanvasIn(YZero + hi)
-                    sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = XCanvasIn(XZero + Width2 * 0.5)
                     SpanEndY = SpanStartY
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     ' The ponding base spans ±InL / 8, the inner wall faces, so the water narrows
                     ' into the opening.
                     SpanEndX = XCanvasIn(XZero + InL(InNo) / 8)
                     SpanEndY = YCanvasIn(YZero)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanEndX = XCanvasIn(XZero - InL(InNo) / 8)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                    sData = sData + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                    sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     tPath.Data = Geometry.Parse(sData)
                     CanvasIn.Children.Add(tPath)
                 End If
@@ -1229,15 +1230,15 @@ Partial Public Class MainWindow
 
                 SpanStartX = XCanvasIn(XZero - CurbOpening * 0.5 + Gutter - ThroatBottom)
                 SpanStartY = YCanvasIn(YZero + ThroatBottom * Sx) + LWT
-                sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero - CurbOpening * 0.5 + Gutter)
                 SpanEndY = YCanvasIn(YZero) + LWT
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero + CurbOpening * 0.5 - Gutter)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero + CurbOpening * 0.5 - Gutter + ThroatBottom)
                 SpanEndY = SpanStartY
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 tPath.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(tPath)
 
@@ -1275,22 +1276,22 @@ Partial Public Class MainWindow
                 End If
                 SpanStartX = XCanvasIn(XZero - CurbOpening * 0.5 + Gutter)
                 SpanStartY = YCanvasIn(YZero + ThroatHeight + Gutter) - 5
-                sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX
                 SpanEndY = YCanvasIn(YZero + hi)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanStartX = XCanvasIn(XZero + CurbOpening * 0.5 - Gutter)
-                sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 'Inlet dimension
                 SpanStartX = (XCanvasIn(XZero - CurbOpening * 0.5 + Gutter) + 5)
                 SpanStartY = YCanvasIn(YZero + hi) + 5
-                sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = (XCanvasIn(XZero + CurbOpening * 0.5 - Gutter) - 5)
                 SpanEndY = SpanStartY
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                 DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -1314,10 +1315,10 @@ Partial Public Class MainWindow
                 If Not InCurrentCalc(InNo) Or Not SurfWaterOn Then
                     SpanStartX = XCanvasIn(XZero)
                     SpanStartY = YCanvasIn(YZero) - 5
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
                     SpanEndY = YCanvasIn(YZero + ThroatHeight) + 5
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                     DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -1344,28 +1345,28 @@ Partial Public Class MainWindow
                     ' the height set for the first one.
                     SpanStartX = XCanvasIn(XZero - CurbOpening * 0.5 + Gutter - lInletSpread)
                     SpanStartY = YCanvasIn(YZero + PondDepth) - 5
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
                     SpanEndY = YCanvasIn(YZero + hi)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     SpanStartX = XCanvasIn(XZero + CurbOpening * 0.5 - Gutter + lInletSpread)
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanStartX = (XCanvasIn(XZero - CurbOpening * 0.5 + Gutter - lInletSpread) + 5)
                     SpanStartY = YCanvasIn(YZero + hi) + 5
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = (XCanvasIn(XZero - CurbOpening * 0.5 + Gutter) - 5)
                     SpanEndY = SpanStartY
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                     DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
                     SpanStartX = (XCanvasIn(XZero + CurbOpening * 0.5 - Gutter + lInletSpread) - 5)
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = (XCanvasIn(XZero + CurbOpening * 0.5 - Gutter) + 5)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                     DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
 
@@ -1412,18 +1413,18 @@ Partial Public Class MainWindow
                     tPath.Opacity = 0.6
                     SpanStartX = XCanvasIn(XZero - lInletSpread * 0.5)
                     SpanStartY = YCanvasIn(YZero + hi)
-                    sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = XCanvasIn(XZero + lInletSpread * 0.5)
                     SpanEndY = SpanStartY
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanEndX = XCanvasIn(XZero + CurbOpening * 0.5)
                     SpanEndY = YCanvasIn(YZero)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanEndX = XCanvasIn(XZero - CurbOpening * 0.5)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                    sData = sData + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                    sData = sData + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     tPath.Data = Geometry.Parse(sData)
                     CanvasIn.Children.Add(tPath)
 
@@ -1438,21 +1439,21 @@ Partial Public Class MainWindow
 
                     SpanStartX = XCanvasIn(XZero - lInletSpread * 0.5)
                     SpanStartY = YCanvasIn(YZero + hi) - 5
-                    sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
                     SpanEndY = YCanvasIn(YZero + lParm)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     SpanStartX = XCanvasIn(XZero + lInletSpread * 0.5)
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanStartX = (XCanvasIn(XZero - lInletSpread * 0.5) + 5)
                     SpanStartY = YCanvasIn(YZero + lParm) + 5
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = (XCanvasIn(XZero + lInletSpread * 0.5) - 5)
                     SpanEndY = SpanStartY
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                     DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                     tPath.Data = Geometry.Parse(sData)
@@ -1496,15 +1497,15 @@ Partial Public Class MainWindow
 
                 SpanStartX = XCanvasIn(XZero - CurbOpening * 0.5 - ThroatTop)
                 SpanStartY = YCanvasIn(YZero + ThroatTop * InSx(InNo)) + LWT
-                sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero - CurbOpening * 0.5)
                 SpanEndY = YCanvasIn(YZero) + LWT
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero + CurbOpening * 0.5)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero + CurbOpening * 0.5 + ThroatTop)
                 SpanEndY = SpanStartY
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 tPath.Data = Geometry.Parse(sData)
                 CanvasIn.Children.Add(tPath)
 
@@ -1521,15 +1522,15 @@ Partial Public Class MainWindow
                     lParm = lParm + 2
                     SpanStartX = XCanvasIn(XZero - GtW(InNo) * 0.5 + lParm * Width3)
                     SpanStartY = YCanvasIn(YZero)
-                    lPathStr = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    lPathStr = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = XCanvasIn(XZero - GtW(InNo) * 0.5 + lParm * Width3 + Width3)
                     SpanEndY = SpanStartY
-                    lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     SpanEndY = YCanvasIn(YZero - 1 / InchesPerFt)
-                    lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
-                    lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
-                    lPathStr = lPathStr + " L " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+                    lPathStr = lPathStr + " L " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     tPath.Data = Geometry.Parse(lPathStr)
                     CanvasIn.Children.Add(tPath)
                 Next
@@ -1540,18 +1541,18 @@ Partial Public Class MainWindow
                 tPath.Fill = Brushes.DimGray
                 SpanStartX = XCanvasIn(XZero - GtW(InNo) * 0.5)
                 SpanStartY = YCanvasIn(YZero)
-                lPathStr = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                lPathStr = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero + GtW(InNo) * 0.5)
                 SpanEndY = SpanStartY
-                lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 'Bottom throat line
                 SpanStartX = XCanvasIn(XZero - GtW(InNo) * 0.5)
                 SpanStartY = YCanvasIn(YZero - 1 / InchesPerFt)
-                lPathStr = lPathStr + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                lPathStr = lPathStr + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                 SpanEndX = XCanvasIn(XZero + GtW(InNo) * 0.5)
                 SpanEndY = SpanStartY
-                lPathStr = lPathStr + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                lPathStr = lPathStr + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 tPath.Data = Geometry.Parse(lPathStr)
                 CanvasIn.Children.Add(tPath)
@@ -1568,10 +1569,10 @@ Partial Public Class MainWindow
                         lParm = lParm + 2
                         SpanStartX = XCanvasIn((XZero - GtW(InNo) * 0.5 + lParm * Width3 + Width3 * 1.5))
                         SpanStartY = YCanvasIn(YZero - 2 / InchesPerFt)
-                        sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                        sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
                         SpanEndY = YCanvasIn(YZero - 5 / InchesPerFt)
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
                         tPath.Data = Geometry.Parse(sData)
                         CanvasIn.Children.Add(tPath)
@@ -1588,22 +1589,22 @@ Partial Public Class MainWindow
                     Throat = 0.33 * SIFeetFactor
                     SpanStartX = XCanvasIn(XZero - GtW(InNo) * 0.5)
                     SpanStartY = YCanvasIn(YZero) - 5
-                    sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
                     SpanEndY = YCanvasIn(YZero + Throat)
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanStartX = XCanvasIn(XZero + GtW(InNo) * 0.5)
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = SpanStartX
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     SpanStartX = (XCanvasIn((XZero - GtW(InNo) * 0.5)) + 5)
                     SpanStartY = YCanvasIn(YZero + Throat) + 5
-                    sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                    sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndX = (XCanvasIn((XZero + GtW(InNo) * 0.5)) - 5)
                     SpanEndY = SpanStartY
-                    sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                    sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                     DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                     DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
@@ -1634,22 +1635,22 @@ Partial Public Class MainWindow
                         Throat = 0.66 * SIFeetFactor
                         SpanStartX = XCanvasIn(XZero - InGw(InNo) * 0.5)
                         SpanStartY = YCanvasIn(YZero) - 5
-                        sData = " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                        sData = " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
                         SpanEndY = YCanvasIn(YZero + Throat)
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         SpanStartX = XCanvasIn(XZero + InGw(InNo) * 0.5)
-                        sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                        sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         SpanStartX = (XCanvasIn((XZero - InGw(InNo) * 0.5)) + 5)
                         SpanStartY = YCanvasIn(YZero + Throat) + 5
-                        sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
+                        sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                         SpanEndX = (XCanvasIn((XZero + InGw(InNo) * 0.5)) - 5)
                         SpanEndY = SpanStartY
-                        sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                        sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
                         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
