@@ -9,6 +9,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports C1.WPF.C1Chart
 Imports C1.WPF
 Imports C1.WPF.FlexGrid
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -161,8 +162,8 @@ Partial Public Class MainWindow
                 newYtick += 1 / nn
                 SpanStartY = YCanvasCh(BottomY + newYtick * _scaleY)
                 SpanEndY = SpanStartY
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " L " & SpanEndX & "," & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next SecondaryIndex
         Next SharedIndex
         path4.Data = Geometry.Parse(sData)
@@ -181,8 +182,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasCh(BottomY) + 0.01 * CanvasCh.Height
             SpanEndX = SpanStartX
             SpanEndY = YCanvasCh(TopY)
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' Add the x-axis labels next to each tick
             Dim XTickLabel As New Label
             XTickLabel.IsHitTestVisible = False
@@ -234,8 +235,8 @@ Partial Public Class MainWindow
             SpanEndX = XCanvasCh(Xi + XTicks * _scaleX) + 0.01 * CanvasCh.Width
             SpanStartY = YCanvasCh(BottomY + Ytick * _scaleY)
             SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " L " & SpanEndX & "," & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             ' Add the Y-axis labels next to each tick
             Dim YTickLabel As New Label
             Select Case ChType(ChNo)
@@ -335,12 +336,12 @@ Partial Public Class MainWindow
             ' Points 1 to NPointsCh form the curve, and index 0 is left out.
             SpanStartX = ChQ(ChNo, 1)
             SpanStartY = ChDepth(ChNo, 1)
-            sData = " M " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+            sData = " M " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
 
             For SharedIndex = 2 To NPointsCh(ChNo)
                 SpanEndX = ChQ(ChNo, SharedIndex)
                 SpanEndY = ChDepth(ChNo, SharedIndex)
-                sData &= " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                sData &= " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
             Next SharedIndex
             path2.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(path2)
@@ -359,15 +360,15 @@ Partial Public Class MainWindow
             ' Index 0 holds the row copied by UpdateChPlotData. The dashed line runs from the left
             ' edge to that point and then down to BottomY.
             SpanStartY = ChDepth(ChNo, 0)
-            sData = " M " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+            sData = " M " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
 
             SpanEndX = ChQ(ChNo, 0)
             SpanEndY = ChDepth(ChNo, 0)
-            sData &= " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+            sData &= " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
 
             SpanEndX = ChQ(ChNo, 0)
             SpanEndY = BottomY
-            sData &= " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+            sData &= " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
 
             path7.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(path7)
