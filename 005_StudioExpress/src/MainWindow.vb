@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -274,8 +275,8 @@ Partial Public Class MainWindow
                 SpanStartY = YCanvasCh(BottomY + Pt * _scaleY)
                 SpanEndY = SpanStartY
 
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " L " & SpanEndX & "," & SpanEndY
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next SecondaryIndex
         Next SharedIndex
 
@@ -310,8 +311,8 @@ Partial Public Class MainWindow
             SpanEndX = SpanStartX
             SpanEndY = YCanvasCh(TopY)
 
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             TextLabel = New Label
             TextLabel.IsHitTestVisible = False
@@ -381,8 +382,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasCh(BottomY + PtCount * _scaleY)
             SpanEndY = SpanStartY
 
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " L " & SpanEndX & "," & SpanEndY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' Truncates to hundredths before formatting, so the labels never round up.
             ElevValue = Fix((BottomY + PtCount * _scaleY) * 100) / 100
@@ -566,7 +567,7 @@ Partial Public Class MainWindow
                                         'Set start point available water surface calculation is found
                                         SpanStartX = (StaUp + _scaleX)
                                         SpanStartY = DiaUp
-                                        sData = " M " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+                                        sData = " M " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
                                         ' StaDn keeps the left water edge for the energy line.
                                         ' StaUp and DiaUp then move to the current ground point so
                                         ' the next segment follows the ground.
@@ -578,7 +579,7 @@ Partial Public Class MainWindow
                                     'Set end point available water surface calculation is found
                                     SpanEndX = (StaUp + _scaleX)
                                     SpanEndY = DiaUp
-                                    sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                                    sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
 
                                     If FoundFinal Then
                                         'If we are not on the water surface calculation then
@@ -586,9 +587,9 @@ Partial Public Class MainWindow
                                         WidthDn = StaUp
                                         SpanEndX = StaDn + _scaleX
                                         SpanEndY = DiaUp
-                                        sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                                         FoundFinal = False
-                                        sData = sData & " L " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+                                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
                                         VelPath.Data = Geometry.Parse(sData)
                                         CanvasCh.Children.Add(VelPath)
                                         StaUp = 0
@@ -653,16 +654,16 @@ Partial Public Class MainWindow
 
                         SpanStartX = Dist * Math.Cos(StartAngle) + OffsetX
                         SpanStartY = Dist * Math.Sin(StartAngle) + DiaUp + Dist
-                        sData = " M " & XCanvasCh(SpanStartX + D2) & "," & YCanvasCh(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasCh(SpanStartX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
 
                         ' A Double step can stop up to 0.02 rad short of EndAngle. The explicit
                         ' return to the start still closes the chord.
                         For Angle = StartAngle To EndAngle Step 0.02
                             SpanEndX = Dist * Math.Cos(Angle) + OffsetX
                             SpanEndY = Dist * Math.Sin(Angle) + DiaUp + Dist
-                            sData = sData & " L " & XCanvasCh(SpanEndX + D2) & "," & YCanvasCh(SpanEndY)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                         Next
-                        sData = sData & " L " & XCanvasCh(SpanStartX + D2) & "," & YCanvasCh(SpanStartY)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanStartX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
                         VelPath.Data = Geometry.Parse(sData)
                         CanvasCh.Children.Add(VelPath)
                         StaDn = 0
@@ -680,15 +681,15 @@ Partial Public Class MainWindow
                         VelPath.IsHitTestVisible = False
                         SpanStartX = D2 - (ChBWidth(ChNo) / InchesPerFt) * 0.5
                         SpanStartY = DiaUp + ChDepth(ChNo, 0)
-                        sData = " M " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX + ChBWidth(ChNo) / InchesPerFt
                         SpanEndY = SpanStartY
-                        sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndY = DiaUp
-                        sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                         SpanEndX = SpanStartX
-                        sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
-                        sData = sData & " L " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
                         VelPath.Data = Geometry.Parse(sData)
                         CanvasCh.Children.Add(VelPath)
                         StaDn = 0
@@ -729,15 +730,15 @@ Partial Public Class MainWindow
                             End If
                         Next
 
-                        sData = " M " & XCanvasCh(SpanStartX + D2) & "," & YCanvasCh(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasCh(SpanStartX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
 
                         For W = (StartAngle + 0.02) To EndAngle Step 0.02
                             SpanEndX = (LW * Math.Cos(W))
                             SpanEndY = (D1 * Math.Sin(W) + DiaUp + D1)
-                            sData = sData & " L " & XCanvasCh(SpanEndX + D2) & "," & YCanvasCh(SpanEndY)
+                            sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                         Next
 
-                        sData = sData & " L " & XCanvasCh(SpanStartX + D2) & "," & YCanvasCh(SpanStartY)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanStartX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
                         VelPath.Data = Geometry.Parse(sData)
                         CanvasCh.Children.Add(VelPath)
                         StaDn = 0
@@ -761,7 +762,7 @@ Partial Public Class MainWindow
                         EndAngle = Math.PI
                         SpanStartX = LW
                         SpanStartY = DiaUp
-                        sData = " M " & XCanvasCh(SpanStartX + D2) & "," & YCanvasCh(SpanStartY)
+                        sData = " M " & Convert.ToString(XCanvasCh(SpanStartX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
 
                         Dim W As Double
                         ' Runs from the right foot over the crown to the left foot. Arc points
@@ -771,11 +772,11 @@ Partial Public Class MainWindow
                             SpanEndX = (LW * Math.Cos(W))
                             SpanEndY = (D1 * Math.Sin(W))
                             If SpanEndY <= ChDepth(ChNo, 0) Then 'Calculate the top of the water
-                                sData = sData & " L " & XCanvasCh(SpanEndX + D2) & "," & YCanvasCh(SpanEndY + DiaUp)
+                                sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY + DiaUp), CultureInfo.InvariantCulture)
                             End If
                         Next
 
-                        sData = sData & " L " & XCanvasCh(SpanStartX + D2) & "," & YCanvasCh(SpanStartY)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanStartX + D2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
                         VelPath.Data = Geometry.Parse(sData)
                         CanvasCh.Children.Add(VelPath)
                         StaDn = 0
@@ -794,11 +795,11 @@ Partial Public Class MainWindow
                     SpanStartX = (StaDn + _scaleX)
                     SpanStartY = ChInvEl(ChNo) + ChEGL(ChNo, 0)
 
-                    sData = " M " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+                    sData = " M " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
 
                     SpanEndX = (WidthDn + _scaleX)
                     SpanEndY = SpanStartY
-                    sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
 
                     EGPath.Data = Geometry.Parse(sData)
                     CanvasCh.Children.Add(EGPath)
@@ -843,13 +844,13 @@ Partial Public Class MainWindow
                 ' segment is therefore a horizontal lead-in of one interval.
                 SpanStartX = StaEl(1, 0, ChNo)
                 SpanStartY = StaEl(1, 1, ChNo)
-                sData = " M " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+                sData = " M " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
 
                 For SharedIndex = 1 To MaxUserPts
                     SpanEndX = StaEl(SharedIndex, 0, ChNo)
                     SpanEndY = StaEl(SharedIndex, 1, ChNo)
                     If SpanEndX > 0 Or SpanEndY > 0 Then
-                        sData = sData & " L " & XCanvasCh(SpanEndX + 1 * _scaleX) & "," & YCanvasCh(SpanEndY)
+                        sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX + 1 * _scaleX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                         StaUp = SpanEndX
                         DiaUp = SpanEndY
                     End If
@@ -860,7 +861,7 @@ Partial Public Class MainWindow
                 SpanEndX = StaUp + 2 * _scaleX 'Extend line for next channel
                 If SpanEndX > BeginX + XTicks * _scaleX Then SpanEndX = BeginX + XTicks * _scaleX
                 SpanEndY = DiaUp
-                sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
 
                 SectionPath.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(SectionPath)
@@ -916,9 +917,9 @@ Partial Public Class MainWindow
 
                     SpanStartX += LabelSize.Width
                     SpanEndX = SpanStartX + 0.045 * CanvasCh.Width
-                    sData = " M " & SpanStartX & "," & SpanStartY
+                    sData = " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
                     SpanEndY = SpanStartY
-                    sData = sData & " L " & SpanEndX & "," & SpanEndY
+                    sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     VelPath.Data = Geometry.Parse(sData)
                     CanvasCh.Children.Add(VelPath)
                     SpanStartX = SpanEndX
@@ -950,10 +951,10 @@ Partial Public Class MainWindow
                 Path.Stroke = LineColor
                 Path.StrokeThickness = 6
                 Path.IsHitTestVisible = False
-                sData = " M " & XCanvasCh(XArr(0) + CenterX) & "," & YCanvasCh(YArr(0))
+                sData = " M " & Convert.ToString(XCanvasCh(XArr(0) + CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(YArr(0)), CultureInfo.InvariantCulture)
 
                 For SharedIndex = 1 To XY
-                    sData = sData & " L " & XCanvasCh(XArr(SharedIndex) + CenterX) & "," & YCanvasCh(YArr(SharedIndex))
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(XArr(SharedIndex) + CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(YArr(SharedIndex)), CultureInfo.InvariantCulture)
                 Next
 
                 Path.Data = Geometry.Parse(sData)
@@ -968,17 +969,17 @@ Partial Public Class MainWindow
                 Path.IsHitTestVisible = False
                 SpanStartX = CenterX - (ChBWidth(ChNo) / InchesPerFt) * 0.5
                 SpanStartY = DiaUp + (ChDepthDia(ChNo) / InchesPerFt)
-                sData = " M " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY)
+                sData = " M " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY), CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX + ChBWidth(ChNo) / InchesPerFt
                 SpanEndY = SpanStartY
-                sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                 SpanEndY = DiaUp
-                sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                 SpanEndX = SpanStartX
-                sData = sData & " L " & XCanvasCh(SpanEndX) & "," & YCanvasCh(SpanEndY)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanEndY), CultureInfo.InvariantCulture)
                 ' Arithmetic binds tighter than &, so the closing point sits 3 canvas units above
                 ' the start.
-                sData = sData & " L " & XCanvasCh(SpanStartX) & "," & YCanvasCh(SpanStartY) - 3
+                sData = sData & " L " & Convert.ToString(XCanvasCh(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(SpanStartY) - 3, CultureInfo.InvariantCulture)
                 Path.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(Path)
             Case 8
@@ -1005,10 +1006,10 @@ Partial Public Class MainWindow
                 Path.Stroke = LineColor
                 Path.StrokeThickness = 6
                 Path.IsHitTestVisible = False
-                sData = " M " & XCanvasCh(XArr(0) + CenterX) & "," & YCanvasCh(YArr(0))
+                sData = " M " & Convert.ToString(XCanvasCh(XArr(0) + CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(YArr(0)), CultureInfo.InvariantCulture)
 
                 For SharedIndex = 1 To XY
-                    sData = sData & " L " & XCanvasCh(XArr(SharedIndex) + CenterX) & "," & YCanvasCh(YArr(SharedIndex))
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(XArr(SharedIndex) + CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(YArr(SharedIndex)), CultureInfo.InvariantCulture)
                 Next
 
                 Path.Data = Geometry.Parse(sData)
@@ -1038,13 +1039,13 @@ Partial Public Class MainWindow
                 Path.Stroke = LineColor
                 Path.StrokeThickness = 6
                 Path.IsHitTestVisible = False
-                sData = " M " & XCanvasCh(XArr(0) + CenterX) & "," & YCanvasCh(YArr(0)) - 3
+                sData = " M " & Convert.ToString(XCanvasCh(XArr(0) + CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(YArr(0)) - 3, CultureInfo.InvariantCulture)
 
                 For SharedIndex = 1 To XY
-                    sData = sData & " L " & XCanvasCh(XArr(SharedIndex) + CenterX) & "," & YCanvasCh(YArr(SharedIndex)) - 3
+                    sData = sData & " L " & Convert.ToString(XCanvasCh(XArr(SharedIndex) + CenterX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(YArr(SharedIndex)) - 3, CultureInfo.InvariantCulture)
                 Next
 
-                sData = sData & " L " & XCanvasCh(XArr(0) + CenterX) + 3 & "," & YCanvasCh(YArr(0)) - 3
+                sData = sData & " L " & Convert.ToString(XCanvasCh(XArr(0) + CenterX) + 3, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(YArr(0)) - 3, CultureInfo.InvariantCulture)
 
                 Path.Data = Geometry.Parse(sData)
                 CanvasCh.Children.Add(Path)
