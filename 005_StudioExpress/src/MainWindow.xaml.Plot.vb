@@ -1,3 +1,5 @@
+Imports System.Globalization
+
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
@@ -29,8 +31,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(35)
         SpanEndX = XCanvasCh(70)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         path.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
 
@@ -61,14 +63,14 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(34)
         SpanEndX = XCanvasCh(55)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         SpanStartX = XCanvasCh(47)
         SpanStartY = YCanvasCh(33)
         SpanEndX = XCanvasCh(53)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         path.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
 
@@ -84,22 +86,22 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(40)
         SpanEndX = XCanvasCh(30)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(30)
         SpanEndY = YCanvasCh(25)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(70)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(70)
         SpanEndY = YCanvasCh(40)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanEndX = XCanvasCh(80)
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         path.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
 
@@ -115,8 +117,8 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(25)
         SpanEndX = XCanvasCh(29)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         path.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(path)
@@ -151,16 +153,16 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(25)
         SpanEndX = XCanvasCh(80)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         ' The dimension runs from 26 to 39, one unit inside the bed (25) and bank (40). Both arrow
         ' calls put a head at each end.
         SpanStartX = XCanvasCh(79)
         SpanStartY = YCanvasCh(26)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasCh(39)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         path.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -193,23 +195,23 @@ Partial Public Class MainWindow
         SpanStartY = YCanvasCh(20)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasCh(24)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(70)
         SpanStartY = YCanvasCh(20)
         SpanEndX = SpanStartX
         SpanEndY = YCanvasCh(24)
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
         SpanStartX = XCanvasCh(31)
         SpanStartY = YCanvasCh(21)
 
         SpanEndX = XCanvasCh(69)
         SpanEndY = SpanStartY
-        sData = sData & " M " & SpanStartX & "," & SpanStartY
-        sData = sData & " L " & SpanEndX & "," & SpanEndY
+        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
         DrawLineArrow(SpanStartX, SpanEndX, SpanStartY, SpanEndY)
         DrawLineArrow(SpanEndX, SpanStartX, SpanEndY, SpanStartY)
         path.Data = System.Windows.Media.Geometry.Parse(sData)
