@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits Window
@@ -73,8 +74,8 @@ Partial Public Class ReportViewerWindow
             ' A single rule under the header block, 1.5 grid rows below the top margin, spanning
             ' the full 30 columns.
             SpanStartX = MarginL : SpanStartY = CSng(MarginT + 1.5 * _gridSpacing) : SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = SpanStartY
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " H " & CStr(SpanEndX)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(CType(gridLines, UIElement))
 
@@ -119,14 +120,14 @@ Partial Public Class ReportViewerWindow
             sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(235, 235, 235))
             SpanStartX = MarginL + 8 * _gridSpacing : SpanStartY = CSng(MarginT + 9.5 * _gridSpacing) : SpanEndX = SpanStartX + 22 * _gridSpacing
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " H " & CStr(SpanEndX)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             SpanStartY = CSng(MarginT + 18.5 * _gridSpacing)
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " H " & CStr(SpanEndX)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             SpanStartY = CSng(MarginT + 26.5 * _gridSpacing)
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " H " & CStr(SpanEndX)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(CType(gridLines, UIElement))
 
@@ -137,8 +138,8 @@ Partial Public Class ReportViewerWindow
             sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(200, 200, 200))
             SpanStartX = MarginL : SpanStartY = MarginT + 7 * _gridSpacing : SpanEndX = SpanStartX + cv.Width() - MarginL - MarginR
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " H " & CStr(SpanEndX)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(CType(gridLines, UIElement))
 
@@ -149,8 +150,8 @@ Partial Public Class ReportViewerWindow
             sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(235, 235, 235))
             SpanStartX = MarginL + 7 * _gridSpacing : SpanStartY = CSng(MarginT + 6.5 * _gridSpacing) : SpanEndX = SpanStartX + 19 * _gridSpacing
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " H " & CStr(SpanEndX)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(CType(gridLines, UIElement))
 
@@ -161,8 +162,8 @@ Partial Public Class ReportViewerWindow
             sData = ""
             gridLines.Stroke = New SolidColorBrush(Color.FromRgb(200, 200, 200))
             SpanStartX = MarginL + 4 * _gridSpacing : SpanStartY = MarginT + 6 * _gridSpacing : SpanEndX = SpanStartX : SpanEndY = SpanStartY + 31 * _gridSpacing
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " V " & CStr(SpanEndY)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(CType(gridLines, UIElement))
 
@@ -181,8 +182,8 @@ Partial Public Class ReportViewerWindow
                     SpanStartY = MarginT + 7 * _gridSpacing : SpanEndY = SpanStartY + 30 * _gridSpacing
                 End If
                 SpanStartX = MarginL + 8 * _gridSpacing + SharedIndex * 6 * _gridSpacing
-                sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                sData = sData & " V " & CStr(SpanEndY)
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(CType(gridLines, UIElement))
@@ -196,12 +197,12 @@ Partial Public Class ReportViewerWindow
             ' Description header keeps one cell over rows 6 to 8.
             For SharedIndex = 1 To 30
                 SpanStartY = MarginT + (7 + SharedIndex) * _gridSpacing
-                sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-                sData = sData & " H " & CStr(SpanEndX)
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             Next
             SpanStartX = MarginL + 8 * _gridSpacing : SpanEndX = SpanStartX + 22 * _gridSpacing : SpanStartY = MarginT + 7 * _gridSpacing : SpanEndY = SpanStartY
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " H " & CStr(SpanEndX)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(CType(gridLines, UIElement))
 
@@ -211,11 +212,11 @@ Partial Public Class ReportViewerWindow
             ' Outer border of the table, 30 columns wide and 31 rows tall, drawn as one closed
             ' path.
             sData = "" : SpanStartX = MarginL : SpanStartY = MarginT + 6 * _gridSpacing : SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = SpanStartY + 31 * _gridSpacing
-            sData = sData & " M " & CStr(SpanStartX) & "," & CStr(SpanStartY)
-            sData = sData & " H " & CStr(SpanEndX)
-            sData = sData & " V " & CStr(SpanEndY)
-            sData = sData & " H " & CStr(SpanStartX)
-            sData = sData & " V " & CStr(SpanStartY)
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             cv.Children.Add(CType(gridLines, UIElement))
 
