@@ -3,6 +3,7 @@ Imports System.Windows.Media
 Imports System.Windows.Controls
 Imports System.Windows.Shapes
 Imports System.Windows.Documents
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits Window
@@ -93,8 +94,8 @@ Partial Public Class ReportViewerWindow
             SpanStartX = MarginL : SpanStartY = MarginT + 1.5 * _gridSpacing
             ' Header rule at row 1.5, the same 30-unit width as the box below.
             SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " H " & SpanEndX
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             Canvas.Children.Add(gridLines)
 
@@ -126,11 +127,11 @@ Partial Public Class ReportViewerWindow
             ' Outer box from row 4.5 to row 40 and 30 grid units wide. Parameters, table and
             ' picture must all fit inside it.
             SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = MarginT + 40 * _gridSpacing
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " H " & SpanEndX
-            sData &= " V " & SpanEndY
-            sData &= " H " & SpanStartX
-            sData &= " V " & SpanStartY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData &= " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData &= " H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData &= " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             Canvas.Children.Add(gridLines)
 
@@ -568,8 +569,8 @@ Partial Public Class ReportViewerWindow
             SpanStartX = MarginL : SpanStartY = MarginT + 4.5 * _gridSpacing
             SpanEndX = SpanStartX + 30 * _gridSpacing
             SpanStartY = MarginT + Y * _gridSpacing
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " H " & SpanEndX
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             Canvas.Children.Add(gridLines)
 
@@ -607,16 +608,16 @@ Partial Public Class ReportViewerWindow
                 ' three bands: header names, units and the sample values.
                 For SharedIndex = 1 To 4
                     Y += 1 : SpanStartY = MarginT + Y * _gridSpacing
-                    sData &= " M " & SpanStartX & "," & SpanStartY
-                    sData &= " H " & SpanEndX
+                    sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 Next
                 For SharedIndex = 1 To 10
                     ' Vertical dividers sit at 2.7, 5.4 … 27 grid units and run from row 17 to row
                     ' 20. The last column spans 27 to the box edge at 30. That is why the final
                     ' Xpos centre is 28.5 rather than 28.35.
                     SpanStartX = MarginL + SharedIndex * 2.7 * _gridSpacing : SpanStartY = MarginT + (Y - 3) * _gridSpacing : SpanEndX = SpanStartX : SpanEndY = SpanStartY + 3 * _gridSpacing
-                    sData &= " M " & SpanStartX & "," & SpanStartY
-                    sData &= " V " & SpanEndY
+                    sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData &= " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Next
                 gridLines.Data = Geometry.Parse(sData)
                 Canvas.Children.Add(gridLines)
@@ -719,8 +720,8 @@ Partial Public Class ReportViewerWindow
                 SpanStartX = MarginL : SpanStartY = MarginT + Y * _gridSpacing
                 SpanEndX = SpanStartX + 30 * _gridSpacing
                 SpanStartY = MarginT + Y * _gridSpacing
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " H " & SpanEndX
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 Canvas.Children.Add(gridLines)
             End If
