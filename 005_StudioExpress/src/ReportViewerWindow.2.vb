@@ -5,6 +5,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Shapes
 Imports System.Windows.Controls.Primitives
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits Window
@@ -82,8 +83,8 @@ Partial Public Class ReportViewerWindow
             ' The header rule spans 30 grid units from the left margin at 1.5 grid units down.
             ' Every later rule and the box use the same 30-unit width.
             SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             myCan.Children.Add(gridLines)
 
@@ -116,11 +117,11 @@ Partial Public Class ReportViewerWindow
             ' The box outline runs from 4.5 to 40 grid units down, drawn as one closed M-H-V-H-V
             ' path. The diagram height is capped against this bottom edge.
             SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = MarginT + 40 * _gridSpacing
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
-            sData = sData & " V " & SpanEndY
-            sData = sData & " H " & SpanStartX
-            sData = sData & " V " & SpanStartY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             myCan.Children.Add(gridLines)
             ' r counts rows in grid units. The box top is at 4.5, so the first row is centred at
@@ -472,8 +473,8 @@ Partial Public Class ReportViewerWindow
             SpanStartY = MarginT + 4.5 * _gridSpacing
             SpanEndX = SpanStartX + 30 * _gridSpacing
             SpanStartY = MarginT + r * _gridSpacing
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             myCan.Children.Add(gridLines)
 
@@ -518,13 +519,13 @@ Partial Public Class ReportViewerWindow
                 For SharedIndex = 1 To 4
                     r = r + 1
                     SpanStartY = MarginT + r * _gridSpacing
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY
-                    sData = sData & " H " & SpanEndX
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 Next SharedIndex
                 For SharedIndex = 1 To 9
                     SpanStartX = MarginL + SharedIndex * 3 * _gridSpacing : SpanStartY = MarginT + (r - 3) * _gridSpacing : SpanEndX = SpanStartX : SpanEndY = SpanStartY + 3 * _gridSpacing
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY
-                    sData = sData & " V " & SpanEndY
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Next SharedIndex
                 gridLines.Data = Geometry.Parse(sData)
                 myCan.Children.Add(gridLines)
@@ -610,8 +611,8 @@ Partial Public Class ReportViewerWindow
                 SpanStartY = MarginT + r * _gridSpacing
                 SpanEndX = SpanStartX + 30 * _gridSpacing
                 SpanStartY = MarginT + r * _gridSpacing
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " H " & SpanEndX
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 myCan.Children.Add(gridLines)
 
