@@ -11,6 +11,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Shapes
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits Window
@@ -91,7 +92,7 @@ Partial Public Class ReportViewerWindow
             ' sData or it would redraw the previous segments.
             sData = ""
             SpanStartX = MarginL : SpanStartY = MarginT + 1.5 * _gridSpacing : SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = SpanStartY
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " H " & SpanEndX
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             panel.Children.Add(gridLines)
 
@@ -101,9 +102,9 @@ Partial Public Class ReportViewerWindow
             gridLines.StrokeThickness = Dth
             sData = "" : gridLines.Stroke = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(235, 235, 235))
             SpanStartX = MarginL + 6 * _gridSpacing : SpanStartY = MarginT + 5.5 * Dth : SpanEndX = SpanStartX + 24 * _gridSpacing
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " H " & SpanEndX
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             SpanStartY = MarginT + 12.5 * Dth
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " H " & SpanEndX
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             panel.Children.Add(gridLines)
 
@@ -112,7 +113,7 @@ Partial Public Class ReportViewerWindow
             sData = "" : gridLines.Stroke = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(200, 200, 200))
             ' A darker full-width band behind the column header row at 3.5 rows.
             SpanStartX = MarginL : SpanStartY = MarginT + 3.5 * Dth : SpanEndX = SpanStartX + panel.Width - MarginL - MarginR
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " H " & SpanEndX
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             panel.Children.Add(gridLines)
 
@@ -120,7 +121,7 @@ Partial Public Class ReportViewerWindow
             gridLines.StrokeThickness = _gridSpacing * 6
             sData = "" : gridLines.Stroke = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(200, 200, 200))
             SpanStartX = MarginL + 3 * _gridSpacing : SpanStartY = MarginT + 3 * Dth : SpanEndX = SpanStartX : SpanEndY = SpanStartY + 38 * Dth
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " V " & SpanEndY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
 
             gridLines = New Path
@@ -131,8 +132,8 @@ Partial Public Class ReportViewerWindow
             ' columns 1 onward are return periods.
             For SharedIndex = 0 To 8
                 SpanStartX = MarginL + 6 * _gridSpacing + SharedIndex * YrWidth
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " V " & SpanEndY
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             panel.Children.Add(gridLines)
@@ -146,8 +147,8 @@ Partial Public Class ReportViewerWindow
             ' Row boundaries from 5 rows down to 10 + NoStorms rows.
             For SharedIndex = 1 To NoStorms + 6
                 SpanStartY = MarginT + (4 + SharedIndex) * Dth
-                sData &= " M " & SpanStartX & "," & SpanStartY
-                sData &= " H " & SpanEndX
+                sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             Next
 
             gridLines.Data = Geometry.Parse(sData)
@@ -159,8 +160,8 @@ Partial Public Class ReportViewerWindow
             ' Relies on SpanStartX and SpanEndX left by the block above, so that block must run
             ' first.
             sData = "" : SpanStartY = MarginT + 4 * Dth
-            sData &= " M " & SpanStartX & "," & SpanStartY
-            sData &= " H " & SpanEndX
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             panel.Children.Add(gridLines)
 
@@ -169,10 +170,10 @@ Partial Public Class ReportViewerWindow
             gridLines.StrokeThickness = 1
             ' The border is added after the grey lines so it paints over their ends.
             sData = "" : SpanStartX = MarginL : SpanStartY = MarginT + 3 * Dth : SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = SpanStartY + 38 * Dth
-            sData &= " M " & SpanStartX & "," & SpanStartY : sData &= " H " & SpanEndX
-            sData &= " V " & SpanEndY
-            sData &= " H " & SpanStartX
-            sData &= " V " & SpanStartY
+            sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData &= " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData &= " H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData &= " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             panel.Children.Add(gridLines)
 
