@@ -4,6 +4,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits System.Windows.Window
@@ -110,8 +111,8 @@ Partial Public Class ReportViewerWindow
             SpanStartY = MarginT + 1.5 * _gridSpacing
             SpanEndX = SpanStartX + 30 * _gridSpacing
             SpanEndY = SpanStartY
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
 
             gridLines.Data = Geometry.Parse(sData)
             oCanvas.Children.Add(gridLines)
@@ -152,11 +153,11 @@ Partial Public Class ReportViewerWindow
             SpanEndX = SpanStartX + 30 * _gridSpacing
             SpanEndY = MarginT + 40 * _gridSpacing
 
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
-            sData = sData & " V " & SpanEndY
-            sData = sData & " H " & SpanStartX
-            sData = sData & " V " & SpanStartY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             oCanvas.Children.Add(gridLines)
 
@@ -714,8 +715,8 @@ Partial Public Class ReportViewerWindow
             SpanEndX = SpanStartX + 30 * _gridSpacing
             SpanStartY = MarginT + iY * _gridSpacing
 
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             oCanvas.Children.Add(gridLines)
 
@@ -760,8 +761,8 @@ Partial Public Class ReportViewerWindow
                 For SharedIndex = 1 To 4
                     iY += 1
                     SpanStartY = MarginT + iY * _gridSpacing
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY
-                    sData = sData & " H " & SpanEndX
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 Next
 
                 ' Seven verticals 3.75 units apart split the 30-unit width into 8 columns (8 x
@@ -772,8 +773,8 @@ Partial Public Class ReportViewerWindow
                     SpanStartY = MarginT + (iY - 3) * _gridSpacing
                     SpanEndX = SpanStartX
                     SpanEndY = SpanStartY + 3 * _gridSpacing
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY
-                    sData = sData & " V " & SpanEndY
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 Next
                 gridLines.Data = Geometry.Parse(sData)
@@ -899,8 +900,8 @@ Partial Public Class ReportViewerWindow
                 SpanEndX = SpanStartX + 30 * _gridSpacing
                 SpanStartY = MarginT + iY * _gridSpacing
 
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " H " & SpanEndX
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 oCanvas.Children.Add(gridLines)
 
