@@ -6,6 +6,7 @@ Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports C1.WPF
 Imports System.Windows.Markup
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits Window
@@ -92,8 +93,8 @@ Partial Public Class ReportViewerWindow
             SpanStartY = MarginT + 1.5 * _gridSpacing
             SpanEndX = SpanStartX + 30 * _gridSpacing
             SpanEndY = SpanStartY
-            sData &= Chr(32) & "M " & SpanStartX & "," & SpanStartY
-            sData &= Chr(32) & "H " & SpanEndX
+            sData &= Chr(32) & "M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= Chr(32) & "H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             page.Children.Add(gridLines)
 
@@ -127,11 +128,11 @@ Partial Public Class ReportViewerWindow
             SpanEndX = SpanStartX + 30 * _gridSpacing
             ' The outer box runs from row 4.5 to row 40 and is closed with H, V, H, V segments.
             SpanEndY = MarginT + 40 * _gridSpacing
-            sData &= Chr(32) & "M " & SpanStartX & "," & SpanStartY
-            sData &= Chr(32) & "H " & SpanEndX
-            sData &= Chr(32) & "V " & SpanEndY
-            sData &= Chr(32) & "H " & SpanStartX
-            sData &= Chr(32) & "V " & SpanStartY
+            sData &= Chr(32) & "M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= Chr(32) & "H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData &= Chr(32) & "V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData &= Chr(32) & "H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData &= Chr(32) & "V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             page.Children.Add(gridLines)
 
@@ -547,8 +548,8 @@ Partial Public Class ReportViewerWindow
             SpanStartY = MarginT + 4.5 * _gridSpacing
             SpanEndX = SpanStartX + 30 * _gridSpacing
             SpanStartY = MarginT + L * _gridSpacing
-            sData &= Chr(32) & "M " & SpanStartX & "," & SpanStartY
-            sData &= Chr(32) & "H " & SpanEndX
+            sData &= Chr(32) & "M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData &= Chr(32) & "H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             page.Children.Add(gridLines)
 
@@ -579,8 +580,8 @@ Partial Public Class ReportViewerWindow
                 SpanStartY = MarginT + 4.5 * _gridSpacing
                 SpanEndX = SpanStartX + 30 * _gridSpacing
                 SpanStartY = MarginT + L * _gridSpacing
-                sData &= Chr(32) & "M " & SpanStartX & "," & SpanStartY
-                sData &= Chr(32) & "H " & SpanEndX
+                sData &= Chr(32) & "M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= Chr(32) & "H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 page.Children.Add(gridLines)
 
@@ -621,8 +622,8 @@ Partial Public Class ReportViewerWindow
                 SpanStartY = MarginT + (L - 1) * _gridSpacing
                 SpanEndY = SpanStartY + 4.25 * _gridSpacing
                 SpanEndX = SpanStartX
-                sData &= Chr(32) & "M " & SpanStartX & "," & SpanStartY
-                sData &= Chr(32) & "V " & SpanEndY
+                sData &= Chr(32) & "M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= Chr(32) & "V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 gridLines.Data = Geometry.Parse(sData)
                 page.Children.Add(gridLines)
@@ -834,8 +835,8 @@ Partial Public Class ReportViewerWindow
                 For SharedIndex = 1 To 5
                     L += 1
                     SpanStartY = MarginT + L * _gridSpacing
-                    sData &= Chr(32) & "M " & SpanStartX & "," & SpanStartY
-                    sData &= Chr(32) & "H " & SpanEndX
+                    sData &= Chr(32) & "M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData &= Chr(32) & "H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
 
                 Next
 
@@ -856,8 +857,8 @@ Partial Public Class ReportViewerWindow
                     End Select
 
                     SpanEndX = SpanStartX
-                    sData &= Chr(32) & "M " & SpanStartX & "," & SpanStartY
-                    sData &= Chr(32) & "V " & SpanEndY
+                    sData &= Chr(32) & "M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData &= Chr(32) & "V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
                 Next
 
@@ -1005,8 +1006,8 @@ Partial Public Class ReportViewerWindow
                 SpanEndX = SpanStartX + 30 * _gridSpacing
 
                 SpanStartY = MarginT + L * _gridSpacing
-                sData &= Chr(32) & "M " & SpanStartX & "," & SpanStartY
-                sData &= Chr(32) & "H " & SpanEndX
+                sData &= Chr(32) & "M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData &= Chr(32) & "H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 page.Children.Add(gridLines)
 
