@@ -5,6 +5,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports C1.WPF
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits Window
@@ -96,8 +97,8 @@ Partial Public Class ReportViewerWindow
             gridLines.StrokeThickness = 1
             sData = ""
             SpanStartX = MarginL : SpanStartY = MarginT + 1.5 * _gridSpacing : SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = SpanStartY 'start, finish
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             myCanvas.Children.Add(gridLines)
 
@@ -152,8 +153,8 @@ Partial Public Class ReportViewerWindow
             sData = ""
             For SharedIndex = 1 To NumLines Step 2
                 SpanStartX = MarginL : SpanStartY = MarginT + (5.5 + SharedIndex) * _gridSpacing : SpanEndX = SpanStartX + 30 * _gridSpacing
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " H " & SpanEndX
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
             myCanvas.Children.Add(gridLines)
@@ -791,11 +792,11 @@ Partial Public Class ReportViewerWindow
             ' row LineNum ends on a half, so Fix gives that row's bottom edge. For example, rows
             ' centred at 5.5 through 11.5 leave LineNum at 12.5, and the frame closes at row 12.
             sData = "" : SpanStartX = MarginL : SpanStartY = MarginT + 5 * _gridSpacing : SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = MarginT + Fix(LineNum) * _gridSpacing
-            sData = sData & " M " & SpanStartX & "," & SpanStartY : sData = sData & " H " & SpanEndX : sData = sData & " V " & SpanEndY : sData = sData & " H " & SpanStartX : sData = sData & " V " & SpanStartY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             ' The second outline starts where the summary box ends and runs down to the bottom
             ' margin. It has three sides, using the summary box's bottom edge as its top.
             SpanStartY = SpanEndY : SpanEndY = myCanvas.Height - MarginB
-            sData = sData & " M " & SpanStartX & "," & SpanStartY : sData = sData & " V " & SpanEndY : sData = sData & " H " & SpanEndX : sData = sData & " V " & SpanStartY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             myCanvas.Children.Add(gridLines)
 
@@ -948,8 +949,8 @@ Partial Public Class ReportViewerWindow
                 gridLines.Stroke = Brushes.Black
                 gridLines.StrokeThickness = 1
                 sData = "" : SpanStartX = MarginL : SpanEndX = SpanStartX + 30 * _gridSpacing : SpanStartY = MarginT + (LineNum) * _gridSpacing
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " H " & SpanEndX
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 myCanvas.Children.Add(gridLines)
 
@@ -1169,8 +1170,8 @@ Partial Public Class ReportViewerWindow
                     ' second, fourth and later data rows.
                     For SharedIndex = LineNum + 4 To 39 Step 2
                         SpanStartX = MarginL : SpanStartY = MarginT + (SharedIndex + 0.5) * _gridSpacing : SpanEndX = SpanStartX + 30 * _gridSpacing
-                        sData = sData & " M " & SpanStartX & "," & SpanStartY
-                        sData = sData & " H " & SpanEndX
+                        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                        sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                     Next
                     gridLines.Data = Geometry.Parse(sData)
                     myCanvas.Children.Add(gridLines)
@@ -1183,21 +1184,21 @@ Partial Public Class ReportViewerWindow
                     ' Outer frame of the table, drawn as three sides from the top of the heading
                     ' band at LineNum + 1 down to the bottom margin.
                     SpanStartY = MarginT + (LineNum + 1) * _gridSpacing : SpanEndY = myCanvas.Height - MarginB
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY : sData = sData & " V " & SpanEndY : sData = sData & " H " & SpanEndX : sData = sData & " V " & SpanStartY
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
                     SpanStartX = MarginL : SpanStartY = MarginT + LineNum * _gridSpacing : SpanStartY = SpanStartY + 1 * _gridSpacing : SpanEndX = SpanStartX + 30 * _gridSpacing : SpanEndY = SpanStartY 'start, finish
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY : sData = sData & " H " & SpanEndX
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                     ' The second rule closes the two-line heading band, whose labels are centred
                     ' at LineNum + 1.65 and LineNum + 2.25.
                     SpanStartY = SpanStartY + 2 * _gridSpacing
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY : sData = sData & " H " & SpanEndX
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                     ' Thin lines at 3, 9, 15, 21 and 27 grid units split each time column from its
                     ' flow column.
                     For SharedIndex = 1 To 3 * 3 Step 2
                         SpanStartX = MarginL + 3 * _gridSpacing * SharedIndex
                         SpanStartY = MarginT + (LineNum + 1) * _gridSpacing
                         SpanEndY = myCanvas.Height - MarginB
-                        sData = sData & " M " & SpanStartX & "," & SpanStartY : sData = sData & " V " & SpanEndY
+                        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     Next
 
                     gridLines.Data = Geometry.Parse(sData)
@@ -1213,7 +1214,7 @@ Partial Public Class ReportViewerWindow
                         SpanStartX = MarginL + 3 * _gridSpacing * SharedIndex
                         SpanStartY = MarginT + (LineNum + 1) * _gridSpacing
                         SpanEndY = myCanvas.Height - MarginB
-                        sData = sData & " M " & SpanStartX & "," & SpanStartY : sData = sData & " V " & SpanEndY
+                        sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                     Next
                     gridLines.Data = Geometry.Parse(sData)
                     myCanvas.Children.Add(gridLines)
