@@ -7,6 +7,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits Window
@@ -111,8 +112,8 @@ Partial Public Class ReportViewerWindow
             SpanEndY = SpanStartY
             ' A single rule at 1.5 grid, between the title row and the version and date row at 2
             ' grid.
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             pageCanvas.Children.Add(gridLines)
 
@@ -150,11 +151,11 @@ Partial Public Class ReportViewerWindow
             ' Outline box from 4.5 to 40 grid, drawn right, down, left and back up to close it.
             ' The image below is kept inside its bottom edge.
             SpanEndY = MarginT + 40 * _gridSpacing
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
-            sData = sData & " V " & SpanEndY
-            sData = sData & " H " & SpanStartX
-            sData = sData & " V " & SpanStartY
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             pageCanvas.Children.Add(gridLines)
 
@@ -669,8 +670,8 @@ Partial Public Class ReportViewerWindow
             SpanStartY = MarginT + 4.5 * _gridSpacing
             SpanEndX = SpanStartX + (30 * _gridSpacing)
             SpanStartY = MarginT + Lin * _gridSpacing
-            sData = sData & " M " & SpanStartX & "," & SpanStartY
-            sData = sData & " H " & SpanEndX
+            sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             pageCanvas.Children.Add(gridLines)
 
@@ -715,8 +716,8 @@ Partial Public Class ReportViewerWindow
                 For SharedIndex = 1 To 4
                     Lin = Lin + 1
                     SpanStartY = MarginT + Lin * _gridSpacing
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY
-                    sData = sData & " H " & SpanEndX
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 Next SharedIndex
                 ' Nine dividers at every 3 grid units split the 30-grid width into ten cells. Only
                 ' the first eight cells get text. Each divider runs from Lin - 3 down three lines,
@@ -726,8 +727,8 @@ Partial Public Class ReportViewerWindow
                     SpanStartY = MarginT + ((Lin - 3) * _gridSpacing)
                     SpanEndX = SpanStartX
                     SpanEndY = SpanStartY + (3 * _gridSpacing)
-                    sData = sData & " M " & SpanStartX & "," & SpanStartY
-                    sData = sData & " V " & SpanEndY
+                    sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
                 Next SharedIndex
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
@@ -824,8 +825,8 @@ Partial Public Class ReportViewerWindow
                 SpanStartY = MarginT + (Lin * _gridSpacing)
                 SpanEndX = SpanStartX + (30 * _gridSpacing)
                 SpanStartY = MarginT + (Lin * _gridSpacing)
-                sData = sData & " M " & SpanStartX & "," & SpanStartY
-                sData = sData & " H " & SpanEndX
+                sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
                 gridLines.Data = Geometry.Parse(sData)
                 pageCanvas.Children.Add(gridLines)
             End If
