@@ -5,6 +5,7 @@ Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports Microsoft.VisualBasic.Interaction
+Imports System.Globalization
 
 Partial Public Class ReportViewerWindow
     Inherits Window
@@ -88,13 +89,13 @@ Partial Public Class ReportViewerWindow
             ' so alternate rows are shaded.
             SpanStartY = MarginT + 5.5 * _gridSpacing
             SpanEndX = SpanStartX + 27 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " H " + CStr(SpanEndX)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             ' Only Poly fills the fourth coefficient row, so only Poly shades it.
             If IdfType = "Poly" Then
                 SpanStartY = MarginT + 7.5 * _gridSpacing
-                sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                sData = sData + " H " + CStr(SpanEndX)
+                sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             End If
             gridLines.Data = Geometry.Parse(sData)
             ' Added before the border and the text so they draw over the shading. Canvas draws
@@ -114,18 +115,18 @@ Partial Public Class ReportViewerWindow
             ' return-period heading row, then four coefficient rows.
             SpanEndX = SpanStartX + 30 * _gridSpacing
             SpanEndY = SpanStartY + 6 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " H " + CStr(SpanEndX)
-            sData = sData + " V " + CStr(SpanEndY)
-            sData = sData + " H " + CStr(SpanStartX)
-            sData = sData + " V " + CStr(SpanStartY)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             ' Divides off the 3-unit label column on the left.
             SpanStartX = MarginL + 3 * _gridSpacing
             SpanStartY = MarginT + 2 * _gridSpacing
             SpanEndY = SpanStartY + 6 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " V " + CStr(SpanEndY)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             SpanStartY = MarginT + 3 * _gridSpacing
             SpanEndY = SpanStartY + 5 * _gridSpacing
@@ -133,8 +134,8 @@ Partial Public Class ReportViewerWindow
             ' title row stays one open cell.
             For SharedIndex = 6 To 27 Step 3
                 SpanStartX = MarginL + SharedIndex * _gridSpacing
-                sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                sData = sData + " V " + CStr(SpanEndY)
+                sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData + " V " + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next SharedIndex
 
             ' Starts at x = 3, leaving the label column open across rows 2 to 4 so "Equation" and
@@ -142,14 +143,14 @@ Partial Public Class ReportViewerWindow
             SpanStartX = MarginL + 3 * _gridSpacing
             SpanStartY = MarginT + 3 * _gridSpacing
             SpanEndX = SpanStartX + 27 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " H " + CStr(SpanEndX)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
 
             SpanStartX = MarginL
             SpanStartY = MarginT + 4 * _gridSpacing
             SpanEndX = SpanStartX + 30 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " H " + CStr(SpanEndX)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             canvas.Children.Add(gridLines)
 
@@ -285,8 +286,8 @@ Partial Public Class ReportViewerWindow
                 SpanStartX = MarginL
                 SpanStartY = MarginT + (12.5 + SharedIndex) * _gridSpacing
                 SpanEndX = SpanStartX + 27 * _gridSpacing
-                sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                sData = sData + " H " + CStr(SpanEndX)
+                sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             Next SharedIndex
             gridLines.Data = Geometry.Parse(sData)
             canvas.Children.Add(gridLines)
@@ -304,34 +305,34 @@ Partial Public Class ReportViewerWindow
             ' The intensity table spans rows 9 to 24: title, heading row, the Cf row, then twelve
             ' Tc rows.
             SpanEndY = SpanStartY + 15 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " H " + CStr(SpanEndX)
-            sData = sData + " V " + CStr(SpanEndY)
-            sData = sData + " H " + CStr(SpanStartX)
-            sData = sData + " V " + CStr(SpanStartY)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             ' An open-topped box from the table's bottom down to the bottom margin frames the
             ' chart. It reuses the table's bottom edge.
             SpanStartY = SpanEndY
             SpanEndY = canvas.Height - MarginB
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " V " + CStr(SpanEndY)
-            sData = sData + " H " + CStr(SpanEndX)
-            sData = sData + " V " + CStr(SpanStartY)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
 
             SpanStartX = MarginL + 3 * _gridSpacing
             SpanStartY = MarginT + 9 * _gridSpacing
             SpanEndY = SpanStartY + 15 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " V " + CStr(SpanEndY)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " V " + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             ' Dividers start at row 10, below the title row.
             SpanStartY = MarginT + 10 * _gridSpacing
             SpanEndY = SpanStartY + 14 * _gridSpacing
             For SharedIndex = 6 To 27 Step 3
                 SpanStartX = MarginL + SharedIndex * _gridSpacing
-                sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                sData = sData + " V " + CStr(SpanEndY)
+                sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData + " V " + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next SharedIndex
 
             ' As in the first table, this line skips the label column so "Tc" and "(min)" can
@@ -339,14 +340,14 @@ Partial Public Class ReportViewerWindow
             SpanStartX = MarginL + 3 * _gridSpacing
             SpanStartY = MarginT + 10 * _gridSpacing
             SpanEndX = SpanStartX + 27 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " H " + CStr(SpanEndX)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
 
             SpanStartX = MarginL
             SpanStartY = MarginT + 11 * _gridSpacing
             SpanEndX = SpanStartX + 30 * _gridSpacing
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " H " + CStr(SpanEndX)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " H " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
             canvas.Children.Add(gridLines)
 
