@@ -6,6 +6,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports StudioExpress.MainMod
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -192,8 +193,8 @@ Partial Public Class MainWindow
                 ny = ny + (1 / u)
                 SpanStartY = YCanvasWr(BottomY + (ny * _scaleY))
                 SpanEndY = SpanStartY
-                sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-                sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+                sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+                sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next SecondaryIndex
         Next SharedIndex
         dsh.Data = Geometry.Parse(sData)
@@ -213,8 +214,8 @@ Partial Public Class MainWindow
             SpanStartY = YCanvasWr(BottomY) + 0.01 * CanvasWr.Height
             SpanEndX = SpanStartX
             SpanEndY = YCanvasWr(TopY)
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Lb = New Label()
             Lb.IsHitTestVisible = False
             ' Fractional X steps need two decimals, or adjacent labels would read the same.
@@ -263,8 +264,8 @@ Partial Public Class MainWindow
             SpanEndX = XCanvasWr(Sngx + XTicks * _scaleX) + 0.01 * CanvasWr.Width
             SpanStartY = YCanvasWr(BottomY + nX * _scaleY)
             SpanEndY = SpanStartY
-            sData = sData + " M " + CStr(SpanStartX) + "," + CStr(SpanStartY)
-            sData = sData + " L " + CStr(SpanEndX) + "," + CStr(SpanEndY)
+            sData = sData + " M " + Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
+            sData = sData + " L " + Convert.ToString(SpanEndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
 
             Lb = New Label()
             ' Truncate, not round, to two decimals. For example, 2.567 shows as 2.56.
@@ -348,11 +349,11 @@ Partial Public Class MainWindow
             ' Index 0 holds the current computed point. The rating curve runs from 1 to NPointsWr.
             SpanStartX = WrQ(WrNo, 1)
             SpanStartY = WrDepth(WrNo, 1)
-            sData = " M " + CStr(XCanvasWr(SpanStartX)) + "," + CStr(YCanvasWr(SpanStartY))
+            sData = " M " + Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) + "," + Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
             For SharedIndex = 2 To NPointsWr(WrNo)
                 SpanEndX = WrQ(WrNo, SharedIndex)
                 SpanEndY = WrDepth(WrNo, SharedIndex)
-                sData = sData + " L " + CStr(XCanvasWr(SpanEndX)) + "," + CStr(YCanvasWr(SpanEndY))
+                sData = sData + " L " + Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) + "," + Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
             Next SharedIndex
             PathFigure.Data = Geometry.Parse(sData)
             CanvasWr.Children.Add(PathFigure)
@@ -369,13 +370,13 @@ Partial Public Class MainWindow
             ' down to BottomY.
             SpanStartX = Sngx
             SpanStartY = WrDepth(WrNo, 0)
-            sData = " M " + CStr(XCanvasWr(SpanStartX)) + "," + CStr(YCanvasWr(SpanStartY))
+            sData = " M " + Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) + "," + Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
             SpanEndX = WrQ(WrNo, 0)
             SpanEndY = WrDepth(WrNo, 0)
-            sData = sData + " L " + CStr(XCanvasWr(SpanEndX)) + "," + CStr(YCanvasWr(SpanEndY))
+            sData = sData + " L " + Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) + "," + Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
             SpanEndX = WrQ(WrNo, 0)
             SpanEndY = BottomY
-            sData = sData + " L " + CStr(XCanvasWr(SpanEndX)) + "," + CStr(YCanvasWr(SpanEndY))
+            sData = sData + " L " + Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) + "," + Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
             PathFigure.Data = Geometry.Parse(sData)
             CanvasWr.Children.Add(PathFigure)
             'single red point
