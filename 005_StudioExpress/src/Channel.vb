@@ -361,8 +361,8 @@ Module Channel
         Angle1 = Math.PI + 0.01 'just past angle of 180 deg (arch may not be wide)
         Do
 
-            I = (T * 0.5) * (1 - System.Math.Cos(Angle1 * 0.5))
-            I = I - T * 0.5
+            I = (A * 0.5) * (1 - System.Math.Cos(Angle1 * 0.5))
+            I = I - A * 0.5
             O = Y
             ' The arch is treated as the upper half of an ellipse of span T and rise 2·DD: ellipse
             ' segment area minus A1, the half below the invert. This rewrites ChArea slot 0.
