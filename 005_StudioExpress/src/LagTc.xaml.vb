@@ -106,7 +106,7 @@ Public Class LagTc
             Case "Lag"
                 ' Lag in hours with length in feet. L 1000, value 2.5 and slope 4 give 251.19 *
                 ' 2.404 / 3800 = 0.159 h.
-                ETcmin = HydrographLength(HyNo) ^ 0.8 * (ENextTostr + 1) ^ 0.7 / (1900 * BasinStorage(HyNo) ^ 0.5)
+                ETcmin = If(GoMetric, HydrographLength(HyNo) / 0.3048, HydrographLength(HyNo)) ^ 0.8 * (ENextTostr + 1) ^ 0.7 / (1900 * BasinStorage(HyNo) ^ 0.5)
                 TimeOfConcentration(HyNo) = 1.67 * ETcmin
                 TimeOfConcentration(HyNo) = TimeOfConcentration(HyNo) * 60
                 ' Truncates rather than rounds to 0.1 min, so 15.92 becomes 15.9.
