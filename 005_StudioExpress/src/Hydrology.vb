@@ -452,7 +452,7 @@ Module Hydrology
                 For SharedIndex = 0 To Tb / Dur
                     HyStor(SharedIndex, HyNo) = (QT(HyNo) / B) * SharedIndex
                 Next
-                Dim MRComputeTime As Integer = Tpk(HyNo)
+                Dim MRComputeTime As Integer = Tpk(HyNo) / Dur
                 For SharedIndex = MRComputeTime To Pts
                     If HydrographFlows(SharedIndex, HyNo) = 0 Then Exit For
                 Next
