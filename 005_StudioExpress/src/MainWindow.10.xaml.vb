@@ -462,11 +462,11 @@ Partial Public Class MainWindow
         dlg.Filter = "Csv files (*.csv)|*.csv|Txt files (*.txt)|*.txt|Html files (*.html)|*.html"
         If dlg.ShowDialog() = True Then
             Using outStream As Stream = dlg.OpenFile()
-                ' The format is chosen from the file extension, using a case-sensitive match. Any
-                ' name that does not end in ".csv" or ".txt" is saved as Html.
-                If dlg.SafeFileName.EndsWith(".csv") Then
+                ' The format is chosen from the file extension, in any case. Any name that does
+                ' not end in ".csv" or ".txt" is saved as Html.
+                If dlg.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
                     grd.Save(outStream, C1.WPF.FlexGrid.FileFormat.Csv)
-                ElseIf dlg.SafeFileName.EndsWith(".txt") Then
+                ElseIf dlg.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then
                     grd.Save(outStream, C1.WPF.FlexGrid.FileFormat.Text)
                 Else
                     grd.Save(outStream, C1.WPF.FlexGrid.FileFormat.Html)
