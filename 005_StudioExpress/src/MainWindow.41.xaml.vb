@@ -585,10 +585,10 @@ Partial Public Class MainWindow
         If dlg.ShowDialog() Then
             Using stream = dlg.OpenFile()
                 ' The extension of the chosen name, not the selected filter, decides the format. A
-                ' name not ending in ".jpg" or ".bmp" (case-sensitive) is written as PNG.
-                If dlg.SafeFileName.EndsWith(".jpg") Then
+                ' name not ending in ".jpg" or ".bmp" (in any case) is written as PNG.
+                If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                     C1.WPF.C1Chart.Extended.Export.SaveImage(EstStorChart, stream, C1.WPF.C1Chart.Extended.ImageFormat.Jpg)
-                ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                ElseIf dlg.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                     C1.WPF.C1Chart.Extended.Export.SaveImage(EstStorChart, stream, C1.WPF.C1Chart.Extended.ImageFormat.Bmp)
                 Else
                     C1.WPF.C1Chart.Extended.Export.SaveImage(EstStorChart, stream, C1.WPF.C1Chart.Extended.ImageFormat.Png)
