@@ -518,11 +518,11 @@ Partial Public Class WindowIDF
         dlg.Filter = "Jpeg files (*.jpg)|*.jpg|Bmp files (*.bmp)|*.bmp|Png files (*.png)|*.png"
         If dlg.ShowDialog() = True Then
             Using stream = dlg.OpenFile()
-                ' The format comes from the case-sensitive file suffix; any other name is saved as
+                ' The format comes from the file suffix, in any case; any other name is saved as
                 ' PNG.
-                If dlg.SafeFileName.EndsWith(".jpg") Then
+                If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                     Export.SaveImage(IDFChart, stream, ImageFormat.Jpg)
-                ElseIf dlg.SafeFileName.EndsWith(".bmp") Then
+                ElseIf dlg.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                     Export.SaveImage(IDFChart, stream, ImageFormat.Bmp)
                 Else
                     Export.SaveImage(IDFChart, stream, ImageFormat.Png)
@@ -542,9 +542,9 @@ Partial Public Class WindowIDF
             Using stream = dlg.OpenFile()
                 ' The file suffix picks the format; anything other than ".csv" or ".txt" is saved
                 ' as HTML.
-                If dlg.SafeFileName.EndsWith(".csv") Then
+                If dlg.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
                     FlexGrid.Save(stream, C1.WPF.FlexGrid.FileFormat.Csv)
-                ElseIf dlg.SafeFileName.EndsWith(".txt") Then
+                ElseIf dlg.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then
                     FlexGrid.Save(stream, C1.WPF.FlexGrid.FileFormat.Text)
                 Else
                     FlexGrid.Save(stream, C1.WPF.FlexGrid.FileFormat.Html)
