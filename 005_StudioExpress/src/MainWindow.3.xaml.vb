@@ -324,10 +324,11 @@ Partial Public Class MainWindow
             ' cursor.
             Mouse.OverrideCursor = Nothing
             MsgBox(ex.Message)
+            Exit Sub
         Finally
         End Try
-        ' This clears the override on both the success and the error path. Without it the wait
-        ' cursor would stay on every element of the application.
+        ' Reached only after a completed write (a failed one returns from the Catch above and stays
+        ' unsaved). Without this the wait cursor would stay on every element of the application.
         Mouse.OverrideCursor = Nothing
         INeedSaved = False
     End Sub
