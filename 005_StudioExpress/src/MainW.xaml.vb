@@ -227,7 +227,6 @@ Partial Public Class MainWindow
                         Else
                             SaveDialog()
                         End If
-                        MainMod.INeedSaved = False
                     End If
             End Select
         End If
