@@ -14,6 +14,7 @@ Partial Public Class MainWindow
         Dim sInput As String = ""
 
         Dim bType As Boolean = GoMetric
+        Dim LoadFailed As Boolean = False
         Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
 
         Dim str() As String
@@ -338,13 +339,15 @@ Partial Public Class MainWindow
             ' failure stay in the arrays.
             Mouse.OverrideCursor = Nothing
             MsgBox(ex.Message)
+            LoadFailed = True
+            STXFilename = ""
         Finally
             FileClose(iFile)
         End Try
 
         ' This runs after both a full load and a caught failure, but not after the unit-mismatch
-        ' exit.
-        INeedSaved = False
+        ' exit. The model matches the file on disk unless the read failed part way.
+        INeedSaved = LoadFailed
         Mouse.OverrideCursor = Nothing
         SetWindowTitle()
     End Sub

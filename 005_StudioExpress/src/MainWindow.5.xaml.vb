@@ -133,10 +133,6 @@ Partial Public Class MainWindow
         UpdateGwInputGrid()
         Call PlotRetPondDiagram()
 
-        ' This is cleared only after every grid and plot has been refilled, so a freshly opened
-        ' project starts out as unchanged.
-        INeedSaved = False
-
     End Sub
 
 
@@ -284,9 +280,6 @@ Partial Public Class MainWindow
 
             UpdateGwInputGrid()
             Call PlotRetPondDiagram()
-
-            ' mark document as clean
-            INeedSaved = False
         End If
 
     End Sub
