@@ -36,6 +36,13 @@ Public Class JobTests
         ' Critical depth is the first 0.01 ft step where A^3 / T reaches Q^2 / g.
         Dim Crit = Function(y As Double) ((4 + 2 * y) * y) ^ 3 / (4 + 4 * y) >= Q ^ 2 / 32.16
         Assert.True(Crit(ChYc(1, 0)) And Not Crit(ChYc(1, 0) - 0.01))
+        ' An arch pipe 48 in wide and 12 in high is the top half of an ellipse 4 ft by 2 ft; its
+        ' critical depth, where Q^2 T = g A^3, is measured up that ellipse, not along the span.
+        ChType(1) = ChannelType.ArchP : ChBWidth(1) = 48 : ChDepthDia(1) = 12 : ChMethod(1) = 0
+        Channel.ComputeChannel(0.5)
+        Dim Qa As Double = ChQ(1, 0)
+        Dim CritA = Function(y As Double) Qa ^ 2 * 4 * Math.Sqrt(1 - y ^ 2) >= 32.16 * (2 * (Math.Asin(y) + y * Math.Sqrt(1 - y ^ 2))) ^ 3
+        Assert.True(CritA(ChYc(1, 0) - 0.02) And Not CritA(ChYc(1, 0) + 0.02))
     End Sub
 
     <Fact>
@@ -106,6 +113,12 @@ Public Class JobTests
         Assert.Equal(Qpk(1), HydrographFlows(10, 1), 3)
         Assert.Equal(0.0F, HydrographFlows(20, 1), 3)
         Assert.Equal(Qpk(1) * 10 * 60, Vol(1), 1)
+        ' At 5-min steps a target of half the peak stores the inflow less the outflow triangle that
+        ' ends with the inflow at 2 Tc: half the volume.
+        ReDim MRStor(Max), HyStor(Pts, Max)
+        Dur = 5 : QT(1) = Qpk(1) / 2
+        Hydrology.ComputeRatHyd()
+        Assert.Equal(Vol(1) / 2, MRStor(1), 0)
         ' A Tc shorter than MinTc is read from the curves at MinTc; an empty return period gives 0.
         Assert.Equal(Hydrology.Intensity(RpIndex.Two, 5), Hydrology.Intensity(RpIndex.Two, 2))
         Assert.Equal(0.0F, Hydrology.Intensity(RpIndex.One, 10))
