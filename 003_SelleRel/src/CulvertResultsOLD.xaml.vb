@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -77,8 +78,8 @@ Partial Public Class MainWindow
                     ChartY1 = YCanvas(Yz)
                     ChartX2 = XCanvas(50) + 0.4 * Wc
                     ChartY2 = ChartY1
-                    sData = " M " & ChartX1 & "," & ChartY1
-                    sData = sData + " L " & ChartX2 & "," & ChartY2
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     pth.Data = Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(pth)
                 End If
@@ -118,8 +119,8 @@ Partial Public Class MainWindow
                     ChartY1 = YCanvas(25) + 0.5 * Hc
                     ChartX2 = XCanvas(50) + 0.5 * Wc
                     ChartY2 = ChartY1
-                    sData = " M " & ChartX1 & "," & ChartY1
-                    sData = sData + " L " & ChartX2 & "," & ChartY2
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     pth.Data = Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(pth)
                 End If
@@ -177,14 +178,14 @@ Partial Public Class MainWindow
                 ChartY1 = YCanvas(20)
                 ChartX2 = ChartX1
                 ChartY2 = YCanvas(18.5)
-                sData = sData + " M " & ChartX1 & "," & ChartY1
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(49.95) + 0.5 * Wc
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(20)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(50.1) - 0.5 * Wc
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 pth.Data = Windows.Media.Geometry.Parse(sData)
                 CanvasCu.Children.Add(pth)
                 'Plot box bottom
@@ -196,14 +197,14 @@ Partial Public Class MainWindow
                 ChartY1 = YCanvas(20)
                 ChartX2 = XCanvas(51.05) - 0.5 * Wc
                 ChartY2 = ChartY1
-                sData = sData + " M " & ChartX1 & "," & ChartY1
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX1 = XCanvas(49) + 0.5 * Wc
                 ChartY1 = YCanvas(20)
                 ChartX2 = XCanvas(49.9) + 0.5 * Wc
                 ChartY2 = ChartY1
-                sData = sData + " M " & ChartX1 & "," & ChartY1
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 pth.Data = Windows.Media.Geometry.Parse(sData)
                 CanvasCu.Children.Add(pth)
                 'Add flow line
@@ -217,15 +218,15 @@ Partial Public Class MainWindow
                     ChartY1 = YCanvas(20)
                     ChartX2 = ChartX1
                     ChartY2 = YCanvas(18.5)
-                    sData = sData + " M " & ChartX1 & "," & ChartY1
-                    sData = sData + " L " & ChartX2 & "," & ChartY2
+                    sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(49) + 0.5 * Wc
-                    sData = sData + " L " & ChartX2 & "," & ChartY2
+                    sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartY2 = YCanvas(20)
-                    sData = sData + " L " & ChartX2 & "," & ChartY2
+                    sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(51) - 0.5 * Wc
-                    sData = sData + " L " & ChartX2 & "," & ChartY2
+                    sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     pth.Data = Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(pth)
                 End If
@@ -283,8 +284,8 @@ Partial Public Class MainWindow
         End Select
         ChartY1 = YCanvas(25)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         pth.Data = Windows.Media.Geometry.Parse(sData)
         CanvasCu.Children.Add(pth)
 
@@ -313,15 +314,15 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(24)
         ChartX2 = XCanvas(54)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX1 = XCanvas(48)
         ChartY1 = YCanvas(23)
         ChartX2 = XCanvas(52)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         pth.Data = Windows.Media.Geometry.Parse(sData)
         CanvasCu.Children.Add(pth)
@@ -350,13 +351,13 @@ Partial Public Class MainWindow
         End If
         ChartX2 = XCanvas(44) - 0.5 * Wc
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartY1 = YCanvas(Yoff) - 0.5 * Hc
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ' The arrow runs from 1 unit inside the top extension line to 1 unit inside the bottom
         ' one, leaving room for the arrowheads. For shape 6 the bottom end sits 1 unit above the
@@ -369,8 +370,8 @@ Partial Public Class MainWindow
         End If
         ChartX1 = XCanvas(45) - 0.5 * Wc
         ChartX2 = ChartX1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' Calling it twice with the ends swapped puts a head on both ends of the dimension line.
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
@@ -415,20 +416,20 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(22) + 0.5 * Hc
         ChartX2 = ChartX1
         ChartY2 = YCanvas(18) + 0.5 * Hc
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX1 = XCanvas(50) + 0.5 * Wc
         ChartX2 = ChartX1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartY1 = YCanvas(19) + 0.5 * Hc
         ChartY2 = ChartY1
         ChartX1 = XCanvas(51) - 0.5 * Wc
         ChartX2 = XCanvas(49) + 0.5 * Wc
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
@@ -485,8 +486,8 @@ Partial Public Class MainWindow
             ChartY1 = YCanvas(Yoff) + 0.5 * Hc
             ChartX2 = XCanvas(55) + 0.5 * Wc
             ChartY2 = ChartY1
-            sData = " M " & ChartX1 & "," & ChartY1
-            sData = sData + " L " & ChartX2 & "," & ChartY2
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
 
             pth.Data = Windows.Media.Geometry.Parse(sData)
@@ -522,22 +523,22 @@ Partial Public Class MainWindow
                 ChartY1 = YCanvas(55)
                 ChartX2 = XCanvas(30)
                 ChartY2 = ChartY1
-                sData = sData + " M " & ChartX1 & "," & ChartY1
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(49)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(70)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(55)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(90)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Case 1 '1 = weir embankment
                 'Plot variable top with points
                 Dim E As New Ellipse  'Starting point
                 ChartX1 = XCanvas(10)
                 ChartY1 = YCanvas(61)
-                sData = sData + " M " & ChartX1 & "," & ChartY1
+                sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 E = New Ellipse
                 E.Fill = Brushes.Green
                 ' The dot size is a fixed 8, not passed through XCanvas, so dots keep the same
@@ -551,7 +552,7 @@ Partial Public Class MainWindow
                 'High point
                 ChartX2 = XCanvas(20)
                 ChartY2 = YCanvas(59)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 E = New Ellipse
                 E.Fill = Brushes.Green
                 E.Height = 8
@@ -563,7 +564,7 @@ Partial Public Class MainWindow
                 'top elev
                 ChartX2 = XCanvas(28)
                 ChartY2 = YCanvas(55)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 E = New Ellipse
                 E.Fill = Brushes.Green
                 E.Height = 8
@@ -575,7 +576,7 @@ Partial Public Class MainWindow
                 'Bottom  
                 ChartX2 = XCanvas(45)
                 ChartY2 = YCanvas(49)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 E = New Ellipse
                 E.Fill = Brushes.Green
                 E.Height = 8
@@ -585,7 +586,7 @@ Partial Public Class MainWindow
                 CanvasCu.Children.Add(E)
 
                 ChartX2 = XCanvas(55)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 E = New Ellipse
                 E.Fill = Brushes.Green
                 E.Height = 8
@@ -597,7 +598,7 @@ Partial Public Class MainWindow
                 'Top  
                 ChartX2 = XCanvas(72)
                 ChartY2 = YCanvas(55)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 E = New Ellipse
                 E.Fill = Brushes.Green
                 E.Height = 8
@@ -608,7 +609,7 @@ Partial Public Class MainWindow
 
                 ChartX2 = XCanvas(80)
                 ChartY2 = YCanvas(59)
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 E = New Ellipse
                 E.Fill = Brushes.Green
                 E.Height = 8
@@ -620,7 +621,7 @@ Partial Public Class MainWindow
                 ChartX2 = XCanvas(90)
                 ' ChartY1 still holds the starting height (61), so the profile ends at the same
                 ' height it began and stays symmetric.
-                sData = sData + " L " & ChartX2 & "," & ChartY1
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 E = New Ellipse
                 E.Fill = Brushes.Green
                 E.Height = 8
@@ -644,8 +645,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(55)
         ChartX2 = XCanvas(69)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         pth.Data = Windows.Media.Geometry.Parse(sData)
         CanvasCu.Children.Add(pth)
 
@@ -672,15 +673,15 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(54)
         ChartX2 = XCanvas(55)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX1 = XCanvas(48)
         ChartY1 = YCanvas(53)
         ChartX2 = XCanvas(52)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         pth.Data = Windows.Media.Geometry.Parse(sData)
         CanvasCu.Children.Add(pth)
@@ -695,21 +696,21 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(48)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(44)
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX1 = XCanvas(70)
         ChartX2 = ChartX1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ' The arrow stops 1 unit inside the extension lines at 30 and 70.
         ChartY1 = YCanvas(45)
         ChartY2 = ChartY1
         ChartX1 = XCanvas(31)
         ChartX2 = XCanvas(69)
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
@@ -750,8 +751,8 @@ Partial Public Class MainWindow
             ChartX2 = XCanvas(75)
             ChartY2 = ChartY1
         End If
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         pth.Data = Windows.Media.Geometry.Parse(sData)
