@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -261,8 +262,8 @@ Partial Public Class MainWindow
                 n += (1 / m)
                 ChartY1 = YCanvas(BottomY + (n * ScaleY))
                 ChartY2 = ChartY1
-                sData = sData & " M " & ChartX1 & "," & ChartY1
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next QIndex
         Next ItemIndex
         GridOutline.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -289,8 +290,8 @@ Partial Public Class MainWindow
             ChartY1 = CSng(YCanvas(BottomY) + (0.01 * CanvasCu.Height))
             ChartX2 = ChartX1
             ChartY2 = YCanvas(TopY)
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             'rounds to two decimals
             GridLabel = New Label
@@ -360,8 +361,8 @@ Partial Public Class MainWindow
             'y tick mark
             ChartY1 = YCanvas(BottomY + (i * ScaleY))
             ChartY2 = ChartY1
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             'write out Y tick labels here to customize text positioning.
             GridLabel = New Label
@@ -512,32 +513,32 @@ Partial Public Class MainWindow
                     ' crest shows as a notch that the water box fills.
                     ChartX1 = XCanvas(BeginX)
                     ChartY1 = YCanvas(HwElev)
-                    sData = sData & " M " & ChartX1 & "," & ChartY1
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                     ChartY2 = ChartY1
                     ChartX2 = XCanvas(CSng(((BeginX + (ScaleX * XTicks)) * 0.5) - (CrestLength(CulvNo) * 0.5)))
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     'Y components
                     ChartY2 = YCanvas(TopElev(CulvNo))
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(CSng(((BeginX + (ScaleX * XTicks)) * 0.5) + (CrestLength(CulvNo) * 0.5)))
                     ChartY2 = YCanvas(TopElev(CulvNo))
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(CSng(((BeginX + (ScaleX * XTicks)) * 0.5) + (CrestLength(CulvNo) * 0.5)))
                     ChartY2 = YCanvas(HwElev)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(BeginX + (ScaleX * XTicks))
                     ChartY2 = YCanvas(HwElev)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     'Print shelf at INV D + half of new water surface
                     ChartY2 = YCanvas(CSng(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed))
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(BeginX)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
-                    sData = sData & " L " & ChartX1 & "," & ChartY1
+                    sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -555,18 +556,18 @@ Partial Public Class MainWindow
                     'draw across bottom of culvert to fill embankment
                     ChartY1 = YCanvas(CSng(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed))
                     ChartX1 = XCanvas(BeginX)
-                    sData = sData & " M " & ChartX1 & "," & ChartY1
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(BeginX + (ScaleX * XTicks))
                     ChartY2 = ChartY1
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartY2 = YCanvas(BottomY)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(BeginX)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
-                    sData = sData & " L " & ChartX1 & "," & ChartY1
+                    sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -582,9 +583,9 @@ Partial Public Class MainWindow
                     'draw water surface across top of embankment hump
                     ChartY1 = YCanvas(HwElev)
                     ChartX1 = XCanvas(BeginX)
-                    sData = " M " & ChartX1 & "," & ChartY1
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                     ChartX1 = XCanvas(BeginX + (ScaleX * XTicks))
-                    sData = sData & " L " & ChartX1 & "," & ChartY1
+                    sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -602,18 +603,18 @@ Partial Public Class MainWindow
 
                         ChartY1 = YCanvas(HwElev)
                         ChartX1 = XCanvas(CSng(((BeginX + (ScaleX * XTicks)) * 0.5) - (CrestLength(CulvNo) * 0.5)))
-                        sData = " M " & ChartX1 & "," & ChartY1
+                        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                         ChartX2 = ChartX1
                         ChartY2 = YCanvas(TopElev(CulvNo))
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                         ChartX2 = XCanvas(CSng(((BeginX + (ScaleX * XTicks)) * 0.5) + (CrestLength(CulvNo) * 0.5)))
                         ChartY2 = YCanvas(TopElev(CulvNo))
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartX2 = XCanvas(CSng(((BeginX + (ScaleX * XTicks)) * 0.5) + (CrestLength(CulvNo) * 0.5)))
                         ChartY2 = YCanvas(HwElev)
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
-                        sData = sData & " L " & ChartX1 & "," & ChartY1
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
@@ -628,10 +629,10 @@ Partial Public Class MainWindow
 
                         ChartY1 = YCanvas(TopElev(CulvNo))
                         ChartX1 = XCanvas(CSng(((BeginX + (ScaleX * XTicks)) * 0.5) - (CrestLength(CulvNo) * 0.5)))
-                        sData = " M " & ChartX1 & "," & ChartY1
+                        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                         ChartX2 = XCanvas(CSng(((BeginX + (ScaleX * XTicks)) * 0.5) + (CrestLength(CulvNo) * 0.5)))
                         ChartY2 = ChartY1
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
@@ -731,7 +732,7 @@ Partial Public Class MainWindow
                                             'create starting point for shape
                                             ChartX1 = LastLeftX + pvtX 'add X offset to x 1
                                             ChartY1 = LastLeftY
-                                            sData = " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+                                            sData = " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                                             litX = LastLeftX
                                             LastLeftY = TopStaEl(ItemIndex, 1, CulvNo)
                                             LastLeftX = TopStaEl(ItemIndex, 0, CulvNo)
@@ -740,16 +741,16 @@ Partial Public Class MainWindow
                                         ChartX2 = LastLeftX + pvtX
                                         ChartY2 = LastLeftY
                                         'continue the shape across the X profile
-                                        sData = sData & " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                                         'complete the shape if needed
                                         If LastRightHGLAccess Then
                                             topLeftX = LastLeftX
                                             ChartX2 = litX + pvtX
                                             ChartY2 = LastLeftY
-                                            sData = sData & " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                                            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                                             LastRightHGLAccess = False
                                             'close the shape
-                                            sData = sData & " L " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+                                            sData = sData & " L " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                                             'draw the shape
                                             Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                                             CanvasCu.Children.Add(Outline)
@@ -787,13 +788,13 @@ Partial Public Class MainWindow
                     'section 2 - draw across left side of embankment hump to crest.
                     ChartX1 = XCanvas(BeginX)
                     ChartY1 = YCanvas(TopStaEl(1, 1, CulvNo))
-                    sData = " M " & ChartX1 & "," & ChartY1
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     ' The first station is drawn at pvtX whatever its own station value, and
                     ' its elevation is carried flat from the left edge of the axis.
                     ChartX2 = XCanvas(CSng(BeginX + pvtX))
                     ChartY2 = ChartY1
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     MxPts = MaxSecPts
                     ' Starts at 2 because point 1 is already placed.
@@ -801,23 +802,23 @@ Partial Public Class MainWindow
                         If TopStaEl(ItemIndex, 0, CulvNo) > 0 Or TopStaEl(ItemIndex, 1, CulvNo) > 0 Then
                             ChartX2 = XCanvas(TopStaEl(ItemIndex, 0, CulvNo) + pvtX)
                             ChartY2 = YCanvas(TopStaEl(ItemIndex, 1, CulvNo))
-                            sData = sData & " L " & ChartX2 & "," & ChartY2
+                            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         End If
                     Next ItemIndex
 
                     ' ChartY2 still holds the last non-empty station's elevation, so the
                     ' profile is continued flat to the right edge of the axis.
                     ChartX2 = XCanvas(BeginX + (ScaleX * XTicks))
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     'Print shelf at Y inv elev + half of new water surface
                     ChartY2 = YCanvas(CSng(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed))
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(BeginX)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
-                    sData = sData & " L " & ChartX1 & "," & ChartY1
+                    sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -866,19 +867,19 @@ Partial Public Class MainWindow
 
                     ChartY1 = YCanvas(CSng(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed))
                     ChartX1 = XCanvas(BeginX)
-                    sData = sData & " M " & ChartX1 & "," & ChartY1
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(BeginX + (ScaleX * XTicks))
                     ChartY2 = ChartY1
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartY2 = YCanvas(BottomY)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(BeginX)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
-                    sData = sData & " L " & ChartX1 & "," & ChartY1
+                    sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -920,17 +921,17 @@ Partial Public Class MainWindow
             'across pavement over the total horizontal span of all barrels
             ChartX1 = CSng(((0 - (BarrelCount(CulvNo) / 2)) * (PSpan(CulvNo) * PipeWallThickness)) - 3 * wsFall)
             ChartY1 = InvD(CulvNo) + PRise(CulvNo) + (3 * wsFall)
-            sData = " M " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+            sData = " M " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
             ChartX2 = CSng(((0 + (BarrelCount(CulvNo) / 2)) * (PSpan(CulvNo) * PipeWallThickness)) + 3 * wsFall)
             ChartY2 = ChartY1
-            sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
 
             'then down below the invert
             ChartY2 = InvD(CulvNo) - (2 * wsFall)
-            sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
-            sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
-            sData = sData & " L " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
 
             Outline.Data = System.Windows.Media.Geometry.Parse(sData)
             CanvasCu.Children.Add(Outline)
@@ -981,9 +982,9 @@ Partial Public Class MainWindow
                         Outline.StrokeThickness = 0.75
                     End If
 
-                    sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     For ItemIndex = 1 To mCnt
-                        sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                     Next ItemIndex
 
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -1007,9 +1008,9 @@ Partial Public Class MainWindow
                     Outline.StrokeThickness = 0
                     Outline.IsHitTestVisible = False
 
-                    sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     For ItemIndex = 1 To mCnt
-                        sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                     Next ItemIndex
 
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -1053,17 +1054,17 @@ Partial Public Class MainWindow
                         Outline.IsHitTestVisible = False
                         ChartX1 = CSng((OffsetHGL * Math.Cos(degXa)) + m2)
                         ChartY1 = CSng((OffsetHGL * Math.Sin(degXa)) + depZIn + OffsetHGL)
-                        sData = " M " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = " M " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                         For degX = degXa To degXb Step 0.02
                             ChartX2 = CSng((OffsetHGL * Math.Cos(degX)) + m2)
                             ChartY2 = CSng((OffsetHGL * Math.Sin(degX)) + depZIn + OffsetHGL)
                             ' Points below the top of the embedment are skipped, so the water
                             ' is not drawn over the embedded fill.
                             If ChartY2 >= (InvD(CulvNo) + DepthOfEmbed) Then
-                                sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+                                sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                             End If
                         Next degX
-                        sData = sData & " L " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
 
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
@@ -1101,14 +1102,14 @@ Partial Public Class MainWindow
                         Outline.IsHitTestVisible = False
                         ChartX1 = CSng((OffsetHGL * Math.Cos(degXa)) + m2)
                         ChartY1 = CSng((OffsetHGL * Math.Sin(degXa)) + depZIn + OffsetHGL)
-                        sData = " M " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = " M " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
 
                         For degX = degXa To degXb Step 0.02
                             ChartX2 = CSng((OffsetHGL * Math.Cos(degX)) + m2)
                             ChartY2 = CSng((OffsetHGL * Math.Sin(degX)) + depZIn + OffsetHGL)
-                            sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+                            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                         Next degX
-                        sData = sData & " L " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
 
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
@@ -1150,9 +1151,9 @@ Partial Public Class MainWindow
                     End If
 
                     Outline.IsHitTestVisible = False
-                    sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     For ItemIndex = 1 To mCnt
-                        sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                     Next ItemIndex
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -1173,9 +1174,9 @@ Partial Public Class MainWindow
                     Outline.Stroke = Brushes.LightGray
                     Outline.StrokeThickness = 1
                     Outline.IsHitTestVisible = False
-                    sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     For ItemIndex = 1 To mCnt
-                        sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                     Next ItemIndex
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -1191,11 +1192,11 @@ Partial Public Class MainWindow
                         ChartX2 = XCanvas(m2X(1) + BarrelOffset)
                         ChartY1 = YCanvas(InvD(CulvNo))
                         ChartY2 = YCanvas(InvD(CulvNo) - wsFall)
-                        sData = " M " & ChartX1 & "," & ChartY1
-                        sData = sData & " L " & ChartX2 & "," & ChartY1
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
-                        sData = sData & " L " & ChartX1 & "," & ChartY2
-                        sData = sData & " L " & ChartX1 & "," & ChartY1
+                        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
                     End If
@@ -1212,15 +1213,15 @@ Partial Public Class MainWindow
                         ' to HglDown.
                         ChartX1 = (PSpan(CulvNo) * PipeWallThickness) * BarrelNum2 + wsFall
                         ChartY1 = HglDown(CulvNo)
-                        sData = " M " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = " M " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                         ChartX2 = ChartX1 + PSpan(CulvNo)
                         ChartY2 = ChartY1
-                        sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                         ChartY2 = InvD(CulvNo)
-                        sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                         ChartX2 = ChartX1
-                        sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
-                        sData = sData & " L " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
                     End If
@@ -1268,13 +1269,13 @@ Partial Public Class MainWindow
                         Outline.StrokeThickness = 0.75
                     End If
                     Outline.IsHitTestVisible = False
-                    sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     For ItemIndex = 1 To mCnt
-                        sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                     Next ItemIndex
                     ' Closing to the first point draws the flat chord along the base of the
                     ' half-ellipse.
-                    sData = sData & " L " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
 
@@ -1297,11 +1298,11 @@ Partial Public Class MainWindow
                     Outline.Stroke = Brushes.LightGray
                     Outline.StrokeThickness = 1
                     Outline.IsHitTestVisible = False
-                    sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     For ItemIndex = 1 To mCnt
-                        sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                     Next ItemIndex
-                    sData = sData & " L " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
 
@@ -1312,11 +1313,11 @@ Partial Public Class MainWindow
                         Outline.Fill = Brushes.Goldenrod
                         Outline.StrokeThickness = 2
                         Outline.IsHitTestVisible = False
-                        sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
-                        sData = sData & " L " & XCanvas(m2X(0) - PSpan(CulvNo) + BarrelOffset) & "," & YCanvas(m2Y(0))
-                        sData = sData & " L " & XCanvas(m2X(0) - PSpan(CulvNo) + BarrelOffset) & "," & YCanvas(m2Y(0) - wsFall)
-                        sData = sData & " L " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0) - wsFall)
-                        sData = sData & " L " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                        sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) - PSpan(CulvNo) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) - PSpan(CulvNo) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0) - wsFall), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0) - wsFall), CultureInfo.InvariantCulture)
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
                     End If
@@ -1357,15 +1358,15 @@ Partial Public Class MainWindow
                             Outline.StrokeThickness = 0.75
                         End If
                         Outline.IsHitTestVisible = False
-                        sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                        sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                         ' The end bound of a For loop is evaluated once, before the first
                         ' pass, so "1 To ItemIndex" runs up to the last index the angle loop
                         ' above actually filled. That is 19 or 20 depending on how the Double
                         ' steps round.
                         For ItemIndex = 1 To ItemIndex
-                            sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                            sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                         Next ItemIndex
-                        sData = sData & " L " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
 
@@ -1391,11 +1392,11 @@ Partial Public Class MainWindow
                         Outline.Stroke = Brushes.LightGray
                         Outline.StrokeThickness = 0
                         Outline.IsHitTestVisible = False
-                        sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                        sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                         For ItemIndex = 1 To ItemIndex
-                            sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                            sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                         Next ItemIndex
-                        sData = sData & " L " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
 
@@ -1412,11 +1413,11 @@ Partial Public Class MainWindow
                             Outline.IsHitTestVisible = False
                             sData = ""
 
-                            sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                            sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                             For ItemIndex = 1 To ItemIndex
-                                sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                                sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                             Next ItemIndex
-                            sData = sData & " L " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                            sData = sData & " L " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
 
                             Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                             CanvasCu.Children.Add(Outline)
@@ -1439,16 +1440,16 @@ Partial Public Class MainWindow
                         'draw the hgl on the inside of the barrel
                         ChartX1 = OffsetHGLx + m2
                         ChartY1 = depZIn
-                        sData = " M " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = " M " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                         For degX = 0 To Math.PI Step 0.02
                             ChartX2 = CSng((OffsetHGLx * Math.Cos(degX)) + m2)
                             ChartY2 = CSng((OffsetHGL * Math.Sin(degX)) + depZIn)
                             If ChartY2 <= HglDown(CulvNo) Then
-                                sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+                                sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                             End If
                         Next degX
 
-                        sData = sData & " L " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
 
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
@@ -1490,9 +1491,9 @@ Partial Public Class MainWindow
                     End If
                     Outline.IsHitTestVisible = False
 
-                    sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     For ItemIndex = 1 To mCnt
-                        sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                     Next ItemIndex
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -1517,9 +1518,9 @@ Partial Public Class MainWindow
                     Outline.StrokeThickness = 0
                     Outline.IsHitTestVisible = False
 
-                    sData = " M " & XCanvas(m2X(0) + BarrelOffset) & "," & YCanvas(m2Y(0))
+                    sData = " M " & Convert.ToString(XCanvas(m2X(0) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(0)), CultureInfo.InvariantCulture)
                     For ItemIndex = 1 To mCnt
-                        sData = sData & " L " & XCanvas(m2X(ItemIndex) + BarrelOffset) & "," & YCanvas(m2Y(ItemIndex))
+                        sData = sData & " L " & Convert.ToString(XCanvas(m2X(ItemIndex) + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(m2Y(ItemIndex)), CultureInfo.InvariantCulture)
                     Next ItemIndex
                     Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Outline)
@@ -1554,15 +1555,15 @@ Partial Public Class MainWindow
                             End If
                         Next degX
 
-                        sData = " M " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = " M " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                         ' Sweeps from just past the left waterline point to its mirror, then
                         ' closes back across the water surface.
                         For newDegX = (degXW + 0.02) To degXW2 Step 0.02
                             ChartX2 = CSng((OffsetHGLx * Math.Cos(newDegX)) + m2)
                             ChartY2 = CSng((OffsetHGL * Math.Sin(newDegX)) + depZIn + OffsetHGL)
-                            sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+                            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                         Next newDegX
-                        sData = sData & " L " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                         Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                         CanvasCu.Children.Add(Outline)
                     End If
@@ -1597,10 +1598,10 @@ Partial Public Class MainWindow
             ' At or above the crest the width is capped at the crest length.
             If SlopeCrestHG > CrestLength(CulvNo) Then SlopeCrestHG = CrestLength(CulvNo)
             ChartX1 = CSng(0 - SlopeCrestHG * 0.5)
-            sData = " M " & XCanvas(ChartX1 + BarrelOffset) & "," & YCanvas(ChartY1)
+            sData = " M " & Convert.ToString(XCanvas(ChartX1 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
             ChartX2 = CSng(0 + SlopeCrestHG * 0.5)
             ChartY2 = ChartY1
-            sData = sData & " L " & XCanvas(ChartX2 + BarrelOffset) & "," & YCanvas(ChartY2)
+            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + BarrelOffset), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
             Outline.Data = System.Windows.Media.Geometry.Parse(sData)
             CanvasCu.Children.Add(Outline)
 
@@ -1714,7 +1715,7 @@ Partial Public Class MainWindow
                         If LastHGLAccess Then
                             ChartX1 = AccessHGLx
                             ChartY1 = AccessHGLy
-                            sData = " M " & XCanvas(ChartX1 + ChannelSc) & "," & YCanvas(ChartY1)
+                            sData = " M " & Convert.ToString(XCanvas(ChartX1 + ChannelSc), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                             ' AveX keeps the entry X so the pool is closed back at the water
                             ' level.
                             AveX = AccessHGLx
@@ -1724,14 +1725,14 @@ Partial Public Class MainWindow
                         End If
                         ChartX2 = AccessHGLx
                         ChartY2 = AccessHGLy
-                        sData = sData & " L " & XCanvas(ChartX2 + ChannelSc) & "," & YCanvas(ChartY2)
+                        sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + ChannelSc), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                         If ThisHGLAccess Then
                             X3 = AccessHGLx
                             ChartX2 = AveX
                             ChartY2 = AccessHGLy
-                            sData = sData & " L " & XCanvas(ChartX2 + ChannelSc) & "," & YCanvas(ChartY2)
+                            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + ChannelSc), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                             ThisHGLAccess = False
-                            sData = sData & " L " & XCanvas(ChartX1 + ChannelSc) & "," & YCanvas(ChartY1)
+                            sData = sData & " L " & Convert.ToString(XCanvas(ChartX1 + ChannelSc), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                             Outline.Data = System.Windows.Media.Geometry.Parse(sData)
                             CanvasCu.Children.Add(Outline)
                             AccessHGLx = 0
@@ -1760,13 +1761,13 @@ Partial Public Class MainWindow
             ' shifted by ChannelSc.
             ChartX1 = StationElevation(1, 0, ZCoord) + ChannelSc
             ChartY1 = StationElevation(1, 1, ZCoord)
-            sData = " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+            sData = " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
             MxPts = MaxUserPts
             For ItemIndex = 1 To MxPts
                 ChartX2 = StationElevation(ItemIndex, 0, ZCoord)
                 ChartY2 = StationElevation(ItemIndex, 1, ZCoord)
                 If ChartX2 > 0 Or ChartY2 > 0 Then
-                    sData = sData & " L " & XCanvas(ChartX2 + ChannelSc) & "," & YCanvas(ChartY2)
+                    sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + ChannelSc), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                     X3 = ChartX2
                     Y3 = ChartY2
                 End If
