@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
 
@@ -178,8 +179,8 @@ Partial Public Class MainWindow
                 y2 += 1 / y
                 ChartY1 = YCanvas(BottomY + (y2) * ScaleY)
                 ChartY2 = ChartY1
-                sData &= " M " & ChartX1 & "," & ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next
         Next ItemIndex
         chr.Data = Geometry.Parse(sData)
@@ -204,8 +205,8 @@ Partial Public Class MainWindow
             ChartY1 = YCanvas(BottomY) + 0.01 * CanvasCu.Height
             ChartX2 = ChartX1
             ChartY2 = YCanvas(TopY)
-            sData &= " M " & ChartX1 & "," & ChartY1
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'LABEL for grid - X Axis
             chrText = New Controls.Label
             chrText.IsHitTestVisible = False
@@ -263,8 +264,8 @@ Partial Public Class MainWindow
             ChartX2 = XCanvas(BeginX + XTicks * ScaleX) + 0.01 * CanvasCu.Width
             ChartY1 = YCanvas(BottomY + yTick * ScaleY)
             ChartY2 = ChartY1
-            sData &= " M " & ChartX1 & "," & ChartY1
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'Number label for X and Y axis
             chrText = New Controls.Label
             ' Fix(x * 100) / 100 truncates to two decimals: 103.456 shows as 103.45.
@@ -398,7 +399,7 @@ Partial Public Class MainWindow
             Else
                 ChartY1 = HglDown(CulvNo)
             End If
-            sData = " M " & ChartX1 & "," & YCanvas(ChartY1)
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
             ' The fill left of the downstream face is drawn only when the starting water level is
             ' above the crown there.
             If ChartY1 > InvD(CulvNo) + Ph Then
@@ -406,19 +407,19 @@ Partial Public Class MainWindow
                 ChartX2 = XCanvas(2.0 * ScaleX + RoadwayLevel(CulvNo) * 0.5 + EffTW * 0.5)
                 ChartY1 = YCanvas(ChartY1)
                 ChartY2 = ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go up to CROWN of culvert
                 ChartY2 = YCanvas(InvD(CulvNo) + Ph)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go left to right end of inlet face
                 ChartX2 = XCanvas(PD)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go left to left end of inlet deck
                 ChartX2 = XCanvas(PD - intup)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go down to HGL
                 ChartY2 = YCanvas(HglDown(CulvNo))
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 chrWsel.Data = Geometry.Parse(sData)
                 CanvasCu.Children.Add(chrWsel)
             End If
@@ -434,7 +435,7 @@ Partial Public Class MainWindow
             ChartX1 = XCanvas(PU + ScaleX)
             ChartY1 = YCanvas(HglJunction(CulvNo))
             ChartY2 = ChartY1
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             If HglJunction(CulvNo) >= InvU(CulvNo) + Ph Then
                 If slpH <> 0 Then
                     'go left to end of embank deck
@@ -445,7 +446,7 @@ Partial Public Class MainWindow
                         If TopWidth(CulvNo) < ScaleX Then intup = TopWidth(CulvNo) Else intup = ScaleX
                         ChartX2 = XCanvas(PU - (RoadwayLevel(CulvNo) - EffTW) * 0.5)
                         ChartY2 = ChartY1
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         'M-22=add the elliptic curve here for HGL under road
                         'center of HGL under the road
                         x3 = CSng(ChartX2 - XCanvas(intup) * 0.75)
@@ -455,9 +456,9 @@ Partial Public Class MainWindow
                         Hderiv = (HglJunction(CulvNo) - TopElev(CulvNo)) * 0.33
                         ChartY2 = YCanvas(HglJunction(CulvNo) - Hderiv)
                         y4 = ChartY2
-                        sData &= " C " & x3 & "," & y3 & "," & x1 & "," & y4 & "," & ChartX2 & "," & ChartY2
+                        sData &= " C " & Convert.ToString(x3, CultureInfo.InvariantCulture) & "," & Convert.ToString(y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(x1, CultureInfo.InvariantCulture) & "," & Convert.ToString(y4, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartX2 = ChartX2 + XCanvas(intup - TopWidth(CulvNo))
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         'go up & left to road edge at inv-edge
                         ChartX2 = XCanvas(PD - Math.Pow(Hderiv ^ 2 + (Hderiv / slpV) ^ 2, 0.5))
                         If StartHG(CulvNo).StartsWith("Channel") Then
@@ -475,10 +476,10 @@ Partial Public Class MainWindow
                         End If
                         ChartY2 = YCanvas(ChartY2)
                     End If
-                    sData &= " L " & ChartX2 & "," & ChartY2
+                    sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Else
                     ChartX2 = XCanvas(PU)
-                    sData &= " L " & ChartX2 & "," & ChartY2
+                    sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 End If
 
                 'go down to up-roadway-edge
@@ -486,16 +487,16 @@ Partial Public Class MainWindow
                     ChartY2 = YCanvas(HglJunction(CulvNo)) 'go down to bottom of road
                 End If
                 ChartX2 = XCanvas(PU - (RoadwayLevel(CulvNo) - EffTW) * 0.5)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go down to HGL at upstream culvert face
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go right to downstream culvert face
                 ChartX2 = XCanvas(PU + ScaleX)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go up to HglJunction(CulvNo)
                 ChartY2 = YCanvas(HglJunction(CulvNo))
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             End If
 
             chrWsel.Data = Geometry.Parse(sData)
@@ -513,17 +514,17 @@ Partial Public Class MainWindow
             chrEmbank.IsHitTestVisible = False
             ChartX1 = XCanvas(2.0 * ScaleX + ExcavWidth)
             ChartY1 = YCanvas(InvD(CulvNo) + Ph)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(2.0 * ScaleX + (RoadwayLevel(CulvNo) - EffTW) * 0.5)
             ChartY2 = YCanvas(TopElev(CulvNo))
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(2.0 * ScaleX + (RoadwayLevel(CulvNo) - EffTW) * 0.5 + EffTW)
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX - ExcavWidth)
             ChartY2 = YCanvas(InvU(CulvNo) + Ph)
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'go back to start
-            sData &= " L " & ChartX1 & "," & ChartY1
+            sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             chrEmbank.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(chrEmbank)
 
@@ -536,10 +537,10 @@ Partial Public Class MainWindow
                 sData = ""
                 ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + 2.0 * ScaleX - EffTW * 0.42)
                 ChartY1 = YCanvas(TopElev(CulvNo))
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + 2.0 * ScaleX + EffTW * 0.42)
                 ChartY2 = ChartY1
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 chrPave.Data = Geometry.Parse(sData)
                 CanvasCu.Children.Add(chrPave)
             End If
@@ -572,38 +573,38 @@ Partial Public Class MainWindow
             ChartY1 = ChInvEl(ZCoord)
             If ChartY1 < BottomY Then ChartY1 = BottomY
             ChartY1 = YCanvas(ChartY1)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             'go to downstream toe of embankment
             If InlEdge(CulvNo) = 2 Then
                 ChartX2 = XCanvas(PD - ScaleX)
                 ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 ChartX2 = XCanvas(PD - Pv)
             Else
                 ChartX2 = XCanvas(PD - ScaleX)
                 ChartY2 = ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 ChartX2 = XCanvas(PD)
             End If
             ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         Else
             ' For InlEdge 2 the invert is carried past each face by Pv downstream and Pw upstream
             ' along SLInv. Example: InvD 100, SLInv 0.02, Pv 5 gives 99.9 at PD - Pv.
             If InlEdge(CulvNo) = 2 Then
                 ChartY1 = YCanvas(InvD(CulvNo) + DepthOfEmbed - SLInv(CulvNo) * Pv)
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(PD - Pv)
                 ChartY2 = ChartY1
             Else
                 ChartY1 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(PD)
                 ChartY2 = ChartY1
             End If
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         End If
         'On down to invert
         If InlEdge(CulvNo) = 2 Then
@@ -611,24 +612,24 @@ Partial Public Class MainWindow
             ChartX2 = XCanvas(PU + Pw)
 
             ChartY2 = YCanvas(InvU(CulvNo) + DepthOfEmbed + Pw * SLInv(CulvNo))
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         Else
             'go right to upstream face of culvert
             ChartX2 = XCanvas(PU)
             ChartY2 = YCanvas(InvU(CulvNo) + DepthOfEmbed)
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         End If
 
         'GO TO top downstream corner of deck
         ChartX2 = XCanvas(0 + ScaleX * XTicks)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(BottomY)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         'GO TO bottom downstream corner of deck
         ChartX2 = XCanvas(0.0)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         'GO TO bottom upstream corner of deck
-        sData &= " L " & ChartX1 & "," & ChartY1
+        sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         chrCulvWall.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(chrCulvWall)
 
@@ -668,51 +669,51 @@ Partial Public Class MainWindow
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
                 ChartY1 = YCanvas(InvU(CulvNo) - dWalL)
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph + 3.0 * dWalL)
-                sData &= " M " & ChartX1 & "," & ChartY1 'TOP coping
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture) 'TOP coping
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX - 1.0 * SIFeetFactor)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph + dWalL)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Case 2
                 'LEFT SIDE   LEFT 'BLUE' WALL from upstream face yellow (invert)   ****FIRST
                 ChartX1 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX + Pw + dWalL / WallSlopeL)
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX - dWalL / WallSlopeL)
                 ChartY1 = YCanvas(InvU(CulvNo) + Pw * SLInv(CulvNo) - dWalL)
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph + dWalL)
-                sData &= " M " & ChartX1 & "," & ChartY1 'TOP coping end
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture) 'TOP coping end
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Case Else
                 ChartX1 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
                 ChartY1 = YCanvas(InvU(CulvNo) - dWalL)
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph + dWalL)
-                sData &= " M " & ChartX1 & "," & ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         End Select
 
         Select Case InlEdge(CulvNo)
             Case 1
                 ChartX2 = XCanvas(0.0 + 2.0 * ScaleX + 1.0 * SIFeetFactor)
                 ChartY2 = YCanvas(InvD(CulvNo) + Ph + dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvD(CulvNo) + Ph + 3.0 * dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2 'TOP coping start
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture) 'TOP coping start
                 ChartX2 = XCanvas(0.0 + 2.0 * ScaleX)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvD(CulvNo) + Ph + dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             Case 2
                 'RIGHT SIDE RIGHT 'BLUE' WALL from downstream
                 ChartX2 = XCanvas(0.0 + 2.0 * ScaleX + dWalL / WallSlopeU)
                 ChartY2 = YCanvas(InvD(CulvNo) + Ph + dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2 'coping end down
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture) 'coping end down
             Case Else
                 'RIGHT SIDE RIGHT 'BLUE' WALL from downstream
                 ChartX2 = XCanvas(0.0 + 2.0 * ScaleX)
                 ChartY2 = YCanvas(InvD(CulvNo) + Ph + dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2 'coping end down
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture) 'coping end down
         End Select
 
         Select Case InlEdge(CulvNo)
@@ -720,23 +721,23 @@ Partial Public Class MainWindow
                 '(invert)   *****SECOND
                 ChartX2 = XCanvas(0.0 + 2.0 * ScaleX)
                 ChartY2 = YCanvas(InvD(CulvNo) - dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvD(CulvNo) - dWalL * 2.0)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'upper left corner of coping
                 ChartX2 = XCanvas(0.0 + 2.0 * ScaleX + 1.0 * SIFeetFactor)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvD(CulvNo) - dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Case 2
                 ChartX2 = XCanvas(2.0 * ScaleX - Pv - dWalL / WallSlopeU)
                 CopingEndX = 2.0 * ScaleX - Pv - dWalL / WallSlopeU
                 ChartY2 = YCanvas(InvD(CulvNo) - Pv * SLInv(CulvNo) - dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Case Else
                 ChartX2 = XCanvas(0.0 + 2.0 * ScaleX)
                 ChartY2 = YCanvas(InvD(CulvNo) - dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         End Select
 
         Select Case InlEdge(CulvNo)
@@ -744,19 +745,19 @@ Partial Public Class MainWindow
                 'then across to upper left of 'blue' wall
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX - 1.0 * SIFeetFactor)
                 ChartY2 = YCanvas(InvU(CulvNo) - dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvU(CulvNo) - 2.0 * dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'top left 'blue' wall corner
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvU(CulvNo) - dWalL)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'draw back to start to close shape
-                sData = sData & " L " & ChartX1 & "," & ChartY1
+                sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             Case Else
                 'draw back to start to close shape
-                sData = sData & " L " & ChartX1 & "," & ChartY1
+                sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         End Select
         Pen.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(Pen)
@@ -786,13 +787,13 @@ Partial Public Class MainWindow
         'Add in top coping
         ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
         ChartY2 = YCanvas(InvU(CulvNo) + Ph)
-        sData = " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         'now go to downstream invert
         'go across to the culvert
         ChartX2 = XCanvas(0.0 + 2.0 * ScaleX)
         ChartY2 = YCanvas(InvD(CulvNo) + Ph)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         If InlEdge(CulvNo) = 2 Then
             ChartX2 = XCanvas(2.0 * ScaleX - Pv)
@@ -801,10 +802,10 @@ Partial Public Class MainWindow
             ChartX2 = XCanvas(0.0 + 2.0 * ScaleX)
             ChartY2 = YCanvas(InvD(CulvNo))
         End If
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         'go back to beginning of invert
-        sData = sData & " L " & ChartX1 & "," & ChartY1
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         CulvPen.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(CulvPen)
@@ -820,10 +821,10 @@ Partial Public Class MainWindow
             'Pipe Ends
             ChartX1 = XCanvas(PU - dWalU)
             ChartY1 = YCanvas(InvU(CulvNo))
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
             ChartY2 = YCanvas(InvU(CulvNo) + Ph)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             CulvPen.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(CulvPen)
             CulvPen = New System.Windows.Shapes.Path
@@ -832,10 +833,10 @@ Partial Public Class MainWindow
             CulvPen.IsHitTestVisible = False
             ChartX1 = XCanvas(PD + dWalU)
             ChartY1 = YCanvas(InvD(CulvNo))
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
             ChartY2 = YCanvas(InvD(CulvNo) + Ph)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             CulvPen.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(CulvPen)
         End If
@@ -863,11 +864,11 @@ Partial Public Class MainWindow
             If InlEdge(CulvNo) = 2 Then
                 ChartY1 = YCanvas(InvD(CulvNo) + x - SLInv(CulvNo) * Pv)
                 ChartX1 = XCanvas(PD - Pv)
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             Else
                 ChartX1 = XCanvas(PD)
                 ChartY1 = YCanvas(InvD(CulvNo) + x)
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             End If
             x1 = ChartX1
             y1 = ChartY1
@@ -876,22 +877,22 @@ Partial Public Class MainWindow
                 ChartX2 = XCanvas(PU + Pw)
 
                 ChartY2 = YCanvas(InvU(CulvNo) + x + Pw * SLInv(CulvNo))
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             Else
                 'go to upstream face
                 ChartX2 = XCanvas(PU)
                 ChartY2 = YCanvas(InvU(CulvNo) + x)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             End If
             ChartY2 = YCanvas(InvU(CulvNo))
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartY2 = YCanvas(InvD(CulvNo))
             'go free invert
             ChartX2 = x1
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartY2 = y1
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             chrCulvWall.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(chrCulvWall)
         End If
@@ -935,10 +936,10 @@ Partial Public Class MainWindow
                 If ChartY1 > InvD(CulvNo) + Ph Then ChartY1 = InvD(CulvNo) + Ph
                 ChartY1 = YCanvas(ChartY1)
 
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(PD - ScaleX)
                 ChartY2 = ChartY1
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 If InlEdge(CulvNo) = 2 Then
                     ChartY2 = InvD(CulvNo) + DepthOfEmbed
@@ -948,12 +949,12 @@ Partial Public Class MainWindow
                 End If
                 If ChartY2 < BottomY Then ChartY2 = BottomY
                 ChartY2 = YCanvas(ChartY2)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
                 ChartY2 = ChInvEl(ZCoord)
                 ChartY2 = YCanvas(ChartY2)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
-                sData = sData & " L " & ChartX1 & "," & ChartY1
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 chrWsel.Data = Geometry.Parse(sData)
                 CanvasCu.Children.Add(chrWsel)
             End If
@@ -976,7 +977,7 @@ Partial Public Class MainWindow
             End If
             If ChartY1 > InvD(CulvNo) + Ph Then ChartY1 = InvD(CulvNo) + Ph
             ChartY1 = YCanvas(ChartY1)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             CX1 = XCanvas(PD - ScaleX * 0.5)
             CY1 = ChartY1
@@ -987,12 +988,12 @@ Partial Public Class MainWindow
             ChartY2 = CY2
             ChartX2 = XCanvas(PD)
             If StartHG(CulvNo).StartsWith("Channel") And ChannelHgl(CulvNo) < InvD(CulvNo) + Ph Then
-                sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Else
                 If HglDown(CulvNo) >= InvD(CulvNo) + Ph Then
                     ChartX2 = XCanvas(PD) 'HGDN unchanged except top width zone
                 End If
-                sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             End If
             ChartX2 = XCanvas(PU)
             ' With a jump, the water runs flat at HglJunction2 to JumpLocation, then curves up to
@@ -1011,12 +1012,12 @@ Partial Public Class MainWindow
                     ChartX2 = HglDown(CulvNo) - (InvD(CulvNo) + Ph)
                     ChartX2 = ChartX2 / (SLInv(CulvNo) - tembSlope) 'length along normal line til depth crosses overall height
                     ChartY2 = InvD(CulvNo) + Ph + ChartX2 * SLInv(CulvNo)
-                    sData &= " L " & XCanvas(ChartX2 + PD) & "," & YCanvas(ChartY2)
+                    sData &= " L " & Convert.ToString(XCanvas(ChartX2 + PD), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 End If
                 'Yjsta is just above downstream inlet edge or 1/4 height offset at flat slope
                 Rtmp = XCanvas(PD + JumpLocation(CulvNo))
                 ChartY2 = YCanvas(HglJunction2(CulvNo))
-                sData = sData & " L " & Rtmp & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(Rtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 CY2 = YCanvas(CSng(HglJunction1(CulvNo) - SLInv(CulvNo) * JmpLen(CulvNo) * 0.5))
                 ChartY2 = YCanvas(HglJunction1(CulvNo))
@@ -1026,17 +1027,17 @@ Partial Public Class MainWindow
                 CX2 = CX1
                 Rtmp = XCanvas(PD + JumpLocation(CulvNo) + JmpLen(CulvNo))
 
-                sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & Rtmp & "," & ChartY2
+                sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Rtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go to upstream hw EL.
                 If HglUp(CulvNo) > InvU(CulvNo) + Ph Then
                     ChartY2 = YCanvas(InvU(CulvNo) + Ph)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Else
                     'go to eg at jump
                     tembSlope = (HglUp(CulvNo) - HglJunction1(CulvNo)) / (RoadwayLevel(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
                     ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                     ChartX2 = XCanvas(PU - ScaleX)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     If HglJunction(CulvNo) <= InvU(CulvNo) + Ph Then
                         CX1 = XCanvas(PU)
                         CY1 = YCanvas(HglUp(CulvNo))
@@ -1044,7 +1045,7 @@ Partial Public Class MainWindow
                         CY2 = YCanvas(HglJunction(CulvNo))
                         ChartX2 = XCanvas(PU + ScaleX)
                         ChartY2 = YCanvas(HglJunction(CulvNo))
-                        sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                        sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     Else
                         CX1 = XCanvas(PU)
                         CY1 = YCanvas(HglUp(CulvNo))
@@ -1052,14 +1053,14 @@ Partial Public Class MainWindow
                         CY2 = YCanvas(InvU(CulvNo) + Ph)
                         ChartX2 = XCanvas(PU)
                         ChartY2 = CY2
-                        sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                        sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         'add curve end y for smooth transition to bridge opening  M-22 
                         ChartX2 = XCanvas(PU + ScaleX)
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     End If
                 End If
                 ChartX2 = XCanvas(PU + ScaleX)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Else
                 If HglUp(CulvNo) > InvU(CulvNo) + Ph Then
                     'go to upstream HW line include hgup
@@ -1076,15 +1077,15 @@ Partial Public Class MainWindow
                         ChartY2 = YCanvas(HglDown(CulvNo) + tembSlope * ChartX2)
                         ChartX2 = XCanvas(PD + ChartX2)
                     End If
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     'Go down downstream face of road to invert Hw line extended for drop
                     ChartX2 = XCanvas(PU)
                     ChartY2 = YCanvas(InvU(CulvNo) + Ph)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     'Go forward around the initial curve deflection
                     'along the invert 
                     ChartX2 = XCanvas(PU + ScaleX) ' add slop on jump
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Else
                     If InlControl(CulvNo) Or HglJunction(CulvNo) > InvU(CulvNo) + Ph Then
                         If HglDown(CulvNo) > InvD(CulvNo) + Ph Then
@@ -1092,12 +1093,12 @@ Partial Public Class MainWindow
                             ChartX2 = HglDown(CulvNo) - (InvD(CulvNo) + Ph)
                             ChartX2 = ChartX2 / (SLInv(CulvNo) - tembSlope)
                             ChartY2 = InvD(CulvNo) + PRise(CulvNo) + ChartX2 * SLInv(CulvNo)
-                            sData = sData & " L " & XCanvas(ChartX2 + PD) & "," & YCanvas(ChartY2)
+                            sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + PD), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                         End If
                         tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
                         ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                         ChartX2 = XCanvas(PU - ScaleX)
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         If HglJunction(CulvNo) <= InvU(CulvNo) + Ph Then
                             CX1 = XCanvas(PU)
                             CY1 = YCanvas(HglUp(CulvNo))
@@ -1105,7 +1106,7 @@ Partial Public Class MainWindow
                             CY2 = YCanvas(HglJunction(CulvNo))
                             ChartX2 = XCanvas(PU + ScaleX)
                             ChartY2 = YCanvas(HglJunction(CulvNo))
-                            sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                            sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         Else
                             CX1 = XCanvas(PU)
                             CY1 = YCanvas(HglUp(CulvNo))
@@ -1113,22 +1114,22 @@ Partial Public Class MainWindow
                             CY2 = YCanvas(InvU(CulvNo) + Ph)
                             ChartX2 = XCanvas(PU)
                             ChartY2 = CY2
-                            sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                            sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                             ChartX2 = XCanvas(PU + ScaleX)
-                            sData = sData & " L " & ChartX2 & "," & ChartY2
+                            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         End If
                     Else
                         'go to upstream HW line
                         ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                         ChartX2 = XCanvas(PU - ScaleX)
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         CX1 = XCanvas(PU)
                         CY1 = YCanvas(HglUp(CulvNo))
                         CX2 = CX1
                         CY2 = YCanvas(HglJunction(CulvNo))
                         ChartX2 = XCanvas(PU + ScaleX)
                         ChartY2 = YCanvas(HglJunction(CulvNo))
-                        sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                        sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     End If
                 End If
             End If
@@ -1139,10 +1140,10 @@ Partial Public Class MainWindow
             Else
                 ChartY2 = YCanvas(InvU(CulvNo) + DepthOfEmbed)
             End If
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(PU)
             ChartY2 = YCanvas(InvU(CulvNo) + DepthOfEmbed)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             If StartHG(CulvNo).StartsWith("Channel") Then
                 ZCoord = Val(Microsoft.VisualBasic.Strings.Right(StartHG(CulvNo), 2))
@@ -1153,23 +1154,23 @@ Partial Public Class MainWindow
                     ChartX2 = XCanvas(PD)
                     ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
                 End If
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = ChInvEl(ZCoord)
                 If ChartY2 < BottomY Then ChartY2 = BottomY
                 ChartY2 = YCanvas(ChartY2)
                 ChartX2 = XCanvas(PD - ScaleX)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Else
                 ChartX2 = XCanvas(PD)
                 ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(PD - ScaleX)
                 If InlEdge(CulvNo) = 2 Then
                     ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed - Pv * SLInv(CulvNo))
                 Else
                     ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
                 End If
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             End If
             If HglDown(CulvNo) > InvD(CulvNo) + Ph Then
                 ChartY2 = YCanvas(InvD(CulvNo) + Ph)
@@ -1178,7 +1179,7 @@ Partial Public Class MainWindow
                 ChartY2 = YCanvas(HglDown(CulvNo))
             End If
 
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             chrWsel.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(chrWsel)
 
@@ -1199,17 +1200,17 @@ Partial Public Class MainWindow
                     If ChartY1 < InvD(CulvNo) Then ChartY1 = InvD(CulvNo)
                     If ChartY1 > HglDown(CulvNo) Then ChartY1 = HglDown(CulvNo)
                     ChartY1 = YCanvas(ChartY1)
-                    sData = " M " & ChartX1 & "," & ChartY1
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(PD - ScaleX)
                     ChartY2 = ChartY1
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 Else
 
                     ChartY1 = Ylbase
                     ChartY1 = YCanvas(ChartY1)
                     'MovTo
-                    sData = " M " & ChartX1 & "," & ChartY1
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                 End If
 
@@ -1220,14 +1221,14 @@ Partial Public Class MainWindow
                 CY2 = YCanvas(CY2)
                 ChartY2 = CY2
                 ChartX2 = XCanvas(PD)
-                sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(PU)
 
                 If Jump(CulvNo) = True Then
                     'Yjsta is just above downstream inlet edge or 1/4 height offset at flat slope
                     Rtmp = XCanvas(PD + JumpLocation(CulvNo))
                     ChartY2 = YCanvas(HglJunction2(CulvNo))
-                    sData = sData & " L " & Rtmp & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(Rtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     CY2 = YCanvas(CSng(HglJunction1(CulvNo) - SLInv(CulvNo) * JmpLen(CulvNo) * 0.5))
                     ChartY2 = YCanvas(HglJunction1(CulvNo))
@@ -1235,15 +1236,15 @@ Partial Public Class MainWindow
                     CY1 = YCanvas(HglJunction2(CulvNo))
                     CX2 = CX1
                     Rtmp = XCanvas(PD + JumpLocation(CulvNo) + JmpLen(CulvNo))
-                    sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & Rtmp & "," & ChartY2
+                    sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Rtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     If HglUp(CulvNo) > InvU(CulvNo) + Ph Then
                         ChartY2 = YCanvas(InvU(CulvNo) + Ph)
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     Else
                         tembSlope = (HglUp(CulvNo) - HglJunction1(CulvNo)) / (RoadwayLevel(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
                         ChartX2 = XCanvas(PU - ScaleX)
                         ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         If HglJunction(CulvNo) <= InvU(CulvNo) + Ph Then
                             CX1 = XCanvas(PU)
                             CY1 = YCanvas(HglUp(CulvNo))
@@ -1251,7 +1252,7 @@ Partial Public Class MainWindow
                             CY2 = YCanvas(HglJunction(CulvNo))
                             ChartX2 = XCanvas(PU + ScaleX)
                             ChartY2 = YCanvas(HglJunction(CulvNo))
-                            sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                            sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         Else
                             CX1 = XCanvas(PU)
                             CY1 = YCanvas(HglUp(CulvNo))
@@ -1259,27 +1260,27 @@ Partial Public Class MainWindow
                             CY2 = YCanvas(InvU(CulvNo) + Ph)
                             ChartX2 = XCanvas(PU)
                             ChartY2 = CY2
-                            sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                            sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                             ChartX2 = XCanvas(PU + ScaleX)
                             ChartY2 = YCanvas(HglJunction(CulvNo))
                             CY1 = ChartY2
                             ' "S" mirrors the previous curve's second control point, so the line
                             ' leaves the upstream face smoothly.
-                            sData = sData & " S " & CX1 & "," & CY1 & "," & ChartX2 & "," & ChartY2
+                            sData = sData & " S " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         End If
                     End If
                 Else
                     If HglUp(CulvNo) > InvU(CulvNo) + Ph Then
                         'make line stop at up side of road
                         ChartY2 = YCanvas(HglUp(CulvNo))
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         CX1 = XCanvas(PU + ScaleX * 0.5)
                         CY1 = YCanvas(HglUp(CulvNo))
                         CX2 = CX1
                         CY2 = YCanvas(HglJunction(CulvNo))
                         ChartX2 = XCanvas(PU + ScaleX)
                         ChartY2 = YCanvas(HglJunction(CulvNo))
-                        sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                        sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     Else
                         'can go into the road and continue
                         'add slope at crossing for down
@@ -1287,7 +1288,7 @@ Partial Public Class MainWindow
                             tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
                             ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                             ChartX2 = XCanvas(PU - ScaleX)
-                            sData = sData & " L " & ChartX2 & "," & ChartY2
+                            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                             If HglJunction(CulvNo) <= InvU(CulvNo) + Ph Then
                                 CX1 = XCanvas(PU)
                                 CY1 = YCanvas(HglUp(CulvNo))
@@ -1295,7 +1296,7 @@ Partial Public Class MainWindow
                                 CY2 = YCanvas(HglJunction(CulvNo))
                                 ChartX2 = XCanvas(PU + ScaleX)
                                 ChartY2 = YCanvas(HglJunction(CulvNo))
-                                sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                                sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                             Else
                                 CX1 = XCanvas(PU)
                                 CY1 = YCanvas(HglUp(CulvNo))
@@ -1303,24 +1304,24 @@ Partial Public Class MainWindow
                                 CY2 = YCanvas(InvU(CulvNo) + Ph)
                                 ChartX2 = XCanvas(PU)
                                 ChartY2 = CY2
-                                sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                                sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartX2 = XCanvas(PU + ScaleX)
                                 ChartY2 = YCanvas(HglJunction(CulvNo))
                                 CY1 = ChartY2
-                                sData = sData & " S " & CX1 & "," & CY1 & "," & ChartX2 & "," & ChartY2
+                                sData = sData & " S " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                             End If
                         Else
                             'go to upstream HW line
                             ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                             ChartX2 = XCanvas(PU - ScaleX)
-                            sData = sData & " L " & ChartX2 & "," & ChartY2
+                            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                             CX1 = XCanvas(PU)
                             CY1 = YCanvas(HglUp(CulvNo))
                             CX2 = CX1
                             CY2 = YCanvas(HglJunction(CulvNo))
                             ChartX2 = XCanvas(PU + ScaleX)
                             ChartY2 = YCanvas(HglJunction(CulvNo))
-                            sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                            sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         End If
                     End If
                 End If
@@ -1340,10 +1341,10 @@ Partial Public Class MainWindow
                     ChartX1 = XCanvas(PD - 2 * ScaleX)
                     ChartY1 = ChannelEgl(CulvNo) 'just do EG line at channel
                     ChartY1 = YCanvas(ChartY1)
-                    sData = " M " & ChartX1 & "," & ChartY1
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(PD - ScaleX)
                     ChartY2 = ChartY1
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 Else
 
@@ -1351,7 +1352,7 @@ Partial Public Class MainWindow
                     ChartY1 = Ylbase
                     ChartY1 = YCanvas(ChartY1)
                     'MovTo
-                    sData = " M " & ChartX1 & "," & ChartY1
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 End If
 
                 CX1 = XCanvas(PD - ScaleX * 0.5)
@@ -1361,7 +1362,7 @@ Partial Public Class MainWindow
                 CY2 = YCanvas(CY2)
                 ChartY2 = CY2
                 ChartX2 = XCanvas(PD)
-                sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(PU)
 
                 'Option EG elevation from low at downstream inlet , up to tailwater
@@ -1371,16 +1372,16 @@ Partial Public Class MainWindow
                     ' Through the jump, each energy point is the HGL plus that section's velocity
                     ' head.
                     ChartY2 = YCanvas(HglJunction2(CulvNo) + VelocityHeadJunction2(CulvNo))
-                    sData = sData & " L " & Rtmp & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(Rtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartY2 = YCanvas(HglJunction1(CulvNo) + VelocityHeadJunction1(CulvNo))
                     Rtmp = XCanvas(PD + JumpLocation(CulvNo) + JmpLen(CulvNo))
-                    sData = sData & " L " & Rtmp & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(Rtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     tembSlope = (EglUp(CulvNo) - (HglJunction1(CulvNo) + VelocityHeadJunction1(CulvNo))) / (RoadwayLevel(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
                     ChartY2 = YCanvas(EglUp(CulvNo) - ScaleX * tembSlope)
                     ChartX2 = XCanvas(PU - ScaleX)
 
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(PU)
                     ChartY2 = YCanvas(EglJunction(CulvNo))
@@ -1388,32 +1389,32 @@ Partial Public Class MainWindow
                     CX2 = CX1
                     CY1 = YCanvas(EglUp(CulvNo) - ScaleX * tembSlope * 0.5)
                     CY2 = ChartY2
-                    sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                    sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     'add slope for jumpline forward
                     ChartX2 = XCanvas(PU + ScaleX * 0.5)
                     ChartY2 = YCanvas(EglJunction(CulvNo))
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(PU + ScaleX)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Else
                     If HglUp(CulvNo) > InvU(CulvNo) + Ph Then
                         'make eg stop at up side of road
                         ChartY2 = YCanvas(EglUp(CulvNo))
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         CX1 = XCanvas(CSng(PU + ScaleX * 0.5))
                         CY1 = YCanvas(EglUp(CulvNo))
                         CX2 = CX1
                         CY2 = YCanvas(EglJunction(CulvNo))
                         ChartX2 = XCanvas(PU + ScaleX)
                         ChartY2 = YCanvas(EglJunction(CulvNo))
-                        sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                        sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     Else
                         If InlControl(CulvNo) Or HglJunction(CulvNo) > InvU(CulvNo) + Ph Then
                             tembSlope = (EglUp(CulvNo) - EglDown(CulvNo)) / RoadwayLevel(CulvNo)
                             ChartY2 = YCanvas(EglUp(CulvNo) - ScaleX * tembSlope)
                             ChartX2 = XCanvas(PU - ScaleX)
-                            sData = sData & " L " & ChartX2 & "," & ChartY2
+                            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                             'go to upstream face
                             ChartX2 = XCanvas(PU)
                             ChartY2 = YCanvas(EglJunction(CulvNo))
@@ -1421,17 +1422,17 @@ Partial Public Class MainWindow
                             CX2 = CX1
                             CY1 = YCanvas(EglUp(CulvNo) - ScaleX * tembSlope * 0.5)
                             CY2 = ChartY2
-                            sData = sData & " C " & CX1 & "," & CY1 & "," & CX2 & "," & CY2 & "," & ChartX2 & "," & ChartY2
+                            sData = sData & " C " & Convert.ToString(CX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         Else
                             ChartY2 = YCanvas(EglUp(CulvNo))
-                            sData = sData & " L " & ChartX2 & "," & ChartY2
+                            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         End If
                         'ADD slope at crossing for down
                         ChartX2 = XCanvas(PU + ScaleX * 0.5)
                         ChartY2 = YCanvas(EglJunction(CulvNo))
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartX2 = XCanvas(PU + ScaleX)
-                        sData = sData & " L " & ChartX2 & "," & ChartY2
+                        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -1449,10 +1450,10 @@ Partial Public Class MainWindow
                 sData = ""
                 ChartX1 = PD
                 ChartY1 = InvD(CulvNo) + DepthOfEmbed + DischargeCoefficient(CulvNo)
-                sData = " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+                sData = " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 ChartX2 = PU
                 ChartY2 = InvU(CulvNo) + DepthOfEmbed + DischargeCoefficient(CulvNo)
-                sData = sData & " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData = sData & " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 chrKnot.Data = Geometry.Parse(sData)
                 CanvasCu.Children.Add(chrKnot)
             End If
