@@ -1,5 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -179,25 +180,25 @@ Partial Public Class MainWindow
                 End Select
                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - HalfOfExs + Tp)
                 ChartY2 = ChartY1
-                sData &= " M " & ChartX1 & "," & ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + HalfOfExs + Tp)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
-                sData &= " L " & ChartX2 & "," & ChartY2
-                sData &= " L " & ChartX1 & "," & ChartY1
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             Else
                 ChartX1 = XCanvas(0.0)
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo))
                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - HalfOfExs + Tp)
                 ChartY2 = ChartY1
-                sData &= " M " & ChartX1 & "," & ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + HalfOfExs + Tp)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
-                sData &= " L " & ChartX2 & "," & ChartY2
-                sData &= " L " & ChartX1 & "," & ChartY1
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             End If
             'end of invert soffit
 
@@ -232,15 +233,15 @@ Partial Public Class MainWindow
         sData = ""
         ChartX1 = XCanvas(-XsExs)
         ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
-        sData &= " L " & ChartX2 & "," & ChartY2
-        sData &= " L " & ChartX1 & "," & ChartY1
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         myEmb.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(myEmb)
         'RHF
@@ -255,15 +256,15 @@ Partial Public Class MainWindow
         ' + XsExs.
         ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
         ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(RoadwayLevel(CulvNo) + XsExs)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
-        sData &= " L " & ChartX2 & "," & ChartY2
-        sData &= " L " & ChartX1 & "," & ChartY1
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         myEmb.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(myEmb)
 
@@ -278,15 +279,15 @@ Partial Public Class MainWindow
         sData = ""
         ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
         ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
-        sData &= " L " & ChartX2 & "," & ChartY2
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
-        sData &= " L " & ChartX2 & "," & ChartY2
-        sData &= " L " & ChartX1 & "," & ChartY1
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         myFlag.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(myFlag)
 
@@ -303,15 +304,15 @@ Partial Public Class MainWindow
             sData = ""
             ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.42)
             ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
             ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.42)
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartY2 = ChartY1
-            sData &= " L " & ChartX2 & "," & ChartY2
-            sData &= " L " & ChartX1 & "," & ChartY1
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             myFlag.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(myFlag)
             ' Edge stripes appear from 16 × SIFeetFactor up, set 0.5 × SIFeetFactor inside each
@@ -332,16 +333,16 @@ Partial Public Class MainWindow
                 sData = ""
                 ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.42 + 0.5 * SIFeetFactor)
                 ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
                 ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.42 - 0.5 * SIFeetFactor)
                 ' The second stripe begins with a move, so the two edge lines stay separate
                 ' instead of being joined across the pavement.
-                sData &= " M " & ChartX2 & "," & ChartY2
+                sData &= " M " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 myFlag.Data = Geometry.Parse(sData)
                 CanvasCu.Children.Add(myFlag)
             End If
@@ -363,10 +364,10 @@ Partial Public Class MainWindow
                 sData = ""
                 ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                 ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
                 ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 myFlag.Data = Geometry.Parse(sData)
                 CanvasCu.Children.Add(myFlag)
 
@@ -381,10 +382,10 @@ Partial Public Class MainWindow
                 sData = ""
                 ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                 ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
                 ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 myFlag.Data = Geometry.Parse(sData)
                 CanvasCu.Children.Add(myFlag)
 
@@ -404,18 +405,18 @@ Partial Public Class MainWindow
             sData = ""
             ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
             ChartY1 = YCanvas(yMin + DeltaY * 0.5 - CrestLength(CulvNo) * 0.5)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
             ChartY2 = ChartY1
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
             ChartY1 = YCanvas(yMin + DeltaY * 0.5 + CrestLength(CulvNo) * 0.5)
             ' These are two separate lines at ±CrestLength / 2 across the crown; the move keeps
             ' them from being joined.
-            sData &= " M " & ChartX1 & "," & ChartY1
+            sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
             ChartY2 = ChartY1
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             myEmb.Data = Geometry.Parse(sData)
             If SkewAng(CulvNo) <> 0 Then
                 ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
@@ -475,15 +476,15 @@ Partial Public Class MainWindow
                         ChartY1 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - 4 * HalfOfExs + Tp)
                         ChartX2 = ChartX1
                         ChartY2 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + 4 * HalfOfExs + Tp)
-                        sData &= " M " & ChartX1 & "," & ChartY1
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartX2 = XCanvas(0.0 + 0.5 * SIFeetFactor)
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartY2 = ChartY1
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartX2 = ChartX1
-                        sData &= " L " & ChartX2 & "," & ChartY2
-                        sData &= " L " & ChartX1 & "," & ChartY1
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                        sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                         If SkewAng(CulvNo) <> 0 Then
                             ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
@@ -514,15 +515,15 @@ Partial Public Class MainWindow
                         ChartY1 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - 3 * HalfOfExs + Tp)
                         ChartX2 = ChartX1
                         ChartY2 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + 3 * HalfOfExs + Tp)
-                        sData &= " M " & ChartX1 & "," & ChartY1
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartX2 = XCanvas(RoadwayLevel(CulvNo) - 0.5 * SIFeetFactor)
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartY2 = ChartY1
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartX2 = ChartX1
-                        sData &= " L " & ChartX2 & "," & ChartY2
-                        sData &= " L " & ChartX1 & "," & ChartY1
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                        sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                         If SkewAng(CulvNo) <> 0 Then
                             ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                             ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -568,13 +569,13 @@ Partial Public Class MainWindow
                                 ChartX2 = XCanvas(0.0 + HalfOfExs)
                                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + HalfOfExs + Tp)
                                 ChartY2 = ChartY1
-                                sData &= " M " & ChartX1 & "," & ChartY1
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - HalfOfExs + Tp)
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartX2 = ChartX1
-                                sData &= " L " & ChartX2 & "," & ChartY2
-                                sData &= " L " & ChartX1 & "," & ChartY1
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -607,13 +608,13 @@ Partial Public Class MainWindow
                                 ChartX2 = XCanvas(0.0)
                                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + Tp)
                                 ChartY2 = ChartY1
-                                sData &= " M " & ChartX1 & "," & ChartY1
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 + Tp)
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartX2 = ChartX1
-                                sData &= " L " & ChartX2 & "," & ChartY2
-                                sData &= " L " & ChartX1 & "," & ChartY1
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -652,13 +653,13 @@ Partial Public Class MainWindow
                                 ChartX2 = XCanvas(CenterX + RiseHeight / SlopeX + HalfOfExs)
                                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + HalfOfExs + Tp)
                                 ChartY2 = ChartY1
-                                sData &= " M " & ChartX1 & "," & ChartY1
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - HalfOfExs + Tp)
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartX2 = ChartX1
-                                sData &= " L " & ChartX2 & "," & ChartY2
-                                sData &= " L " & ChartX1 & "," & ChartY1
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -691,13 +692,13 @@ Partial Public Class MainWindow
                                 ChartX2 = XCanvas(CenterX + RiseHeight / SlopeX)
                                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + Tp)
                                 ChartY2 = ChartY1
-                                sData &= " M " & ChartX1 & "," & ChartY1
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 + Tp)
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartX2 = ChartX1
-                                sData &= " L " & ChartX2 & "," & ChartY2
-                                sData &= " L " & ChartX1 & "," & ChartY1
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -765,11 +766,11 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 1.0
                                 myExs.IsHitTestVisible = False
 
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To Casenes
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
-                                sData &= " L " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
 
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
@@ -829,11 +830,11 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 1.0
                                 myExs.IsHitTestVisible = False
 
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To Casenes
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
-                                sData &= " L " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
 
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
@@ -887,14 +888,14 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 1.0
                                 myExs.IsHitTestVisible = False
 
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 ' The upper bound is read once, when the loop starts. It therefore
                                 ' equals the last index the sampling loop filled, and only those
                                 ' kept points are drawn.
                                 For ItemIndex = 1 To ItemIndex
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
-                                sData &= " L " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
 
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
@@ -952,11 +953,11 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 1.0
                                 myExs.IsHitTestVisible = False
 
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To ItemIndex
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
-                                sData &= " L " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
 
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
@@ -1014,9 +1015,9 @@ Partial Public Class MainWindow
 
                                 ' No closing segment is added; the fill closes the figure back to
                                 ' the first point.
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To Casenes
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
                                 myExs.Data = Geometry.Parse(sData)
                                 If SkewAng(CulvNo) <> 0 Then
@@ -1069,9 +1070,9 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 1.0
                                 myExs.IsHitTestVisible = False
 
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To Casenes
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
                                 myExs.Data = Geometry.Parse(sData)
                                 If SkewAng(CulvNo) <> 0 Then
@@ -1118,9 +1119,9 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 0.0
                                 myExs.IsHitTestVisible = False
 
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To Casenes
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
@@ -1171,9 +1172,9 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 1.0
                                 myExs.IsHitTestVisible = False
 
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To Casenes
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
@@ -1217,13 +1218,13 @@ Partial Public Class MainWindow
                                 ChartX2 = XCanvas(CenterX)
                                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + HalfOfExs + Tp)
                                 ChartY2 = ChartY1
-                                sData &= " M " & ChartX1 & "," & ChartY1
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - HalfOfExs + Tp)
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartX2 = ChartX1
-                                sData &= " L " & ChartX2 & "," & ChartY2
-                                sData &= " L " & ChartX1 & "," & ChartY1
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -1256,13 +1257,13 @@ Partial Public Class MainWindow
                                 ChartX2 = XCanvas(RoadwayLevel(CulvNo))
                                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + HalfOfExs + Tp)
                                 ChartY2 = ChartY1
-                                sData &= " M " & ChartX1 & "," & ChartY1
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - HalfOfExs + Tp)
-                                sData &= " L " & ChartX2 & "," & ChartY2
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 ChartX2 = ChartX1
-                                sData &= " L " & ChartX2 & "," & ChartY2
-                                sData &= " L " & ChartX1 & "," & ChartY1
+                                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -1322,11 +1323,11 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 0.0
                                 myExs.IsHitTestVisible = False
 
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To Casenes
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
-                                sData &= " L " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -1379,11 +1380,11 @@ Partial Public Class MainWindow
                                 End If
                                 myExs.StrokeThickness = 0.0
                                 myExs.IsHitTestVisible = False
-                                sData = " M " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData = " M " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 For ItemIndex = 1 To ItemIndex
-                                    sData &= " L " & XCanvas(xs(ItemIndex)) & "," & YCanvas(ys(ItemIndex))
+                                    sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
-                                sData &= " L " & XCanvas(xs(0)) & "," & YCanvas(ys(0))
+                                sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
                                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -1447,7 +1448,7 @@ Partial Public Class MainWindow
                 If Barrel = 1 Then
                     HGLbottom = CSng(YCrest + PSpan(CulvNo) * 0.5 + Tp)
                 End If
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 If (InlEdge(CulvNo) = 2 And SlopeX > 0.0) Then
                     Select Case CuShape(CulvNo)
                         Case 0, 5 'Circle, 42" - 60" RCP
@@ -1464,12 +1465,12 @@ Partial Public Class MainWindow
                     ChartX2 = XCanvas(RoadwayLevel(CulvNo))
                 End If
                 ChartY2 = ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(YCrest + PSpan(CulvNo) * 0.5 + Tp)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
-                sData &= " L " & ChartX2 & "," & ChartY2
-                sData &= " L " & ChartX1 & "," & ChartY1
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 If SkewAng(CulvNo) <> 0 Then
                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                     ChartY2 = YCanvas(YCrest + Tp)
@@ -1545,25 +1546,25 @@ Partial Public Class MainWindow
                         ' the barrel's left end.
                         ChartX1 = XCanvas(-XsExs)
                         ChartY1 = YCanvas(YCrest - D * 0.5)
-                        sData = " M " & ChartX1 & "," & ChartY1
+                        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                         ChartY2 = YCanvas(YCrest + D * 0.5)
                         ChartX2 = ChartX1
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     Catch
                         ChartX1 = XCanvas(-XsExs)
                         ChartY1 = YCanvas(YCrest - PSpan(CulvNo) * 0.5 + Tp)
-                        sData = " M " & ChartX1 & "," & ChartY1
+                        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                         ChartY2 = YCanvas(YCrest + PSpan(CulvNo) * 0.5 + Tp)
                         ChartX2 = ChartX1
-                        sData &= " L " & ChartX2 & "," & ChartY2
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     End Try
                 Else
                     ChartX1 = XCanvas(-XsExs)
                     ChartY1 = YCanvas(YCrest - PSpan(CulvNo) * 0.5 + Tp)
-                    sData = " M " & ChartX1 & "," & ChartY1
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                     ChartY2 = YCanvas(YCrest + PSpan(CulvNo) * 0.5 + Tp)
                     ChartX2 = ChartX1
-                    sData &= " L " & ChartX2 & "," & ChartY2
+                    sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 End If
 
                 If InlEdge(CulvNo) = 2 And SideSlope > 0.0 Then
@@ -1581,10 +1582,10 @@ Partial Public Class MainWindow
                     ChartX2 = XCanvas(0.0)
                 End If
                 ChartY2 = YCanvas(YCrest + PSpan(CulvNo) * 0.5 + Tp)
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(YCrest - PSpan(CulvNo) * 0.5 + Tp)
-                sData &= " L " & ChartX2 & "," & ChartY2
-                sData &= " L " & ChartX1 & "," & ChartY1
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 If SkewAng(CulvNo) <> 0 Then
                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                     ChartY2 = YCanvas(YCrest + Tp)
@@ -1630,24 +1631,24 @@ Partial Public Class MainWindow
                 Else
                     ChartX1 = RoadwayLevel(CulvNo)
                 End If
-                sData = " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+                sData = " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 ChartX2 = 0.5 * (RoadwayLevel(CulvNo) + TopWidth(CulvNo))
                 ChartY2 = YCrest - 0.5 * CrDepth
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartX2 = 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo))
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartX2 = -XsExs
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartY2 = YCrest + 0.5 * CrDepth
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartX2 = 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo))
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartX2 = 0.5 * (RoadwayLevel(CulvNo) + TopWidth(CulvNo))
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartY2 = HGLbottom + HalfOfExs
                 ChartX2 = ChartX1
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
-                sData &= " L " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 If SkewAng(CulvNo) <> 0 Then
                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                     ' Tp still holds the offset of the last barrel from the HGL loop, so the skew
@@ -1695,7 +1696,7 @@ Partial Public Class MainWindow
                 Else
                     ChartX1 = RoadwayLevel(CulvNo)
                 End If
-                sData = " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+                sData = " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 If SID1 > 0.0 Then
                     ' This is the distance beyond the right crown edge where the HGL meets the
                     ' slope. TopElev 110, HglJunction 106 and a slope of 0.4 give 10, so with
@@ -1711,13 +1712,13 @@ Partial Public Class MainWindow
                 ' than it is at the crest edge.
                 If XJut > 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo)) Then XJut = 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo))
                 ChartY2 = HGLtop - XJut * YJut
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartY2 = HGLbottom + XJut * YJut
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
                 ChartY2 = HGLbottom + HalfOfExs
-                sData &= " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
-                sData &= " L " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 If SkewAng(CulvNo) <> 0 Then
                     ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
                     ' Tp still holds the offset of the last barrel from the HGL loop, so the skew
