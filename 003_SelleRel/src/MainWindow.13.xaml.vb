@@ -12,6 +12,7 @@ Imports C1.WPF.FlexGrid
 Imports C1.WPF.C1Chart
 Imports C1.WPF.C1Chart.Extended
 Imports Microsoft.Win32
+Imports System.Globalization
 
 Partial Class MainWindow
     Inherits Window
@@ -175,8 +176,8 @@ Partial Class MainWindow
                 yTickM = yTick
                 ChartY1 = YCanvas(BottomY + yTickM * ScaleY)
                 ChartY2 = ChartY1
-                sData = sData + " M " & ChartX1 & "," & ChartY1
-                sData = sData + " L " & ChartX2 & "," & ChartY2
+                sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next QIndex
         Next ItemIndex
 
@@ -201,8 +202,8 @@ Partial Class MainWindow
             ChartY1 = CSng(YCanvas(BottomY) + 0.01 * CanvasCu.Height)
             ChartX2 = ChartX1
             ChartY2 = YCanvas(TopY)
-            sData = sData + " M " & ChartX1 & "," & ChartY1
-            sData = sData + " L " & ChartX2 & "," & ChartY2
+            sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             lable = New Label
             lable.IsHitTestVisible = False
@@ -254,8 +255,8 @@ Partial Class MainWindow
             ChartX2 = XCanvas(LeftQ + XTicks * ScaleX) + 0.01 * CanvasCu.Width
             ChartY1 = YCanvas(BottomY + J * ScaleY)
             ChartY2 = ChartY1
-            sData = sData + " M " & ChartX1 & "," & ChartY1
-            sData = sData + " L " & ChartX2 & "," & ChartY2
+            sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             lable = New Label
             lable.Content = Format(Fix((BottomY + J * ScaleY) * 100) / 100, UnitFormat)
@@ -349,8 +350,8 @@ Partial Class MainWindow
             ChartY1 = TopElev(CulvNo)
             ChartX2 = ChartX1 + XTicks * ScaleX
             ChartY2 = ChartY1
-            sData = sData + " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
-            sData = sData + " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+            sData = sData + " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
 
             Path3rd.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(Path3rd)
@@ -389,8 +390,8 @@ Partial Class MainWindow
             ChartY1 = InvU(CulvNo) + PRise(CulvNo)
             ChartX2 = ChartX1 + XTicks * ScaleX
             ChartY2 = ChartY1
-            sData = sData + " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
-            sData = sData + " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+            sData = sData + " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
+            sData = sData + " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
 
             Path3rd.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(Path3rd)
@@ -425,11 +426,11 @@ Partial Class MainWindow
             sData = ""
             ChartX1 = FlowTable(CulvNo, 1)
             ChartY1 = HglEnergyTable(CulvNo, 1)
-            sData = sData + " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+            sData = sData + " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
             For ItemIndex = 2 To NPoints(CulvNo)
                 ChartX2 = FlowTable(CulvNo, ItemIndex)
                 ChartY2 = HglEnergyTable(CulvNo, ItemIndex)
-                sData = sData + " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+                sData = sData + " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
             Next ItemIndex
             PathX.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(PathX)
@@ -453,15 +454,15 @@ Partial Class MainWindow
             ' down to the bottom grid line. The marker sits at its corner.
             ChartX1 = LeftQ
             ChartY1 = HglJunction(CulvNo)
-            sData = sData + " M " & XCanvas(ChartX1) & "," & YCanvas(ChartY1)
+            sData = sData + " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
 
             ChartX2 = ChannelFlow(CulvNo)
             ChartY2 = HglJunction(CulvNo)
-            sData = sData + " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+            sData = sData + " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
 
             ChartX2 = ChannelFlow(CulvNo)
             ChartY2 = BottomY
-            sData = sData + " L " & XCanvas(ChartX2) & "," & YCanvas(ChartY2)
+            sData = sData + " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
 
             PathX.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(PathX)
