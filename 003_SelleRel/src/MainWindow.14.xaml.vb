@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 Imports System.Windows.Media.Brushes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -207,8 +208,8 @@ Partial Public Class MainWindow
                 Xwa += 1 / XMult
                 ChartY1 = YCanvasCh(BottomY + Xwa * ScaleY)
                 ChartY2 = ChartY1
-                sData &= " M " & ChartX1 & "," & ChartY1
-                sData &= " L " & ChartX2 & "," & ChartY2
+                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next
         Next
 
@@ -232,8 +233,8 @@ Partial Public Class MainWindow
             ChartY1 = YCanvasCh(BottomY) + 0.01 * CanvasCh.Height
             ChartX2 = ChartX1
             ChartY2 = YCanvasCh(TopY)
-            sData &= " M " & ChartX1 & "," & ChartY1
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             L = New Label 'Tick values
             L.IsHitTestVisible = False
@@ -310,8 +311,8 @@ Partial Public Class MainWindow
             ChartX2 = XCanvasCh(BeginX + XTicks * ScaleX) + 0.01 * CanvasCh.Width
             ChartY1 = YCanvasCh(BottomY + Y * ScaleY)
             ChartY2 = ChartY1
-            sData &= " M " & ChartX1 & "," & ChartY1
-            sData &= " L " & ChartX2 & "," & ChartY2
+            sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             L = New Label 'Invert tick value
             ' Truncates to two decimals before formatting.
@@ -461,7 +462,7 @@ Partial Public Class MainWindow
                                 ' and Xds keeps the left waterline X.
                                 ChartX1 = Xw + ScaleX
                                 ChartY1 = Yw
-                                sData = " M " & XCanvasCh(ChartX1) & "," & YCanvasCh(ChartY1)
+                                sData = " M " & Convert.ToString(XCanvasCh(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY1), CultureInfo.InvariantCulture)
                                 Xds = Xw
                                 ' After the move-to, the next line segment must go to the current
                                 ' ground point, not back to the interpolated waterline.
@@ -472,7 +473,7 @@ Partial Public Class MainWindow
 
                             ChartX2 = Xw + ScaleX
                             ChartY2 = Yw
-                            sData &= " L " & XCanvasCh(ChartX2) & "," & YCanvasCh(ChartY2)
+                            sData &= " L " & Convert.ToString(XCanvasCh(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
 
                             If EGLFound Then
                                 ' Yds here holds the right waterline X, which is where the EGL
@@ -482,9 +483,9 @@ Partial Public Class MainWindow
                                 ' then back to the start.
                                 ChartX2 = Xds + ScaleX
                                 ChartY2 = Yw
-                                sData &= " L " & XCanvasCh(ChartX2) & "," & YCanvasCh(ChartY2)
+                                sData &= " L " & Convert.ToString(XCanvasCh(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
                                 EGLFound = False
-                                sData &= " L " & XCanvasCh(ChartX1) & "," & YCanvasCh(ChartY1)
+                                sData &= " L " & Convert.ToString(XCanvasCh(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY1), CultureInfo.InvariantCulture)
                                 pHg.Data = Geometry.Parse(sData)
                                 CanvasCh.Children.Add(pHg)
                                 If CheckEGLCh.IsChecked Then
@@ -497,11 +498,11 @@ Partial Public Class MainWindow
                                     ' The EGL is drawn at invert plus the first EGL table value,
                                     ' across the water surface width only.
                                     ChartY1 = ChInvEl(ChannelNumber) + ChannelEglTable(ChannelNumber, 0)
-                                    sData = " M " & XCanvasCh(ChartX1) & "," & YCanvasCh(ChartY1)
+                                    sData = " M " & Convert.ToString(XCanvasCh(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY1), CultureInfo.InvariantCulture)
 
                                     ChartX2 = Yds + ScaleX
                                     ChartY2 = ChartY1
-                                    sData &= " L " & XCanvasCh(ChartX2) & "," & YCanvasCh(ChartY2)
+                                    sData &= " L " & Convert.ToString(XCanvasCh(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
                                     pHg.Data = Geometry.Parse(sData)
                                     CanvasCh.Children.Add(pHg)
                                 End If
@@ -543,7 +544,7 @@ Partial Public Class MainWindow
         ChartX1 = StationElevation(1, 0, ChannelNumber)
         ChartY1 = StationElevation(1, 1, ChannelNumber)
 
-        sData = " M " & XCanvasCh(ChartX1) & "," & YCanvasCh(ChartY1)
+        sData = " M " & Convert.ToString(XCanvasCh(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY1), CultureInfo.InvariantCulture)
         For ItemIndex = 1 To MaxUserPts
 
             ChartX2 = StationElevation(ItemIndex, 0, ChannelNumber) 'X2 is the left sta
@@ -551,7 +552,7 @@ Partial Public Class MainWindow
             ' A slot with both station and elevation equal to zero is treated as empty and
             ' skipped.
             If ChartX2 > 0 Or ChartY2 > 0 Then
-                sData &= " L " & XCanvasCh(ChartX2 + 1 * ScaleX) & "," & YCanvasCh(ChartY2)
+                sData &= " L " & Convert.ToString(XCanvasCh(ChartX2 + 1 * ScaleX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
                 ' Keeps the last used point for the lead-out segment.
                 Xw = ChartX2 : Yw = ChartY2
             End If
@@ -560,7 +561,7 @@ Partial Public Class MainWindow
         ' Matching flat lead-out of one interval past the last used point.
         ChartX2 = Xw + 2 * ScaleX
         ChartY2 = Yw
-        sData &= " L " & XCanvasCh(ChartX2) & "," & YCanvasCh(ChartY2)
+        sData &= " L " & Convert.ToString(XCanvasCh(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
 
         pSC.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(pSC)
