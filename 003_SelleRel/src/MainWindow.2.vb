@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -177,8 +178,8 @@ Partial Public Class MainWindow
                 Ys += (1 / NGridLines)
                 ChartY1 = YCanvasCh(BottomY + Ys * ScaleY)
                 ChartY2 = ChartY1
-                sData = sData & " M " & ChartX1 & "," & ChartY1
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next
         Next
         Path1.Data = Geometry.Parse(sData)
@@ -200,8 +201,8 @@ Partial Public Class MainWindow
             ChartY1 = CSng(YCanvasCh(BottomY) + 0.01 * CanvasCh.Height)
             ChartX2 = ChartX1
             ChartY2 = YCanvasCh(TopY)
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             lbl1 = New Label
             lbl1.IsHitTestVisible = False
@@ -255,8 +256,8 @@ Partial Public Class MainWindow
 
             ChartY1 = YCanvasCh(BottomY + Y * ScaleY)
             ChartY2 = ChartY1
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             lbl1 = New Label
 
@@ -344,11 +345,11 @@ Partial Public Class MainWindow
             ' Entries 1 to NPointsCh form the curve. Entry 0 is the current point used below.
             ChartX1 = ChannelFlowTable(ChannelNumber, 1)
             ChartY1 = ChDepth(ChannelNumber, 1)
-            sData = " M " & XCanvasCh(ChartX1) & "," & YCanvasCh(ChartY1)
+            sData = " M " & Convert.ToString(XCanvasCh(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY1), CultureInfo.InvariantCulture)
             For ItemIndex = 2 To NPointsCh(ChannelNumber)
                 ChartX2 = ChannelFlowTable(ChannelNumber, ItemIndex)
                 ChartY2 = ChDepth(ChannelNumber, ItemIndex)
-                sData = sData & " L " & XCanvasCh(ChartX2) & "," & YCanvasCh(ChartY2)
+                sData = sData & " L " & Convert.ToString(XCanvasCh(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
             Next
             PathHc1.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(PathHc1)
@@ -367,14 +368,14 @@ Partial Public Class MainWindow
             ' curve, then down to BottomY.
             ChartX1 = X0
             ChartY1 = ChDepth(ChannelNumber, 0)
-            sData = " M " & XCanvasCh(ChartX1) & "," & YCanvasCh(ChartY1)
+            sData = " M " & Convert.ToString(XCanvasCh(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY1), CultureInfo.InvariantCulture)
             ChartX2 = ChannelFlowTable(ChannelNumber, 0)
             ChartY2 = ChDepth(ChannelNumber, 0)
-            sData = sData & " L " & XCanvasCh(ChartX2) & "," & YCanvasCh(ChartY2)
+            sData = sData & " L " & Convert.ToString(XCanvasCh(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
 
             ChartX2 = ChannelFlowTable(ChannelNumber, 0)
             ChartY2 = BottomY
-            sData = sData & " L " & XCanvasCh(ChartX2) & "," & YCanvasCh(ChartY2)
+            sData = sData & " L " & Convert.ToString(XCanvasCh(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
             PathQd1.Data = Geometry.Parse(sData)
             CanvasCh.Children.Add(PathQd1)
 
