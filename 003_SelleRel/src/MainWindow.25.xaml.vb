@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Controls
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -49,8 +50,8 @@ Partial Public Class MainWindow
         ChartX2 = XCanvas(22.25)
         ChartY2 = YCanvas(33)
 
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
@@ -87,14 +88,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(32)
         ChartX2 = XCanvas(17)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(13)
         ChartY1 = YCanvas(31)
         ChartX2 = XCanvas(16)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
         '======================================================================= 
@@ -110,8 +111,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(40)
         ChartX2 = XCanvas(93)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
@@ -144,14 +145,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(39)
         ChartX2 = XCanvas(87)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(81)
         ChartY1 = YCanvas(38)
         ChartX2 = XCanvas(86)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
         '======================================================================= 
@@ -168,13 +169,13 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(30)
         ChartX2 = XCanvas(35)
         ChartY2 = YCanvas(50)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(65)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(32)
         ChartX2 = XCanvas(80)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
         '======================================================================= 
@@ -189,11 +190,11 @@ Partial Public Class MainWindow
             ' which keeps it parallel to the barrel floor.
             ChartX1 = XCanvas(20)
             ChartY1 = YCanvas(23)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             ChartX2 = XCanvas(80)
             ChartY2 = YCanvas(25)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
 
             MyPath.Data = Geometry.Parse(sData)
@@ -213,16 +214,16 @@ Partial Public Class MainWindow
         ChartX2 = XCanvas(20)
         ChartY1 = YCanvas(20)
         ChartY2 = YCanvas(30)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(80)
         ChartY2 = YCanvas(32)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(22)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' This closes back to (20,20) by reusing ChartX1/ChartY1 from the start of the outline, so
         ' no other assignment to them may go between that point and here.
-        sData = sData & " L " & ChartX1 & "," & ChartY1
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
         'Culvert Length Arrow 
@@ -240,15 +241,15 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(19)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(15)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX1 = XCanvas(80)
         ChartY1 = YCanvas(21)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(17)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ' The dimension line rises 2 units over 60, the same as the barrel invert from (20,20) to
         ' (80,22), so it runs parallel 4 units below it. It is inset 1 unit at each end so the
@@ -257,8 +258,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(16)
         ChartX2 = XCanvas(79)
         ChartY2 = YCanvas(18)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ' The second call swaps the ends, so the same line gets a head at each end.
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
@@ -326,8 +327,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(33)
         ChartX2 = XCanvas(5)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
@@ -360,8 +361,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(20)
         ChartX2 = XCanvas(15)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
@@ -396,8 +397,8 @@ Partial Public Class MainWindow
             ChartY1 = YCanvas(23)
             ChartX2 = XCanvas(15)
             ChartY2 = ChartY1
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
             MyPath.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(MyPath)
@@ -429,8 +430,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(25)
         ChartX2 = XCanvas(30)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
@@ -506,18 +507,18 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(51)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(55)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(65)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(36)
         ChartY1 = YCanvas(54)
         ChartX2 = XCanvas(64)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         MyPath.Data = Geometry.Parse(sData)
@@ -551,8 +552,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(50)
         ChartX2 = XCanvas(30)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         MyPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(MyPath)
@@ -586,14 +587,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(22)
         ChartX2 = XCanvas(93)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(92)
         ChartY1 = YCanvas(39)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(23)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         MyPath.Data = Geometry.Parse(sData)
