@@ -4,6 +4,7 @@ Imports Microsoft.Win32
 Imports System.Windows.Media
 Imports System.IO
 Imports System.Xml.Serialization
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -50,7 +51,7 @@ Partial Public Class MainWindow
         ChartX1 = XCanvas(30)
         ChartY1 = YCanvas(19)
 
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         ChartX2 = XCanvas(38)
         ChartY2 = YCanvas(16)
@@ -58,9 +59,9 @@ Partial Public Class MainWindow
         G1 = ChartY1
         ' The control point shares the start's height, so the curve leaves the headwall level (y
         ' 19) horizontally. It then drops to y 16 at x 38 and runs flat to x 80.
-        sData = sData & " Q " & D1 & "," & G1 & "," & ChartX2 & "," & ChartY2
+        sData = sData & " Q " & Convert.ToString(D1, CultureInfo.InvariantCulture) & "," & Convert.ToString(G1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(80)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         aPathfixed.Data = Geometry.Parse(sData)
 
@@ -76,10 +77,10 @@ Partial Public Class MainWindow
         ' This is offset by one canvas unit from the slab's top edge (y 14), so the 3-thick line
         ' does not sit exactly on the slab outline.
         ChartY1 = YCanvas(14) + 1
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
         ChartX2 = XCanvas(80)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         aPathBottom.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(aPathBottom)
 
@@ -90,17 +91,17 @@ Partial Public Class MainWindow
         aPathTopSlab.StrokeThickness = 2
         ChartX1 = XCanvas(30)
         ChartY1 = YCanvas(14)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         ChartX2 = XCanvas(70)
         ChartY2 = ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(9)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX2 = ChartX1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
-        sData = sData & " L " & ChartX1 & "," & ChartY1
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         aPathTopSlab.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(aPathTopSlab)
 
@@ -114,19 +115,19 @@ Partial Public Class MainWindow
         aPathHeadwall.Fill = CulvBrush
         ChartX1 = XCanvas(10)
         ChartY1 = YCanvas(20.5)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         ChartY2 = ChartY1
         ChartX2 = XCanvas(30)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartY2 = YCanvas(14)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX2 = ChartX1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
-        sData = sData & " L " & ChartX1 & "," & ChartY1
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         aPathHeadwall.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(aPathHeadwall)
 
@@ -141,18 +142,18 @@ Partial Public Class MainWindow
         ' at x 30 (y 38 to 52) and 30 units wide at x 70 (y 30 to 60), which is 8 units of flare
         ' on each side over a 40-unit length.
         ChartY1 = YCanvas(52)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         ChartX2 = XCanvas(70)
         ChartY2 = YCanvas(60)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(30)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX2 = ChartX1
         ChartY2 = YCanvas(38)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
-        sData = sData & " L " & ChartX1 & "," & ChartY1
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         aPathTopSlab.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(aPathTopSlab)
@@ -165,19 +166,19 @@ Partial Public Class MainWindow
         aPathHeadwall.Fill = CulvBrush
         ChartX1 = XCanvas(10)
         ChartY1 = YCanvas(48)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         ChartY2 = ChartY1
         ChartX2 = XCanvas(30)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartY2 = YCanvas(42)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX2 = ChartX1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
-        sData = sData & " L " & ChartX1 & "," & ChartY1
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         aPathHeadwall.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(aPathHeadwall)
 
@@ -192,11 +193,11 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(57)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(60)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX2 = XCanvas(58)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         aPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(aPath)
@@ -242,19 +243,19 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(29)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(23)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(70)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY1 = YCanvas(26)
         ChartY2 = ChartY1
         ' The dimension line stops half a unit inside the extension lines at x 30 and 70.
         ChartX1 = XCanvas(30.5)
         ChartX2 = XCanvas(69.5)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' DrawLineArrow takes both x values first, then both y values. It is called once in each
         ' direction, one call per end of the dimension line.
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
@@ -285,20 +286,20 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(60)
         ChartX2 = XCanvas(75)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(71)
         ChartY1 = YCanvas(30)
         ChartX2 = XCanvas(75)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY1 = YCanvas(59)
         ChartY2 = YCanvas(31)
         ChartX1 = XCanvas(74)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' This follows the length dimension's pattern: ticks at the apron's outlet edges (y 60 and
         ' y 30), with the dimension line inset by one unit at each end.
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
@@ -330,14 +331,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(9)
         ChartX2 = XCanvas(75)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY1 = YCanvas(13)
         ChartY2 = YCanvas(9.5)
         ChartX1 = XCanvas(74)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' The dimension spans from just under the slab top (13) to just above its bottom (9.5).
         ' The tick at y 9 is level with the slab bottom.
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
@@ -369,15 +370,15 @@ Partial Public Class MainWindow
         ChartY2 = YCanvas(5)
         ChartX1 = XCanvas(50)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         ' The leader turns at y 5 and runs to x 53. The label is placed half a unit further, at x
         ' 53.5, centred on that height.
         ChartX2 = XCanvas(50)
-        sData = sData & " M " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(53)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         aPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(aPath)
@@ -404,8 +405,8 @@ Partial Public Class MainWindow
         ChartY2 = YCanvas(17)
         ChartX1 = XCanvas(74)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' There is only one call here, from y 17 toward y 19, unlike the two-way dimension lines.
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
 
