@@ -7,6 +7,7 @@ Imports System.Windows.Markup
 Imports C1.WPF
 Imports System.Math
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -42,16 +43,16 @@ Partial Public Class MainWindow
         tmpPath.Stroke = HGLBrush
         ChartX1 = XCanvas(30)
         ChartY1 = YCanvas(45)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(45)
         ChartY2 = YCanvas(35)
         ctrlX = XCanvas(40)
         ' The control point is level with the start, so the curve leaves the culvert horizontally;
         ' a quadratic Bezier starts out heading toward its control point.
         ctrlY = ChartY1
-        sData = sData & " Q " & ctrlX & "," & ctrlY & "," & ChartX2 & "," & ChartY2
+        sData = sData & " Q " & Convert.ToString(ctrlX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ctrlY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(90)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         tmpPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(tmpPath)
         ' This stroke runs from the culvert face at y=40 down to y=35, then back to x=30 along
@@ -61,14 +62,14 @@ Partial Public Class MainWindow
         tmpPath.Stroke = HGLBrush
         ChartX1 = XCanvas(30)
         ChartY1 = YCanvas(40)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(38)
         ChartY2 = YCanvas(35)
         ctrlX = XCanvas(35)
         ctrlY = ChartY1
-        sData = sData & " Q " & ctrlX & "," & ctrlY & "," & ChartX2 & "," & ChartY2
+        sData = sData & " Q " & Convert.ToString(ctrlX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ctrlY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(30)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         tmpPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(tmpPath)
         LBMPath = New Path
@@ -79,8 +80,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(32.5)
         ChartX2 = XCanvas(87)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' The arguments are x2, x1, y2, y1, the reverse of the segment just built.
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         LBMPath.Data = Geometry.Parse(sData)
@@ -91,14 +92,14 @@ Partial Public Class MainWindow
         tmpPath.StrokeThickness = 3.0
         ChartX1 = XCanvas(10)
         ChartY1 = YCanvas(40)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
         ChartX2 = XCanvas(30)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' The step from y=40 down to y=30 at x=30 is the drop measured by Drop Height. Level y=30
         ' is the ground that the scour hole is cut into.
         ChartY2 = YCanvas(30)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(80)
         ' The control point lies below yMin, but the curve stays inside the plot. With both ends
         ' at y=30 and the control point at y=-5, the curve's midpoint is 0.25*30 + 0.5*(-5) +
@@ -107,9 +108,9 @@ Partial Public Class MainWindow
         ' together with these values.
         ctrlY = YCanvas(-5)
         ctrlX = XCanvas(45)
-        sData = sData & " Q " & ctrlX & "," & ctrlY & "," & ChartX2 & "," & ChartY2
+        sData = sData & " Q " & Convert.ToString(ctrlX, CultureInfo.InvariantCulture) & "," & Convert.ToString(ctrlY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(90)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         tmpPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(tmpPath)
 
@@ -121,15 +122,15 @@ Partial Public Class MainWindow
         ' and its face lines up with the drop at x=30.
         ChartX1 = XCanvas(10)
         ChartY1 = YCanvas(50)
-        sData = " M " & ChartX1 & "," & ChartY1
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
         ChartX2 = XCanvas(30)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(40)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = ChartX1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
-        sData = sData & " L " & ChartX1 & "," & ChartY1
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         tmpPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(tmpPath)
 
@@ -144,20 +145,20 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(24)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(5)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(80)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY1 = YCanvas(6)
         ChartY2 = ChartY1
         ' The dimension runs from 31 to 79, one unit inside the extension lines at 30 and 80,
         ' which bound the 50-unit scour length.
         ChartX1 = XCanvas(31)
         ChartX2 = XCanvas(79)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' The same segment is passed in both directions, so each end serves once as the arrow end.
         ' The arguments are the two x values followed by the two y values.
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
@@ -192,14 +193,14 @@ Partial Public Class MainWindow
         ChartX2 = ChartX1
         ChartY1 = YCanvas(11)
         ChartY2 = YCanvas(8)
-        sData = " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY1 = YCanvas(9)
         ChartY2 = ChartY1
         ChartX1 = XCanvas(31)
         ChartX2 = XCanvas(49)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         LBMPath.Data = Geometry.Parse(sData)
@@ -228,14 +229,14 @@ Partial Public Class MainWindow
         ChartY2 = ChartY1
         ChartX1 = XCanvas(35)
         ChartX2 = XCanvas(75)
-        sData = " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY1 = YCanvas(29)
         ChartY2 = YCanvas(13)
         ChartX1 = XCanvas(50)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         LBMPath.Data = Geometry.Parse(sData)
@@ -264,14 +265,14 @@ Partial Public Class MainWindow
         ChartY2 = ChartY1
         ChartX1 = XCanvas(19)
         ChartX2 = XCanvas(29)
-        sData = " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY1 = YCanvas(39)
         ChartY2 = YCanvas(31)
         ChartX1 = XCanvas(20)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         LBMPath.Data = Geometry.Parse(sData)
@@ -302,13 +303,13 @@ Partial Public Class MainWindow
         ChartY2 = YCanvas(25)
         ChartX1 = XCanvas(84)
         ChartX2 = ChartX1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         ChartX2 = XCanvas(84)
-        sData = sData & " M " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(86)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         LBMPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(LBMPath)
         genLabel = New Label
