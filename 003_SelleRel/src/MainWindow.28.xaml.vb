@@ -7,6 +7,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 
 Partial Public Class MainWindow
@@ -56,13 +57,13 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(34)
         ChartX2 = XCanvas(90)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(26)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(10)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
-        sData = sData + " L " + CStr(ChartX1) + "," + CStr(ChartY1)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
 
@@ -77,8 +78,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(30)
         ChartX2 = XCanvas(90)
         ChartY2 = YCanvas(30)
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
 
@@ -92,8 +93,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(30)
         ChartX2 = XCanvas(90)
         ChartY2 = YCanvas(30)
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' The same dashed line is turned 20 degrees about its own midpoint at x 50, y 30, so the
         ' skewed base crosses the straight one at the centre. The angle is fixed and does not come
         ' from any input.
@@ -110,10 +111,10 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(30)
         ChartX2 = XCanvas(31.2)
         ChartY2 = YCanvas(39)
-        sData = " M " + CStr(XCanvas(30)) + "," + CStr(YCanvas(31))
+        sData = " M " + Convert.ToString(XCanvas(30), CultureInfo.InvariantCulture) + "," + Convert.ToString(YCanvas(31), CultureInfo.InvariantCulture)
         ' The arc runs from x 30, y 31 to x 31.2, y 39, the same points the arrowheads below start
         ' from. The flags give a 20 degree rotation, a small arc and sweep direction 1.
-        sData = sData + " A " + CStr(ChartX1) + "," + CStr(ChartY1) + ",20,0,1," + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " A " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture) + ",20,0,1," + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
         p = New Path()
@@ -169,13 +170,13 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(yMax + 5)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(yMin - 5)
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(65)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(yMax + 5)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
 
@@ -187,13 +188,13 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(yMax + 5)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(yMin - 5)
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(65)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvas(yMax + 5)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
 
@@ -205,14 +206,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(45)
         ChartX2 = XCanvas(65)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(35)
         ChartY1 = YCanvas(15)
         ChartX2 = XCanvas(65)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
 
@@ -225,14 +226,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(46)
         ChartX2 = XCanvas(65)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(35)
         ChartY1 = YCanvas(14)
         ChartX2 = XCanvas(65)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
 
@@ -246,8 +247,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(30)
         ChartX2 = XCanvas(9)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' Every flow arrow runs from smaller to larger x, so flow points the same way upstream (3
         ' to 9), downstream (91 to 97) and inside the section (47 to 53).
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
@@ -255,22 +256,22 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(30)
         ChartX2 = XCanvas(97)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         ChartX1 = XCanvas(47)
         ChartY1 = YCanvas(41)
         ChartX2 = XCanvas(53)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         ChartX1 = XCanvas(47)
         ChartY1 = YCanvas(19)
         ChartX2 = XCanvas(53)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
@@ -286,18 +287,18 @@ Partial Public Class MainWindow
         ChartY1 = YCanvas(46)
         ChartX2 = XCanvas(71)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY1 = YCanvas(14)
         ChartY2 = ChartY1
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvas(70)
         ChartY1 = YCanvas(45)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(15)
-        sData = sData + " M " + CStr(ChartX1) + "," + CStr(ChartY1)
-        sData = sData + " L " + CStr(ChartX2) + "," + CStr(ChartY2)
+        sData = sData + " M " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         ' Calling again with the ends swapped puts a head on both ends of the crest dimension,
         ' which runs from y 45 to 15.
