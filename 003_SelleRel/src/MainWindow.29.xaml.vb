@@ -1,5 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -41,13 +42,13 @@ Partial Public Class MainWindow
         ' The vertical axis runs from 60 down to 13, past the horizontal axis at 15, so the axes
         ' cross. DrawLineArrow takes both X values and then both Y values.
         ChartX1 = XCanvas(10) : ChartY1 = YCanvas(60) : ChartX2 = ChartX1 : ChartY2 = YCanvas(13)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         ' This line starts at 9, one unit left of the vertical axis at 10, to close the crossing.
         ChartX1 = XCanvas(9) : ChartY1 = YCanvas(15) : ChartX2 = XCanvas(90) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         P.Data = Media.Geometry.Parse(sData)
         CanvasCu.Children.Add(P)
@@ -89,8 +90,8 @@ Partial Public Class MainWindow
         P.Stroke = Media.Brushes.Green
         P.StrokeThickness = 2
         ChartX1 = XCanvas(9) : ChartY1 = YCanvas(45) : ChartX2 = XCanvas(61) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         P.Data = Media.Geometry.Parse(sData)
         CanvasCu.Children.Add(P)
 
@@ -115,8 +116,8 @@ Partial Public Class MainWindow
         P.Stroke = Media.Brushes.DarkSlateGray
         P.StrokeThickness = 2
         ChartX1 = XCanvas(9) : ChartY1 = YCanvas(25) : ChartX2 = XCanvas(40) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         P.Data = Media.Geometry.Parse(sData)
         CanvasCu.Children.Add(P)
 
@@ -142,11 +143,11 @@ Partial Public Class MainWindow
         P.Stroke = HGLBrush
         P.StrokeThickness = 3
         ChartX1 = XCanvas(11) : ChartY1 = YCanvas(16) : ChartX2 = XCanvas(80) : ChartY2 = YCanvas(53)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ' Both control points sit at x=45, the first at the start height and the second at the end
         ' height. The curve therefore leaves (11,16) flat, rises in an S, and arrives flat at
         ' (80,53), above the embankment line at 45.
-        sData = sData & " C " & XCanvas(45) & "," & ChartY1 & "," & XCanvas(45) & "," & ChartY2 & "," & ChartX2 & "," & ChartY2
+        sData = sData & " C " & Convert.ToString(XCanvas(45), CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(XCanvas(45), CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         P.Data = Media.Geometry.Parse(sData)
         CanvasCu.Children.Add(P)
 
@@ -202,8 +203,8 @@ Partial Public Class MainWindow
         P.StrokeThickness = 3
         ' Spans exactly between the channel walls at x=30 and x=70.
         ChartX1 = XCanvasCh(30) : ChartY1 = YCanvasCh(35) : ChartX2 = XCanvasCh(70) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         P.Data = Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -223,11 +224,11 @@ Partial Public Class MainWindow
         P.StrokeThickness = 1
         ' Two short lines centred on x=50, each narrower than the one above (45–55, then 47–53).
         ChartX1 = XCanvasCh(45) : ChartY1 = YCanvasCh(34) : ChartX2 = XCanvasCh(55) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(47) : ChartY1 = YCanvasCh(33) : ChartX2 = XCanvasCh(53) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         P.Data = Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -240,15 +241,15 @@ Partial Public Class MainWindow
         ' down to the invert at 25, bottom from 30 to 70, wall back up, bank to 80. The bottom
         ' width is 40 units and the depth is 15.
         ChartX1 = XCanvasCh(20) : ChartY1 = YCanvasCh(40) : ChartX2 = XCanvasCh(30) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(30) : ChartY2 = YCanvasCh(25)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(70)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(70) : ChartY2 = YCanvasCh(40)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
-        ChartX2 = XCanvasCh(80) : sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        ChartX2 = XCanvasCh(80) : sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         P.Data = Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -259,8 +260,8 @@ Partial Public Class MainWindow
         P.Fill = Media.Brushes.DimGray
         ' Stops at 29, one unit short of the wall at 30.
         ChartX1 = XCanvasCh(20) : ChartY1 = YCanvasCh(25) : ChartX2 = XCanvasCh(29) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         P.Data = Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
@@ -287,11 +288,11 @@ Partial Public Class MainWindow
         ' dimension line at x=79 runs from 26 to 39, one unit inside the invert (25) and the bank
         ' (40).
         ChartX1 = XCanvasCh(72) : ChartY1 = YCanvasCh(25) : ChartX2 = XCanvasCh(80) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(79) : ChartY1 = YCanvasCh(26) : ChartX2 = ChartX1 : ChartY2 = YCanvasCh(39)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         P.Data = Media.Geometry.Parse(sData)
@@ -318,14 +319,14 @@ Partial Public Class MainWindow
         ' Tick marks rise from 20 to 24 at both walls. The dimension line at 21 runs from 31 to
         ' 69, one unit inside each tick.
         ChartX1 = XCanvasCh(30) : ChartY1 = YCanvasCh(20) : ChartX2 = ChartX1 : ChartY2 = YCanvasCh(24)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(70) : ChartY1 = YCanvasCh(20) : ChartX2 = ChartX1 : ChartY2 = YCanvasCh(24)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(31) : ChartY1 = YCanvasCh(21) : ChartX2 = XCanvasCh(69) : ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         P.Data = Media.Geometry.Parse(sData)
