@@ -6,6 +6,7 @@ Imports System.Security.Cryptography
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -39,8 +40,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(41.0F)
         ChartX2 = XCanvasCh(74.0F)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         CurPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(CurPath)
 
@@ -71,14 +72,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(40.0F)
         ChartX2 = XCanvasCh(55.0F)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(47.0F)
         ChartY1 = YCanvasCh(39.0F)
         ChartX2 = XCanvasCh(53.0F)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         CurPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(CurPath)
 
@@ -93,18 +94,18 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(50.0F)
         ChartX2 = XCanvasCh(20.0F)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(40.0F)
         ChartY2 = YCanvasCh(20.0F)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(60.0F)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(80.0F)
         ChartY2 = YCanvasCh(50.0F)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(90.0F)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         CurPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(CurPath)
 
@@ -119,8 +120,8 @@ Partial Public Class MainWindow
         ' The line stops at x 38, 2 units short of the bed corner at x 40.
         ChartX2 = XCanvasCh(38.0F)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         CurPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(CurPath)
@@ -153,16 +154,16 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(20.0F)
         ChartX2 = XCanvasCh(90.0F)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' This runs 1 unit inside the bed (y 20) and the berm level (y 50) at each end, so the
         ' arrowheads do not overlap those lines.
         ChartX1 = XCanvasCh(89.0F)
         ChartY1 = YCanvasCh(21.0F)
         ChartX2 = ChartX1
         ChartY2 = YCanvasCh(49.0F)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         CurPath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -200,20 +201,20 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(15.0F)
         ChartX2 = ChartX1
         ChartY2 = YCanvasCh(19.0F)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(60.0F)
         ChartY1 = YCanvasCh(15.0F)
         ChartX2 = ChartX1
         ChartY2 = YCanvasCh(19.0F)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(41.0F)
         ChartY1 = YCanvasCh(16.0F)
         ChartX2 = XCanvasCh(59.0F)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         CurPath.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -244,22 +245,22 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(36.0F)
         ChartX2 = ChartX1
         ChartY2 = YCanvasCh(30.0F)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(32.0F)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         'Right Inclination Setup
         ChartX1 = XCanvasCh(68.0F)
         ChartY1 = YCanvasCh(30.0F)
         ChartX2 = XCanvasCh(72.0F)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartX2 = XCanvasCh(72.0F)
         ChartY2 = YCanvasCh(36.0F)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         CurPath.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(CurPath)
 
