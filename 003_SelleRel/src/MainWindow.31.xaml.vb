@@ -7,6 +7,7 @@ Imports C1.WPF
 Imports System.Windows.Media.Animation
 Imports C1.WPF.C1Chart
 Imports C1.WPF.C1Chart.Extended
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -45,8 +46,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(41)
         ChartX2 = XCanvasCh(64)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -75,14 +76,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(40)
         ChartX2 = XCanvasCh(55)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(47)
         ChartY1 = YCanvasCh(39)
         ChartX2 = XCanvasCh(53)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -97,16 +98,16 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(50)
         ChartX2 = XCanvasCh(30)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(50)
         ChartY2 = YCanvasCh(20)
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(70)
         ChartY2 = YCanvasCh(50)
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(80)
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
@@ -122,8 +123,8 @@ Partial Public Class MainWindow
         ' line.
         ChartX2 = XCanvasCh(48)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
@@ -155,16 +156,16 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(20)
         ChartX2 = XCanvasCh(80)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(79)
         ' Runs from 21 to 49, one unit inside the invert (20) and the bank level (50), so both
         ' arrowheads sit within the depth.
         ChartY1 = YCanvasCh(21)
         ChartX2 = ChartX1
         ChartY2 = YCanvasCh(49)
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         p.Data = Geometry.Parse(sData)
@@ -198,19 +199,19 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(36)
         ChartX2 = ChartX1
         ChartY2 = YCanvasCh(30)
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(42)
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(58)
         ChartY1 = YCanvasCh(30)
         ChartX2 = XCanvasCh(62)
         ChartY2 = ChartY1
-        sData = sData + " M " & ChartX1 & "," & ChartY1
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(62)
         ChartY2 = YCanvasCh(36)
-        sData = sData + " L " & ChartX2 & "," & ChartY2
+        sData = sData + " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCh.Children.Add(p)
 
