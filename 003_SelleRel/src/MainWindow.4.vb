@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -54,8 +55,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(55)
         ChartX2 = ChartX1
         ChartY2 = YCanvasCh(14)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' DrawLineArrow takes both X values first, then both Y values. The head goes on the first
         ' point (ChartX1, ChartY1), the top of the axis. It must run before Geometry.Parse below,
         ' or the head is not part of this path.
@@ -66,8 +67,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(15)
         ChartX2 = XCanvasCh(90)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' The arguments are swapped relative to the vertical axis, so the head lands at the x = 90
         ' end.
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
@@ -148,8 +149,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(35)
         ChartX2 = XCanvasCh(70)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         P.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
@@ -179,14 +180,14 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(34)
         ChartX2 = XCanvasCh(55)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX1 = XCanvasCh(47)
         ChartY1 = YCanvasCh(33)
         ChartX2 = XCanvasCh(53)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         P.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
 
@@ -200,27 +201,27 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(40)
         ChartX2 = XCanvasCh(30)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvasCh(30)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(40)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(45)
         ChartY2 = YCanvasCh(20)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(60)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = YCanvasCh(25)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvasCh(70)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         '  channel go up to bank bot
         ChartY2 = YCanvasCh(40)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' channel bank top
         ChartX2 = XCanvasCh(80)
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         P.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
@@ -316,8 +317,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(60)
         ChartX2 = ChartX1
         ChartY2 = YCanvasCh(13)
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
 
         ' horizontal flow axis
@@ -325,8 +326,8 @@ Partial Public Class MainWindow
         ChartY1 = YCanvasCh(15)
         ChartX2 = XCanvasCh(90)
         ChartY2 = ChartY1
-        sData = sData & " M " & ChartX1 & "," & ChartY1
-        sData = sData & " L " & ChartX2 & "," & ChartY2
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
 
 
@@ -374,7 +375,7 @@ Partial Public Class MainWindow
         ChartX2 = XCanvasCh(80)
         ChartY2 = YCanvasCh(53)
 
-        sData = sData & " M " & ChartX1 & "," & ChartY1
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         Dim X3, Y3 As Single
         X3 = XCanvasCh(50)
@@ -386,7 +387,7 @@ Partial Public Class MainWindow
         ' This is a cubic Bezier ("C" control1, control2, end). It runs from (11,16) to (80,53)
         ' with control points (50,53) and (45,50). The curve leaves the origin heading right and
         ' flattens toward the end.
-        sData = sData & " C " & X3 & "," & Y3 & "," & DnX3 & "," & DnY3 & "," & ChartX2 & "," & ChartY2
+        sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnX3, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnY3, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         P.Data = System.Windows.Media.Geometry.Parse(sData)
         CanvasCh.Children.Add(P)
@@ -455,11 +456,11 @@ Partial Public Class MainWindow
         Y4 = DnYcrd - AW * Math.Sin(AngPerp)
         X3 = DnXcrd - AW * Math.Cos(AngPara)
         X4 = DnXcrd - AW * Math.Cos(AngPerp)
-        sData = sData & " M " & X3 & "," & Y3
-        sData = sData & " L " & DnXcrd & "," & DnYcrd
+        sData = sData & " M " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(DnXcrd, CultureInfo.InvariantCulture) & "," & Convert.ToString(DnYcrd, CultureInfo.InvariantCulture)
         ' Z closes the triangle so that a Fill on the owning Path can paint it. The axis path has
         ' no Fill, so its heads are outlines only.
-        sData = sData & " L " & X4 & "," & Y4 & " Z"
+        sData = sData & " L " & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y4, CultureInfo.InvariantCulture) & " Z"
         ' z - Close / fill path connects with last point of path
 
     End Sub
