@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -165,8 +166,8 @@ Partial Public Class MainWindow
                 S = S + 1 / Div
                 ChartY1 = YCanvas(BottomY + (S) * ScaleY)
                 ChartY2 = ChartY1
-                sData = sData & " M " & ChartX1 & "," & ChartY1
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next QIndex
         Next ItemIndex
         'Gridlines end
@@ -193,8 +194,8 @@ Partial Public Class MainWindow
             ChartY1 = YCanvas(BottomY) + 0.01 * CanvasCu.Height
             ChartX2 = ChartX1
             ChartY2 = YCanvas(TopY)
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             '
             labelL = New Label
             labelL.IsHitTestVisible = False
@@ -240,8 +241,8 @@ Partial Public Class MainWindow
             '
             ChartY1 = YCanvas(BottomY + (Y) * ScaleY)
             ChartY2 = ChartY1
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'Labels
             labelL = New Label
             ' Y labels count from the centreline, truncated to two decimals; the same value is
@@ -359,7 +360,7 @@ Partial Public Class MainWindow
             'Start at outside corner
             ChartX1 = XCanvas(EndY) - 3
             ChartY1 = YCanvas(BeginY + PSpan(CulvNo) * 0.5 + CulvSpan) + 3
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             '
             'Draw headwall start right-opening-curve top
             ChartX2 = XCanvas(EndY + ScourLoc(CulvNo))
@@ -368,7 +369,7 @@ Partial Public Class MainWindow
             CtlY1 = ChartY1
             CtlX2 = CtlX1
             CtlY2 = YCanvas(BeginY + ScourWidth(CulvNo) * 0.5)
-            sData = sData & " C " & CtlX1 & "," & CtlY1 & "," & CtlX2 & "," & CtlY2 & "," & ChartX2 & "," & ChartY2
+            sData = sData & " C " & Convert.ToString(CtlX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'Draw water level start right-opening-curve bottom
             ChartX2 = XCanvas(EndY + ScourLength(CulvNo))
             ChartY2 = YCanvas(BeginY + PSpan(CulvNo) * 0.5 + CulvSpan)
@@ -376,18 +377,18 @@ Partial Public Class MainWindow
             CtlY1 = YCanvas(BeginY + ScourWidth(CulvNo) * 0.5)
             CtlX2 = CtlX1
             CtlY2 = ChartY2
-            sData = sData & " C " & CtlX1 & "," & CtlY1 & "," & CtlX2 & "," & CtlY2 & "," & ChartX2 & "," & ChartY2
+            sData = sData & " C " & Convert.ToString(CtlX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ' Past the hole the channel runs at barrel-group width to the end of the X axis, then
             ' crosses to the other side.
             ChartX2 = XCanvas(BeginX + ScaleX * XTicks)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartY2 = YCanvas(BeginY - PSpan(CulvNo) * 0.5 - CulvSpan)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             '
             'Draw water level start right-opening-curve bottom
             ChartY2 = YCanvas(BeginY - PSpan(CulvNo) * 0.5 - CulvSpan)
             ChartX2 = XCanvas(EndY + ScourLength(CulvNo))
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             '
             'Draw water level start right-opening-curve top
             ChartX2 = XCanvas(EndY + ScourLoc(CulvNo))
@@ -396,7 +397,7 @@ Partial Public Class MainWindow
             CtlY1 = YCanvas(BeginY - PSpan(CulvNo) * 0.5 - CulvSpan)
             CtlX2 = CtlX1
             CtlY2 = ChartY2
-            sData = sData & " C " & CtlX1 & "," & CtlY1 & "," & CtlX2 & "," & CtlY2 & "," & ChartX2 & "," & ChartY2
+            sData = sData & " C " & Convert.ToString(CtlX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             '
             'Draw final start coner headwall
             ChartX2 = ChartX1
@@ -405,9 +406,9 @@ Partial Public Class MainWindow
             CtlY1 = YCanvas(BeginY - ScourWidth(CulvNo) * 0.5)
             CtlX2 = CtlX1
             CtlY2 = ChartY2
-            sData = sData & " C " & CtlX1 & "," & CtlY1 & "," & CtlX2 & "," & CtlY2 & "," & ChartX2 & "," & ChartY2
+            sData = sData & " C " & Convert.ToString(CtlX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlY1, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(CtlY2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'Draw to startcorner
-            sData = sData & " L " & ChartX1 & "," & ChartY1
+            sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             magen.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(magen)
 
@@ -469,14 +470,14 @@ Partial Public Class MainWindow
             ChartX2 = XCanvas(EndY)
             ChartY1 = YCanvas(BeginY - PSpan(CulvNo) * 0.5 + culvwsbottom)
             ChartY2 = ChartY1
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartY2 = YCanvas(BeginY + PSpan(CulvNo) * 0.5 + culvwsbottom)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'Return back start point
-            sData = sData & " L " & ChartX1 & "," & ChartY1
+            sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             CuPath.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(CuPath)
         Next QIndex
