@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -215,8 +216,8 @@ Partial Public Class MainWindow
                 Ys += CSng(1) / Lines
                 ChartY1 = YCanvas(BottomY + Ys * ScaleY)
                 ChartY2 = ChartY1
-                sData &= " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next
 
         Next
@@ -252,8 +253,8 @@ Partial Public Class MainWindow
             ChartX2 = ChartX1
             ChartY2 = YCanvas(TopY)
 
-            sData &= " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             Txt1 = New Label()
             Txt1.IsHitTestVisible = False
@@ -315,8 +316,8 @@ Partial Public Class MainWindow
             ChartY1 = YCanvas(BottomY + I * ScaleY)
             ChartY2 = ChartY1
 
-            sData &= " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             Txt1 = New Label()
             ' Values are relative to the centerline and are truncated, not rounded, to two
@@ -447,31 +448,31 @@ Partial Public Class MainWindow
         ' drop it is a plain trapezoid.
         ChartX1 = XCanvas(OriginX) - 2
         ChartY1 = YCanvas(CSng(OriginY + ScourApronWUp * 0.5))
-        sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         If DropY > 0 Then
             ChartX2 = XCanvas(OriginX + DropY)
             ChartY2 = ChartY1
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         End If
 
         ChartX2 = XCanvas(OriginX + ScourApronL(CulvNo))
         ChartY2 = YCanvas(CSng(OriginY + ScourApronW(CulvNo) * 0.5))
-        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         ChartY2 = YCanvas(CSng(OriginY - ScourApronW(CulvNo) * 0.5))
-        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
         If DropY > 0 Then
             ChartX2 = XCanvas(OriginX + DropY)
             ChartY2 = YCanvas(CSng(OriginY - ScourApronWUp * 0.5))
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         End If
 
         ChartX2 = ChartX1
         ChartY2 = YCanvas(CSng(OriginY - ScourApronWUp * 0.5))
-        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
-        sData &= " L " & CStr(ChartX1) & "," & CStr(ChartY1)
+        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
         ApronPath.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(ApronPath)
@@ -522,49 +523,49 @@ Partial Public Class MainWindow
             ' The top edge is the inner face of the outermost barrel wall: half a barrel plus XZw
             ' from the centerline, less CulvC.
             ChartY1 = YCanvas(CSng(OriginY + CulvXL * 0.5 + XZw - CulvC))
-            sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             ChartX2 = XCanvas(OriginX)
             ChartY2 = ChartY1
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             If DropY > 0 Then
                 ChartX2 = XCanvas(OriginX + DropY)
                 ChartY2 = ChartY1
-                sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             End If
 
             ChartX2 = XCanvas(OriginX + ScourApronL(CulvNo))
             ' The water band narrows to 90% of the apron width at the apron end and runs one
             ' x-step past it.
             ChartY2 = YCanvas(CSng(OriginY + ScourApronW(CulvNo) * 0.45))
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             ChartX2 = XCanvas(OriginX + ScourApronL(CulvNo) + ScaleX)
             ChartY2 = YCanvas(CSng(OriginY + ScourApronW(CulvNo) * 0.45))
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             ChartX2 = XCanvas(OriginX + ScourApronL(CulvNo) + ScaleX)
             ChartY2 = YCanvas(CSng(OriginY - ScourApronW(CulvNo) * 0.45))
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             ChartX2 = XCanvas(OriginX + ScourApronL(CulvNo))
             ChartY2 = YCanvas(CSng(OriginY - ScourApronW(CulvNo) * 0.45))
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             If DropY > 0 Then
                 ChartX2 = XCanvas(OriginX + DropY)
                 ChartY2 = YCanvas(CSng(OriginY - CulvXL * 0.5 - XZw + CulvC))
-                sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             End If
 
             ChartX2 = XCanvas(OriginX)
             ChartY2 = YCanvas(CSng(OriginY - CulvXL * 0.5 - XZw + CulvC))
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             ChartX2 = ChartX1
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
-            sData &= " L " & CStr(ChartX1) & "," & CStr(ChartY1)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             HydL.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(HydL)
@@ -647,8 +648,8 @@ Partial Public Class MainWindow
             ChartY1 = YCanvas(CSng(OriginY - CulvXL * 0.5 + HStart))
             ChartX2 = XCanvas(OriginX)
             ChartY2 = ChartY1
-            sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             ' Follow culvert profile
 
@@ -661,28 +662,28 @@ Partial Public Class MainWindow
                     Case 1, 7   ' Square entrance
 
                         ChartY2 = YCanvas(CSng(OriginY - CulvXL * 0.5 + CulvC + HStart))
-                        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                         ' The end face is set back half a barrel width between walls of thickness
                         ' CulvC.
                         ChartX2 = XCanvas(CSng(OriginX - CulvXL * 0.5))
-                        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                         ChartY2 = YCanvas(CSng(OriginY + CulvXL * 0.5 - CulvC + HStart))
-                        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                         ChartX2 = XCanvas(OriginX)
-                        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                         ChartY2 = YCanvas(CSng(OriginY + CulvXL * 0.5 + HStart))
-                        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     Case Else
 
                         ' Slightly rounded inlet edge
 
                         ChartY2 = YCanvas(CSng(OriginY - CulvXL * 0.5 + CulvC + HStart))
-                        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                         Dim QX, QY As Single
                         ' The curve's control point is three quarters of a barrel width behind
@@ -693,10 +694,10 @@ Partial Public Class MainWindow
                         ChartX2 = XCanvas(OriginX)
                         ChartY2 = YCanvas(CSng(OriginY + CulvXL * 0.5 - CulvC + HStart))
 
-                        sData &= " Q " & CStr(QX) & "," & CStr(QY) & "," & CStr(ChartX2) & "," & CStr(ChartY2)
+                        sData &= " Q " & Convert.ToString(QX, CultureInfo.InvariantCulture) & "," & Convert.ToString(QY, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                         ChartY2 = YCanvas(CSng(OriginY + CulvXL * 0.5 + HStart))
-                        sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                        sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 End Select
 
@@ -706,14 +707,14 @@ Partial Public Class MainWindow
 
                 ChartY2 = YCanvas(CSng(OriginY + CulvXL * 0.5 + HStart))
                 ' Any InlEdge other than 2 draws a straight end at OriginX.
-                sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             End If
 
             ChartX2 = ChartX1
-            sData &= " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
-            sData &= " L " & CStr(ChartX1) & "," & CStr(ChartY1)
+            sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             CuPath.Data = Geometry.Parse(sData)
 
