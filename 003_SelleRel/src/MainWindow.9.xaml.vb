@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -194,8 +195,8 @@ Partial Public Class MainWindow
                 YPosInInches = YPosInInches + 1 / J
                 ChartY1 = YCanvas(BottomY + YPosInInches * ScaleY)
                 ChartY2 = ChartY1
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next
         Next
         Path1.Data = Geometry.Parse(sData)
@@ -218,8 +219,8 @@ Partial Public Class MainWindow
             ChartY1 = YCanvas(BottomY) + 0.01 * CanvasCu.Height
             ChartX2 = ChartX1
             ChartY2 = YCanvas(TopY)
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             FigLabel = New Label
             FigLabel.IsHitTestVisible = False
             ' Distance labels are relative to the outlet. Example: with ScaleX 10 they read -20,
@@ -261,8 +262,8 @@ Partial Public Class MainWindow
             ChartX2 = XCanvas(BeginX + XTicks * ScaleX) + 0.01 * CanvasCu.Width
             ChartY1 = YCanvas(BottomY + YTick * ScaleY)
             ChartY2 = ChartY1
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             FigLabel = New Label
             ' Values are truncated, not rounded, to two decimals. Example: 12.349 shows as 12.34.
             FigLabel.Content = Format(Fix((BottomY + YTick * ScaleY) * 100.0!) / 100.0!, UnitFormat)
@@ -377,7 +378,7 @@ Partial Public Class MainWindow
                     ' edge, down to BottomY, back to the outlet, and up to the lower landing
                     ' level. From there it goes out to HGW2 and curves back to the outlet invert
                     ' before closing.
-                    sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(Zz + HGW)
                     If StartHG(CulvNo).StartsWith("Channel") = True Then
                         ' ChartY2 holds an elevation here, not a canvas y; it is converted after
@@ -403,26 +404,26 @@ Partial Public Class MainWindow
                     ' curve leaves the outlet horizontally.
                     XEmb = XCanvas(Zz + HGW * 0.75)
                     YEmb = ChartY1
-                    sData = sData & " Q " & CStr(XEmb) & "," & CStr(YEmb) & "," & CStr(ChartX2) & "," & CStr(ChartY2)
+                    sData = sData & " Q " & Convert.ToString(XEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(BeginX + XTicks * ScaleX)
-                    sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartY2 = YCanvas(BottomY)
-                    sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(Zz)
-                    sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ' This keeps the lower edge of the fill from rising above the outlet invert
                     ' plus embed depth.
                     If ZC > InvD(CulvNo) + DepthOfEmbed Then ZC = InvD(CulvNo) + DepthOfEmbed
                     ChartY2 = YCanvas(ZC)
-                    sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(Zz + HGW2)
-                    sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
                     ChartX2 = XCanvas(Zz)
                     XEmb = XCanvas(Zz + HGW2 * 0.75)
                     YEmb = ChartY2
-                    sData = sData & " Q " & CStr(XEmb) & "," & CStr(YEmb) & "," & CStr(ChartX2) & "," & CStr(ChartY2)
-                    sData = sData & " L " & CStr(ChartX1) & "," & CStr(ChartY1)
+                    sData = sData & " Q " & Convert.ToString(XEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                     Path13.Data = Geometry.Parse(sData)
                     CanvasCu.Children.Add(Path13)
                 End If
@@ -439,12 +440,12 @@ Partial Public Class MainWindow
         ' The left edge sits Zz upstream of the outlet, so its invert is raised by slope times Zz.
         ChartY1 = InvD(CulvNo) + SLInv(CulvNo) * Zz + DepthOfEmbed
         ChartY1 = YCanvas(ChartY1)
-        sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(BottomY)
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(BeginX + XTicks * ScaleX)
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' ZBed is set here and reused by the apron line and the scour dimension below, so it must
         ' stay ahead of them. The channel invert is clamped to BottomY and, unlike the other
         ' branch, gets no embed depth.
@@ -458,9 +459,9 @@ Partial Public Class MainWindow
             ZBed = InvD(CulvNo) - ScourDropHt(CulvNo) + DepthOfEmbed
             ChartY2 = YCanvas(ZBed)
         End If
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(Zz + ScourLength(CulvNo))
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(Zz + ScourLoc(CulvNo))
         ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed - ScourDropHt(CulvNo) - ScourDepth(CulvNo))
 
@@ -470,15 +471,15 @@ Partial Public Class MainWindow
         YEmb = YCanvas(ZBed)
         XEmb1 = XEmb
         YEmb1 = YCanvas(InvD(CulvNo) + DepthOfEmbed - ScourDropHt(CulvNo) - ScourDepth(CulvNo))
-        sData = sData & " C " & CStr(XEmb) & "," & CStr(YEmb) & "," & CStr(XEmb1) & "," & CStr(YEmb1) & "," & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " C " & Convert.ToString(XEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(XEmb1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(Zz)
         ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
         XEmb = XCanvas(Zz + ScourDepth(CulvNo) * 0.25)
         YEmb1 = YCanvas(InvD(CulvNo) + DepthOfEmbed - ScourDropHt(CulvNo))
         XEmb1 = XEmb
         YEmb = YCanvas(InvD(CulvNo) + DepthOfEmbed - ScourDropHt(CulvNo) - ScourDepth(CulvNo))
-        sData = sData & " C " & CStr(XEmb) & "," & CStr(YEmb) & "," & CStr(XEmb1) & "," & CStr(YEmb1) & "," & CStr(ChartX2) & "," & CStr(ChartY2)
-        sData = sData & " L " & CStr(ChartX1) & "," & CStr(ChartY1)
+        sData = sData & " C " & Convert.ToString(XEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(XEmb1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         Path4.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(Path4)
 
@@ -488,10 +489,10 @@ Partial Public Class MainWindow
         Path4.StrokeThickness = 3.0
         ChartX1 = XCanvas(BeginX + XTicks * ScaleX)
         ChartY1 = YCanvas(ZBed)
-        sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(Zz + ScourLength(CulvNo))
         ChartY2 = ChartY1
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(Zz + ScourLoc(CulvNo))
         ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed - ScourDropHt(CulvNo) - ScourDepth(CulvNo))
 
@@ -499,14 +500,14 @@ Partial Public Class MainWindow
         YEmb = YCanvas(ZBed)
         XEmb1 = XEmb
         YEmb1 = YCanvas(InvD(CulvNo) + DepthOfEmbed - ScourDropHt(CulvNo) - ScourDepth(CulvNo))
-        sData = sData & " C " & CStr(XEmb) & "," & CStr(YEmb) & "," & CStr(XEmb1) & "," & CStr(YEmb1) & "," & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " C " & Convert.ToString(XEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(XEmb1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(Zz)
         ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
         XEmb = XCanvas(Zz + ScourDepth(CulvNo) * 0.25)
         YEmb1 = YCanvas(InvD(CulvNo) + DepthOfEmbed - ScourDropHt(CulvNo))
         XEmb1 = XEmb
         YEmb = YCanvas(InvD(CulvNo) + DepthOfEmbed - ScourDropHt(CulvNo) - ScourDepth(CulvNo))
-        sData = sData & " C " & CStr(XEmb) & "," & CStr(YEmb) & "," & CStr(XEmb1) & "," & CStr(YEmb1) & "," & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " C " & Convert.ToString(XEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb, CultureInfo.InvariantCulture) & "," & Convert.ToString(XEmb1, CultureInfo.InvariantCulture) & "," & Convert.ToString(YEmb1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         Path4.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(Path4)
 
@@ -524,16 +525,16 @@ Partial Public Class MainWindow
         XEmb = BeginX + XTicks * ScaleX
         XEmb1 = Zz + ScourLength(CulvNo)
         ChartX2 = XCanvas(XEmb1 + (XEmb - XEmb1) * 0.5)
-        sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' The vertical leg sits 20 px left of that end and 6 px inside both levels. It is arrowed
         ' in both directions.
         ChartY1 = ChartY1 - 6.0!
         ChartY2 = YCanvas(ZBed) + 6.0!
         ChartX1 = ChartX2 - 20.0!
         ChartX2 = ChartX1
-        sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
         DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
         Path4.Data = Geometry.Parse(sData)
@@ -578,13 +579,13 @@ Partial Public Class MainWindow
         Shape1.Stroke = Brushes.Gray
         ChartX1 = XCanvas(BeginX)
         ChartY1 = YCanvas(InvD(CulvNo) + (SLInv(CulvNo) * Zz) + PRise(CulvNo) + DepthOfEmbed)
-        sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
+        sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(InvD(CulvNo) + (SLInv(CulvNo) * Zz))
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartX2 = XCanvas(Zz)
         ChartY2 = YCanvas(InvD(CulvNo))
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ' InlEdge 2 pulls the outlet top back by 75% of rise plus embed depth, giving a sloped
         ' end.
         If InlEdge(CulvNo) = 2 Then
@@ -594,8 +595,8 @@ Partial Public Class MainWindow
             ChartX2 = XCanvas(Zz)
             ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed + PRise(CulvNo))
         End If
-        sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
-        sData = sData & " L " & CStr(ChartX1) & "," & CStr(ChartY1)
+        sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         Shape1.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(Shape1)
 
@@ -607,10 +608,10 @@ Partial Public Class MainWindow
             Shape1.StrokeDashArray = LineDashArray
             ChartX1 = XCanvas(BeginX)
             ChartY1 = YCanvas(InvD(CulvNo) + (SLInv(CulvNo) * Zz) + DepthOfEmbed)
-            sData = " M " & CStr(ChartX1) & "," & CStr(ChartY1)
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(Zz)
             ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
-            sData = sData & " L " & CStr(ChartX2) & "," & CStr(ChartY2)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Shape1.Data = Geometry.Parse(sData)
             CanvasCu.Children.Add(Shape1)
         End If
