@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits Window
@@ -239,8 +240,8 @@ Partial Public Class MainWindow
                     yTW += 1 / ytext
                     ChartY1 = YCanvas(BottomY + yTW * ScaleY)
                     ChartY2 = ChartY1
-                    sData = sData & " M " & ChartX1 & "," & ChartY1
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Next
             Next
             Path1.Data = System.Windows.Media.Geometry.Parse(sData)
@@ -266,8 +267,8 @@ Partial Public Class MainWindow
                 ChartY1 = YCanvas(BottomY) + 0.01 * CanvasCu.Height
                 ChartX2 = ChartX1
                 ChartY2 = YCanvas(TopY)
-                sData = sData & " M " & ChartX1 & "," & ChartY1
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 t = New System.Windows.Controls.Label
                 t.IsHitTestVisible = False
@@ -313,8 +314,8 @@ Partial Public Class MainWindow
                 ChartX2 = XCanvas(BeginX + XTicks * ScaleX) + 0.01 * CanvasCu.Width
                 ChartY1 = YCanvas(BottomY + TickNo * ScaleY)
                 ChartY2 = ChartY1
-                sData = sData & " M " & ChartX1 & "," & ChartY1
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'Draw the left scale label
                 t = New System.Windows.Controls.Label
                 ' Fix(x * 100) / 100 truncates to two decimals before formatting. Example: 94.999
@@ -435,7 +436,7 @@ Partial Public Class MainWindow
                     'HydraulicGrade line in feet
                     ChartX1 = XCanvas(BeginX)
                     ChartY1 = YCanvas(HglDown(CulvNo))
-                    sData = " M " & ChartX1 & "," & ChartY1
+                    sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                     ' The water surface is a quadratic curve from the HGL at the left edge to the
                     ' tailwater level SF past the outlet. The control point at HGL height makes
                     ' the curve leave level.
@@ -464,33 +465,33 @@ Partial Public Class MainWindow
                     'Define the 4 Quadradic control points in the geometry with the following X,Y pairs:
                     XCanv2 = XCanvas(xtext + SF * 0.75)
                     YCanv2 = ChartY1
-                    sData = sData & " Q " & XCanv2 & "," & YCanv2 & "," & ChartX2 & "," & ChartY2
+                    sData = sData & " Q " & Convert.ToString(XCanv2, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanv2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     'Draw the Bottom Hatch and add to the DstrWaterSf
                     ChartX2 = XCanvas(BeginX + XTicks * ScaleX)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartY2 = YCanvas(InvD(CulvNo) - ScourDropHt(CulvNo))
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartX2 = XCanvas(xtext)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ' Draw the upstream v line
                     If YCanv1 > InvD(CulvNo) + DepthOfEmbed Then YCanv1 = InvD(CulvNo) + DepthOfEmbed
                     ChartY2 = YCanvas(YCanv1)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ' SoftW sets how far the lower curve reaches past the outlet before returning
                     ' to the invert.
                     ChartX2 = XCanvas(xtext + SoftW)
-                    sData = sData & " L " & ChartX2 & "," & ChartY2
+                    sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
                     ChartX2 = XCanvas(xtext)
                     XCanv3 = XCanvas(xtext + SoftW * 0.75)
                     YCanv2 = ChartY2
-                    sData = sData & " Q " & XCanv3 & "," & YCanv2 & "," & ChartX2 & "," & ChartY2
+                    sData = sData & " Q " & Convert.ToString(XCanv3, CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanv2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     'Go to the left upstream edge of the water surface and close the polygon      
-                    sData = sData & " L " & ChartX1 & "," & ChartY1
+                    sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                     Path2.Data = System.Windows.Media.Geometry.Parse(sData)
                     CanvasCu.Children.Add(Path2)
@@ -508,12 +509,12 @@ Partial Public Class MainWindow
             ' Example: 0.01 * 10 puts it 0.1 above InvD.
             ChartY1 = InvD(CulvNo) + SLInv(CulvNo) * xtext + DepthOfEmbed
             ChartY1 = YCanvas(ChartY1)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
             ChartY2 = YCanvas(BottomY)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(BeginX + XTicks * ScaleX)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             If StartHG(CulvNo).StartsWith("Channel") Then
                 ZCoord = Val(Right(StartHG(CulvNo), 2))
                 ChartY2 = ChInvEl(ZCoord)
@@ -525,14 +526,14 @@ Partial Public Class MainWindow
                 BankElev = InvD(CulvNo) - ScourDropHt(CulvNo) + DepthOfEmbed
                 ChartY2 = YCanvas(BankElev)
             End If
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'Draw the line below the culvert apron
             ChartX2 = XCanvas(xtext)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'New the second half of the form to close
-            sData = sData & " L " & ChartX1 & "," & ChartY1
+            sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             Path12.Data = System.Windows.Media.Geometry.Parse(sData)
             CanvasCu.Children.Add(Path12)
 
@@ -544,15 +545,15 @@ Partial Public Class MainWindow
             ' Start one pixel left of the outlet so the apron meets the culvert without a gap.
             ChartX1 = XCanvas(xtext) - 1
             ChartY1 = YCanvas(InvD(CulvNo) - ScourDropHt(CulvNo) + DepthOfEmbed)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(xtext + ScourApronL(CulvNo))
             ChartY2 = ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartY2 = YCanvas(InvD(CulvNo) - ScourDropHt(CulvNo) - ScourApronD(CulvNo) + DepthOfEmbed)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
-            sData = sData & " L " & ChartX1 & "," & ChartY1
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             Path1.Data = System.Windows.Media.Geometry.Parse(sData)
             CanvasCu.Children.Add(Path1)
 
@@ -570,16 +571,16 @@ Partial Public Class MainWindow
             C = BeginX + XTicks * ScaleX
             B = xtext + ScourApronL(CulvNo)
             ChartX2 = XCanvas(B + (C - B) * 0.5)
-            sData = " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ' Canvas y grows downward, so these 6-pixel insets make the arrow tips stop short of
             ' each apron face.
             ChartY1 = ChartY1 - 6
             ChartY2 = YCanvas(InvD(CulvNo) - ScourDropHt(CulvNo) + DepthOfEmbed) + 6
             ChartX1 = ChartX2 - 20
             ChartX2 = ChartX1
-            sData = sData & " M " & ChartX1 & "," & ChartY1
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'Add Arrow heads
             DrawLineArrow(ChartX1, ChartX2, ChartY1, ChartY2)
             DrawLineArrow(ChartX2, ChartX1, ChartY2, ChartY1)
@@ -627,13 +628,13 @@ Partial Public Class MainWindow
             Path1.Stroke = Brushes.Gray
             ChartX1 = XCanvas(BeginX)
             ChartY1 = YCanvas(InvD(CulvNo) + SLInv(CulvNo) * xtext + PRise(CulvNo) + DepthOfEmbed)
-            sData = " M " & ChartX1 & "," & ChartY1
+            sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
             ChartY2 = YCanvas(InvD(CulvNo) + SLInv(CulvNo) * xtext)
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartX2 = XCanvas(xtext)
             ChartY2 = YCanvas(InvD(CulvNo))
-            sData = sData & " L " & ChartX2 & "," & ChartY2
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'If square edmging then large rectangle at inlet
             If InlEdge(CulvNo) = 2 Then
                 ' Square edging draws the top corner 0.75 * (rise + embedment) upstream of the
@@ -644,8 +645,8 @@ Partial Public Class MainWindow
                 ChartX2 = XCanvas(xtext)
                 ChartY2 = YCanvas(InvD(CulvNo) + PRise(CulvNo) + DepthOfEmbed)
             End If
-            sData = sData & " L " & ChartX2 & "," & ChartY2
-            sData = sData & " L " & ChartX1 & "," & ChartY1
+            sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData = sData & " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             Path1.Data = System.Windows.Media.Geometry.Parse(sData)
             CanvasCu.Children.Add(Path1)
             If CuShape(CulvNo) = 6 Then
@@ -655,10 +656,10 @@ Partial Public Class MainWindow
                 Path1.StrokeDashArray = LineDashArray
                 ChartX1 = XCanvas(BeginX)
                 ChartY1 = YCanvas(InvD(CulvNo) + SLInv(CulvNo) * xtext + DepthOfEmbed)
-                sData = " M " & ChartX1 & "," & ChartY1
+                sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = XCanvas(xtext)
                 ChartY2 = YCanvas(InvD(CulvNo) + DepthOfEmbed)
-                sData = sData & " L " & ChartX2 & "," & ChartY2
+                sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Path1.Data = System.Windows.Media.Geometry.Parse(sData)
                 CanvasCu.Children.Add(Path1)
             End If
