@@ -4,6 +4,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Media
 
 Imports C1.WPF.C1Chart
+Imports System.Globalization
 
 Partial Public Class ReportWindow
     ''' <summary>
@@ -245,13 +246,13 @@ Partial Public Class ReportWindow
             ' fourth, so shading alternates rows.
             ChartY1 = MarginT + 5.5 * gs
             ChartX2 = ChartX1 + 27 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
 
             If IdfType = "Poly" Then
                 ChartY1 = MarginT + 7.5 * gs
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " H " & CStr(ChartX2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
             End If
 
             ' Bands are added before the black grid so the grid lines draw over them. Canvas
@@ -270,18 +271,18 @@ Partial Public Class ReportWindow
             ChartY1 = MarginT + 2 * gs
             ChartX2 = ChartX1 + 30 * gs
             ChartY2 = ChartY1 + 6 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
-            sData = sData & " V " & CStr(ChartY2)
-            sData = sData & " H " & CStr(ChartX1)
-            sData = sData & " V " & CStr(ChartY1)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             ' This divider separates the row-label column (0 to 3 steps) from the value columns.
             ChartX1 = MarginL + 3 * gs
             ChartY1 = MarginT + 2 * gs
             ChartY2 = ChartY1 + 6 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " V " & CStr(ChartY2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             ' Column dividers every 3 steps, from 6 to 27, start at row 3. This leaves the
             ' equation line in row 2 to 3 undivided.
@@ -289,23 +290,23 @@ Partial Public Class ReportWindow
             ChartY2 = ChartY1 + 5 * gs
             For ItemIndex = 6 To 27 Step 3
                 ChartX1 = MarginL + ItemIndex * gs
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " V " & CStr(ChartY2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next ItemIndex
 
             ' This line runs under the equation, across the value columns only.
             ChartX1 = MarginL + 3 * gs
             ChartY1 = MarginT + 3 * gs
             ChartX2 = ChartX1 + 27 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
 
             ' Full-width line under the return-period header row (3 to 4).
             ChartX1 = MarginL
             ChartY1 = MarginT + 4 * gs
             ChartX2 = ChartX1 + 30 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
 
@@ -441,8 +442,8 @@ Partial Public Class ReportWindow
                 ChartX1 = MarginL
                 ChartY1 = MarginT + (12.5 + ItemIndex) * gs
                 ChartX2 = ChartX1 + 27 * gs
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " H " & CStr(ChartX2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
             Next ItemIndex
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
@@ -457,48 +458,48 @@ Partial Public Class ReportWindow
             ChartY1 = MarginT + 9 * gs
             ChartX2 = ChartX1 + 30 * gs
             ChartY2 = ChartY1 + 15 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
-            sData = sData & " V " & CStr(ChartY2)
-            sData = sData & " H " & CStr(ChartX1)
-            sData = sData & " V " & CStr(ChartY1)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             'vertical lines
             ChartY1 = ChartY2
             ' This second frame runs from the table bottom down to the bottom margin (1056 - 48 =
             ' 1008, the same as MarginT + 40 steps). The chart is placed inside it.
             ChartY2 = root.Height - MarginB
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " V " & CStr(ChartY2)
-            sData = sData & " H " & CStr(ChartX2)
-            sData = sData & " V " & CStr(ChartY1)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             ChartX1 = MarginL + 3 * gs
             ChartY1 = MarginT + 9 * gs
             ChartY2 = ChartY1 + 15 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " V " & CStr(ChartY2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
             ' Column dividers start at row 10, below the table title.
             ChartY1 = MarginT + 10 * gs
             ChartY2 = ChartY1 + 14 * gs
             For ItemIndex = 6 To 27 Step 3
                 ChartX1 = MarginL + ItemIndex * gs
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " V " & CStr(ChartY2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Next ItemIndex
 
             ChartX1 = MarginL + 3 * gs
             ChartY1 = MarginT + 10 * gs
             ChartX2 = ChartX1 + 27 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
 
             ChartX1 = MarginL
             ChartY1 = MarginT + 11 * gs
             ChartX2 = ChartX1 + 30 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
 
@@ -732,8 +733,8 @@ Partial Public Class ReportWindow
             ChartY1 = MarginT + 1.5 * gs
             ChartX2 = ChartX1 + 30 * gs
             ChartY2 = ChartY1
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
 
@@ -771,11 +772,11 @@ Partial Public Class ReportWindow
             ' Forty steps reaches the bottom margin (48 + 960 = 1008), so this box fills the rest
             ' of the page.
             ChartY2 = MarginT + 40 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
-            sData = sData & " V " & CStr(ChartY2)
-            sData = sData & " H " & CStr(ChartX1)
-            sData = sData & " V " & CStr(ChartY1)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
 
@@ -1418,8 +1419,8 @@ Partial Public Class ReportWindow
             ChartY1 = MarginT + 4.5 * gs
             ChartX2 = ChartX1 + 30 * gs
             ChartY1 = MarginT + y * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
 
@@ -1462,8 +1463,8 @@ Partial Public Class ReportWindow
                 For ItemIndex = 1 To 5
                     y = y + 1
                     ChartY1 = MarginT + y * gs
-                    sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                    sData = sData & " H " & CStr(ChartX2)
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
                 Next ItemIndex
 
                 ' Short dividers in the group heading row only. Those at 9 and 15 steps split
@@ -1472,21 +1473,21 @@ Partial Public Class ReportWindow
                 ChartY1 = MarginT + (y - 4) * gs
                 ChartX2 = ChartX1
                 ChartY2 = ChartY1 + 1 * gs
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " V " & CStr(ChartY2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 ChartX1 = MarginL + 15 * gs
                 ChartX2 = ChartX1
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " V " & CStr(ChartY2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                 ' Scour and apron headings span 15 to 30 steps, so the divider at 21 that splits
                 ' Depth from HGL is left out for them.
                 If Not Report.ScourReport And Not Report.ApronReport Then
                     ChartX1 = MarginL + 21 * gs
                     ChartX2 = ChartX1
-                    sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                    sData = sData & " V " & CStr(ChartY2)
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 End If
 
                 ' Full column dividers every 3 steps, through the three rows under the headings.
@@ -1495,8 +1496,8 @@ Partial Public Class ReportWindow
                     ChartY1 = MarginT + (y - 3) * gs
                     ChartX2 = ChartX1
                     ChartY2 = ChartY1 + 3 * gs
-                    sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                    sData = sData & " V " & CStr(ChartY2)
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Next ItemIndex
                 gridLines.Data = Windows.Media.Geometry.Parse(sData)
                 root.Children.Add(gridLines)
@@ -1761,8 +1762,8 @@ Partial Public Class ReportWindow
                 ChartY1 = MarginT + y * gs
                 ChartX2 = ChartX1 + 30 * gs
                 ChartY1 = MarginT + y * gs
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " H " & CStr(ChartX2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
                 gridLines.Data = Windows.Media.Geometry.Parse(sData)
                 root.Children.Add(gridLines)
             End If
@@ -1892,8 +1893,8 @@ Partial Public Class ReportWindow
             ChartY1 = MarginT + 1.5 * gs
             ChartX2 = ChartX1 + 30 * gs
             ChartY2 = ChartY1
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
 
@@ -1927,11 +1928,11 @@ Partial Public Class ReportWindow
             ChartY1 = MarginT + 4.5 * gs
             ChartX2 = ChartX1 + 30 * gs
             ChartY2 = MarginT + 40 * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
-            sData = sData & " V " & CStr(ChartY2)
-            sData = sData & " H " & CStr(ChartX1)
-            sData = sData & " V " & CStr(ChartY1)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture)
+            sData = sData & " V " & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
@@ -2329,8 +2330,8 @@ Partial Public Class ReportWindow
             ChartY1 = MarginT + 4.5 * gs
             ChartX2 = ChartX1 + 30 * gs
             ChartY1 = MarginT + y * gs
-            sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-            sData = sData & " H " & CStr(ChartX2)
+            sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+            sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
             gridLines.Data = Windows.Media.Geometry.Parse(sData)
             root.Children.Add(gridLines)
 
@@ -2371,8 +2372,8 @@ Partial Public Class ReportWindow
                 For ItemIndex = 1 To 4
                     y = y + 1
                     ChartY1 = MarginT + y * gs
-                    sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                    sData = sData & " H " & CStr(ChartX2)
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
                 Next ItemIndex
 
                 'vertical lines
@@ -2383,8 +2384,8 @@ Partial Public Class ReportWindow
                     ChartY1 = MarginT + (y - 3) * gs
                     ChartX2 = ChartX1
                     ChartY2 = ChartY1 + 3 * gs
-                    sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                    sData = sData & " V " & CStr(ChartY2)
+                    sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                    sData = sData & " V " & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Next ItemIndex
                 gridLines.Data = Windows.Media.Geometry.Parse(sData)
                 root.Children.Add(gridLines)
@@ -2491,8 +2492,8 @@ Partial Public Class ReportWindow
                 ChartY1 = MarginT + y * gs
                 ChartX2 = ChartX1 + 30 * gs
                 ChartY1 = MarginT + y * gs
-                sData = sData & " M " & CStr(ChartX1) & "," & CStr(ChartY1)
-                sData = sData & " H " & CStr(ChartX2)
+                sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
+                sData = sData & " H " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture)
                 gridLines.Data = Windows.Media.Geometry.Parse(sData)
                 root.Children.Add(gridLines)
             End If
