@@ -1818,12 +1818,14 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
             MDepth = MDepth - E
             If SLInv(CulvNo) > 0 Then
                 Check = ChannelFlow(CulvNo) * GetCompNv(Dn) / (ManningEquationConstant * SLInv(CulvNo) ^ 0.5)
+                HrDn = MDepth / WpArch(Dn)
             Else
                 ' With no positive slope, Check equals E, the full arch area, so the search runs
                 ' to the crown.
                 Check = E
+                HrDn = 1
             End If
-            If MDepth >= Check Then GoTo 9
+            If MDepth * HrDn ^ 0.667 >= Check Then GoTo 9
         Next Dn
 9:
     End Sub
@@ -1916,7 +1918,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
     End Sub
     ''' <summary>
     ''' Searches from just past π, the springline, upward by 0.01 until specific energy rises.
-    ''' Subtracting half the span makes ea zero at T = π, and subtracting HalfArea keeps only the
+    ''' Subtracting PRise makes ea zero at T = π, and subtracting HalfArea keeps only the
     ''' area above the springline. Tcr and DischargeCoefficient both end holding the depth ea.
     ''' </summary>
     Public Sub CriticalArch()
@@ -1929,8 +1931,8 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         vol_ch = PRise(CulvNo) * 2
         T = Math.PI + 0.01
         Do
-            ea = PSpan(CulvNo) * 0.5 * (1.0# - Math.Cos(T * 0.5))
-            ea -= PSpan(CulvNo) * 0.5
+            ea = vol_ch * 0.5 * (1.0# - Math.Cos(T * 0.5))
+            ea -= vol_ch * 0.5
             ee = emin
             AreaDown(CulvNo) = PSpan(CulvNo) * vol_ch * 0.125 * (T - Math.Sin(T))
             AreaDown(CulvNo) = AreaDown(CulvNo) - HalfArea 'Remove the area below the springline
@@ -2114,7 +2116,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
             Else
                 ReK = GetCentroid(Y(J) / PRise(X))
                 ReK *= PRise(X)
-                If ReK >= 1 Then ReK = ElB - TartEl
+                If ElB - TartEl > Y(J) Then ReK = ElB - TartEl
             End If
             ' Momentum function: Q²/(g·A) plus centroid depth times area. The jump is placed where
             ' the outlet-side value first reaches the inlet-side value.
@@ -2314,8 +2316,8 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
                     If JmpLen(X) < 0 Then JmpLen(X) = 0
                     HglJunction2(X) = InvD(X) + SLInv(X) * JumpLocation(X) + Y(J)
                     VelocityHeadJunction2(X) = HV(J)
-                    HglJunction1(X) = InvD(X) + SLInv(X) * (JumpLocation(X) + JmpLen(X)) + YJ(J)
-                    VelocityHeadJunction1(X) = HJ(J)
+                    HglJunction1(X) = InvD(X) + SLInv(X) * (JumpLocation(X) + JmpLen(X)) + YJ(Cv - J)
+                    VelocityHeadJunction1(X) = HJ(Cv - J)
                     Jump(X) = True
                     Exit For
                 End If
