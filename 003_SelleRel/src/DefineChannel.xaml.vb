@@ -159,6 +159,7 @@ Public Class DefineChannel
 
     Private Sub MenuInsertRow_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuInsertRow.Click
         ZCoord = SelRow
+        If ZCoord + 1 >= StaElGrid.Rows.Count Then Exit Sub
         Dim Dat1, Dat2, Dat3 As String
         ' Working from the bottom up copies each row before it is overwritten. The row count is
         ' fixed, so the last row's contents are dropped.
@@ -208,8 +209,8 @@ Public Class DefineChannel
 
     Private Sub MenuPasteUDefGrid_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuPasteUDefGrid.Click
         StaElGrid.Paste()
-        ' This rewrites every row whose stored elevation is above zero from the stored arrays,
-        ' then resets the first row's station format and "n/a".
-        Call UpdateStaElGrid()
+        ' The pasted values stay; only the first row's station format and "n/a" are reset.
+        StaElGrid(0, 0) = Format(Val(StaElGrid(0, 0)), UnitFormat)
+        StaElGrid(0, 2) = "n/a"
     End Sub
 End Class
