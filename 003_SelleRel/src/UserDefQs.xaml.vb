@@ -178,6 +178,7 @@ Public Class UserDefQs
         Dim S1, S2 As String
 
         ZCoord = SelRow
+        If ZCoord + 1 >= DefQGrid.Rows.Count Then Exit Sub
 
         ' This copies from the bottom up so each row is moved before it is overwritten; the last
         ' row's contents are dropped.
