@@ -239,7 +239,7 @@ Public Class Settings
                 Case Is > LastRow
                     SettingsGrid.Select(i + 1, 0)
                 Case Else
-                    SettingsGrid.Select(i - 1, 0)
+                    SettingsGrid.Select(i - If(SettingsGrid.Rows(i - 1).Visible, 1, 2), 0)
             End Select
         End If
     End Sub
