@@ -18,6 +18,7 @@ Partial Public Class MainWindow
         ' This starts at the current setting but is replaced by the third line of the file. That
         ' line must convert to Boolean, or the Catch reports the error.
         Dim XSecMetric As Boolean = GoMetric
+        Dim LoadFailed As Boolean = False
         Mouse.OverrideCursor = Cursors.Wait
         Try
             ' FreeFile gives the next unused file number, so this reader does not collide with any
@@ -280,12 +281,13 @@ Partial Public Class MainWindow
             ' reached, so the failed file does not enter the recent list.
             Mouse.OverrideCursor = Nothing
             MsgBox(ex.Message)
+            LoadFailed = True
+            CSTFilename = ""
         Finally
             FileClose(Cid)
         End Try
-        ' This runs after both a full read and a caught error, so a partly loaded project is also
-        ' marked as not needing a save.
-        INeedSaved = False
+        ' The project read whole matches the file on disk; a partly loaded one still needs a save.
+        INeedSaved = LoadFailed
         Mouse.OverrideCursor = Nothing
         SetWindowTitle()
 
