@@ -166,6 +166,7 @@ Partial Public Class MainWindow
         Catch ex As Exception
             Mouse.OverrideCursor = Nothing
             MsgBox(ex.Message)
+            Exit Sub
         Finally
             FileClose(OutputFileNum)
             Mouse.OverrideCursor = Nothing
@@ -325,7 +326,6 @@ Partial Public Class MainWindow
             UpdateCulvInputGrid()
             UpdateChInputGrid()
             PlotDirectorCulv()
-            INeedSaved = False
         End If
     End Sub
 
