@@ -389,8 +389,6 @@ Partial Public Class MainWindow
                         Else
                             SaveDialog()
                         End If
-                        ' The flag is cleared after either save path.
-                        INeedSaved = False
                     End If
             End Select
 
