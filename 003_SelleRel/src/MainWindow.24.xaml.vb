@@ -135,12 +135,11 @@ Partial Public Class MainWindow
         ' save the file
         If result = True Then
             Using writeto As Object = dlg.OpenFile()
-                ' The format follows the file name's ending. Any name not ending in ".csv" or
-                ' ".txt" is written as HTML, and the match is case-sensitive, so "DATA.CSV"
-                ' becomes HTML.
-                If dlg.SafeFileName.EndsWith(".csv") Then
+                ' The format follows the file name's ending, in any case. Any name not ending in
+                ' ".csv" or ".txt" is written as HTML.
+                If dlg.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
                     FlexGridName.Save(writeto, FileFormat.Csv)
-                ElseIf dlg.SafeFileName.EndsWith(".txt") Then
+                ElseIf dlg.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then
                     FlexGridName.Save(writeto, FileFormat.Text)
                 Else
                     FlexGridName.Save(writeto, FileFormat.Html)
