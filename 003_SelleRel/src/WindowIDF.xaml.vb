@@ -1417,10 +1417,10 @@ Partial Public Class WindowIDF
         Dim result As Boolean? = saveFileDialog.ShowDialog()
         If result = True Then
             Using fs As Stream = saveFileDialog.OpenFile()
-                ' EndsWith is case-sensitive, so ".JPG" or any other ending writes PNG.
-                If saveFileDialog.SafeFileName.EndsWith(".jpg") Then
+                ' Any ending other than .jpg or .bmp, in any case, writes PNG.
+                If saveFileDialog.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then
                     C1.WPF.C1Chart.Extended.Export.SaveImage(IDFChart, fs, C1.WPF.C1Chart.Extended.ImageFormat.Jpg)
-                ElseIf saveFileDialog.SafeFileName.EndsWith(".bmp") Then
+                ElseIf saveFileDialog.SafeFileName.EndsWith(".bmp", StringComparison.OrdinalIgnoreCase) Then
                     C1.WPF.C1Chart.Extended.Export.SaveImage(IDFChart, fs, C1.WPF.C1Chart.Extended.ImageFormat.Bmp)
                 Else
                     C1.WPF.C1Chart.Extended.Export.SaveImage(IDFChart, fs, C1.WPF.C1Chart.Extended.ImageFormat.Png)
@@ -1438,9 +1438,9 @@ Partial Public Class WindowIDF
         If result = True Then
             Using fs As Stream = saveFileDialog.OpenFile()
                 ' Any ending other than .csv or .txt saves HTML.
-                If saveFileDialog.SafeFileName.EndsWith(".csv") Then
+                If saveFileDialog.SafeFileName.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
                     myGrid.[Save](fs, C1.WPF.FlexGrid.FileFormat.Csv)
-                ElseIf saveFileDialog.SafeFileName.EndsWith(".txt") Then
+                ElseIf saveFileDialog.SafeFileName.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then
                     myGrid.[Save](fs, C1.WPF.FlexGrid.FileFormat.Text)
                 Else
                     myGrid.[Save](fs, C1.WPF.FlexGrid.FileFormat.Html)
