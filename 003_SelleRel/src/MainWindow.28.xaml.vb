@@ -114,7 +114,8 @@ Partial Public Class MainWindow
         sData = " M " + Convert.ToString(XCanvas(30), CultureInfo.InvariantCulture) + "," + Convert.ToString(YCanvas(31), CultureInfo.InvariantCulture)
         ' The arc runs from x 30, y 31 to x 31.2, y 39, the same points the arrowheads below start
         ' from. The flags give a 20 degree rotation, a small arc and sweep direction 1.
-        sData = sData + " A " + Convert.ToString(ChartX1, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY1, CultureInfo.InvariantCulture) + ",20,0,1," + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
+        Dim rArc As Double = Math.Sqrt((XCanvas(30) - ChartX1) ^ 2 + (YCanvas(31) - ChartY1) ^ 2)
+        sData = sData + " A " + Convert.ToString(rArc, CultureInfo.InvariantCulture) + "," + Convert.ToString(rArc, CultureInfo.InvariantCulture) + ",20,0,1," + Convert.ToString(ChartX2, CultureInfo.InvariantCulture) + "," + Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         p.Data = Geometry.Parse(sData)
         CanvasCu.Children.Add(p)
         p = New Path()
