@@ -573,7 +573,7 @@ Partial Public Class MainWindow
             For ItemIndex = 1 To MaxUserPts
                 ChartX2 = StationElevation(ItemIndex, 0, ChannelNumber) + ScaleX
                 ChartY2 = StationElevation(ItemIndex, 1, ChannelNumber)
-                If ChartX2 > 0 Or ChartY2 > 0 Then
+                If StationElevation(ItemIndex, 0, ChannelNumber) > 0 Or ChartY2 > 0 Then
                     Dim Epnt As New System.Windows.Shapes.Ellipse
                     Epnt = New Ellipse
                     Epnt.Stroke = DarkRed
