@@ -44,6 +44,22 @@ Public Class CulvertTests
     End Sub
 
     <Fact>
+    Public Sub SteepPipeJumpIsSweptOutBelowALowTailwater()
+        ' A 4 ft pipe, 100 ft at 5 %, 40 cfs, tailwater 103: the barrel enters at critical depth
+        ' (1.89) and runs supercritical to 0.988 at the outlet (standard step towards yn = 0.92).
+        ' The momentum Q²/(g·A) + ȳ·A of the 3 ft tailwater, 18.5 with centroid depth ȳ = 1.34, is
+        ' below that of the supercritical stream, 21.6, so no jump stands in the barrel.
+        RoundPipe(4, 40)
+        InvU(1) = 105 : RoadwayLevel(1) = 100
+        StartHG(1) = "Known Elevation" : KnownElev(1) = 103
+        ComputeJunctionLoss()
+        ComputeCulv()
+        Assert.Equal(106.89, HglUp(1), 0.02)
+        Assert.False(Jump(1))
+        Assert.Equal(100.988, HglDown(1), 0.01)
+    End Sub
+
+    <Fact>
     Public Sub CohesionlessScourOfARoundPipe()
         RoundPipe(4, 50)
         ScourSoilType(1) = 0 : ScourStdDev(1) = 2 : ScourDropHt(1) = 0 : SLInv(1) = 0
