@@ -380,9 +380,9 @@ Partial Public Class MainWindow
                         ChartGrid(i, iCol) = GridLableTime 'Add label to table
                         GridLableFlow.Content = Format(Hyd(i, Y, IdfIndex), FormatQ(Hyd(i, Y, IdfIndex)))
                         ChartGrid(i, iCol + 1) = GridLableFlow
-                        ' The scan stops at the first peak row unless the HNo hydrograph is Mod
+                        ' The scan stops at the first peak row unless this hydrograph is Mod
                         ' Rational. In that case every row equal to the peak is bolded.
-                        If HydType(HNo) <> "Mod Rational" Then Exit For
+                        If HydType(Y) <> "Mod Rational" Then Exit For
 
                     End If
                 End If
