@@ -3292,8 +3292,7 @@ Module MainMod
 
     Public Function GetChartTitle(ByVal ModelIndex As Integer) As String
         ' The index must match the UGModel values; 0 is the generic chamber and unknown values
-        ' return "". ChrW(174) is a fixed code point, while Chr(153) goes through the system ANSI
-        ' code page.
+        ' return "". ChrW takes fixed code points, so the signs do not depend on the code page.
         Select Case ModelIndex
             Case 0
                 GetChartTitle = "UG Chamber"
@@ -3308,21 +3307,21 @@ Module MainMod
             Case 5 ' Cultec Recharger 902HD chamber
                 GetChartTitle = "Cultec Recharger" & ChrW(174) & " 902HD Chamber"
             Case 6 'StormKeeper SK75 chamber
-                GetChartTitle = "StormKeeper" & Chr(153) & " SK75 Chamber"
+                GetChartTitle = "StormKeeper" & ChrW(8482) & " SK75 Chamber"
             Case 7 'StormKeeper SK180 chamber
-                GetChartTitle = "StormKeeper" & Chr(153) & " SK180 Chamber"
+                GetChartTitle = "StormKeeper" & ChrW(8482) & " SK180 Chamber"
             Case 8 'StormTech SC-160LP chamber
                 GetChartTitle = "StormTech" & ChrW(174) & " SC-160LP Chamber"
             Case 9
-                GetChartTitle = "StormTech" & ChrW(174) & " SC-310" & Chr(153) & " Chamber"
+                GetChartTitle = "StormTech" & ChrW(174) & " SC-310" & ChrW(8482) & " Chamber"
             Case 10 'StormTech SC-740 chamber
-                GetChartTitle = "StormTech" & ChrW(174) & " SC-740" & Chr(153) & " Chamber"
+                GetChartTitle = "StormTech" & ChrW(174) & " SC-740" & ChrW(8482) & " Chamber"
             Case 11 'StormTech SC-780 chamber
-                GetChartTitle = "StormTech" & ChrW(174) & " SC-780" & Chr(153) & " Chamber"
+                GetChartTitle = "StormTech" & ChrW(174) & " SC-780" & ChrW(8482) & " Chamber"
             Case 12 'StormTech MC-3500 chamber
-                GetChartTitle = "StormTech" & ChrW(174) & " MC-3500" & Chr(153) & " Chamber"
+                GetChartTitle = "StormTech" & ChrW(174) & " MC-3500" & ChrW(8482) & " Chamber"
             Case 13 'StormTech MC-4500 chamber
-                GetChartTitle = "StormTech" & ChrW(174) & " MC-4500" & Chr(153) & " Chamber"
+                GetChartTitle = "StormTech" & ChrW(174) & " MC-4500" & ChrW(8482) & " Chamber"
             Case 14
                 GetChartTitle = "Triton S-29 Stormwater Chamber"
             Case 15
@@ -3332,9 +3331,9 @@ Module MainMod
             Case 17
                 GetChartTitle = "Triton M-6 Stormwater Chamber"
             Case 18 'Prinsco HydroStor HS75 chamber
-                GetChartTitle = "Prinsco HydroStor" & Chr(153) & " HS75 Chamber"
+                GetChartTitle = "Prinsco HydroStor" & ChrW(8482) & " HS75 Chamber"
             Case 19 'Prinsco HydroStor HS180 chamber
-                GetChartTitle = "Prinsco HydroStor" & Chr(153) & " HS180 Chamber"
+                GetChartTitle = "Prinsco HydroStor" & ChrW(8482) & " HS180 Chamber"
             Case 20 'StormChamber SC-34 chamber
                 GetChartTitle = "StormChamber" & ChrW(174) & " SC-34 Chamber"
             Case 21 'StormChamber SC-44 chamber
@@ -3368,9 +3367,9 @@ Module MainMod
             Case 35
                 GetChartTitle = "Cultec Recharger" & ChrW(174) & " 360HD Chamber"
             Case 36
-                GetChartTitle = "StormTech" & ChrW(174) & " MC-7200" & Chr(153) & " Chamber"
+                GetChartTitle = "StormTech" & ChrW(174) & " MC-7200" & ChrW(8482) & " Chamber"
             Case 37
-                GetChartTitle = "StormTech" & ChrW(174) & " SC-800" & Chr(153) & " Chamber"
+                GetChartTitle = "StormTech" & ChrW(174) & " SC-800" & ChrW(8482) & " Chamber"
             Case Else
                 GetChartTitle = ""
         End Select
