@@ -134,10 +134,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 6
                 EndCapStor = 2.73
                 EndCapLen = 11.4
-                ' Chr(153) goes through the system ANSI code page and gives the trademark sign
-                ' only under Windows-1252. Under another code page the title shows a different
-                ' character.
-                ChChartTitle = "StormKeeper" & Chr(153) & " SK75 Chamber"
+                ChChartTitle = "StormKeeper" & Convert.ToChar(8482) & " SK75 Chamber"
             Case 7
                 'StormKeeper SK180
                 UGShape(Rno) = "Arch"
@@ -150,7 +147,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 8
                 EndCapStor = 22.4
                 EndCapLen = 30.1
-                ChChartTitle = "StormKeeper" & Chr(153) & " SK180 Chamber"
+                ChChartTitle = "StormKeeper" & Convert.ToChar(8482) & " SK180 Chamber"
             Case 8
                 'StormTech SC-160LP
                 UGShape(Rno) = "Arch"
@@ -176,7 +173,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 6
                 EndCapStor = 0
                 EndCapLen = 6
-                ChChartTitle = "StormTech" & Convert.ToChar(174) & " SC-310" & Chr(153) & " Chamber"
+                ChChartTitle = "StormTech" & Convert.ToChar(174) & " SC-310" & Convert.ToChar(8482) & " Chamber"
             Case 10
                 'StormTech SC-740
                 UGShape(Rno) = "Arch"
@@ -189,7 +186,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 6
                 EndCapStor = 0
                 EndCapLen = 8
-                ChChartTitle = "StormTech" & Convert.ToChar(174) & " SC-740" & Chr(153) & " Chamber"
+                ChChartTitle = "StormTech" & Convert.ToChar(174) & " SC-740" & Convert.ToChar(8482) & " Chamber"
             Case 11
                 'StormTech SC-780
                 UGShape(Rno) = "Arch"
@@ -202,7 +199,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 6
                 EndCapStor = 0
                 EndCapLen = 8
-                ChChartTitle = "StormTech" & Convert.ToChar(174) & " SC-780" & Chr(153) & " Chamber"
+                ChChartTitle = "StormTech" & Convert.ToChar(174) & " SC-780" & Convert.ToChar(8482) & " Chamber"
             Case 12
                 'Storm Tech MC-3500
                 UGShape(Rno) = "Arch"
@@ -215,7 +212,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 9
                 EndCapStor = 15.6
                 EndCapLen = 26.5
-                ChChartTitle = "StormTech" & Convert.ToChar(174) & " MC-3500" & Chr(153) & " Chamber"
+                ChChartTitle = "StormTech" & Convert.ToChar(174) & " MC-3500" & Convert.ToChar(8482) & " Chamber"
             Case 13
                 'Storm Tech MC-4500
                 UGShape(Rno) = "Arch"
@@ -228,7 +225,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 9
                 EndCapStor = 35.7
                 EndCapLen = 30.7
-                ChChartTitle = "StormTech" & Convert.ToChar(174) & " MC-4500" & Chr(153) & " Chamber"
+                ChChartTitle = "StormTech" & Convert.ToChar(174) & " MC-4500" & Convert.ToChar(8482) & " Chamber"
             Case 14
                 'Xerxes S-29B
                 UGShape(Rno) = "Arch"
@@ -293,7 +290,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 6
                 EndCapStor = 5.8
                 EndCapLen = 20.4
-                ChChartTitle = "Prinsco HydroStor" & Chr(153) & " HS75 Chamber"
+                ChChartTitle = "Prinsco HydroStor" & Convert.ToChar(8482) & " HS75 Chamber"
             Case 19
                 'Prinsco HydroStor180
                 UGShape(Rno) = "Arch"
@@ -306,7 +303,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 8
                 EndCapStor = 19
                 EndCapLen = 21.7
-                ChChartTitle = "Prinsco HydroStor" & Chr(153) & " HS180 Chamber"
+                ChChartTitle = "Prinsco HydroStor" & Convert.ToChar(8482) & " HS180 Chamber"
             Case 20
                 'StormChamber SC-34
                 UGShape(Rno) = "Arch"
@@ -542,7 +539,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 9
                 EndCapStor = 39.5
                 EndCapLen = 32.8
-                ChChartTitle = "StormTech" & Convert.ToChar(174) & " MC-7200" & Chr(153) & " Chamber"
+                ChChartTitle = "StormTech" & Convert.ToChar(174) & " MC-7200" & Convert.ToChar(8482) & " Chamber"
             Case 37
                 'Storm Tech SC-800
                 UGShape(Rno) = "Arch"
@@ -555,7 +552,7 @@ Partial Public Class PondDesignWindow
                 UGSpacinglocal = 6
                 EndCapStor = 0
                 EndCapLen = 12.2
-                ChChartTitle = "StormTech" & Convert.ToChar(174) & " SC-800" & Chr(153) & " Chamber"
+                ChChartTitle = "StormTech" & Convert.ToChar(174) & " SC-800" & Convert.ToChar(8482) & " Chamber"
 
         End Select
 
