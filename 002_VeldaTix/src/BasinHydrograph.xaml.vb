@@ -4,6 +4,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class PondReportWindow
     Inherits System.Windows.Window
@@ -102,11 +103,11 @@ Partial Public Class PondReportWindow
             Y2 = Y1 + 37.75 * _gridScale
 
             'Draw chart area
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " H " & X2
-            sData = sData & " V " & Y2
-            sData = sData & " H " & X1
-            sData = sData & " V " & Y1
+            sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " V " & Y2.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " H " & X1.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " V " & Y1.ToString(CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
 
             'Create an Image and set its width and height
