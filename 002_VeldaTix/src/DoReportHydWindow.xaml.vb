@@ -5,6 +5,7 @@ Imports System.Windows.Documents
 Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports System.Windows.Shapes
+Imports System.Globalization
 
 Partial Public Class PondReportWindow
     Inherits Window
@@ -115,8 +116,8 @@ Partial Public Class PondReportWindow
                 ' The rule under the header sits at row 2 and spans 30 grid units, the same width
                 ' as every frame and band on the page.
                 X1 = MarginL : Y1 = MarginT + 2 * _gridScale : X2 = X1 + 30 * _gridScale : Y2 = Y1
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
+                sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
                 .Data = Geometry.Parse(sData)
             End With
             myCanvas.Children.Add(gridLines)
@@ -194,8 +195,8 @@ Partial Public Class PondReportWindow
                 ' _gridScale, so it covers exactly one label row.
                 For X = 1 To n Step 2
                     X1 = MarginL : Y1 = MarginT + (5.5 + X) * _gridScale : X2 = X1 + 30 * _gridScale
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " H " & X2
+                    sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
                 Next X
                 .Data = Geometry.Parse(sData)
             End With
@@ -2267,17 +2268,17 @@ Partial Public Class PondReportWindow
                 ' closes at 12. A second box runs from there to the bottom margin and holds the
                 ' worksheet, the notes and the chart.
                 X1 = MarginL : Y1 = MarginT + 5 * _gridScale : X2 = X1 + 30 * _gridScale : Y2 = MarginT + Fix(m) * _gridScale
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " H " & X2
-                sData = sData & " V " & Y2
-                sData = sData & " H " & X1
-                sData = sData & " V " & Y1
+                sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
+                sData = sData & " V " & Y2.ToString(CultureInfo.InvariantCulture)
+                sData = sData & " H " & X1.ToString(CultureInfo.InvariantCulture)
+                sData = sData & " V " & Y1.ToString(CultureInfo.InvariantCulture)
 
                 Y1 = Y2 : Y2 = myCanvas.Height - MarginB
-                sData = sData & " M " & X1 & "," & Y1
-                sData = sData & " V " & Y2
-                sData = sData & " H " & X2
-                sData = sData & " V " & Y1
+                sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                sData = sData & " V " & Y2.ToString(CultureInfo.InvariantCulture)
+                sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
+                sData = sData & " V " & Y1.ToString(CultureInfo.InvariantCulture)
                 .Data = Geometry.Parse(sData)
             End With
             myCanvas.Children.Add(gridLines)
@@ -2499,8 +2500,8 @@ Partial Public Class PondReportWindow
                     .StrokeThickness = 1
                     sData = ""
                     X1 = MarginL : X2 = X1 + 30 * _gridScale : Y1 = MarginT + m * _gridScale
-                    sData = sData & " M " & X1 & "," & Y1
-                    sData = sData & " H " & X2
+                    sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
                     .Data = Geometry.Parse(sData)
                 End With
                 myCanvas.Children.Add(gridLines)
@@ -2728,8 +2729,8 @@ Partial Public Class PondReportWindow
                         ' the bands fall on rows 5.5, 7.5 and so on up to 39.5.
                         For X = m + 4 To 39 Step 2
                             X1 = MarginL : Y1 = MarginT + (X + 0.5) * _gridScale : X2 = X1 + 30 * _gridScale
-                            sData = sData & " M " & X1 & "," & Y1
-                            sData = sData & " H " & X2
+                            sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                            sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
                         Next X
                         .Data = Geometry.Parse(sData)
                     End With
@@ -2746,18 +2747,18 @@ Partial Public Class PondReportWindow
                         X1 = MarginL : X2 = X1 + 30 * _gridScale
                         Y1 = MarginT + (m + 1) * _gridScale
                         Y2 = myCanvas.Height - MarginB
-                        sData = sData & " M " & X1 & "," & Y1
-                        sData = sData & " V " & Y2
-                        sData = sData & " H " & X2
-                        sData = sData & " V " & Y1
+                        sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " V " & Y2.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " V " & Y1.ToString(CultureInfo.InvariantCulture)
 
                         X1 = MarginL : Y1 = MarginT + m * _gridScale : Y1 += 1 * _gridScale : X2 = X1 + 30 * _gridScale : Y2 = Y1
-                        sData = sData & " M " & X1 & "," & Y1
-                        sData = sData & " H " & X2
+                        sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
 
                         Y1 += 2 * _gridScale
-                        sData = sData & " M " & X1 & "," & Y1
-                        sData = sData & " H " & X2
+                        sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " H " & X2.ToString(CultureInfo.InvariantCulture)
 
                         ' Thin lines at 3, 9, 15, 21 and 27 grid units split each pair into Time
                         ' and Outflow. The heavy lines at 6, 12, 18 and 24 separate the five
@@ -2766,8 +2767,8 @@ Partial Public Class PondReportWindow
                             X1 = MarginL + 3 * _gridScale * X
                             Y1 = MarginT + (m + 1) * _gridScale
                             Y2 = myCanvas.Height - MarginB
-                            sData = sData & " M " & X1 & "," & Y1
-                            sData = sData & " V " & Y2
+                            sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                            sData = sData & " V " & Y2.ToString(CultureInfo.InvariantCulture)
                         Next X
                         .Data = Geometry.Parse(sData)
                     End With
@@ -2783,8 +2784,8 @@ Partial Public Class PondReportWindow
                             X1 = MarginL + 3 * _gridScale * X
                             Y1 = MarginT + (m + 1) * _gridScale
                             Y2 = myCanvas.Height - MarginB
-                            sData = sData & " M " & X1 & "," & Y1
-                            sData = sData & " V " & Y2
+                            sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                            sData = sData & " V " & Y2.ToString(CultureInfo.InvariantCulture)
                         Next X
                         .Data = Geometry.Parse(sData)
                     End With
