@@ -3,6 +3,7 @@ Imports System.Windows.Media
 Imports System.Windows.Controls
 Imports System.Windows.Shapes
 Imports System.Windows.Input
+Imports System.Globalization
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window
@@ -243,8 +244,8 @@ Partial Public Class MainWindow
             X2 = X1
             Y2 = YCanvasPlPr(YTop)
             ' All grid lines are gathered into one path string and parsed once.
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             Lbl = New Label
             Lbl.Content = Format(XBase + X * Grid - BaseX, "0.##")
             Lbl.Foreground = Brushes.Black
@@ -270,8 +271,8 @@ Partial Public Class MainWindow
             X2 = XCanvasPlPr(XBase + MajorGridNoX * Grid) + 0.01 * CanvasPlPr.Width
             Y1 = YCanvasPlPr(YBase + i * MajorGridIncrement)
             Y2 = Y1
-            sData = sData & " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             Lbl = New Label
             Lbl.Content = Format(YBase + i * MajorGridIncrement - YC0, "0.##")
             Lbl.Foreground = Brushes.Black
@@ -346,36 +347,36 @@ Partial Public Class MainWindow
         X = TopRow
         X1 = XCanvasPlPr(BaseX - EmergencyWeirLength(X) * 0.5 + BlkW)
         Y1 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5)
-        sData = " M " & X1 & "," & Y1
+        sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
         XC11 = XCanvasPlPr(BaseX - EmergencyWeirLength(X) * 0.5)
         YC11 = Y1
         X2 = XC11
         Y2 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5 + BlkW)
-        sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+        sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
         Y2 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5 - BlkW)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
         YC11 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5)
         XC11 = XCanvasPlPr(BaseX - EmergencyWeirLength(X) * 0.5)
         Y2 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5)
         X2 = XCanvasPlPr(BaseX - EmergencyWeirLength(X) * 0.5 + BlkW)
-        sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+        sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
         'Bottom Half
         X2 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5 - BlkW)
         Y2 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
         XC22 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5)
         YC22 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5)
         X2 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5)
         Y2 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5 - BlkW)
-        sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
+        sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
         Y2 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5 + BlkW)
-        sData = sData & " L " & X2 & "," & Y2
+        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
         XC22 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5)
         YC22 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5)
         X2 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5 - BlkW)
         Y2 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5)
-        sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
-        sData = sData & " L " & X1 & "," & Y1
+        sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+        sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
         BarTop.Data = Geometry.Parse(sData)
         CanvasPlPr.Children.Add(BarTop)
 
@@ -501,11 +502,11 @@ Partial Public Class MainWindow
             Y2 = YCanvasPlPr(YC0 - H3 * 0.5)
             X1 = XCanvasPlPr(BaseX + WeirLength - Step1)
             X2 = XCanvasPlPr(BaseX + WeirLength)
-            HeadwallData = " M " & X1 & "," & Y1
-            HeadwallData = HeadwallData & " L " & X1 & "," & Y2
-            HeadwallData = HeadwallData & " L " & X2 & "," & Y2
-            HeadwallData = HeadwallData & " L " & X2 & "," & Y1
-            HeadwallData = HeadwallData & " L " & X1 & "," & Y1
+            HeadwallData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+            HeadwallData = HeadwallData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+            HeadwallData = HeadwallData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+            HeadwallData = HeadwallData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+            HeadwallData = HeadwallData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
 
             Headwall.Data = Geometry.Parse(HeadwallData)
             CanvasPlPr.Children.Add(Headwall)
@@ -527,36 +528,36 @@ Partial Public Class MainWindow
             sData = ""
             X1 = XCanvasPlPr(BaseX - EmergencyWeirLength(X) * 0.5 + BlkW)
             Y1 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5)
-            sData = " M " & X1 & "," & Y1
+            sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
             XC11 = XCanvasPlPr(BaseX - EmergencyWeirLength(X) * 0.5)
             YC11 = Y1
             X2 = XC11
             Y2 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5 + BlkW)
-            sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+            sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             Y2 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5 - BlkW)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             YC11 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5)
             XC11 = XCanvasPlPr(BaseX - EmergencyWeirLength(X) * 0.5)
             Y2 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5)
             X2 = XCanvasPlPr(BaseX - EmergencyWeirLength(X) * 0.5 + BlkW)
-            sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+            sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             'Bottom Half
             X2 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5 - BlkW)
             Y2 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             XC22 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5)
             YC22 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5)
             X2 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5)
             Y2 = YCanvasPlPr(YC0 + EmergencyWeirWidth(X) * 0.5 - BlkW)
-            sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
+            sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             Y2 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5 + BlkW)
-            sData = sData & " L " & X2 & "," & Y2
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
             XC22 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5)
             YC22 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5)
             X2 = XCanvasPlPr(BaseX + EmergencyWeirLength(X) * 0.5 - BlkW)
             Y2 = YCanvasPlPr(YC0 - EmergencyWeirWidth(X) * 0.5)
-            sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
-            sData = sData & " L " & X1 & "," & Y1
+            sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
 
             EmergencyWeirOutlet.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(EmergencyWeirOutlet)
@@ -745,12 +746,12 @@ Partial Public Class MainWindow
             EmergencyWeirPath.Name = "Weir" & Format(OutNo, "0")
             EmergencyWeirPath.ToolTip = WType(OutNo, PNo) & " Weir " & Format(OutNo - 1, "0")
             EmergencyWeirPath.Cursor = Cursors.Hand
-            sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+            sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
             For X = 1 To WeirSetsDefined
-                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X))
+                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X)).ToString(CultureInfo.InvariantCulture)
             Next X
             'Return to Start
-            sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+            sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
             EmergencyWeirPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(EmergencyWeirPath)
 
@@ -762,12 +763,12 @@ Partial Public Class MainWindow
                 EmergencyWeirPath.StrokeThickness = 2
                 EmergencyWeirPath.Stroke = Brushes.DimGray
             End If
-            sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+            sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
             For X = 1 To WeirSetsDefined
-                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X))
+                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X)).ToString(CultureInfo.InvariantCulture)
             Next X
             'Return to Start
-            sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+            sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
             EmergencyWeirPath.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(EmergencyWeirPath)
 
@@ -780,10 +781,10 @@ Partial Public Class MainWindow
                     EmergencyWeirPath.StrokeThickness = 1
                     EmergencyWeirPath.Stroke = Brushes.DimGray
                     sData = ""
-                    sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 4)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 4))
-                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 5)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 5))
-                    sData = sData & " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 6)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 6))
-                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 7)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 7))
+                    sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 4)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 4)).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 5)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 5)).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 6)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 6)).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 7)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 7)).ToString(CultureInfo.InvariantCulture)
                     EmergencyWeirPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(EmergencyWeirPath)
                 Case "Compound"
@@ -796,12 +797,12 @@ Partial Public Class MainWindow
                         EmergencyWeirPath.Stroke = Brushes.DimGray
                     End If
                     EmergencyWeirPath.Fill = Brushes.White
-                    sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 4)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 4))
+                    sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 4)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 4)).ToString(CultureInfo.InvariantCulture)
                     For X = 5 To 7
-                        sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X))
+                        sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X)).ToString(CultureInfo.InvariantCulture)
                     Next X
                     'Return to Start
-                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 4)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 4))
+                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 4)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 4)).ToString(CultureInfo.InvariantCulture)
                     EmergencyWeirPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(EmergencyWeirPath)
                 Case "V-notch"
@@ -809,8 +810,8 @@ Partial Public Class MainWindow
                     EmergencyWeirPath.StrokeThickness = 1
                     EmergencyWeirPath.Stroke = Brushes.DimGray
                     sData = ""
-                    sData = " M " & XCanvasPlPr(BaseX) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
-                    sData = sData & " L " & XCanvasPlPr(BaseX) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 1))
+                    sData = " M " & XCanvasPlPr(BaseX).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(BaseX).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 1)).ToString(CultureInfo.InvariantCulture)
                     EmergencyWeirPath.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(EmergencyWeirPath)
             End Select
@@ -855,36 +856,36 @@ Partial Public Class MainWindow
 
                         X1 = XCanvasPlPr(BaseX - D * 0.5 + BlkW)
                         Y1 = YCanvasPlPr(YC0 - D * 0.5)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                         XC11 = XCanvasPlPr(BaseX - D * 0.5)
                         YC11 = Y1
                         X2 = XC11
                         Y2 = YCanvasPlPr(YC0 - D * 0.5 + BlkW)
-                        sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+                        sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         Y2 = YCanvasPlPr(YC0 + D * 0.5 - BlkW)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         YC11 = YCanvasPlPr(YC0 + D * 0.5)
                         XC11 = XCanvasPlPr(BaseX - D * 0.5)
                         Y2 = YCanvasPlPr(YC0 + D * 0.5)
                         X2 = XCanvasPlPr(BaseX - D * 0.5 + BlkW)
-                        sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+                        sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         'Bottom Half
                         X2 = XCanvasPlPr(BaseX + D * 0.5 - BlkW)
                         Y2 = YCanvasPlPr(YC0 + D * 0.5)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         XC22 = XCanvasPlPr(BaseX + D * 0.5)
                         YC22 = YCanvasPlPr(YC0 + D * 0.5)
                         X2 = XCanvasPlPr(BaseX + D * 0.5)
                         Y2 = YCanvasPlPr(YC0 + D * 0.5 - BlkW)
-                        sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
+                        sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         Y2 = YCanvasPlPr(YC0 - D * 0.5 + BlkW)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         XC22 = XCanvasPlPr(BaseX + D * 0.5)
                         YC22 = YCanvasPlPr(YC0 - D * 0.5)
                         X2 = XCanvasPlPr(BaseX + D * 0.5 - BlkW)
                         Y2 = YCanvasPlPr(YC0 - D * 0.5)
-                        sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
-                        sData = sData & " L " & X1 & "," & Y1
+                        sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                     Case 1
                         Dim W2 As Single = BtmLength(PNo) + 2 * FlowDepth * BtmSS(PNo)
                         Dim L2 As Single = BtmWidth(PNo) + 2 * FlowDepth * BtmSS(PNo)
@@ -892,36 +893,36 @@ Partial Public Class MainWindow
 
                         X1 = XCanvasPlPr(BaseX - W2 * 0.5 + BlkW)
                         Y1 = YCanvasPlPr(YC0 - L2 * 0.5)
-                        sData = " M " & X1 & "," & Y1
+                        sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                         XC11 = XCanvasPlPr(BaseX - W2 * 0.5)
                         YC11 = Y1
                         X2 = XC11
                         Y2 = YCanvasPlPr(YC0 - L2 * 0.5 + BlkW)
-                        sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+                        sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         Y2 = YCanvasPlPr(YC0 + L2 * 0.5 - BlkW)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         YC11 = YCanvasPlPr(YC0 + L2 * 0.5)
                         XC11 = XCanvasPlPr(BaseX - W2 * 0.5)
                         Y2 = YCanvasPlPr(YC0 + L2 * 0.5)
                         X2 = XCanvasPlPr(BaseX - W2 * 0.5 + BlkW)
-                        sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+                        sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         'Bottom Half
                         X2 = XCanvasPlPr(BaseX + W2 * 0.5 - BlkW)
                         Y2 = YCanvasPlPr(YC0 + L2 * 0.5)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         XC22 = XCanvasPlPr(BaseX + W2 * 0.5)
                         YC22 = YCanvasPlPr(YC0 + L2 * 0.5)
                         X2 = XCanvasPlPr(BaseX + W2 * 0.5)
                         Y2 = YCanvasPlPr(YC0 + L2 * 0.5 - BlkW)
-                        sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
+                        sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         Y2 = YCanvasPlPr(YC0 - L2 * 0.5 + BlkW)
-                        sData = sData & " L " & X2 & "," & Y2
+                        sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                         XC22 = XCanvasPlPr(BaseX + W2 * 0.5)
                         YC22 = YCanvasPlPr(YC0 - L2 * 0.5)
                         X2 = XCanvasPlPr(BaseX + W2 * 0.5 - BlkW)
                         Y2 = YCanvasPlPr(YC0 - L2 * 0.5)
-                        sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
-                        sData = sData & " L " & X1 & "," & Y1
+                        sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+                        sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                 End Select
                 Bar1.Data = Geometry.Parse(sData)
                 CanvasPlPr.Children.Add(Bar1)
@@ -946,11 +947,11 @@ Partial Public Class MainWindow
                                 Area2(OutNo, 2) = WsArea2
                                 WeirCoords(OutNo, 3) = WeirCoords(OutNo, 2)
                                 Area2(OutNo, 3) = Area2(OutNo, 0)
-                                sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+                                sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
                                 For X = 1 To WeirSetsDefined
-                                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X))
+                                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X)).ToString(CultureInfo.InvariantCulture)
                                 Next X
-                                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+                                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
                             Case "Broad Crested", "Cipoletti"
                                 ' The side widening here uses the actual head MElev − WSEL instead
                                 ' of the head to the top of the pond.
@@ -968,11 +969,11 @@ Partial Public Class MainWindow
                                 Area2(OutNo, 2) = WsArea2
                                 WeirCoords(OutNo, 3) = WeirCoords(OutNo, 2)
                                 Area2(OutNo, 3) = Area2(OutNo, 0)
-                                sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+                                sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
                                 For X = 1 To WeirSetsDefined
-                                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X))
+                                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X)).ToString(CultureInfo.InvariantCulture)
                                 Next X
-                                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+                                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
                             Case "Compound"
                                 ' Above WSELUp the full compound width flows. Below it, only the
                                 ' centre section of width WSEX flows.
@@ -995,11 +996,11 @@ Partial Public Class MainWindow
                                     WeirCoords(OutNo, 3) = WeirCoords(OutNo, 2)
                                     Area2(OutNo, 3) = Area2(OutNo, 0)
                                 End If
-                                sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+                                sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
                                 For X = 1 To 3
-                                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X))
+                                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X)).ToString(CultureInfo.InvariantCulture)
                                 Next X
-                                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+                                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
                             Case "V-notch"
                                 Dim Angle As Double = WSL(OutNo, PNo) * 0.5 * 2 * Math.PI / 360.0
                                 ' The notch width at the actual head is shaded as a rectangle from
@@ -1013,11 +1014,11 @@ Partial Public Class MainWindow
                                 Area2(OutNo, 2) = WsArea2
                                 WeirCoords(OutNo, 3) = 0 + Length
                                 Area2(OutNo, 3) = ProfileCentroid
-                                sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+                                sData = " M " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
                                 For X = 1 To 3
-                                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X))
+                                    sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, X)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, X)).ToString(CultureInfo.InvariantCulture)
                                 Next X
-                                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0))
+                                sData = sData & " L " & XCanvasPlPr(BaseX + WeirCoords(OutNo, 0)).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(YC0 + Area2(OutNo, 0)).ToString(CultureInfo.InvariantCulture)
                         End Select
                         ActiveWeirLine.Data = Geometry.Parse(sData)
                         CanvasPlPr.Children.Add(ActiveWeirLine)
@@ -1035,8 +1036,8 @@ Partial Public Class MainWindow
             X1 = XCanvasPlPr(XBase) - 0.01 * CanvasPlPr.Width + BarLeft0
             Y1 = CanvasPlPr.Height * 0.92
             X2 = X1 + 20
-            sData = " M " & X1 & "," & Y1
-            sData = sData & " L " & X2 & "," & Y1
+            sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
             BarBottom.Data = Geometry.Parse(sData)
             CanvasPlPr.Children.Add(BarBottom)
 
@@ -1087,72 +1088,72 @@ Partial Public Class MainWindow
                             Next X
                             X1 = XCanvasPlPr(BaseX - D * 0.5 + BlkW)
                             Y1 = YCanvasPlPr(YC0 - D * 0.5)
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                             XC11 = XCanvasPlPr(BaseX - D * 0.5)
                             YC11 = Y1
                             X2 = XC11
                             Y2 = YCanvasPlPr(YC0 - D * 0.5 + BlkW)
-                            sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+                            sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             Y2 = YCanvasPlPr(YC0 + D * 0.5 - BlkW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             YC11 = YCanvasPlPr(YC0 + D * 0.5)
                             XC11 = XCanvasPlPr(BaseX - D * 0.5)
                             Y2 = YCanvasPlPr(YC0 + D * 0.5)
                             X2 = XCanvasPlPr(BaseX - D * 0.5 + BlkW)
-                            sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+                            sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             'Bottom Half
                             X2 = XCanvasPlPr(BaseX + D * 0.5 - BlkW)
                             Y2 = YCanvasPlPr(YC0 + D * 0.5)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             XC22 = XCanvasPlPr(BaseX + D * 0.5)
                             YC22 = YCanvasPlPr(YC0 + D * 0.5)
                             X2 = XCanvasPlPr(BaseX + D * 0.5)
                             Y2 = YCanvasPlPr(YC0 + D * 0.5 - BlkW)
-                            sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
+                            sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             Y2 = YCanvasPlPr(YC0 - D * 0.5 + BlkW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             XC22 = XCanvasPlPr(BaseX + D * 0.5)
                             YC22 = YCanvasPlPr(YC0 - D * 0.5)
                             X2 = XCanvasPlPr(BaseX + D * 0.5 - BlkW)
                             Y2 = YCanvasPlPr(YC0 - D * 0.5)
-                            sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+                            sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                         Case 1
                             ' The trapezoid sizes here use GLElev as the depth.
                             Dim W2 As Single = BtmLength(PNo) + 2 * GLElev * BtmSS(PNo)
                             Dim L2 As Single = BtmWidth(PNo) + 2 * GLElev * BtmSS(PNo)
                             X1 = XCanvasPlPr(BaseX - W2 * 0.5 + BlkW)
                             Y1 = YCanvasPlPr(YC0 - L2 * 0.5)
-                            sData = " M " & X1 & "," & Y1
+                            sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                             XC11 = XCanvasPlPr(BaseX - W2 * 0.5)
                             YC11 = Y1
                             X2 = XC11
                             Y2 = YCanvasPlPr(YC0 - L2 * 0.5 + BlkW)
-                            sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+                            sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             Y2 = YCanvasPlPr(YC0 + L2 * 0.5 - BlkW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             YC11 = YCanvasPlPr(YC0 + L2 * 0.5)
                             XC11 = XCanvasPlPr(BaseX - W2 * 0.5)
                             Y2 = YCanvasPlPr(YC0 + L2 * 0.5)
                             X2 = XCanvasPlPr(BaseX - W2 * 0.5 + BlkW)
-                            sData = sData & " Q " & XC11 & "," & YC11 & "," & X2 & "," & Y2
+                            sData = sData & " Q " & XC11.ToString(CultureInfo.InvariantCulture) & "," & YC11.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             'Bottom Half
                             X2 = XCanvasPlPr(BaseX + W2 * 0.5 - BlkW)
                             Y2 = YCanvasPlPr(YC0 + L2 * 0.5)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             XC22 = XCanvasPlPr(BaseX + W2 * 0.5)
                             YC22 = YCanvasPlPr(YC0 + L2 * 0.5)
                             X2 = XCanvasPlPr(BaseX + W2 * 0.5)
                             Y2 = YCanvasPlPr(YC0 + L2 * 0.5 - BlkW)
-                            sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
+                            sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             Y2 = YCanvasPlPr(YC0 - L2 * 0.5 + BlkW)
-                            sData = sData & " L " & X2 & "," & Y2
+                            sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
                             XC22 = XCanvasPlPr(BaseX + W2 * 0.5)
                             YC22 = YCanvasPlPr(YC0 - L2 * 0.5)
                             X2 = XCanvasPlPr(BaseX + W2 * 0.5 - BlkW)
                             Y2 = YCanvasPlPr(YC0 - L2 * 0.5)
-                            sData = sData & " Q " & XC22 & "," & YC22 & "," & X2 & "," & Y2
-                            sData = sData & " L " & X1 & "," & Y1
+                            sData = sData & " Q " & XC22.ToString(CultureInfo.InvariantCulture) & "," & YC22.ToString(CultureInfo.InvariantCulture) & "," & X2.ToString(CultureInfo.InvariantCulture) & "," & Y2.ToString(CultureInfo.InvariantCulture)
+                            sData = sData & " L " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                     End Select
                     Bar1.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(Bar1)
@@ -1167,8 +1168,8 @@ Partial Public Class MainWindow
                     X1 = XCanvasPlPr(XBase) - 0.01 * CanvasPlPr.Width + BarLeft0
                     Y1 = CanvasPlPr.Height * 0.92
                     X2 = X1 + 20
-                    sData = " M " & X1 & "," & Y1
-                    sData = sData & " L " & X2 & "," & Y1
+                    sData = " M " & X1.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & X2.ToString(CultureInfo.InvariantCulture) & "," & Y1.ToString(CultureInfo.InvariantCulture)
                     BarBottom.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(BarBottom)
 
@@ -1225,11 +1226,11 @@ Partial Public Class MainWindow
                     Y2 = YC0 - RiserDiam * 0.5 - ClearanceReq
                     X1 = BaseX + WeirLength - PipeTop - ClearanceReq * 2
                     X2 = BaseX + WeirLength
-                    sData = " M " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
-                    sData = sData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y1)
-                    sData = sData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y2)
-                    sData = sData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y2)
-                    sData = sData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
+                    sData = " M " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(X2).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(X2).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y2).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y2).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
                     ' The outer outline is kept so the water fill below can reuse it.
                     RiserTypeCoords = sData
                     Riser2.Data = Geometry.Parse(sData)
@@ -1246,11 +1247,11 @@ Partial Public Class MainWindow
                     Y2 = YC0 - RiserDiam * 0.5
                     X1 = BaseX + WeirLength - PipeTop - ClearanceReq
                     X2 = BaseX + WeirLength - ClearanceReq
-                    sData = " M " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
-                    sData = sData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y1)
-                    sData = sData & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y2)
-                    sData = sData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y2)
-                    sData = sData & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
+                    sData = " M " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(X2).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(X2).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y2).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y2).ToString(CultureInfo.InvariantCulture)
+                    sData = sData & " L " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
                     Riser2.Data = Geometry.Parse(sData)
                     CanvasPlPr.Children.Add(Riser2)
                     'Max Riser(s)
@@ -1280,11 +1281,11 @@ Partial Public Class MainWindow
                                 X1 = BaseX + WeirLength - PipeTop - ClearanceReq * 2
                                 X2 = X1 + NewWidth
 
-                                RiserTypeCoords = " M " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
-                                RiserTypeCoords = RiserTypeCoords & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y1)
-                                RiserTypeCoords = RiserTypeCoords & " L " & XCanvasPlPr(X2) & "," & YCanvasPlPr(Y2)
-                                RiserTypeCoords = RiserTypeCoords & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y2)
-                                RiserTypeCoords = RiserTypeCoords & " L " & XCanvasPlPr(X1) & "," & YCanvasPlPr(Y1)
+                                RiserTypeCoords = " M " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
+                                RiserTypeCoords = RiserTypeCoords & " L " & XCanvasPlPr(X2).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
+                                RiserTypeCoords = RiserTypeCoords & " L " & XCanvasPlPr(X2).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y2).ToString(CultureInfo.InvariantCulture)
+                                RiserTypeCoords = RiserTypeCoords & " L " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y2).ToString(CultureInfo.InvariantCulture)
+                                RiserTypeCoords = RiserTypeCoords & " L " & XCanvasPlPr(X1).ToString(CultureInfo.InvariantCulture) & "," & YCanvasPlPr(Y1).ToString(CultureInfo.InvariantCulture)
                                 RiserPath2.Data = Geometry.Parse(RiserTypeCoords)
                                 CanvasPlPr.Children.Add(RiserPath2)
                             Else
