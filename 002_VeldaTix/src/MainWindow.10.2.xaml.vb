@@ -183,8 +183,8 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub btnSCS_Click(sender As Object, e As RoutedEventArgs) Handles btnSCS.Click
+        If HNo <= 0 Then HNo = 1
         If HNo <= MaxHyd And HydType(HNo) = Nothing Then
-            If HNo <= 0 Then HNo = 1
             HydType(HNo) = "NRCS Runoff"
             InflowA(HNo) = 0
             InflowB(HNo) = 0
@@ -205,8 +205,8 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub btnRat_Click(sender As Object, e As RoutedEventArgs) Handles btnRat.Click
+        If HNo <= 0 Then HNo = 1
         If HNo <= MaxHyd And HydType(HNo) = Nothing Then
-            If HNo <= 0 Then HNo = 1
             HydType(HNo) = "Rational"
             InflowA(HNo) = 0
             InflowB(HNo) = 0
@@ -363,8 +363,8 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub btnManual_Click(sender As Object, e As RoutedEventArgs) Handles btnManual.Click
+        If HNo <= 0 Then HNo = 1
         If HNo <= MaxHyd And HydType(HNo) = Nothing Then
-            If HNo <= 0 Then HNo = 1
             HydType(HNo) = "Manual"
             AddNewHydrograph()
             SetUpTableGrid()
