@@ -137,9 +137,10 @@ Partial Public Class MainWindow
                         Beep()
                         Exit Sub
                     End If
-                    ' Shift-click fills the first empty slot from 2 upward; only a plain click
-                    ' fills slot 1. Selecting a hydrograph already in the list just beeps.
-                    For X = 2 To MaxSelections
+                    ' Shift-click fills the first empty slot; slot 1 is normally set by a plain
+                    ' click and is only empty when nothing is selected. Selecting a hydrograph
+                    ' already in the list just beeps.
+                    For X = 1 To MaxSelections
                         If HydSelections(X) = 0 Then
                             For Y = 1 To MaxSelections
                                 If HydSelections(Y) = HNo Then
@@ -149,6 +150,9 @@ Partial Public Class MainWindow
                             Next Y
                             HydSelections(X) = HNo
                             Select Case X
+                                Case 1
+                                    Me.SelRect1.SetValue(Canvas.LeftProperty, MousePoint.X - OffsetX - RectOffsetX)
+                                    Me.SelRect1.SetValue(Canvas.TopProperty, MousePoint.Y - OffsetY - RectOffsetY)
                                 Case 2
                                     Me.SelRect2.SetValue(Canvas.LeftProperty, MousePoint.X - OffsetX - RectOffsetX)
                                     Me.SelRect2.SetValue(Canvas.TopProperty, MousePoint.Y - OffsetY - RectOffsetY)
