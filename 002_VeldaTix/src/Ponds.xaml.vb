@@ -291,9 +291,9 @@ Partial Public Class PondDesignWindow
             End If
 
             For X = 1 To PondPts
-                ' A flat step is flagged only when both neighbouring values are positive, so the
+                ' A flat or falling step is flagged only when both neighbouring values are positive, so the
                 ' zero range below the lowest outlet passes. At most one message is shown.
-                If Dis(X - 1, Rno) > 0 And Dis(X, Rno) > 0 And Dis(X, Rno) - Dis(X - 1, Rno) = 0.0 Then
+                If Dis(X - 1, Rno) > 0 And Dis(X, Rno) > 0 And Dis(X, Rno) - Dis(X - 1, Rno) <= 0.0 Then
                     Msg = "Discharge values should increase with stage. You may experience errors during routing calculations."
                     MessageBox.Show(Msg, "Warning", MessageBoxButton.OK, MessageBoxImage.Warning)
                     Exit For
