@@ -166,9 +166,6 @@ Partial Public Class PondDesignWindow
                 End Select
             Next i1
 
-            sData = ""
-            DrawnGen = False
-
             If DrawnGen = False Then
                 sData = sData & " M " & Convert.ToString(XCanvas(RiserX(0) + adj), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(RiserY(0)) + 1.5, CultureInfo.InvariantCulture)
                 For Y = 1 To npts
@@ -234,9 +231,6 @@ Partial Public Class PondDesignWindow
                         Exit For
                     End If
                 Next i1
-
-                sData = ""
-                DrawnGen = False
 
                 If DrawnGen = False Then
                     ' In side view the crest line starts at the strip's right edge, not at the
