@@ -21,6 +21,12 @@ Public Class ReportOptionsWindow
 
     End Sub
 
+    Private OptionsInitialised As Boolean = False
+
+    Private Sub ReportOptions_IsVisibleChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.IsVisibleChanged
+        If Not Me.IsVisible Then OptionsInitialised = False
+    End Sub
+
     Private Sub BtnCancel_Click(sender As Object, e As RoutedEventArgs) Handles BtnCancel.Click
         ' Hide keeps the instance, so the user's choices survive until the window is shown again.
         Me.Hide()
@@ -98,9 +104,12 @@ Public Class ReportOptionsWindow
 
     ''' <summary>
     ''' Activated fires every time the window regains focus, including after the report dialog
-    ''' closes. Edits to the range and frequency boxes are then overwritten.
+    ''' closes, so the boxes are filled only on the first activation after the window is shown.
     ''' </summary>
     Private Sub ReportOptions_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+
+        If OptionsInitialised Then Return
+        OptionsInitialised = True
 
         ' EndHyd takes the last positive entry in HydSelections.
         If HydSelections(1) > 0 Then BeginHyd.Text = HydSelections(1).ToString
