@@ -162,10 +162,13 @@ Partial Public Class PondDesignWindow
 
         ' ctransorteds(Y) holds the storage type index whose bottom elevation is the Y-th lowest.
         Dim ctransorteds(3) As Integer
+        Dim usedTypes(3) As Boolean
         For Y = 0 To 3
             For X = 0 To 3
-                If Elev(X, 0, Rno) = sortedElevs(Y) Then
+                If Elev(X, 0, Rno) = sortedElevs(Y) And Not usedTypes(X) Then
                     ctransorteds(Y) = X
+                    usedTypes(X) = True
+                    Exit For
                 End If
             Next X
         Next Y
