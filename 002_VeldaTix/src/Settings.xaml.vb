@@ -192,6 +192,12 @@ Class Settings
     Private Sub CloseBut_Click(sender As Object, e As RoutedEventArgs) Handles CloseBut.Click
         Close()
     End Sub
+    Private Function ParseCell(value As Object) As Double
+        Dim s As String = Convert.ToString(value, System.Globalization.CultureInfo.CurrentCulture)
+        Dim result As Double
+        If Double.TryParse(s, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.CurrentCulture, result) Then Return result
+        Return Val(s)
+    End Function
     Private Sub OkBut_Click(sender As Object, e As RoutedEventArgs) Handles OkBut.Click
         ' set global settings variables
         ProjTitle = SettingsGrid(1, 0)
@@ -231,17 +237,17 @@ Class Settings
         ' Val reads the leading number, e.g. "15" gives 15. Text that is not a number gives 0.
         Dur = Val(cmbTI.SelectedItem)
         DefaultTimeInterval = Val(cmbDTI.SelectedItem)
-        ShapeFactor = Val(SettingsGrid(4, 0))
-        DefaultnValue = Val(SettingsGrid(7, 0))
+        ShapeFactor = ParseCell(SettingsGrid(4, 0))
+        DefaultnValue = ParseCell(SettingsGrid(7, 0))
         ' The n-value must lie strictly between 0 and 1. Anything else, including unparsable text,
         ' becomes 0.013.
         If DefaultnValue <= 0 Or DefaultnValue >= 1 Then DefaultnValue = 0.013
 
-        DefaultOrificeCoeff = Val(SettingsGrid(8, 0))
+        DefaultOrificeCoeff = ParseCell(SettingsGrid(8, 0))
         ' The orifice coefficient must lie strictly between 0 and 1, otherwise it becomes 0.6.
         If DefaultOrificeCoeff <= 0 Or DefaultOrificeCoeff >= 1 Then DefaultOrificeCoeff = 0.6
 
-        DefaultWeirCoeff = Val(SettingsGrid(9, 0))
+        DefaultWeirCoeff = ParseCell(SettingsGrid(9, 0))
         ' The weir coefficient is accepted in (0, 4]. Outside that range it falls back to the
         ' default for the current unit system.
         If DefaultWeirCoeff <= 0 Or DefaultWeirCoeff > 4 Then
