@@ -73,8 +73,8 @@ Partial Module StormMod
             Next
         Next
 
-        ' Index 0 is never interpolated, so flow at index 0 always becomes zero.
-        For X = 0 To nPoints
+        ' Index 0 is never interpolated, so flow at index 0 is kept.
+        For X = 1 To nPoints
             Hyd(X, HNo, FI) = TmpHyd(X)
         Next
 
