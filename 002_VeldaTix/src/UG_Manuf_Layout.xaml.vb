@@ -215,11 +215,11 @@ Partial Public Class PondDesignWindow
                         MessageBox.Show("Encasement bottom elevation must be <= " & Format(UGInv(Rno), UnitFormat) & UnitFeet, "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
                         Exit Sub
                     End If
-                    If Val(PondGrid(11, 0)) < UGSpan(Rno) And UGEncasement(Rno) = True Then
+                    If UGEncWidth(Rno) < UGSpan(Rno) And UGEncasement(Rno) = True Then
                         MessageBox.Show("Encasement Width must be >= Span", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
                         Exit Sub
                     End If
-                    If Val(PondGrid(12, 0)) + UGEncElev(Rno) < UGInv(Rno) + UGRise(Rno) And UGEncasement(Rno) = True Then
+                    If UGEncHt(Rno) + UGEncElev(Rno) < UGInv(Rno) + UGRise(Rno) And UGEncasement(Rno) = True Then
                         MessageBox.Show("Top of Encasement is below top of chamber(s)", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
                         Exit Sub
                     End If
@@ -437,11 +437,11 @@ Partial Public Class PondDesignWindow
                         MessageBox.Show("Encasement bottom elevation must be <= " & Format(UGInv(Rno), UnitFormat) & UnitFeet, "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
                         Exit Sub
                     End If
-                    If Val(PondGrid(11, 0)) < UGSpan(Rno) And UGEncasement(Rno) = True Then
+                    If UGEncWidth(Rno) < UGSpan(Rno) And UGEncasement(Rno) = True Then
                         MessageBox.Show("Encasement Width must be >= Span", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
                         Exit Sub
                     End If
-                    If Val(PondGrid(12, 0)) + UGEncElev(Rno) < UGInv(Rno) + UGRise(Rno) And UGEncasement(Rno) = True Then
+                    If UGEncHt(Rno) + UGEncElev(Rno) < UGInv(Rno) + UGRise(Rno) And UGEncasement(Rno) = True Then
                         MessageBox.Show("Top of Encasement is below top of chamber(s)", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
                         Exit Sub
                     End If
