@@ -340,7 +340,7 @@ Partial Public Class PondDesignWindow
         mylabel = New Label
 
         mylabel.Content = UGShape(Rno) & " Chambers, " & Nb(Rno).ToString & " Rows @ " &
-             Format(UGEncWidth(Rno), "0.#") & "-" & UnitFeet & " o.c."
+             Format(ChX1, "0.#") & "-" & UnitFeet & " o.c."
 
         mylabel.Content = mylabel.Content & ", " &
         Format(UGRise(Rno), UnitFormat) & " " & UnitFeet & " x " &
