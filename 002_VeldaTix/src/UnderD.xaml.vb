@@ -103,9 +103,9 @@ Partial Public Class PondDesignWindow
                     ' row.
                     If X > PondPts Then X = PondPts
                     OutRise = Dis(X, Rno) - Dis(X - 1, Rno)
-                    ' With no discharge at all, elevation is interpolated from storage instead of
-                    ' from discharge.
-                    If OutRise = 0 And Qpk(0, PNo) = 0 Then
+                    ' With no discharge at all or a flat discharge step, elevation is interpolated
+                    ' from storage instead of from discharge.
+                    If OutRise = 0 Or Qpk(0, PNo) = 0 Then
                         OutRise = Acst(X, Rno) - Acst(X - 1, Rno)
                         ElevRise = Ele(X, Rno) - Ele(X - 1, Rno)
                         Mel(0, PNo) = (ElevRise * (Mstor(0, PNo) - Acst(X - 1, Rno)) / OutRise) + Ele(X - 1, Rno)
@@ -128,17 +128,17 @@ Partial Public Class PondDesignWindow
                         Vol(0, PNo) = Vol(0, PNo) + Hyd(X, 0, PNo) * Dur * 60
                     Next
                 End If
-                ' A zero peak forces elevation and riser stage to zero, overriding the
-                ' interpolation. The -1 overflow flag is unaffected.
-                If Qpk(0, PNo) = 0 Then
+                ' A zero peak with no storage forces elevation and riser stage to zero. The -1
+                ' overflow flag is unaffected.
+                If Qpk(0, PNo) = 0 And Mstor(0, PNo) = 0 Then
                     Mel(0, PNo) = 0
                     MaxRiser(0, PNo) = 0
                 End If
             End If
 
-            ' This block checks only ExfilRate and ActiveP. A True result from ExtractExfilOutflow
-            ' therefore replaces a -1 overflow flag with the recomputed peak.
-            If ExfilRate(Rno) > 0 And ActiveP(PNo) = True Then
+            ' This block runs only for an active storm whose pond did not overflow, so a -1
+            ' overflow flag is kept.
+            If ExfilRate(Rno) > 0 And ActiveP(PNo) = True And Qpk(0, PNo) <> -1 Then
                 Dim SavHNo, SavRno, Con As Integer
                 ' RemoveExfil works with HNo set to 0 and Rn(0) set to this pond. Both are saved
                 ' first so the caller's state can be put back.
