@@ -161,7 +161,7 @@ Partial Public Class WindowIDF
                 Intercept100Yr = 0.338
                 Slope100Yr = 0.67
                 Elevation100Yr = 0.001
-                Hour1Depth2Yr = Intercept2Yr + Slope2Yr * Hr1 * (Hr1 / Hr3)
+                Hour1Depth2Yr = Intercept2Yr + Slope2Yr * Hr1 * (Hr1 / Hr3) + Offset2Yr * (HrElev / 100)
                 Hour1Depth100Yr = Intercept100Yr + Slope100Yr * Hr2 * (Hr2 / Hr4) + Elevation100Yr * (HrElev / 100)
 
             Case "Idaho-3"
