@@ -289,6 +289,7 @@ Partial Public Class WindowIDF
     Private Sub TreeView_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles TreeView.MouseDoubleClick
         ' this Sub provides renaming of the User-Defined Storms
 
+        If TreeView.SelectedItem Is Nothing Then Exit Sub
         Try
             selectedTVI = DirectCast(TreeView.SelectedItem, TreeViewItem)
             Dim strStormName As String = Convert.ToString(selectedTVI.Name)
