@@ -30,6 +30,12 @@ Partial Public Class WindowIDF
 
     Private Sub btnStormImport_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnStormImport.Click
 
+        ' A StormIndex of 0 means no storm has been chosen.
+        If Not StormIndex > 0 Then
+            MsgBox("Please choose a design storm")
+            Exit Sub
+        End If
+
         Dim FID As Integer
         Dim dlg As New Microsoft.Win32.OpenFileDialog
         dlg.DefaultExt = "txt" ' Required file extension 
@@ -48,7 +54,7 @@ Partial Public Class WindowIDF
                 ' for text that is not a number, so such a line is also rejected here.
                 If Val(Line) > 60 Or Val(Line) <= 0 Then
                     Msg = "This file is in the wrong format."
-                    MsgBox(Msg, MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.YesNo, "Import Error")
+                    MsgBox(Msg, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Import Error")
                     FileClose(FID)
                     Exit Sub
                 End If
