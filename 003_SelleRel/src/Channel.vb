@@ -36,9 +36,6 @@ Module Channel
 
         Select Case ChMethod(ChannelNumber)
             Case 0 ' find normal depth
-                ' ChCritical calls ComputeArea at many depths and overwrites area, perimeter and
-                ' top width, so ComputeArea(D) has to run after it.
-                ChCritical()
                 ComputeArea(D)
                 If ChType(ChannelNumber) = 3 Then
                     ' Composite n is (sum of P times n^1.5, divided by total P)^0.667. Two
@@ -52,6 +49,10 @@ Module Channel
                 Q *= (ChSlinv(ChannelNumber) * 0.01) ^ 0.5
                 Q /= ChannelManningN(ChannelNumber)
                 ChannelFlowTable(ChannelNumber, 0) = Q
+                ' ChCritical reads the stored flow and calls ComputeArea at many depths, which
+                ' overwrites area, perimeter and top width, so ComputeArea(D) has to run after it.
+                ChCritical()
+                ComputeArea(D)
                 ChDepth(ChannelNumber, 0) = D
                 ChannelVelocityTable(ChannelNumber, 0) = ChannelFlowTable(ChannelNumber, 0) / ChArea(ChannelNumber, 0)
                 ChannelEglTable(ChannelNumber, 0) = ChDepth(ChannelNumber, 0) + ChannelVelocityTable(ChannelNumber, 0) ^ 2 / (2 * Gravity)
