@@ -117,6 +117,7 @@ Partial Public Class MainWindow
                 MxPts = MaxUserPts
                 For ItemIndex = 1 To MxPts
                     ChartX2 = StationElevation(ItemIndex, 0, ZCoord)
+                    ChartY2 = StationElevation(ItemIndex, 1, ZCoord)
                     If ChartX2 > 0 Or ChartY2 > 0 Then
                         If ChartX2 > ChMinx Then
                             ChMinx = ChartX2
@@ -839,10 +840,10 @@ Partial Public Class MainWindow
                             For ItemIndex = 1 To MaxSecPts
                                 ChartX2 = TopStaEl(ItemIndex, 0, CulvNo) + pvtX
                                 ChartY2 = TopStaEl(ItemIndex, 1, CulvNo)
-                                If ChartX2 > 0 Or ChartY2 > 0 Then
+                                If TopStaEl(ItemIndex, 0, CulvNo) > 0 Or TopStaEl(ItemIndex, 1, CulvNo) > 0 Then
                                     Dim OvTopDot As New Ellipse
-                                    OvTopDot.IsHitTestVisible = False
                                     OvTopDot = New Ellipse
+                                    OvTopDot.IsHitTestVisible = False
                                     OvTopDot.Fill = Brushes.DarkGreen
                                     OvTopDot.Opacity = 0.7
                                     OvTopDot.Height = 6
