@@ -664,6 +664,7 @@ Module MainMod
             Next ItemIndex
         Catch ex As Exception
             MsgBox(ex.Message)
+            LoadDefaultIDFData()
         Finally
             FileClose(Outfile)
         End Try
