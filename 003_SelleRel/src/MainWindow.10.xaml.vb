@@ -1092,7 +1092,7 @@ Partial Public Class MainWindow
                             tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
                             ChartX2 = HglDown(CulvNo) - (InvD(CulvNo) + Ph)
                             ChartX2 = ChartX2 / (SLInv(CulvNo) - tembSlope)
-                            ChartY2 = InvD(CulvNo) + PRise(CulvNo) + ChartX2 * SLInv(CulvNo)
+                            ChartY2 = InvD(CulvNo) + Ph + ChartX2 * SLInv(CulvNo)
                             sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + PD), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                         End If
                         tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
@@ -1120,6 +1120,7 @@ Partial Public Class MainWindow
                         End If
                     Else
                         'go to upstream HW line
+                        tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
                         ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                         ChartX2 = XCanvas(PU - ScaleX)
                         sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
