@@ -147,14 +147,14 @@ Partial Public Class MainWindow
 
         CulvInputGrid(18, 0) = "Discharge"
         '+++++++++++++++++++++++++
-        CulvInputGrid.Rows(19).IsReadOnly = True
+        CulvInputGrid.Rows(18).IsReadOnly = True
 
         CulvInputGrid(23, 0) = "Tailwater"
-        CulvInputGrid.Rows(24).IsReadOnly = True
+        CulvInputGrid.Rows(23).IsReadOnly = True
 
 
         CulvInputGrid(26, 0) = "Scour (Optional)"
-        CulvInputGrid.Rows(24).IsReadOnly = True
+        CulvInputGrid.Rows(26).IsReadOnly = True
 
         CulvShape = New ComboBox
         ' The negative side margins stretch the drop-down slightly past the cell edges. IsTabStop
