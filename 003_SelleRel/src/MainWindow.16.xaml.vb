@@ -198,7 +198,7 @@ Partial Public Class MainWindow
             ' This method puts the button in row 20, and blanks and hides rows 21 and 22, so stale
             ' flow values are not left in hidden cells.
             Case Is = 1
-                CulvInputGrid.RowHeaders(18, 0) = "Discharge Table "
+                CulvInputGrid.RowHeaders(20, 0) = "Discharge Table "
 
                 CulvUserDefQ = New Button
                 CulvUserDefQ.Margin = New Thickness(-2, 1.5, -2, 1.5)
