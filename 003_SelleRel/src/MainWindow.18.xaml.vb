@@ -69,6 +69,7 @@ Partial Public Class MainWindow
             InletCtl(C, ItemIndex) = 0
             JumpLengthTable(C, ItemIndex) = 0
             JumpThresholdTable(C, ItemIndex) = 0
+            RoadTopWidth(C, ItemIndex) = 0
             Scourhs(C, ItemIndex) = 0
             ScourWs(C, ItemIndex) = 0
             ScourLs(C, ItemIndex) = 0
