@@ -63,8 +63,9 @@ Partial Public Class MainWindow
         If PRise(CulvNo) < 0 Then PRise(CulvNo) = 0
         If CuShape(CulvNo) = 0 Then PSpan(CulvNo) = PRise(CulvNo)
         If PRise(CulvNo) = 0 Then CuShape(CulvNo) = 0
-        ' An out-of-range barrel count is replaced with MaxBarrels, not 1.
-        If BarrelCount(CulvNo) < 1 Or BarrelCount(CulvNo) > MaxBarrels Then BarrelCount(CulvNo) = MaxBarrels
+        ' A barrel count below 1 is replaced with 1, and one above MaxBarrels with MaxBarrels.
+        If BarrelCount(CulvNo) < 1 Then BarrelCount(CulvNo) = 1
+        If BarrelCount(CulvNo) > MaxBarrels Then BarrelCount(CulvNo) = MaxBarrels
 
         If CuShape(CulvNo) = 5 And PRise(CulvNo) = PSpan(CulvNo) Then CuShape(CulvNo) = 0 ' Circular shape with Rise and Span not equal.
 
@@ -302,7 +303,7 @@ Partial Public Class MainWindow
         QTotal(CulvNo) = 0 ' Initialize
 
         ' Iterate through roadway flows.
-        Do While Flow < QMax(CulvNo) ' We'll increment flow at the bottom of the loop.
+        Do While (CuQMethod(CulvNo) = 0 And Flow < QMax(CulvNo)) Or (CuQMethod(CulvNo) = 1 And NCount < MaxUserQs) Or (CuQMethod(CulvNo) = 2 And NCount < IdfCount) ' We'll increment flow at the bottom of the loop.
 
             Select Case CuQMethod(CulvNo)
                 Case 0
