@@ -1738,7 +1738,7 @@ Partial Public Class ReportWindow
                 ' are joined by "; ".
                 If txtNote <> "" Or txtTailWaterNote <> "" Then
                     y = y + 1
-                    If txtNote <> "" Then txtTailWaterNote = "; " & txtTailWaterNote
+                    If txtNote <> "" AndAlso txtTailWaterNote <> "" Then txtTailWaterNote = "; " & txtTailWaterNote
 
                     lbl = New Label
                     lbl.FontFamily = New System.Windows.Media.FontFamily("Arial Italic")
