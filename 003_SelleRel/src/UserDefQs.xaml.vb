@@ -148,7 +148,7 @@ Public Class UserDefQs
                     CuUserQsID(ItemIndex, CulvNo) = DefQGrid(ItemIndex - 1, 0)
                     ' Val reads only the leading number, so a blank or non-numeric cell saves as
                     ' 0, and "12abc" saves as 12.
-                    CuUserQs(ItemIndex, CulvNo) = Val(DefQGrid(ItemIndex - 1, 1))
+                    CuUserQs(ItemIndex, CulvNo) = ParseFlow(DefQGrid(ItemIndex - 1, 1))
                     ' Negative flows are stored as zero, which the grid later shows as an empty
                     ' cell.
                     If CuUserQs(ItemIndex, CulvNo) < 0 Then CuUserQs(ItemIndex, CulvNo) = 0
@@ -158,7 +158,7 @@ Public Class UserDefQs
 
                 For ItemIndex = 1 To MaxUserQs
                     ChUserQsID(ItemIndex, ChannelNumber) = DefQGrid(ItemIndex - 1, 0)
-                    ChUserQs(ItemIndex, ChannelNumber) = Val(DefQGrid(ItemIndex - 1, 1))
+                    ChUserQs(ItemIndex, ChannelNumber) = ParseFlow(DefQGrid(ItemIndex - 1, 1))
                     If ChUserQs(ItemIndex, ChannelNumber) < 0 Then ChUserQs(ItemIndex, ChannelNumber) = 0
                 Next
 
@@ -168,6 +168,12 @@ Public Class UserDefQs
 
 
     End Sub
+
+    Friend Shared Function ParseFlow(Text As Object) As Double
+        Dim Result As Double
+        If Double.TryParse(Convert.ToString(Text), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, Result) Then Return Result
+        Return Val(Text)
+    End Function
 
     Private Sub CancelBut_Click(sender As Object, e As RoutedEventArgs) Handles CancelBut.Click
         Close()
@@ -222,7 +228,7 @@ Public Class UserDefQs
         ZCoord = DefQGrid.Rows.Count - 1
         DefQGrid(ZCoord, 0) = ""
         DefQGrid(ZCoord, 1) = ""
-        DefQGrid.Select(SelRow - 1, 0)
+        DefQGrid.Select(Math.Max(SelRow - 1, 0), 0)
 
 
     End Sub
