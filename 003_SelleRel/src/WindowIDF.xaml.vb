@@ -404,7 +404,7 @@ Partial Public Class WindowIDF
         NOAATable(3, 0) = Format(HrElev, GetFormat(HrElev))
         NOAATable(3, 1) = Format(HrElev, GetFormat(HrElev))
         NOAATable.Rows(3).AllowMerging = True
-        cmb.SelectedIndex = Val(Right(HrState, 1))
+        cmb.SelectedIndex = Math.Max(0, cmb.Items.IndexOf(HrState))
         NOAALabel3.Content = "Note: Enter rainfall amounts in total " & UnitIn & "."
     End Sub
 
@@ -1044,6 +1044,10 @@ Partial Public Class WindowIDF
         FinishMe = True
         '--- temporarily flag to finish after compute
         ComputeIDFHydro35()
+        If FinishMe Then
+            FinishMe = False
+            Exit Sub
+        End If
         IDFMethod()
     End Sub
 
@@ -1223,7 +1227,7 @@ Partial Public Class WindowIDF
                             If readline = "Data type: Precipitation depth" Then
                                 MainMod.Msg = "This file is in the wrong format." & vbCr _
                                     & "Please re-export NOAA Data type as Precipitation intensity and try again."
-                                MsgBox(MainMod.Msg, MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.YesNo, "Import Error")
+                                MsgBox(MainMod.Msg, MsgBoxStyle.Exclamation, "Import Error")
                                 FileClose(MyReadFile)
                                 Exit Sub
                             ElseIf readline.StartsWith("Location name") Then
