@@ -203,7 +203,7 @@ Partial Module CalcMod
                                         ' Use trial values of Y to get an estimate on curb opening
                                         If DepInl(X) <> 0 Or InSw(X) > InSx(X) Then
                                             ' if depression or cross slope use Sharp Crested weir
-                                            InL(X) = (TotalFlow / (GrateWeirCoefficient * (InTh(X) / InchesPerFt - DY) ^ 1.5) - 1.8 * InGw(X))
+                                            InL(X) = (TotalFlow / (GrateWeirCoefficient * (InTh(X) / InchesPerFt + DY) ^ 1.5) - 1.8 * InGw(X))
                                             '  above is used for head that includes any depression
                                             YY = InTh(X) / InchesPerFt
                                         Else ' Flat section, so just use broad crested
@@ -220,6 +220,7 @@ Partial Module CalcMod
                                         ' length instead of resizing it.
                                         If InL(X) <= 1 * SiFeetFactor Then
                                             InL(X) = 1 * SiFeetFactor
+                                            EstL = InL(X) * (1 - ClogCurbSag * 0.01)
                                         Else
                                             Exit While
                                         End If
@@ -433,7 +434,7 @@ Partial Module CalcMod
                                         GArea(X) = A1 / (1 - ClogGrateSag * 0.01)
                                     End If
                                     ' First check orifice flow condition
-                                    Qd = 0.67 * GArea(X) * (2 * Gravity * 1 * SiFeetFactor) ^ 0.5
+                                    Qd = 0.67 * A1 * (2 * Gravity * 1 * SiFeetFactor) ^ 0.5
                                     ' Then check weir flow condition
                                     Aby = Qd / (CurbWeirCoefficient * (1 * SiFeetFactor) ^ 1.5)
                                     ' Added trial grate length if user does not provide a value
@@ -561,7 +562,7 @@ Partial Module CalcMod
                                             K1 = 0.15
                                         End If
                                         Sx = InSx(X)
-                                        TempD2 = Sx * (GtL(X)) ^ 2.3
+                                        TempD2 = Sx * (GtL(X) * (1 - ClogGrate * 0.01)) ^ 2.3
                                         TempD2 = 1.0 + K1 * GutterVel ^ 1.8 / TempD2
                                         TempD2 = 1 / TempD2
                                         Qc(X) = TotalFlow * (FrontalFlowRatio * 1 + TempD2 * (1 - FrontalFlowRatio)) 'Orig
