@@ -402,7 +402,7 @@ Partial Module CalcMod
                         Else
                             WettedPerimeter = 2 * ArchAngle + PSpan(J)
                         End If
-                        HydraulicRadiusDown = AreaDn / WettedPerimeter
+                        HydraulicRadiusDown = AreaDn / (WettedPerimeter * BaseNodeCount(J))
                         If AreaDn * HydraulicRadiusDown ^ 0.667 >= Check Then
                             NDepth(J) = ArchAngle
                             NDepthVel(J) = QCh(J) / AreaDn
@@ -584,7 +584,7 @@ Partial Module CalcMod
                 Else
                     WettedPerimeter = 2 * ArchAngle + PSpan(J)
                 End If
-                HydraulicRadiusDown = ArDn(J) / WettedPerimeter
+                HydraulicRadiusDown = ArDn(J) / (WettedPerimeter * BaseNodeCount(J))
                 If ArDn(J) * HydraulicRadiusDown ^ 0.667 >= Check Then
                     NDepth(J) = ArchAngle
                     Exit Sub
@@ -712,6 +712,7 @@ Partial Module CalcMod
         ' has a rise.
         If PipeDecrease = False Then
             If PRise(J) > PRise(DnsLn(J)) And PRise(DnsLn(J)) > 0 Then PRise(J) = PRise(DnsLn(J))
+            PSpan(J) = PRise(J)
         End If
 
     End Sub
