@@ -36,7 +36,7 @@ Partial Module CalcMod
             If InvU(J) = 0 Then
                 Area = (PI / 4) * PRise(J) * PSpan(J) 'Full area
                 Area = Area * BaseNodeCount(J)
-                HR = Area / (PI * PRise(J))
+                HR = Area / (PI * PRise(J) * BaseNodeCount(J))
                 HR = HR ^ 0.667
                 SLInv(J) = (VD * ManningN(J)) / (ManningCoefficient * HR)
                 SLInv(J) = SLInv(J) ^ 2
@@ -391,7 +391,7 @@ Partial Module CalcMod
         ' rise draining into X.
         If PipeDecrease = False Then 'Check for pipe size decrease downstream
             For ColumnIndex = X To LastLineNo
-                If DnsLn(ColumnIndex) = X And PRise(ColumnIndex) > PRise(X) And LType(ColumnIndex) <> 3 Then PRise(X) = PRise(ColumnIndex)
+                If DnsLn(ColumnIndex) = X And PRise(ColumnIndex) > PRise(X) And LType(ColumnIndex) <> 3 Then PRise(X) = PRise(ColumnIndex) : PSpan(X) = PRise(X)
             Next ColumnIndex
         End If
         'Set first estimate of upstream invert
@@ -420,7 +420,7 @@ Partial Module CalcMod
         If FollowGrade = False Then
             Area = (PI / 4) * PRise(X) * PSpan(X)
             Area = Area * BaseNodeCount(X)
-            HR = Area / (PI * PRise(X))
+            HR = Area / (PI * PRise(X) * BaseNodeCount(X))
             HR = HR ^ 0.667
             ' Same velocity-based slope as in CapacityCalc, floored at MinSlope.
             SLInv(X) = (VD * ManningN(X)) / (ManningCoefficient * HR)
