@@ -536,11 +536,11 @@ Partial Module CalcMod
 
         Select Case LType(J)
             Case 0, 2
-                Area = Math.PI / 4 * PRise(CursorX) * PSpan(CursorX) * BaseNodeCount(CursorX)
+                Area = Math.PI / 4 * PRise(J) * PSpan(J) * BaseNodeCount(J)
             Case 1
-                Area = PRise(CursorX) * PSpan(CursorX) * BaseNodeCount(CursorX)
+                Area = PRise(J) * PSpan(J) * BaseNodeCount(J)
             Case 4
-                Area = Math.PI * PSpan(CursorX) * PRise(CursorX) * 2 * 0.25 * 0.5 * BaseNodeCount(CursorX)
+                Area = Math.PI * PSpan(J) * PRise(J) * 2 * 0.25 * 0.5 * BaseNodeCount(J)
         End Select
 
         ' Vo is a dimensionless discharge intensity, Q / (A·√(g·D)). Eo and FrLoss are the
@@ -713,7 +713,7 @@ Partial Module CalcMod
                     ' depth of 1, half full.
                     For ArchAngle = CriticalAngle + 0.01 To 6.28 Step 0.01
                         FlowDepth = (PRise(J) * 0.5 * (1 - Math.Cos(ArchAngle * 0.5)))
-                        Elev = FlowDepth + InvU(J)
+                        Elev = FlowDepth + InvD(J)
                         FlowArea = PRise(J) * PRise(J) * 0.125 * (ArchAngle - Math.Sin(ArchAngle))
                         FlowArea = FlowArea * BaseNodeCount(J)
                         Velocity = QCh(J) / FlowArea
@@ -752,7 +752,7 @@ Partial Module CalcMod
                     ' critical depth to the rise in 0.01 steps and stops at the first depth whose
                     ' specific energy is within 0.01·SiFeetFactor of the downstream EgJ.
                     For ArchAngle = DischargeCoeff(J) + 0.001 To PRise(J) Step 0.01
-                        Elev = ArchAngle + InvU(J)
+                        Elev = ArchAngle + InvD(J)
                         FlowArea = ArchAngle * PSpan(J) * BaseNodeCount(J)
                         Velocity = QCh(J) / FlowArea
                         If Math.Abs(Elev + (Velocity ^ 2 / (2 * Gravity)) - EgJ(DnsLn(J))) < 0.01 * SiFeetFactor Then
