@@ -2118,7 +2118,7 @@ Partial Public Class CompositeReportWindow
                         ' The section is drawn hollow and dashed for a negative angle on a normal
                         ' profile, or a positive angle on a reversed one. Otherwise it is drawn
                         ' filled and solid.
-                        If Ang(ColumnIndex) < 0 And Not ProfReversed Or Ang(ColumnIndex) > 0 And ProfReversed Then
+                        If Ang(ConduitNo2) < 0 And Not ProfReversed Or Ang(ConduitNo2) > 0 And ProfReversed Then
                             Rect1.Fill = Nothing
                             Rect1.StrokeDashArray = LineDashArray
                             Rect1.StrokeThickness = 1
