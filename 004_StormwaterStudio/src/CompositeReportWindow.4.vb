@@ -317,7 +317,7 @@ Partial Public Class CompositeReportWindow
         RightAngleLead = 0
         ' If the label plus 10% is wider than the gap between junction faces, it is moved off the
         ' pipe. RightAngleLead then holds its canvas y, and 0 means inline.
-        If DesSize.Width * 1.1 > Math.Abs(XCanvas2(XCord(LastJNo) - DStrLen * 0.5) - XCanvas2(XCord(LastJNo - 1) + DStrLen)) Then
+        If DesSize.Width * 1.1 > Math.Abs(XCanvas2(XCord(LastJNo) - DStrLen * 0.5) - XCanvas2(XCord(LastJNo - 1) + DStrLen * 0.5)) Then
             If InvD(LNo) > BeginY + ScaleY Then
                 RightAngleLead = YCanvas2(InvD(LNo) - ScaleY) - LastJNo * 5
             Else
@@ -562,7 +562,7 @@ Partial Public Class CompositeReportWindow
         End If
 
         If ProfHGLOn = True And ResultsAreCurrent = True Then
-            If DnsLn(LNo) > 0 Or JNo > 0 Then
+            If JNo > 0 Then
                 NowSta = NowSta & vbCr & "HGL " & Format(HgUp(LNo), UnitFormat)
                 NowSta = NowSta & " Out"
             Else
@@ -611,7 +611,7 @@ Partial Public Class CompositeReportWindow
         End If
 
         If LineEGLOn = True And ResultsAreCurrent = True Then
-            If DnsLn(LNo) > 0 Or JNo > 0 Then
+            If JNo > 0 Then
                 NowSta = NowSta & vbCr & "EGL " & Format(EgU(LNo), UnitFormat)
                 NowSta = NowSta & " Out"
             Else    ' D/S line at D/S junction
