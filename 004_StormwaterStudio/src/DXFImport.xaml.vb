@@ -98,8 +98,7 @@ Class DxfImportWindow
                 MessageBox.Show(Msg, "DXF Import Error", MessageBoxButton.OK, MessageBoxImage.Error)
                 FileClose(DXFile)
                 Close()
-            End If
-            If Type <> "LINE" Then
+            ElseIf Type <> "LINE" Then
                 Msg = "No Lines found"
                 MessageBox.Show(Msg, "DXF Import Error", MessageBoxButton.OK, MessageBoxImage.Error)
                 FileClose(DXFile)
@@ -139,7 +138,7 @@ Class DxfImportWindow
         Dim IsL As Boolean = False
         Dim IsF As Boolean = False
 
-        Dim VX, VY, VZ As Single
+        Dim VX, VY As Double, VZ As Single
         Dim EntityType As String
         Dim Section As String = ""
         Dim Exit1 As Integer = 0
@@ -151,6 +150,7 @@ Class DxfImportWindow
         Else
             ' Because item k is line k, the index is the line to connect to.
             StartingLine = StartLine.SelectedIndex
+            If NewL.IsChecked Then StartingLine = 0
         End If
         ' Index 0 is the "Please Choose..." prompt, not a layer.
         If LayerName.SelectedItem.ToString = Nothing Or LayerName.SelectedIndex = 0 Then
@@ -164,10 +164,10 @@ Class DxfImportWindow
         ReDim X10(Max), X11(Max), Y20(Max), Y21(Max), Z30(Max), Z31(Max)
         ReDim TX10(Max), TX11(Max), TY20(Max), TY21(Max), TZ30(Max), TZ31(Max)
         ' New lines restart numbering at 1, while merging appends after the current last line.
-        If NewL.IsChecked Then LastLineNo = 0
         EntityType = Nothing
         Section = Nothing
         CursorX = LastLineNo
+        If NewL.IsChecked Then CursorX = 0
         Try
             DXFile = FreeFile()
             FileOpen(DXFile, DXFLineInFilePath, OpenMode.Input)
@@ -255,10 +255,9 @@ Class DxfImportWindow
                                                         If IsF = True Then
                                                             VX = Val(A1)
                                                         Else
-                                                            ' At Max this still steps past the array bound. The
-                                                            ' write below then raises, and the Catch reports the
-                                                            ' limit as exceeded.
-                                                            If CursorX = Max Then Exit1 = 1
+                                                            ' At Max the vertex is not read and the polyline ends
+                                                            ' there, keeping the segments already read.
+                                                            If CursorX = Max Then Exit1 = 1 : Exit Select
                                                             ' Only code 10 advances CursorX, so each vertex must
                                                             ' list 10 before its 20 and 30, which write into the
                                                             ' segment just opened.
@@ -338,7 +337,7 @@ Class DxfImportWindow
                                                 If IsF = True Then
                                                     VX = Val(A1)
                                                 Else
-                                                    If CursorX = Max Then Exit1 = 1
+                                                    If CursorX = Max Then Exit1 = 1 : Exit Select
                                                     CursorX += 1
                                                     If IsL = True Then
                                                         X10(CursorX) = VX
@@ -404,6 +403,7 @@ Class DxfImportWindow
             ' Imported lines occupy BeginLine + 1 to LastLineNo, and earlier numbers belong to
             ' existing lines.
             BeginLine = LastLineNo
+            If NewL.IsChecked Then BeginLine = 0
             LastLineNo = CursorX
             ' Reaching Max still imports what was read, after the notice.
             If LastLineNo >= Max Then
@@ -501,7 +501,7 @@ Class DxfImportWindow
 
             DnsLn(BeginLine + 1) = StartingLine
             z = BeginLine + 1
-            EntArray(z) = True
+            EntArray(CursorX) = True
             n = 0
             xz = 0
             Do Until n = 1
@@ -593,7 +593,7 @@ Class DxfImportWindow
                 InvU(CursorX) = Z31(CursorX)
                 ' Start Z is the downstream invert and end Z the upstream one, matching lines
                 ' drawn in their upstream direction. Z 100.0 to 101.0 over 50 gives 0.02.
-                SLInv(CursorX) = (InvU(CursorX) - InvD(CursorX)) / ReachLengths(CursorX)
+                If ReachLengths(CursorX) > 0 Then SLInv(CursorX) = (InvU(CursorX) - InvD(CursorX)) / ReachLengths(CursorX) Else SLInv(CursorX) = 0.0
             Else
                 InvD(CursorX) = 0.0
                 InvU(CursorX) = 0.0
