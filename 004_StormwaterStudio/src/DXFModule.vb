@@ -211,7 +211,7 @@ Module DXFModule
                         E = "HEADER"
                         ' Skips the code line that follows HEADER before looking for the $ names.
                         A1 = LineInput(dxfno)
-                        While StopMe <> 1
+                        While StopMe <> 1 And A1 <> "ENDSEC"
                             A1 = LineInput(dxfno)
                             Select Case A1
                                 Case "$EXTMIN"
@@ -242,7 +242,7 @@ Module DXFModule
                 End Select
             End While
             FileClose(dxfno)
-            ' The header loop leaves StopMe at 1. It is cleared here because the scanning loops
+            ' The header loop may leave StopMe at 1. It is cleared here because the scanning loops
             ' below test it.
             StopMe = 0
 
@@ -270,10 +270,10 @@ Module DXFModule
             ' ---------------------------------------------------------
             'Reset Dwg Limits to nil
 
-            DXFMaxX = 0
-            DXFMaxY = 0
-            ' Min starts high and max at 0, so the first coordinate below 100000000 sets the
-            ' minimum, while the maximum only rises above 0. A single line from (5,-3) to (12,4)
+            DXFMaxX = -100000000
+            DXFMaxY = -100000000
+            ' Min starts high and max low, so the first coordinate below 100000000 sets the
+            ' minimum, and the first above -100000000 sets the maximum. A single line from (5,-3) to (12,4)
             ' gives X from 5 to 12 and Y from -3 to 4.
             DXFMinX = 100000000
             DXFMinY = 100000000
@@ -523,6 +523,7 @@ Module DXFModule
         Dim PolyStart As Boolean = False
         Dim Closed As Boolean = False
         Dim FirstX As Integer = 0
+        Dim LayerBrush As SolidColorBrush = Nothing
 
         Dim dxfno As Integer
 
@@ -601,7 +602,7 @@ Module DXFModule
                                                 DXFL(4, LineX) = Val(A1)
                                             Case 62
                                                 A1 = LineInput(dxfno)
-                                                DXFLColor(LineX) = New SolidColorBrush(GetColor(Val(A1)))
+                                                If Val(A1) <> 256 Then DXFLColor(LineX) = New SolidColorBrush(GetColor(Val(A1)))
                                             Case 0
                                                 StopMe = 1
                                             Case Else
@@ -624,17 +625,17 @@ Module DXFModule
                                     Closed = False
                                     ' Header data comes as pairs of a code line and a value line.
                                     ' Each value is read into B1 and dropped until code 70, the
-                                    ' polyline flag.
+                                    ' polyline flag, or code 0, which ends the header.
                                     Do
                                         A1 = LineInput(dxfno)
-                                        If Val(A1) = 70 Then Exit Do
+                                        If Val(A1) = 70 Or Val(A1) = 0 Then Exit Do
                                         B1 = LineInput(dxfno)
                                     Loop
-                                    A1 = LineInput(dxfno)
-                                    ' Only a flag value of exactly 1 marks the polyline closed.
+                                    If Val(A1) = 70 Then A1 = LineInput(dxfno)
+                                    ' Bit 1 of the flag value marks the polyline closed.
                                     ' FirstX is the index the first vertex segment will get once
                                     ' LineX is advanced.
-                                    If Val(A1) = 1 Then
+                                    If (CInt(Val(A1)) And 1) = 1 Then
                                         Closed = True
                                         FirstX = LineX + 1
                                     End If
@@ -682,7 +683,7 @@ Module DXFModule
                                                             End If
                                                         Case 62
                                                             A1 = LineInput(dxfno)
-                                                            DXFLColor(LineX) = New SolidColorBrush(GetColor(Val(A1)))
+                                                            If Val(A1) <> 256 Then DXFLColor(LineX) = New SolidColorBrush(GetColor(Val(A1)))
                                                         Case 0
                                                             StopMe = 1
                                                         Case Else
@@ -721,6 +722,7 @@ Module DXFModule
                                     'The End Vertex contains the X,Y coordinates of the end of the last line segment.
 
                                     Closed = False
+                                    LayerBrush = Nothing
 
                                     ' Get to the end of the Polyline header ---------------
                                     PolyStart = True
@@ -744,7 +746,7 @@ Module DXFModule
                                                 A1 = LineInput(dxfno)
                                                 For CursorX = 1 To UBound(DXFLayer)
                                                     If A1 = DXFLayer(CursorX) Then
-                                                        DXFLColor(LineX) = New SolidColorBrush(GetColor(Val(A1)))
+                                                        LayerBrush = New SolidColorBrush(GetColor(DXFColor(CursorX)))
                                                         Exit For
                                                     End If
                                                 Next
@@ -755,6 +757,7 @@ Module DXFModule
                                                 LineX += 1
                                                 ReDim Preserve DXFL(4, LineX)
                                                 ReDim Preserve DXFLColor(LineX)
+                                                DXFLColor(LineX) = LayerBrush
                                                 A1 = LineInput(dxfno)
                                                 DXFL(3, LineX) = Val(A1)
                                             Case 20
@@ -772,7 +775,7 @@ Module DXFModule
 
                                             Case 62
                                                 A1 = LineInput(dxfno)
-                                                DXFLColor(LineX) = New SolidColorBrush(GetColor(Val(A1)))
+                                                If Val(A1) <> 256 Then DXFLColor(LineX) = New SolidColorBrush(GetColor(Val(A1)))
                                             Case 0
                                                 StopMe = 1
                                             ' A code 70 met among the vertex data sets the closed
@@ -846,7 +849,7 @@ Module DXFModule
                                                 DXFA(5, ArcX) = Val(A1)
                                             Case 62
                                                 A1 = LineInput(dxfno)
-                                                DXFAColor(ArcX) = New SolidColorBrush(GetColor(Val(A1)))
+                                                If Val(A1) <> 256 Then DXFAColor(ArcX) = New SolidColorBrush(GetColor(Val(A1)))
                                             Case 0
                                                 StopMe = 1
                                             Case Else
