@@ -202,7 +202,7 @@ Public Class InletDefaults
                 DThroatHt = 100
                 DCurbOpening = "Horiz"
                 DGrateArea = 0.4
-                DGrateWidth = 0.635 * SiFeetFactor
+                DGrateWidth = 0.635
                 DGrateLength = 0.635
                 DefaultSx = 0.02
                 DefaultSw = 0.05
