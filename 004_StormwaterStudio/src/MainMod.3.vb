@@ -342,7 +342,7 @@ Partial Module MainMod
             DThroatHt = 100
             DCurbOpening = "Horiz"
             DGrateArea = 0.4
-            DGrateWidth = 0.635 * SiFeetFactor
+            DGrateWidth = 0.635
             DGrateLength = 0.635
             DefaultSx = 0.02
             DefaultSw = 0.05
