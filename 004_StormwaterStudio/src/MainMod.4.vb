@@ -97,7 +97,7 @@ Partial Module MainMod
                 End Select
             Case "Cross Slope, Sx"
                 Select Case Inltype(line)
-                    Case 0, 7 : str = "...."
+                    Case 0, 7, 8 : str = "...."
                     Case Else : str = Format(InSx(line), "0.0000")
                 End Select
             Case "Curb Length"
@@ -160,8 +160,8 @@ Partial Module MainMod
                 End Select
             Case "Grate Length"
                 Select Case Inltype(line)
-                    Case 0, 1, 4, 5, 6, 7 : str = "...."
-                    Case 2, 3, 8 : str = Format(GtL(line), UnitFormat)
+                    Case 0, 1, 4, 6, 7, 8 : str = "...."
+                    Case 2, 3, 5 : str = Format(GtL(line), UnitFormat)
                 End Select
             Case "Grate Width"
                 Select Case Inltype(line)
