@@ -39,7 +39,7 @@ Partial Module MainMod
                 CustomColName(Rep, index, 2) = UnitArea
                 CustomColName(Rep, index, 3) = "2"
             Case "Benching"
-                CustomColName(Rep, index, 1) = "Bench-" & vbCr & "ring"
+                CustomColName(Rep, index, 1) = "Bench-" & vbCr & "ing"
                 CustomColName(Rep, index, 2) = Nothing
                 CustomColName(Rep, index, 3) = "2"
             Case "Bypass Line No."
