@@ -574,21 +574,21 @@ Partial Module MainMod
             Dim yd As Double = end1.Y - start1.Y
             If XD >= 0 Then
                 If yd >= 0 Then
-                    If PtA >= start1.X And PtA <= end1.X And PtB > start1.Y And PtB < end1.Y Then
+                    If PtA >= start1.X And PtA <= end1.X And PtB >= start1.Y And PtB <= end1.Y Then
                         onLine1 = True
                     End If
                 Else
-                    If PtA >= start1.X And PtA <= end1.X And PtB < start1.Y And PtB > end1.Y Then
+                    If PtA >= start1.X And PtA <= end1.X And PtB <= start1.Y And PtB >= end1.Y Then
                         onLine1 = True
                     End If
                 End If
             Else
                 If yd >= 0 Then
-                    If PtA < start1.X And PtA > end1.X And PtB > start1.Y And PtB < end1.Y Then
+                    If PtA <= start1.X And PtA >= end1.X And PtB >= start1.Y And PtB <= end1.Y Then
                         onLine1 = True
                     End If
                 Else
-                    If PtA < start1.X And PtA > end1.X And PtB < start1.Y And PtB > end1.Y Then
+                    If PtA <= start1.X And PtA >= end1.X And PtB <= start1.Y And PtB >= end1.Y Then
                         onLine1 = True
                     End If
                 End If
@@ -597,21 +597,21 @@ Partial Module MainMod
             yd = end2.Y - start2.Y
             If XD >= 0 Then
                 If yd >= 0 Then
-                    If PtA > start2.X And PtA < end2.X And PtB >= start2.Y And PtB <= end2.Y Then
+                    If PtA >= start2.X And PtA <= end2.X And PtB >= start2.Y And PtB <= end2.Y Then
                         onLine2 = True
                     End If
                 Else
-                    If PtA > start2.X And PtA < end2.X And PtB < start2.Y And PtB > end2.Y Then
+                    If PtA >= start2.X And PtA <= end2.X And PtB <= start2.Y And PtB >= end2.Y Then
                         onLine2 = True
                     End If
                 End If
             Else
                 If yd >= 0 Then
-                    If PtA < start2.X And PtA > end2.X And PtB > start2.Y And PtB < end2.Y Then
+                    If PtA <= start2.X And PtA >= end2.X And PtB >= start2.Y And PtB <= end2.Y Then
                         onLine2 = True
                     End If
                 Else
-                    If PtA < start2.X And PtA > end2.X And PtB < start2.Y And PtB > end2.Y Then
+                    If PtA <= start2.X And PtA >= end2.X And PtB <= start2.Y And PtB >= end2.Y Then
                         onLine2 = True
                     End If
                 End If
