@@ -86,8 +86,8 @@ Partial Module MainMod
     Public Function GetDrainageArea(L As Integer) As Single
         Dim Z1 As Integer
         Dim PtNo As Integer
-        Dim TA As Single
-        Dim SA As Single
+        Dim TA As Double
+        Dim SA As Double
         Dim CrntA As Single
         ' Column 0 of each row stores the point count in X, so the outline's vertices run from
         ' index 1 to Z1.
@@ -102,7 +102,7 @@ Partial Module MainMod
             CurrentY = DrainArea(L, PtNo).Y
             EndX = DrainArea(L, PtNo + 1).X
             EndY = DrainArea(L, PtNo + 1).Y
-            TA = CSng(CurrentX * EndY - CurrentY * EndX)
+            TA = CurrentX * EndY - CurrentY * EndX
             SA = SA + TA
         Next
         CurrentX = DrainArea(L, 1).X
@@ -111,7 +111,7 @@ Partial Module MainMod
         EndY = DrainArea(L, Z1).Y
         ' Closing edge from the last vertex back to the first, so the outline need not repeat its
         ' first point.
-        TA = CSng(EndX * CurrentY - EndY * CurrentX)
+        TA = EndX * CurrentY - EndY * CurrentX
         SA = (SA + TA) / 2
         ' Abs makes the result independent of whether the points run clockwise or
         ' counterclockwise.
