@@ -361,7 +361,7 @@ Partial Public Class MainWindow
                                 Case Is >= 0
                                     shfty = -1
                                 Case Else
-                                    shfty = 1
+                                    shfty = 0
                             End Select
                     End Select
                 End If
