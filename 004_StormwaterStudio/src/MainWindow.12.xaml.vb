@@ -542,7 +542,7 @@ Partial Public Class MainWindow
 
                 For LN As Integer = L + 1 To LastLineNo
                     If LType(LN) = 3 And DnsLn(LN) = L Then
-                        Bre = Bearing(L)
+                        Bre = Bearing(LN)
                         DL = PSpan(LN) + 2 * InSx(LN) * PRise(LN)
                         shifted = True
                         ' A culvert with zero width falls back to the same MnPS-based width as
