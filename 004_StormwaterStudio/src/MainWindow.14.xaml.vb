@@ -434,6 +434,12 @@ Partial Public Class MainWindow
             For CursorX = LineNo + 1 To LastLineNo
                 'Compute new bearing and coordinates for all downstream lines
                 Bearing(CursorX) = Bearing(DnsLn(CursorX)) + Ang(CursorX)
+                If Bearing(CursorX) > 180 Then
+                    Bearing(CursorX) = Bearing(CursorX) - Fix(Bearing(CursorX) / 180) * 180 - 180
+                End If
+                If Bearing(CursorX) < -180 Then
+                    Bearing(CursorX) = Bearing(CursorX) - Fix(Bearing(CursorX) / 180) * 180 + 180
+                End If
                 ' A DnsLn of 0 means no downstream line, so the start point is left as is.
                 If DnsLn(CursorX) > 0 Then
                     ReachStartXs(CursorX) = ReachEndXs(DnsLn(CursorX))
