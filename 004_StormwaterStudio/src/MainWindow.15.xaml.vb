@@ -46,7 +46,7 @@ Partial Public Class MainWindow
                 CursorX = CursorX + 1
             Loop
         End If
-        ' Stops at the first diversion line found, so only that line's mate number is moved down.
+        ' Every diversion line whose mate follows the deleted line has its mate number moved down.
         If DivExist Then
             ConstL4 = LastLineNo
             CursorX = 1
@@ -55,7 +55,6 @@ Partial Public Class MainWindow
                     If DivMateLine(CursorX) > LineNo Then
                         DivMateLine(CursorX) = DivMateLine(CursorX) - 1
                     End If
-                    Exit Do
                 End If
                 CursorX = CursorX + 1
             Loop
@@ -151,6 +150,7 @@ Partial Public Class MainWindow
             LnId(CursorX).Y = LnId(CursorX + 1).Y
             InId(CursorX).X = InId(CursorX + 1).X
             InId(CursorX).Y = InId(CursorX + 1).Y
+            Bearing(CursorX) = Bearing(CursorX + 1)
             BaseNodeCount(CursorX) = BaseNodeCount(CursorX + 1)
             IsDiversion(CursorX) = IsDiversion(CursorX + 1)
             DivMateLine(CursorX) = DivMateLine(CursorX + 1)
@@ -263,7 +263,7 @@ Partial Public Class MainWindow
         ' remapped: a link to the deleted line becomes 0 rather than being rerouted.
         For CursorX = 1 To LineNo - 1
             ZX = DnInl(CursorX)
-            If ZX > LastLineNo Then
+            If ZX > LastLineNo + 1 Then
                 DnInl(CursorX) = 0
             Else
                 If ZX > LineNo Then
