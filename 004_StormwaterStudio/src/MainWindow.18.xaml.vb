@@ -142,7 +142,7 @@ Partial Public Class MainWindow
                 ' are usable. For example, InvU 102.5, InvD 100 and length 250 give 0.01, shown as
                 ' 1.00 below. The result is saved into SLInv, so later invert edits are not
                 ' re-derived until SLInv returns to 0.
-                If InvU(LineNo) >= 0 And InvD(LineNo) > 0 And ReachLengths(LineNo) > 0 And SLInv(LineNo) = 0 Then SLInv(LineNo) = (InvU(LineNo) - InvD(LineNo)) / ReachLengths(LineNo)
+                If InvU(LineNo) > 0 And InvD(LineNo) > 0 And ReachLengths(LineNo) > 0 And SLInv(LineNo) = 0 Then SLInv(LineNo) = (InvU(LineNo) - InvD(LineNo)) / ReachLengths(LineNo)
                 LinesInputGrid(14, 0) = Format(SLInv(LineNo) * 100, "0.00")
                 ' While dragging, the stored slope is held and the upstream invert follows the new
                 ' length. For example, InvD 100, length 300 and slope 0.01 give InvU 103.
@@ -550,6 +550,7 @@ Partial Public Class MainWindow
                             InletsInputGrid.Rows(17).Visible = False
                             InletsInputGrid(17, 0) = "n/a"
                             InlSag(LineNo) = 0 'cancel the depression option
+                            InlLoccmb.SelectedIndex = InlSag(LineNo)
                         End If
                 End Select
                 ' This runs after the per-type block, so it has the last word on rows 8, 18 and 19
