@@ -125,8 +125,8 @@ Partial Public Class MainWindow
             For Each GRow In LinesInputGrid.Rows.OfType(Of GroupRow)()
                 If GRow.Index = 22 Then GRow.IsCollapsed = True
             Next
-            LinesInputGrid(22, 0) = "Outfall"
-            LinesInputGrid.Rows(22).IsReadOnly = True
+            LinesInputGrid(23, 0) = "n/a"
+            LinesInputGrid.Rows(23).IsReadOnly = True
             LinesInputGrid.Rows(24).IsReadOnly = True
             LinesInputGrid(24, 0) = "n/a"
         End If
