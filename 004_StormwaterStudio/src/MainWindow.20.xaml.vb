@@ -83,6 +83,7 @@ Partial Public Class MainWindow
             ResultsInputGrid(4, 0) = ""
             ResultsInputGrid(5, 0) = ""
             ResultsInputGrid.Rows(5).Background = Brushes.White
+            ResultsInputGrid.Rows(9).Background = Brushes.White
 
             'LATERAL SIZE 
             If LType(LineNo) = 3 And SelSet(2) = 0 Then 'CONVERT chan dims to feet not inches
@@ -94,10 +95,11 @@ Partial Public Class MainWindow
                 'CAPACITY
                 If SLInv(LineNo) > 0 And PRise(LineNo) > 0 And (PSpan(LineNo) > 0 Or InSx(LineNo) > 0) = True Then
                     ' CapacityCalc runs before QCap is read, and only with positive slope and
-                    ' depth and a nonzero bottom or side slope; otherwise row 9 keeps whatever it
-                    ' held.
+                    ' depth and a nonzero bottom or side slope; otherwise row 9 is blanked.
                     CapacityCalc(LineNo)
                     ResultsInputGrid(9, 0) = Format(QCap(LineNo), UnitFormat)
+                Else
+                    ResultsInputGrid(9, 0) = ""
                 End If
             Else
                 'show circ pipe info
@@ -205,6 +207,8 @@ Partial Public Class MainWindow
             ' and 21.
             ResultsInputGrid.RowHeaders(20, 0) = "Gutter Spread (" & UnitFeet & ") "
             ResultsInputGrid.RowHeaders(21, 0) = "Inlet Spread (" & UnitFeet & ") "
+            ResultsInputGrid.Rows(20).Background = Brushes.White
+            ResultsInputGrid.Rows(21).Background = Brushes.White
 
             Select Case Inltype(LineNo)
                 Case 0, 8 'OFF Line Storage, None Selected
