@@ -59,7 +59,7 @@ Partial Public Class MainWindow
                 End If
             Case 2
                 ConnectingScanIndex = Val(LinesInputGrid(ROw, 0))
-                If ConnectingScanIndex > LastLineNo Then
+                If ConnectingScanIndex > LastLineNo Or ConnectingScanIndex < 0 Then
                     MSg = "Line " & Format(ConnectingScanIndex, "##0") & " does not exist"
                     System.Windows.MessageBox.Show(MSg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Asterisk)
                     LinesInputGrid(ROw, 0) = Format(DnsLn(LineNo), "##0")
