@@ -134,6 +134,7 @@ Partial Public Class MainWindow
                             ' input. Selecting GeUpRow raises SelectionChanged again for that row.
                             If GroundElevationDown(LineNo) = 0 Then LinesInputGrid(GeDnRow, 0) = "Not required"
                             LinesInputGrid.Select(GeUpRow, 0)
+                            Cr = GeUpRow
                         End If
                 End Select
                 SetLineHelpImage(Cr)
@@ -169,8 +170,15 @@ Partial Public Class MainWindow
             Msg = "Make this edit to Lines " & SelSet(1).ToString & " through " & SelSet(NoOfSelections).ToString & "?"
             Dim Tal As Object = MessageBox.Show(Msg, "Global Edit", MessageBoxButton.YesNo,
                                       MessageBoxImage.Question, MessageBoxResult.No)
-            ' Declining returns before any undo snapshot is saved or any data is changed.
-            If Tal = MessageBoxResult.No Then Exit Sub
+            ' Declining blanks the cell again, as it shows for several lines, and returns before
+            ' any undo snapshot is saved or any data is changed.
+            If Tal = MessageBoxResult.No Then
+                Select Case RunoffInputGrid.Selection.TopRow
+                    Case 1, 2, 3, 4, 6
+                        RunoffInputGrid(RunoffInputGrid.Selection.TopRow, 0) = ""
+                End Select
+                Exit Sub
+            End If
             ' Each confirmed multi-line edit gets its own undo snapshot.
             StillGridEditing = False
         End If
