@@ -77,9 +77,10 @@ Partial Public Class MainWindow
                 For CursorX = 1 To MaxSelections
                     If SelSet(CursorX) > 0 Then
                         InL(SelSet(CursorX)) = Val(InletsInputGrid(I, 0))
+                        If InL(SelSet(CursorX)) < 0 Then InL(SelSet(CursorX)) = 0
                     End If
                 Next
-                ' A length of zero or less is stored as 0 for the current line and shown as
+                ' A length of zero or less is stored as 0 and shown as
                 ' "Design" instead of a number.
                 If InL(LineNo) <= 0 Then
                     InL(LineNo) = 0
@@ -213,7 +214,7 @@ Partial Public Class MainWindow
 
                 ' The sag/grade check runs only for a single-line edit. A sag inlet (InlSag = 1)
                 ' is forced to zero slope; an inlet on grade (InlSag = 0) with zero slope is
-                ' rejected. The handler exits before results are marked stale and before the cell
+                ' rejected. The handler exits before the cell
                 ' is reformatted.
                 If SelSet(2) = 0 Then
                 If InlSag(LineNo) = 1 Then
@@ -222,6 +223,8 @@ Partial Public Class MainWindow
                     Msg = "Inlets on grade must have positive longitudinal gutter slope"
                     MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Asterisk)
                     InletsInputGrid.Select(17, 0)
+                    ResultsAreCurrent = False
+                    INeedSaved.ProjectFile = True
                     Exit Sub
                 End If
                 End If
