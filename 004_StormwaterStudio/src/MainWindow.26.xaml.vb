@@ -183,7 +183,7 @@ Partial Public Class MainWindow
         If Not DragSelector And SelSet(2) > 0 Then
             Dim i, j, tmp As Integer
             For i = 1 To MaxSelections - 1
-                For j = i + 1 To MaxSelections - 1
+                For j = i + 1 To MaxSelections
                     If SelSet(i) > SelSet(j) And SelSet(j) > 0 Then
                         tmp = SelSet(i)
                         SelSet(i) = SelSet(j)
