@@ -304,6 +304,7 @@ Partial Public Class MainWindow
                             XTicks = XTicks + 1
                             xMax2 = XCord(1) + (2 * Scx)
                         End If
+                        Exit For
                     End If
                 Next CursorX
 
@@ -616,7 +617,7 @@ Partial Public Class MainWindow
             CurrentX = XCanvas2(XCord(0) - (RlcDn))
             MainMod.EndX = XCanvas2(XCord(0) + (RlcDn))
             InvDn = InvU(DnsLn(SelSet(1))) 'set the invert to the InvU of the selected line u/s
-            If InvDn = 0 Then InvDn = InvD(ConnectingScanIndex)   'if InvU is 0 or blank then inllet is on a chain
+            If InvDn = 0 Then InvDn = InvD(SelSet(1))   'if InvU is 0 or blank then inllet is on a chain
             ' Except at a weir, the base is lowered to the deepest downstream invert among all
             ' lines entering the same structure, so it sits under every incoming pipe. Only lines
             ' numbered after the structure's line are searched.
