@@ -495,7 +495,7 @@ Partial Public Class MainWindow
         ChnlBrushProf.StartPoint = New Point(1, 0)
         ChnlBrushProf.EndPoint = New Point(1, 1)
         ChnlBrushProf.GradientStops.Add(YellowGreenColor)
-        ChnlBrushProf.GradientStops.Add(YellowGreenColor)
+        ChnlBrushProf.GradientStops.Add(DarkGreenColor)
 
         ChnlBrushProf.Freeze()
 
