@@ -18,7 +18,7 @@ Partial Public Class MainWindow
         Dim ScourApronRect, TBR, WaterRect As Shapes.Path
         Dim ApronSect, ApronPlan As TextBlock
         Dim LineArrow As Shapes.Path
-        Dim i, YAxis As Integer
+        Dim i As Integer, YAxis As Single
         Dim ApronY, WaterY As Single
         Dim WidthOfBarrels, ScourApronRectLeft, ScourApronRectWidth As Single
         Dim TxtSize As Size
