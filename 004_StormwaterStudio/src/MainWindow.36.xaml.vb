@@ -844,8 +844,8 @@ Partial Public Class MainWindow
                             CurrentX = XCanvas3(CenterlineX - GrateLength * 0.5 + ConnectingScanIndex * GpathL)
                             CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5)
                             EndX = CurrentX
-                            ' The bars use GtW(LineNo) as it stands, not the defaulted GrateWidth.
-                            EndY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5 + GtW(LineNo))
+                            ' The bars use the defaulted GrateWidth.
+                            EndY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5 + GrateWidth)
                             sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                             sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Next
@@ -854,9 +854,9 @@ Partial Public Class MainWindow
                         ' once.
                         OutlineHeight = Math.Abs(EndY - CurrentY)
 
-                        ' A spacing of GtW / 4 puts the three longitudinal bars at 1/4, 1/2 and
-                        ' 3/4 of the grate width.
-                        GpathL = GtW(LineNo) / 4
+                        ' A spacing of GrateWidth / 4 puts the three longitudinal bars at 1/4, 1/2
+                        ' and 3/4 of the grate width.
+                        GpathL = GrateWidth / 4
                         'back edge of grate
                         For ConnectingScanIndex = 1 To 3 '1/8 1/4 3/8 distance apart
                             CurrentX = XCanvas3(CenterlineX - GrateLength * 0.5)
@@ -878,8 +878,8 @@ Partial Public Class MainWindow
                         GrateOutline.StrokeThickness = GridMinorPathThickness
                         GrateOutline.Height = OutlineHeight
                         GrateOutline.Width = OutlineWidth
-                        ' The outline's top edge is the +GtW side, that is, the larger y.
-                        CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5 + GtW(LineNo))
+                        ' The outline's top edge is the +GrateWidth side, that is, the larger y.
+                        CurrentY = YCanvas3(CenterlineY - InGw(LineNo) * 0.5 + GrateWidth)
                         Canvas.SetLeft(GrateOutline, CurrentX)
                         Canvas.SetTop(GrateOutline, CurrentY)
                         Canvas3.Children.Add(GrateOutline)
