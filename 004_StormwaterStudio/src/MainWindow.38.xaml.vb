@@ -75,8 +75,8 @@ Partial Public Class MainWindow
                     drain.RenderTransform = rt
                     Canvas3.Children.Add(drain)
 
-                    ' The depth check uses the current line's DepU, not the incoming line's.
-                    If ResultsAreCurrent And SurfWaterOn And DepU(LineNo) > 0 Then
+                    ' The depth check uses the incoming line's DepU.
+                    If ResultsAreCurrent And SurfWaterOn And DepU(ConnectingScanIndex) > 0 Then
                         Dim cPath3 As New Path
                         cPath3.Stroke = Brushes.DodgerBlue
                         cPath3.Fill = Brushes.DodgerBlue
