@@ -22,6 +22,7 @@ Partial Public Class MainWindow
             ' MessageBoxResult.Yes and No have the same values, 6 and 7, as vbYes and vbNo.
             Select Case mResult
                 Case vbNo
+                    Exit Sub
                 Case vbYes
                     ' Clearing the flag means later saves skip this question. Answering No leaves
                     ' it set, so the question comes back on the next save.
