@@ -73,12 +73,16 @@ Partial Public Class MainWindow
         ' clears the selection.
         If e.ClickCount() = 1 Then
             MainRibbon.ApplicationMenu.IsDropDownOpen = False 'tell ApplicationMenu to close
+            If RecentProjList.SelectedIndex < 0 Or RecentProjList.SelectedIndex > 4 Then
+                RecentProjList.SelectedIndex = -1
+                Return
+            End If
             ' Ask about saving before NewProject, because NewProject discards the current project.
             SaveProjectDialog() 'save current project
             NewProject() 'close current project and initialize app to new
 
-            ' The selection is read only after the prompt, so the Case Else exit comes after the
-            ' user has already been asked.
+            ' An invalid selection has already returned before the prompt, so the Case Else exit
+            ' is only a fallback.
             Select Case RecentProjList.SelectedIndex
                 Case 0
                     SwsFilePath = My.Settings.MrfFilePath0
@@ -182,8 +186,8 @@ Partial Public Class MainWindow
             ' The project is reset only after a file is chosen, so cancelling keeps the current
             ' project.
             NewProject() 'Reset current session so we're ready to receive a project
-            ' This extension test is case-sensitive. Any other name goes to OpenProjectFile.
-            If OFD.FileName.EndsWith(".stm") Then
+            ' This extension test ignores case. Any other name goes to OpenProjectFile.
+            If OFD.FileName.EndsWith(".stm", System.StringComparison.OrdinalIgnoreCase) Then
                 StmFilename = System.IO.Path.GetFileName(OFD.FileName)
                 StmFilePath = OFD.FileName
                 OpenSTMFile()
