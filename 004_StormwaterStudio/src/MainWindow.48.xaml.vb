@@ -346,10 +346,10 @@ Partial Public Class MainWindow
         FileClose(fileNum)
         ' Keeps the STM name for the success message before the SWS name is derived from it.
         Line = StmFilename
-        ' Replace changes every ".stm" in the string, so "drain.stm" becomes "drain.sws".
-        MainMod.SwsFilename = StmFilename.Replace(".stm", ".sws")
+        ' Only the extension is changed, whatever its case, so "drain.STM" becomes "drain.sws".
+        MainMod.SwsFilename = System.IO.Path.ChangeExtension(StmFilename, ".sws")
 
-        MainMod.SwsFilePath = StmFilePath.Replace(".stm", ".sws")
+        MainMod.SwsFilePath = System.IO.Path.ChangeExtension(StmFilePath, ".sws")
 
         ' The imported project starts out marked as saved.
         MainMod.INeedSaved.ProjectFile = False
