@@ -359,10 +359,9 @@ Partial Public Class MainWindow
             FileClose(INFile)
 
             teststr = StmFilename
-            ' Replace is case-sensitive and changes every ".stm" it finds in the name or path, not
-            ' only the extension.
-            SwsFilename = StmFilename.Replace(".stm", ".sws")
-            SwsFilePath = StmFilePath.Replace(".stm", ".sws")
+            ' Only the extension is changed, whatever its case.
+            SwsFilename = System.IO.Path.ChangeExtension(StmFilename, ".sws")
+            SwsFilePath = System.IO.Path.ChangeExtension(StmFilePath, ".sws")
             Msg = teststr & " was imported successfully." & Chr(13)
             Msg &= "Please review Settings and IDF Curves before proceeding."
             MessageBox.Show(Msg, "Import Successfull!", MessageBoxButton.OK)
@@ -375,6 +374,7 @@ Partial Public Class MainWindow
 
             MessageBox.Show(Msg, "Import File", MessageBoxButton.OK, MessageBoxImage.Error)
             FileClose(INFile) : Canvas1.Cursor = Cursors.Arrow
+            LastLineNo = 0 : ProjTitle = ""
             Exit Sub
         Finally
             FileClose(INFile)
