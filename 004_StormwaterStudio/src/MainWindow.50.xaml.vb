@@ -375,7 +375,7 @@ Partial Public Class MainWindow
 
                         ' FileMode.Create overwrites an existing file of the same name.
                         Dim os1 As New FileStream(SaveFileDialog1.FileName, FileMode.Create)
-                        Dim p As New System.Windows.Media.Imaging.BmpBitmapEncoder()
+                        Dim p As BitmapEncoder = ChartEncoder(SaveFileDialog1.FileName)
                         p.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(rtbCanvas1))
                         p.Save(os1)
                         os1.Close()
@@ -386,7 +386,7 @@ Partial Public Class MainWindow
                         rtbCanvas.Render(Canvas3)
 
                         Dim os2 As New FileStream(SaveFileDialog1.FileName, FileMode.Create)
-                        Dim p As New System.Windows.Media.Imaging.BmpBitmapEncoder()
+                        Dim p As BitmapEncoder = ChartEncoder(SaveFileDialog1.FileName)
                         p.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(rtbCanvas))
                         p.Save(os2)
                         os2.Close()
@@ -396,7 +396,7 @@ Partial Public Class MainWindow
                         rtbCanvas3.Render(Canvas2)
 
                         Dim os3 As New FileStream(SaveFileDialog1.FileName, FileMode.Create)
-                        Dim p As New System.Windows.Media.Imaging.BmpBitmapEncoder()
+                        Dim p As BitmapEncoder = ChartEncoder(SaveFileDialog1.FileName)
                         p.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(rtbCanvas3))
                         p.Save(os3)
                         os3.Close()
@@ -404,6 +404,16 @@ Partial Public Class MainWindow
             End If
         End If
     End Sub
+    Private Function ChartEncoder(FileName As String) As BitmapEncoder
+        Select Case Path.GetExtension(FileName).ToLowerInvariant()
+            Case ".jpg", ".jpeg"
+                Return New JpegBitmapEncoder()
+            Case ".png"
+                Return New PngBitmapEncoder()
+            Case Else
+                Return New BmpBitmapEncoder()
+        End Select
+    End Function
     Private Sub BtnSurfaceOut_Click(sender As Object, e As RoutedEventArgs) Handles BtnSurfaceOut.Click
         SaveChart("Surface")
     End Sub
