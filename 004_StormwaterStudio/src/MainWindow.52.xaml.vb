@@ -39,6 +39,12 @@ Partial Public Class MainWindow
 
         ImageWidthPX = System.Math.Abs(MousePtX(2) - MousePtX(1))
         ImageHeightPX = System.Math.Abs(MousePtY(2) - MousePtY(1))
+        If ImageWidthPX = 0 Or ImageHeightPX = 0 Then
+            Msg = "Invalid control point(s). Georeferencing cannot be completed."
+            MessageBox.Show(Msg, "Georeference Background Map", MessageBoxButton.OK)
+            ControlPtIndex = 0
+            Exit Sub
+        End If
         Dim RealWorldWidth As Double = System.Math.Abs(ControlPtX(2) - ControlPtX(1))
         Dim RealWorldHeight As Double = System.Math.Abs(ControlPtY(2) - ControlPtY(1))
 
@@ -291,10 +297,17 @@ Partial Public Class MainWindow
                     FileClose(HeadFileNum)
                     Exit Sub
                 End If
+                Dim NewCols As Integer = Val(split1(0))
+                If NewCols > MaxCustomCols Then NewCols = MaxCustomCols
+                If split1.Length < NewCols + 2 Then
+                    Msg = "This report header lists fewer column names than its column count"
+                    MessageBox.Show(Msg, "Cannot Import", MessageBoxButton.OK, MessageBoxImage.Error)
+                    Exit Sub
+                End If
                 CustomHeadings = HeaderString
                 CustomCols = Val(split1(0))
-                ' A larger count is clamped. split1 must still hold CustomCols + 2 entries, or the
-                ' Catch reports the exception.
+                ' A larger count is clamped. split1 was checked above to hold CustomCols + 2
+                ' entries.
                 If CustomCols > MaxCustomCols Then CustomCols = MaxCustomCols
 
                 'CustomCols = number of columns
