@@ -179,9 +179,9 @@ Partial Public Class MainWindow
             If ImMovingInlId Then
                 For Each txb As TextBlock In Canvas1.Children.OfType(Of TextBlock)()
                     Dim txbid As String = CStr(txb.GetValue(FrameworkElement.NameProperty))
-                    ' CInt runs before the prefix test, so every TextBlock on the canvas must have
-                    ' a name ending in three digits.
-                    Dim ing As Integer = CInt(Right(txbid, 3))
+                    ' CInt runs only after the prefix test, so only inlet ID labels need a name
+                    ' ending in three digits.
+                    Dim ing As Integer = If(txbid.StartsWith("InlID"), CInt(Right(txbid, 3)), 0)
                     If ing = PendingLabelNo And txbid.StartsWith("InlID") Then
                         Canvas.SetLeft(txb, MousePoint.X - OffsetX)
                         Canvas.SetTop(txb, MousePoint.Y - OffsetY)
@@ -195,7 +195,7 @@ Partial Public Class MainWindow
             ElseIf ImMovingLineId Then
                 For Each txb As TextBlock In Canvas1.Children.OfType(Of TextBlock)()
                     Dim txbid As String = CStr(txb.GetValue(FrameworkElement.NameProperty))
-                    Dim ing As Integer = CInt(Right(txbid, 3))
+                    Dim ing As Integer = If(txbid.StartsWith("LineID"), CInt(Right(txbid, 3)), 0)
                     If ing = PendingLabelNo And txbid.StartsWith("LineID") Then
                         Canvas.SetLeft(txb, MousePoint.X - OffsetX)
                         Canvas.SetTop(txb, MousePoint.Y - OffsetY)
