@@ -209,7 +209,7 @@ Partial Public Class MainWindow
                 If (ImAddingLines Or ImEditing) And IsDragging Then
                     IsDragging = False
                     'Trap invalid lines
-                    If ReachLengths(LineNo) < MinLineLength Then
+                    If ReachLengths(LineNo) < MinLineLength And ImAddingLines Then
                         For Each uielement As Shapes.Line In Canvas1.Children.OfType(Of Shapes.Line)()
                             Dim myname As String
                             myname = uielement.GetValue(NameProperty)
