@@ -79,7 +79,7 @@ Partial Public Class MainWindow
                     ' In surface view every line is grey and dashed, with the selected one
                     ' slightly darker.
                     If LnNum = LineNo Then lin.Stroke = Brushes.Gray Else lin.Stroke = Brushes.LightGray
-                    lin.StrokeThickness = 1.5 * BaseNodeCount(LineNo)
+                    lin.StrokeThickness = 1.5 * BaseNodeCount(LnNum)
                     lin.StrokeDashArray = LineDashArray
                 End If
                 ' The shape is built as a horizontal segment as long as the reach and then rotated
