@@ -98,11 +98,10 @@ Partial Public Class MainWindow
                             If NewRise >= 2700 Then
                                 NewRise = Int(NewRise / 300)
                                 NewRise = NewRise * 300 - 300
-                            End If
                             ' A value on a standard size drops one step: 1200 becomes Int(8) * 150
                             ' - 150 = 1050. A value between standards drops to the one below it.
                             ' Values under 225 keep their size except for the MnPS floor.
-                            If NewRise >= 1050 Then
+                            ElseIf NewRise >= 1050 Then
                                 NewRise = Int(NewRise / 150)
                                 NewRise = NewRise * 150 - 150
                             ElseIf NewRise >= 225 Then
