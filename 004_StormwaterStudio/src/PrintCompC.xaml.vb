@@ -202,7 +202,7 @@ Partial Public Class CompositeReportWindow
 								lbl.Content = dC(CursorX)
 								' Zero areas, coefficients and products print blank. The
 								' description (index 0) is always shown.
-								If CursorX > 0 And Val(dC(CursorX)) = 0 Then lbl.Content = ""
+								If CursorX > 0 And Val(dC(CursorX).Replace(",", ".")) = 0 Then lbl.Content = ""
 								lbl.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
 								desiredSize = lbl.DesiredSize
 								lbl.SetValue(Canvas.TopProperty, CDbl(MarginT + ((4.5 + ColumnIndex + (ac * 4)) * _gridScale) - (desiredSize.Height * 0.5)))
