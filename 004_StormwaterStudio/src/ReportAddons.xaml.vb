@@ -423,7 +423,7 @@ Partial Public Class CompositeReportWindow
                     zo = zo & "; Grate on Grade = " & ClogGrate.ToString
                     zo = zo & "; Grate in Sag = " & ClogGrateSag.ToString
                 End If
-                zo = zo & t & ", " & u
+                If t <> "" AndAlso u <> "" Then zo = zo & t & ", " & u Else zo = zo & t & u
 
                 lb = New Label
                 lb.FontFamily = New FontFamily("Arial")
