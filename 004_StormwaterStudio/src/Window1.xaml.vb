@@ -301,11 +301,11 @@ Partial Public Class MainWindow
         ResultsInputGrid.Item(1, 0) = "Flow"
         CType(ResultsInputGrid.Rows.Item(1), C1.WPF.FlexGrid.RowCol).IsReadOnly = True
         ResultsInputGrid.Item(6, 0) = "Conduit"
-        CType(ResultsInputGrid.Rows.Item(5), C1.WPF.FlexGrid.RowCol).IsReadOnly = True
+        CType(ResultsInputGrid.Rows.Item(6), C1.WPF.FlexGrid.RowCol).IsReadOnly = True
         ResultsInputGrid.Item(13, 0) = "Water Surface"
-        CType(ResultsInputGrid.Rows.Item(10), C1.WPF.FlexGrid.RowCol).IsReadOnly = True
+        CType(ResultsInputGrid.Rows.Item(13), C1.WPF.FlexGrid.RowCol).IsReadOnly = True
         ResultsInputGrid.Item(19, 0) = "Inlet"
-        CType(ResultsInputGrid.Rows.Item(15), C1.WPF.FlexGrid.RowCol).IsReadOnly = True
+        CType(ResultsInputGrid.Rows.Item(19), C1.WPF.FlexGrid.RowCol).IsReadOnly = True
 
         'To allow Column[last] to grow as TEXTBOX for editing, while at the same time remaining as LABEL otherwise, set its minwidth to 1
         ResultsInputGrid.Columns(ResultsInputGrid.Columns.Count - 1).MinWidth = 1
