@@ -89,6 +89,10 @@ Public Class WindowIDF
                     Case 7 ' do nothing, just close
                     Case 6 ' save first
                         SaveIDFDialog()
+                        If INeedSaved.IDFFile = True Then
+                            e.Cancel = True
+                            Exit Sub
+                        End If
                 End Select
             Else
                 SaveIDFCurves()
@@ -895,9 +899,9 @@ Public Class WindowIDF
         Dim D, F1, F2, F3, Y1, Y2, Y3, m12, m23, Lnm23, Cx, CoeffBF As Single
 
         For CursorX = 1 To CurveCount
-            ' Periods whose 15-, 30- or 60-min value is zero or negative get B, D and E of 0 and
+            ' Periods whose 5-, 15-, 30- or 60-min value is zero or negative get B, D and E of 0 and
             ' are not fitted.
-            If Min15(CursorX) > 0 And Min30(CursorX) > 0 And Min60(CursorX) > 0 Then
+            If Min5(CursorX) > 0 And Min15(CursorX) > 0 And Min30(CursorX) > 0 And Min60(CursorX) > 0 Then
                 D = 0.1
                 Do
                     ' Leaving here keeps the coefficients already written for earlier return
