@@ -3,6 +3,9 @@ Imports System.Windows.Media
 Imports C1.WPF.FlexGrid
 
 Public Class EquivalentLW
+    ' True while the length and width shown are results for this pond: those stored with it, or
+    ' those of the last OK.
+    Private EqComputed As Boolean = GwEqL(GwNo) > 0
     Sub New()
         ' This call is required by the designer.
         InitializeComponent()
@@ -82,6 +85,7 @@ Public Class EquivalentLW
         Else
             EquivLWGrid(0, 0) = "" : EquivLWGrid(1, 0) = "" : EquivLWGrid(2, 0) = "" : EquivLWGrid(3, 0) = ""
             GwEqArea(GwNo) = 0 : GwEqDepth(GwNo) = 0 : GwEqPerim(GwNo) = 0 : GwEqL(GwNo) = 0 : GwEqW(GwNo) = 0
+            EqComputed = False
             ' Sets up input grid
             SetupInputGrid()
         End If
@@ -89,9 +93,9 @@ Public Class EquivalentLW
 
     Private Sub CloseBut_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles CloseBut.Click
         ' Copy equivalent length and width to pond
-        If GwEqCheck.IsChecked Then
-            ' Copies the last stored results, which are zero after Clear, and also replaces the
-            ' pond depth.
+        If GwEqCheck.IsChecked AndAlso EqComputed Then
+            ' Copies the results shown (stored with the pond or computed by OK), and also replaces
+            ' the pond depth.
             GwBtmLen(GwNo) = GwEqL(GwNo) : GwBtmWid(GwNo) = GwEqW(GwNo) : GwPondDepth(GwNo) = GwEqDepth(GwNo)
         End If
         Me.Close()
@@ -99,6 +103,7 @@ Public Class EquivalentLW
 
     Private Sub OkBut_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles OkBut.Click
         Dim A As Single, D As Single, P As Single, L As Single, Wid As Single
+        EqComputed = False
         ' Checks for input errors in first column in InputGrid - validity tests checks for blanks
         GwEqArea(GwNo) = Val(EquivLWGrid(0, 0))
         If GwEqArea(GwNo) <= 0 Then
@@ -124,11 +129,17 @@ Public Class EquivalentLW
         ' With L + W = P/2 and L * W = area, L is the larger root of the quadratic. Since A = area
         ' * D, the depth cancels in 4*A/D, so only area and perimeter matter. Example: area 600,
         ' perimeter 100 gives sqrt(2500 - 2400) = 10 and L = (50 + 10)/2 = 30.
-        L = ((P ^ 2) / 4 - 4 * A / D) ^ 0.5
+        L = (P ^ 2) / 4 - 4 * A / D
+        If L < 0 Then
+            MessageBox.Show("Pond Perimeter is too small for the Bottom Area", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
+            EquivLWGrid.Select(2, 0, True) : Exit Sub
+        End If
+        L = L ^ 0.5
         L = P / 2 + L : L = L / 2
         ' Using the larger root makes L the long side, so here Wid = 600 / 30 = 20.
         Wid = GwEqArea(GwNo) / L
         GwEqL(GwNo) = L : GwEqW(GwNo) = Wid
+        EqComputed = True
         ' Sets up input grid with equiv length and width
         SetupInputGrid()
     End Sub
