@@ -68,10 +68,14 @@ Module Groundwater
             ' permeability is positive; otherwise the total time stays the unsaturated time and
             ' the mound outputs stay zero.
             If GwVolSat(GwNo) > 0 And GwKh(GwNo) > 0 Then
-                ' Ratios are capped at 100, the largest ratio with fitted curves.
+                ' Ratios are held between 1 and 100, the smallest and largest ratios with fitted
+                ' curves.
                 Dim LW As Single = GwBtmLen(GwNo) / GwBtmWid(GwNo)
                 If LW > 100 Then
                     LW = 100
+                End If
+                If LW < 1 Then
+                    LW = 1
                 End If
                 ' Ratios within 10% of a fitted ratio snap to it; other ratios come back rounded
                 ' to one decimal and are interpolated below.
