@@ -338,7 +338,9 @@ Module Hydrology
             ' storage.
             For MRSDF(HyNo) = MRSDF(HyNo) + SkipVal To 100 Step SkipVal
                 Tb = TimeOfConcentration(HyNo) * MRSDF(HyNo)
-                Qpk(HyNo) = RunoffCoefficients(HyNo) * Intensity(R, Tb) * DArea(HyNo) * UnitScaleKu * IdfScaleFactors(R)
+                Dim CR As Single = IdfScaleFactors(R) * RunoffCoefficients(HyNo)
+                If CR > 1.0 Then CR = 1.0
+                Qpk(HyNo) = CR * Intensity(R, Tb) * DArea(HyNo) * UnitScaleKu
                 If Qpk(HyNo) < 0 Then Qpk(HyNo) = 0
                 For SharedIndex = 0 To Pts
                     HydrographFlows(SharedIndex, HyNo) = 0
@@ -392,7 +394,7 @@ Module Hydrology
     Sub QuickStorEstimate(ByVal Inflow As Integer)
         Dim Tb As Integer
         Dim tagnod1, tagnod2 As Single
-        Dim DurCoeff = Dur
+        Dim DurCoeff = 1
 
         Dim K As Integer = Pts - 1
         ' Finds the first step at or after the peak where the falling limb is at or below QT. The
@@ -656,6 +658,7 @@ Module Hydrology
                         Abs = (Pt(StormIndex, SharedIndex) - (0.2 * Ia)) ^ 2
                         B = Pt(StormIndex, SharedIndex) + (0.8 * Ia)
                         LocalVol(SharedIndex) = Abs / B
+                        If Pt(StormIndex, SharedIndex) <= 0.2 * Ia Then LocalVol(SharedIndex) = 0
                         If SharedIndex = Pts - 1 Then Exit Do
                     Loop
                     If LocalVol(2) = 0 And Not DistName(StormIndex) = "Synthetic" Then LocalVol(1) = 0
@@ -855,6 +858,7 @@ Module Hydrology
                 Abs = (Pt(StormIndex, SharedIndex) - (0.2 * Ia)) ^ 2
                 B = Pt(StormIndex, SharedIndex) + (0.8 * Ia)
                 LocalVol(SharedIndex) = Abs / B
+                If Pt(StormIndex, SharedIndex) <= 0.2 * Ia Then LocalVol(SharedIndex) = 0
                 If SharedIndex = Pts - 1 Then Exit Do
             Loop
             If LocalVol(2) = 0 And Not DistName(StormIndex) = "Synthetic" Then LocalVol(1) = 0
