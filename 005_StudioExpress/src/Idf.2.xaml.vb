@@ -106,9 +106,9 @@ Partial Public Class WindowIDF
         'merge Ave. elevation so data only has to be entered for one cell
         NOAATable.Rows(3).AllowMerging = True
 
-        ' Val reads only the last character of HrState, so only index 0 to 9 can be restored from
-        ' it. A non-numeric last character gives 0, which selects the "Please choose..." entry.
-        StateCombo.SelectedIndex = Val(Right(HrState, 1))
+        ' HrState holds the chosen entry's text, such as "Oregon-3". A text not in the list (none
+        ' chosen yet) selects the "Please choose..." entry.
+        StateCombo.SelectedIndex = Math.Max(StateCombo.Items.IndexOf(HrState), 0)
 
         NOAALabel3.Content = "Note: Enter rainfall amounts in total " & UnitIn & "."
 
