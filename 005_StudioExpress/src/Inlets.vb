@@ -153,6 +153,7 @@ Module Inlets
                 Exit Do 'curb sag opening calc'd
               Else
                 InL(J) = 1 * SIFeetFactor
+                A1 = InL(J) * (1 - (Clog(J) * 0.01))
               End If
             Loop
             G = DepSlope * InGw(J)
@@ -309,6 +310,8 @@ Module Inlets
             If TotQ > 0 Then GutterCalc(J, TotQ) 'calculate the gutter flow
 
             If TotQ <= 0 Then 'zero all values if no flow is present
+              CapturedFlow(J, 0) = 0
+              FlowBypass(J, 0) = 0
               InletDepth(J, 0) = 0
               GutterDepth(J, 0) = 0
               InletSpread(J, 0) = 0
@@ -329,7 +332,7 @@ Module Inlets
               GArea(J) = Ao / (1 - (Clog(J) * 0.01))
             End If
 
-            Tc = (0.67 * GArea(J) * (2 * Gravity * 1 * SIFeetFactor) ^ 0.5)
+            Tc = (0.67 * Ao * (2 * Gravity * 1 * SIFeetFactor) ^ 0.5)
             RpL = Tc / (WeirCoefficientUS * (1 * SIFeetFactor) ^ 1.5) 'I seriously doubt 1 foot depth is max..on sag.
             If GtL(J) = 0 Then
               GtL(J) = RpL - (2 * Wo)
@@ -442,7 +445,7 @@ Module Inlets
             If CapturedFlow(J, 0) > TotQ Then CapturedFlow(J, 0) = TotQ
 
             CapturedFlow(J, 0) = CapturedFlow(J, 0) + Qef
-            If CapturedFlow(J, 0) > TotQ Then CapturedFlow(J, 0) = Q1
+            If CapturedFlow(J, 0) > Q1 Then CapturedFlow(J, 0) = Q1
             FlowBypass(J, 0) = Q1 - CapturedFlow(J, 0) 'calculate the bypass flow
             InletSpread(J, 0) = TD
             InletDepth(J, 0) = TI
