@@ -226,10 +226,9 @@ Partial Public Class MainWindow
                             ChEGL(ChNo, Jcnt) = ChEGL(ChNo, 0)
                             Shear(ChNo, Jcnt) = Shear(ChNo, 0)
                         Else
-                            ' A failed step still counts as a row, which stays as the cleared
-                            ' zeros. The sweep then stops and keeps the rows already computed.
+                            ' A failed step adds no row. The sweep then stops and keeps the rows
+                            ' already computed.
                             ErrorCalcStop = False
-                            Jcnt += 1
                             ChCurrentCalc(ChNo) = True
                             NPointsCh(ChNo) = Jcnt
                             Exit For
@@ -238,7 +237,7 @@ Partial Public Class MainWindow
                 Next
                 ' The flow range shown is taken from the first and last stored rows.
                 ChQMin(ChNo) = ChQ(ChNo, 1)
-                ChQMax(ChNo) = ChQ(ChNo, Jcnt)
+                ChQMax(ChNo) = ChQ(ChNo, Math.Max(Jcnt, 1))
             Case 1
                 ' Known Q puts the flow in slot 0 and passes a depth of 0.
                 ChQ(ChNo, 0) = ChQMax(ChNo)
@@ -395,6 +394,10 @@ Partial Public Class MainWindow
         Dim dlg As New Microsoft.Win32.SaveFileDialog
         dlg.Filter = "Jpeg files (*.jpg)|*.jpg|Bmp files (*.bmp)|*.bmp|Png files (*.png)|*.png"
         If dlg.ShowDialog() = True Then
+            ' The image is written in the format of the file name's extension.
+            Dim encoder As BitmapEncoder = New BmpBitmapEncoder()
+            If LCase(dlg.FileName).EndsWith(".jpg") Or LCase(dlg.FileName).EndsWith(".jpeg") Then encoder = New JpegBitmapEncoder()
+            If LCase(dlg.FileName).EndsWith(".png") Then encoder = New PngBitmapEncoder()
             Select Case Chartname
                 Case "Channel"
                     ' At 96 dpi, one pixel maps to one device-independent unit, so the image
@@ -402,7 +405,6 @@ Partial Public Class MainWindow
                     Dim bmp As New RenderTargetBitmap(CanvasCh.ActualWidth, CanvasCh.ActualHeight, 96, 96, PixelFormats.Pbgra32)
                     bmp.Render(CanvasCh)
                     Dim fs As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder As New BmpBitmapEncoder()
                     encoder.Frames.Add(BitmapFrame.Create(bmp))
                     encoder.Save(fs)
                     fs.Close()
@@ -410,7 +412,6 @@ Partial Public Class MainWindow
                     Dim bmp As New RenderTargetBitmap(CanvasWr.ActualWidth, CanvasWr.ActualHeight, 96, 96, PixelFormats.Pbgra32)
                     bmp.Render(CanvasWr)
                     Dim fs As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder As New BmpBitmapEncoder()
                     encoder.Frames.Add(BitmapFrame.Create(bmp))
                     encoder.Save(fs)
                     fs.Close()
@@ -418,7 +419,6 @@ Partial Public Class MainWindow
                     Dim bmp As New RenderTargetBitmap(CanvasOr.ActualWidth, CanvasOr.ActualHeight, 96, 96, PixelFormats.Pbgra32)
                     bmp.Render(CanvasOr)
                     Dim fs As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder As New BmpBitmapEncoder()
                     encoder.Frames.Add(BitmapFrame.Create(bmp))
                     encoder.Save(fs)
                     fs.Close()
@@ -426,7 +426,6 @@ Partial Public Class MainWindow
                     Dim bmp As New RenderTargetBitmap(CanvasIn.ActualWidth, CanvasIn.ActualHeight, 96, 96, PixelFormats.Pbgra32)
                     bmp.Render(CanvasIn)
                     Dim fs As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder As New BmpBitmapEncoder()
                     encoder.Frames.Add(BitmapFrame.Create(bmp))
                     encoder.Save(fs)
                     fs.Close()
@@ -434,7 +433,6 @@ Partial Public Class MainWindow
                     Dim bmp As New RenderTargetBitmap(CanvasHy.ActualWidth, CanvasHy.ActualHeight, 96, 96, PixelFormats.Pbgra32)
                     bmp.Render(CanvasHy)
                     Dim fs As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder As New BmpBitmapEncoder()
                     encoder.Frames.Add(BitmapFrame.Create(bmp))
                     encoder.Save(fs)
                     fs.Close()
@@ -442,7 +440,6 @@ Partial Public Class MainWindow
                     Dim bmp As New RenderTargetBitmap(CanvasGw.ActualWidth, CanvasGw.ActualHeight, 96, 96, PixelFormats.Pbgra32)
                     bmp.Render(CanvasGw)
                     Dim fs As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder As New BmpBitmapEncoder()
                     encoder.Frames.Add(BitmapFrame.Create(bmp))
                     encoder.Save(fs)
                     fs.Close()
