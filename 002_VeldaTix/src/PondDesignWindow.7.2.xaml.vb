@@ -371,9 +371,9 @@ Partial Public Class PondDesignWindow
                 MessageBox.Show("You have discharge at stage 0. You may continue, however inaccurate results may occur in the routing process." & vbCr & "Check invert elevations.", "Warning", MessageBoxButton.OK, MessageBoxImage.Warning)
             End If
             For X = 1 To PondPts
-                ' This only catches a flat step between two consecutive stages that both have
+                ' This only catches a flat or falling step between two consecutive stages that both have
                 ' flow. Exit For limits the warning to the first such step.
-                If Dis(X - 1, Rno) > 0.0# And Dis(X, Rno) > 0.0# And (Dis(X, Rno) - Dis(X - 1, Rno)) = 0.0# Then
+                If Dis(X - 1, Rno) > 0.0# And Dis(X, Rno) > 0.0# And (Dis(X, Rno) - Dis(X - 1, Rno)) <= 0.0# Then
                     Msg = "Discharge values should increase with stage. You may experience errors during routing calculations."
                     MessageBox.Show(Msg, "Warning", MessageBoxButton.OK, MessageBoxImage.Warning)
                     Exit For
