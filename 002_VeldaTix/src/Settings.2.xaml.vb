@@ -217,6 +217,13 @@ Public Class Settings
         Me.Close()
     End Sub
 
+    Private Function ParseCell(value As Object) As Double
+        Dim s As String = Convert.ToString(value, System.Globalization.CultureInfo.CurrentCulture)
+        Dim result As Double
+        If Double.TryParse(s, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.CurrentCulture, result) Then Return result
+        Return Val(s)
+    End Function
+
     Private Sub OkBut_Click(sender As Object, e As RoutedEventArgs) Handles OkBut.Click
         Dim T As String
 
@@ -267,8 +274,8 @@ Public Class Settings
         Dur = Val(cmbTI.SelectedItem)
         DefaultTimeInterval = Val(cmbDTI.SelectedItem)
 
-        ' Val gives 0 for non-numeric text, and the shape factor has no range check.
-        ShapeFactor = Val(SettingsGrid(4, 0))
+        ' Non-numeric text gives 0, and the shape factor has no range check.
+        ShapeFactor = ParseCell(SettingsGrid(4, 0))
 
         T = SettingsGrid(5, 0)
         ' Needs a comma and at least three characters, e.g. "0,0". For "2,6" the span is 2 to 6.
@@ -323,15 +330,15 @@ Public Class Settings
 
         ' Out-of-range defaults are replaced silently. n and the orifice coefficient must lie
         ' strictly between 0 and 1, and the weir coefficient must be above 0 and at most 4.
-        DefaultnValue = Val(SettingsGrid(8, 0))
+        DefaultnValue = ParseCell(SettingsGrid(8, 0))
         If DefaultnValue <= 0 Or DefaultnValue >= 1 Then
             DefaultnValue = 0.013
         End If
-        DefaultOrificeCoeff = Val(SettingsGrid(9, 0))
+        DefaultOrificeCoeff = ParseCell(SettingsGrid(9, 0))
         If DefaultOrificeCoeff <= 0 Or DefaultOrificeCoeff >= 1 Then
             DefaultOrificeCoeff = 0.6
         End If
-        DefaultWeirCoeff = Val(SettingsGrid(10, 0))
+        DefaultWeirCoeff = ParseCell(SettingsGrid(10, 0))
         If (DefaultWeirCoeff <= 0 Or DefaultWeirCoeff > 4) Then
             ' GoMetric may have just been changed above, so the fallback follows the newly chosen
             ' system.
