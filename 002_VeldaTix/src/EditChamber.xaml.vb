@@ -400,8 +400,9 @@ Partial Public Class PondDesignWindow
 
         MyLabel = New Label()
         If UGByManuf(Rno) = False Then
-            ' For these sections the on-center distance is the encasement width in feet.
-            MyLabel.Content = UGShape(Rno) & " Chambers, " & Nb(Rno).ToString & " Rows @ " & Format(UGEncWidth(Rno), "0.#") & "-" & UnitFeet & " o.c."
+            ' For these sections the on-center distance is the encasement width in feet, or the
+            ' span when there is no encasement.
+            MyLabel.Content = UGShape(Rno) & " Chambers, " & Nb(Rno).ToString & " Rows @ " & Format(If(UGEncasement(Rno), UGEncWidth(Rno), UGSpan(Rno)), "0.#") & "-" & UnitFeet & " o.c."
             MyLabel.Content = MyLabel.Content & ", " & UGRise(Rno).ToString & " " & UnitFeet & " x " & UGSpan(Rno).ToString & " " & UnitFeet & " x " & UGLength(Rno).ToString & " " & UnitFeet & " (h x w x l)"
         Else
             ' On-center distance is span plus spacing in inches, for example 51 + 6 = 57.
