@@ -392,8 +392,9 @@ Partial Public Class PondDesignWindow
         'Notes
         lbl = New Label()
         If Not UGByManuf(Rno) Then
-            ' For user-defined chambers, row spacing is given as the encasement width in feet.
-            lbl.Content = UGShape(Rno) + " Chambers, " & Nb(Rno).ToString & " Rows @ " & Format(UGEncWidth(Rno), "0.#") & "-" + UnitFeet + " o.c."
+            ' For user-defined chambers, row spacing is given as the encasement width in feet, or
+            ' the span when there is no encasement.
+            lbl.Content = UGShape(Rno) + " Chambers, " & Nb(Rno).ToString & " Rows @ " & Format(If(UGEncasement(Rno), UGEncWidth(Rno), UGSpan(Rno)), "0.#") & "-" + UnitFeet + " o.c."
             lbl.Content += ", " & UGRise(Rno).ToString & " " & UnitFeet & " x "
             lbl.Content += UGSpan(Rno).ToString & " " & UnitFeet & " x "
             lbl.Content += UGLength(Rno).ToString & " " & UnitFeet & " (h x w x l)"
