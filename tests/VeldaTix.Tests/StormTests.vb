@@ -88,5 +88,9 @@ Public Class StormTests
         Assert.Equal(5.5, Hyd(11, 1, 1), 0.0001)
         Assert.Equal(10, Hyd(20, 1, 1), 0.0001)
         Assert.Equal(5, Hyd(40, 1, 1), 0.0001)
+        ' A flow at minute 0 (baseflow) stays.
+        Triangle(2, 10) : Hyd(0, 2, 1) = 1 : HNo = 2
+        ConvertHydTimeInterval(2, 1)
+        Assert.Equal(1, Hyd(0, 2, 1), 0.0001)
     End Sub
 End Class
