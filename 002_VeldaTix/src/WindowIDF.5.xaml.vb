@@ -43,7 +43,7 @@ Partial Public Class WindowIDF
                             ' intensities.
                             If LineIn = "Data type: Precipitation depth" Then
                                 Msg = "This file is in the wrong format." + Chr(13) + "Please export Data as Intensity."
-                                MsgBox(Msg, MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.YesNo, "Import Error")
+                                MsgBox(Msg, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Import Error")
                                 FileClose(Y)
                                 Exit Sub
                             End If
@@ -66,7 +66,7 @@ Partial Public Class WindowIDF
                         ASplit = LineIn.Split(",")
                         If Val(ASplit(0)) = 0 Then
                             Msg = "This file is in the wrong format."
-                            MsgBox(Msg, MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.YesNo, "Import Error")
+                            MsgBox(Msg, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Import Error")
                             FileClose(Y)
                             Exit Sub
 
@@ -129,7 +129,7 @@ Partial Public Class WindowIDF
                 FileClose(Y)
 
                 Msg = "Import was successful."
-                MsgBox(Msg, MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.YesNo, "Import")
+                MsgBox(Msg, MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "Import")
                 ' Only Apply is left enabled, so the imported values must be applied before moving
                 ' on.
                 Btn4Apply.IsEnabled = True
