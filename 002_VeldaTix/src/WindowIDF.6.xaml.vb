@@ -38,7 +38,7 @@ Partial Public Class WindowIDF
                             ' the depth table is never filled from them.
                             If CurrLine = "Data type: Precipitation intensity" Then
                                 Msg = "This file is in the wrong format." & Chr(13) & "Please export Data as Depth."
-                                MsgBox(Msg, vbAbortRetryIgnore + vbYesNo, "Import Error")
+                                MsgBox(Msg, vbOKOnly + vbExclamation, "Import Error")
                                 FileClose(FN)
                                 Exit Sub
                             End If
@@ -57,7 +57,7 @@ Partial Public Class WindowIDF
                         ' field, or it is refused.
                         If Val(ColVals(0)) = 0 Then
                             Msg = "This file is in the wrong format."
-                            MsgBox(Msg, vbAbortRetryIgnore + vbYesNo, "Import Error")
+                            MsgBox(Msg, vbOKOnly + vbExclamation, "Import Error")
                             FileClose(FN)
                             Exit Sub
                         Else
@@ -146,7 +146,7 @@ Partial Public Class WindowIDF
                 Next
 
                 Msg = "Import was successful."
-                MsgBox(Msg, vbAbortRetryIgnore + vbYesNo, "Import")
+                MsgBox(Msg, vbOKOnly + vbInformation, "Import")
                 BtnPrecipApply.Focus()
             Catch ex As Exception
                 MsgBox(ex.Message)
