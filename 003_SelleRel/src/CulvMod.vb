@@ -168,7 +168,7 @@ Module CulvMod
                     Wp = Math.PI * (PRise(CulvNo) + PSpan(CulvNo)) / 2
                     dc = Area / Wp
                 Case 6
-                    GetCircEmbedProp(PRise(CulvNo))
+                    GetCircEmbedProp(PSpan(CulvNo))
                     Area = EmbedArea
                     Wp = EmbedWpBot + EmbedWpSide
                     dc = Area / Wp
@@ -378,6 +378,11 @@ Module CulvMod
                         xSpan = 1
                         c1 = 1.12
                         c2 = 1.12
+                    Case Is < 0 'Adverse slope
+                        x1 = Cr
+                        xSpan = 1
+                        c1 = 1
+                        c2 = 1
                 End Select
                 Cs = (Cr - x1) * (c2 - c1) / xSpan + c1
             Case "Width"
@@ -645,8 +650,8 @@ Module CulvMod
                 Case 6
                     ' For embedded pipes PSpan is the pipe diameter and PRise the clear height
                     ' above the bed, so the bed depth is their difference: a diameter of 6 with
-                    ' 4.5 clear gives 1.5. EmbedDepth must be set before CriticalDepthCirEmbed,
-                    ' which subtracts it.
+                    ' 4.5 clear gives 1.5. CriticalDepthCirEmbed sets the same EmbedDepth and
+                    ' subtracts it.
                     EmbedDepth = PSpan(CulvNo) - PRise(CulvNo)
                     Call CriticalDepthCirEmbed()
 
@@ -1141,7 +1146,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
     End Sub
     ''' <summary>
     ''' Same search over the whole circle of diameter PSpan. Depth is measured above the bed and the
-    ''' area excludes AreaOfEmbed, so EmbedDepth and AreaOfEmbed must be set first. Angles whose
+    ''' area excludes AreaOfEmbed; both it and EmbedDepth are set here from the full pipe. Angles whose
     ''' area is not yet above the bed are skipped.
     ''' </summary>
     Public Sub CriticalDepthCirEmbed()
@@ -1149,6 +1154,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         Dim emin, ea As Single
         Dim ee As Single
         Dim vol_ch As Single = PSpan(CulvNo)
+        GetCircEmbedProp(vol_ch)
         emin = 10000000000.0#
         T = 0.5
 1:
