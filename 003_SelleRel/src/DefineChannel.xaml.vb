@@ -79,9 +79,9 @@ Public Class DefineChannel
     Public Sub UpdateStaElGrid()
         Dim maxPts As Integer = MaxUserPts
         For ItemIndex = 1 To maxPts
-            ' A stored row is shown only when its elevation is above zero; rows at or below zero
-            ' stay blank in the grid.
-            If StationElevation(ItemIndex, 1, ChannelNumber) > 0 Then
+            ' A stored row is shown only when its station or elevation is nonzero; rows with both
+            ' at zero stay blank in the grid.
+            If StationElevation(ItemIndex, 0, ChannelNumber) <> 0 Or StationElevation(ItemIndex, 1, ChannelNumber) <> 0 Then
                 StaElGrid(ItemIndex - 1, 0) = Format(StationElevation(ItemIndex, 0, ChannelNumber), UnitFormat)
                 StaElGrid(ItemIndex - 1, 1) = Format(StationElevation(ItemIndex, 1, ChannelNumber), UnitFormat)
                 StaElGrid(ItemIndex - 1, 2) = Format(ChannelUserManningN(ItemIndex, ChannelNumber), "0.000")
@@ -135,9 +135,9 @@ Public Class DefineChannel
         Dim Col As Integer = StaElGrid.Selection.Column
         If Col = 2 Then
             If Row > 1 Then
-                ' Grid rows are 0-based and the stored arrays are 1-based, hence Row + 1. When no
-                ' n is stored for this row, the value from the row above is carried down.
-                If ChannelUserManningN(Row + 1, ChannelNumber) = 0 Then StaElGrid(Row, 2) = StaElGrid(Row - 1, 2)
+                ' When this row's n cell is blank or zero, the value from the row above is
+                ' carried down.
+                If Val(StaElGrid(Row, 2)) = 0 Then StaElGrid(Row, 2) = StaElGrid(Row - 1, 2)
             ElseIf Row = 0 Then
                 ' The first row's n is fixed at "n/a", so the selection moves to the next row's
                 ' station.
