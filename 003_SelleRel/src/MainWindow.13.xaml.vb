@@ -106,7 +106,7 @@ Partial Class MainWindow
 
         If BottomY + Scyq * YTicks < TopQ Then
             YTicks = YTicks + 1
-        ElseIf BottomY + Scyq * YTicks > TopQ Then
+        ElseIf BottomY + Scyq * (YTicks - 1) >= TopQ Then
             YTicks = YTicks - 1
         End If
 
