@@ -133,10 +133,10 @@ Partial Public Class MainWindow
             End If
         End If
         ' CInt rounds to nearest, then one tick is added if the grid ends short of TopY or removed
-        ' if it overshoots. Example: 13.5 / 2 = 6.75 becomes 7; 99 + 14 overshoots 112.5, so
-        ' YTicks becomes 6.
+        ' if one fewer still reaches it. Example: 13.5 / 2 = 6.75 becomes 7; 99 + 14 reaches 112.5
+        ' and 99 + 12 does not, so YTicks stays 7.
         YTicks = CInt((TopY - BottomY) / p)
-        If BottomY + p * YTicks < TopY Then YTicks += 1 Else If BottomY + p * YTicks > TopY Then YTicks -= 1
+        If BottomY + p * YTicks < TopY Then YTicks += 1 Else If BottomY + p * (YTicks - 1) >= TopY Then YTicks -= 1
         ScaleY = p
         'Modify BottomY and TopY to integral multiple of ScaleY
         If BottomY + 2 * ScaleY <= yMin Then
