@@ -143,7 +143,7 @@ Partial Public Class MainWindow
         YTicks = (TopY - BottomY) / CSy
         If BottomY + CSy * YTicks < TopY Then
             YTicks = YTicks + 1
-        ElseIf BottomY + CSy * YTicks > TopY Then
+        ElseIf BottomY + CSy * (YTicks - 1) >= TopY Then
             YTicks = YTicks - 1
         End If
         ScaleY = CSy
