@@ -176,7 +176,7 @@ Partial Public Class MainWindow
             'and make sure the top of the highest tick is higher than the CulvHD.
             If BottomY + yScaleDiv * YTicks < TopY Then
                 YTicks = YTicks + 1
-            ElseIf BottomY + yScaleDiv * YTicks > TopY Then
+            ElseIf BottomY + yScaleDiv * (YTicks - 1) >= TopY Then
                 YTicks = YTicks - 1
             End If
 
