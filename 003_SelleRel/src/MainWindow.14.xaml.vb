@@ -196,6 +196,7 @@ Partial Public Class MainWindow
 
         'Determine if program needs to change spacing of x-axis
         XMult = CInt(ScaleY * 2)
+        If XMult < 1 Then XMult = 1
         If XMult > 10 Then XMult /= 2
         If XMult >= 10 Then XMult = 5
 
@@ -486,6 +487,12 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(XCanvasCh(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY2), CultureInfo.InvariantCulture)
                                 EGLFound = False
                                 sData &= " L " & Convert.ToString(XCanvasCh(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(ChartY1), CultureInfo.InvariantCulture)
+                                pHg = New Path            'Shade
+                                pHg.Stroke = HGLBrush
+                                pHg.StrokeThickness = 1
+                                pHg.Fill = HGLBrush
+                                pHg.Opacity = Opa
+                                pHg.IsHitTestVisible = False
                                 pHg.Data = Geometry.Parse(sData)
                                 CanvasCh.Children.Add(pHg)
                                 If CheckEGLCh.IsChecked Then
