@@ -157,8 +157,9 @@ Partial Class MainWindow
 
         ' Minor divisions per major tick: twice the step, halved above 10, then capped at 5. Step
         ' 25 gives 50, then 25, then 5. Step 2 gives 4 and step 0.5 gives 1. Step 0.25 gives
-        ' CInt(0.5) = 0 under banker's rounding, so no minor lines are drawn.
+        ' CInt(0.5) = 0 under banker's rounding, which is raised to 1.
         NMinDiv = CInt(ScaleY * 2)
+        If NMinDiv < 1 Then NMinDiv = 1
         If NMinDiv > 10 Then
             NMinDiv = NMinDiv / 2
         End If
