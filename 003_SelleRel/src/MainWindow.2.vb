@@ -163,8 +163,9 @@ Partial Public Class MainWindow
 
         ' Sets the number of sub-gridlines per tick. Step 0.5 gives 1, step 5 gives 10 capped to
         ' 5, and step 25 gives 50, halved to 25, then capped to 5. Step 0.25 gives CInt(0.5) = 0,
-        ' so no gridlines are drawn.
+        ' which is raised to 1.
         NGridLines = CInt(ScaleY * 2)
+        If NGridLines < 1 Then NGridLines = 1
         If NGridLines > 10 Then NGridLines /= 2
         If NGridLines >= 10 Then NGridLines = 5
 
