@@ -175,7 +175,7 @@ Partial Public Class MainWindow
         CanvasCu.Children.Add(Fls)
         '
         'Vertical Axis start
-        Dim BeginY As Integer
+        Dim BeginY As Double
         Dim EndY As Integer
         Dim AxX As New Path()
         '
