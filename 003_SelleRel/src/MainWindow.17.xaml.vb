@@ -81,9 +81,10 @@ Partial Public Class MainWindow
 
             Case 10 'barrels
                 BarrelCount(CulvNo) = Val(CulvInputGrid(row, 0))
-                ' Any count outside 1..MaxBarrels becomes MaxBarrels. That includes a blank entry,
-                ' which Val reads as 0.
-                If BarrelCount(CulvNo) < 1 Or BarrelCount(CulvNo) > MaxBarrels Then BarrelCount(CulvNo) = MaxBarrels
+                ' A count below 1 becomes 1, and one above MaxBarrels becomes MaxBarrels. A blank
+                ' entry, which Val reads as 0, becomes 1.
+                If BarrelCount(CulvNo) < 1 Then BarrelCount(CulvNo) = 1
+                If BarrelCount(CulvNo) > MaxBarrels Then BarrelCount(CulvNo) = MaxBarrels
                 CulvInputGrid(row, 0) = Format(BarrelCount(CulvNo), "0")
 
             Case 11 'skew ang
