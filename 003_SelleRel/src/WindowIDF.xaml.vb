@@ -1055,6 +1055,10 @@ Partial Public Class WindowIDF
         FinishMe = True
         ComputeWesternIDFCurves()
         '--- temporarily flag to finish after compute
+        If FinishMe Then
+            FinishMe = False
+            Exit Sub
+        End If
         IDFMethod()
     End Sub
 
@@ -1248,7 +1252,7 @@ Partial Public Class WindowIDF
                         RP = readline.Split(New Char() {","c})  'RP(0)=DT
                         If Val(RP(0)) = 0 Then
                             MainMod.Msg = "This file is in the wrong format."
-                            MsgBox(MainMod.Msg, MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.YesNo, "Import Error")
+                            MsgBox(MainMod.Msg, MsgBoxStyle.Exclamation, "Import Error")
                             FileClose(MyReadFile)
                             Exit Sub
                         Else
