@@ -88,7 +88,7 @@ Public Class DefineChannel
             End If
         Next
         ' Val of a blank cell gives 0, so the first station always shows a formatted zero.
-        StaElGrid(0, 0) = Format(Val(StaElGrid(0, 0)), UnitFormat) 'to make sure StaElGrid(0,0)=0.000 or 0.00 as applicable for format work
+        StaElGrid(0, 0) = Format(UserDefQs.ParseFlow(StaElGrid(0, 0)), UnitFormat) 'to make sure StaElGrid(0,0)=0.000 or 0.00 as applicable for format work
         StaElGrid(0, 2) = "n/a"
     End Sub
 
@@ -98,9 +98,9 @@ Public Class DefineChannel
         For ItemIndex = 1 To maxPts
             ' Val turns blank or non-numeric text into 0, so cleared rows and the "n/a" in the
             ' first row store zero.
-            StationElevation(ItemIndex, 0, ChannelNumber) = Val(StaElGrid(ItemIndex - 1, 0))
-            StationElevation(ItemIndex, 1, ChannelNumber) = Val(StaElGrid(ItemIndex - 1, 1))
-            ChannelUserManningN(ItemIndex, ChannelNumber) = Val(StaElGrid(ItemIndex - 1, 2))
+            StationElevation(ItemIndex, 0, ChannelNumber) = UserDefQs.ParseFlow(StaElGrid(ItemIndex - 1, 0))
+            StationElevation(ItemIndex, 1, ChannelNumber) = UserDefQs.ParseFlow(StaElGrid(ItemIndex - 1, 1))
+            ChannelUserManningN(ItemIndex, ChannelNumber) = UserDefQs.ParseFlow(StaElGrid(ItemIndex - 1, 2))
         Next
         'define stabar and invel
         Inv = 100000
@@ -137,7 +137,7 @@ Public Class DefineChannel
             If Row > 1 Then
                 ' When this row's n cell is blank or zero, the value from the row above is
                 ' carried down.
-                If Val(StaElGrid(Row, 2)) = 0 Then StaElGrid(Row, 2) = StaElGrid(Row - 1, 2)
+                If UserDefQs.ParseFlow(StaElGrid(Row, 2)) = 0 Then StaElGrid(Row, 2) = StaElGrid(Row - 1, 2)
             ElseIf Row = 0 Then
                 ' The first row's n is fixed at "n/a", so the selection moves to the next row's
                 ' station.
@@ -210,7 +210,7 @@ Public Class DefineChannel
     Private Sub MenuPasteUDefGrid_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuPasteUDefGrid.Click
         StaElGrid.Paste()
         ' The pasted values stay; only the first row's station format and "n/a" are reset.
-        StaElGrid(0, 0) = Format(Val(StaElGrid(0, 0)), UnitFormat)
+        StaElGrid(0, 0) = Format(UserDefQs.ParseFlow(StaElGrid(0, 0)), UnitFormat)
         StaElGrid(0, 2) = "n/a"
     End Sub
 End Class
