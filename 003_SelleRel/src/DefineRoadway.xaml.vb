@@ -41,8 +41,8 @@ Public Class DefineRoadway
     Private Sub OkBut_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles OkBut.Click
         Dim LowEl As Single = 100000, MinSta As Single = 100000, MaxSta As Single = 0
         For ItemIndex = 1 To MaxSecPts
-            TopStaEl(ItemIndex, 0, CulvNo) = Val(StaElGrid(ItemIndex - 1, 0))
-            TopStaEl(ItemIndex, 1, CulvNo) = Val(StaElGrid(ItemIndex - 1, 1))
+            TopStaEl(ItemIndex, 0, CulvNo) = UserDefQs.ParseFlow(StaElGrid(ItemIndex - 1, 0))
+            TopStaEl(ItemIndex, 1, CulvNo) = UserDefQs.ParseFlow(StaElGrid(ItemIndex - 1, 1))
             ' Blank rows are stored as zero and, as everywhere the profile is read, skipped.
             If TopStaEl(ItemIndex, 0, CulvNo) > 0 Or TopStaEl(ItemIndex, 1, CulvNo) > 0 Then
                 LowEl = Math.Min(LowEl, TopStaEl(ItemIndex, 1, CulvNo))
