@@ -182,23 +182,23 @@ Public Class Settings
         InitializeUnits()
         'save values
         'read values from grid to variables
-        My.Settings.nvConc = Val(SettingsGrid(4, 0))
+        My.Settings.nvConc = UserDefQs.ParseFlow(SettingsGrid(4, 0))
         ' Pipe n-values must be above 0 and at most 0.05.
         If My.Settings.nvConc <= 0 Or My.Settings.nvConc > 0.05 Then My.Settings.nvConc = 0.012
-        My.Settings.nvCorSteel = Val(SettingsGrid(5, 0))
+        My.Settings.nvCorSteel = UserDefQs.ParseFlow(SettingsGrid(5, 0))
         If My.Settings.nvCorSteel <= 0 Or My.Settings.nvCorSteel > 0.05 Then My.Settings.nvCorSteel = 0.024
-        My.Settings.nvCorAlum = Val(SettingsGrid(6, 0))
+        My.Settings.nvCorAlum = UserDefQs.ParseFlow(SettingsGrid(6, 0))
         If My.Settings.nvCorAlum <= 0 Or My.Settings.nvCorAlum > 0.05 Then My.Settings.nvCorAlum = 0.031
-        My.Settings.nvPVC = Val(SettingsGrid(7, 0))
+        My.Settings.nvPVC = UserDefQs.ParseFlow(SettingsGrid(7, 0))
         If My.Settings.nvPVC <= 0 Or My.Settings.nvPVC > 0.05 Then My.Settings.nvPVC = 0.011
-        My.Settings.nvHDPE = Val(SettingsGrid(8, 0))
+        My.Settings.nvHDPE = UserDefQs.ParseFlow(SettingsGrid(8, 0))
         If My.Settings.nvHDPE <= 0 Or My.Settings.nvHDPE > 0.05 Then My.Settings.nvHDPE = 0.012
-        My.Settings.nvCorPoly = Val(SettingsGrid(9, 0))
+        My.Settings.nvCorPoly = UserDefQs.ParseFlow(SettingsGrid(9, 0))
         If My.Settings.nvCorPoly <= 0 Or My.Settings.nvCorPoly > 0.05 Then My.Settings.nvCorPoly = 0.024
-        My.Settings.nvOpenBottom = Val(SettingsGrid(10, 0))
+        My.Settings.nvOpenBottom = UserDefQs.ParseFlow(SettingsGrid(10, 0))
         ' Embedment n-value must be above 0 and below 1.
         If My.Settings.nvOpenBottom <= 0 Or My.Settings.nvOpenBottom >= 1 Then My.Settings.nvOpenBottom = 0.035
-        My.Settings.ExitLossCoeff = Val(SettingsGrid(11, 0))
+        My.Settings.ExitLossCoeff = UserDefQs.ParseFlow(SettingsGrid(11, 0))
         ' Exit loss coefficient must lie from 0 to 1 inclusive.
         If My.Settings.ExitLossCoeff < 0 Or My.Settings.ExitLossCoeff > 1 Then My.Settings.ExitLossCoeff = 1
         ' Updates the value in use now, not just the stored setting.
