@@ -23,6 +23,20 @@ Public Class ChannelTests
     End Sub
 
     <Fact>
+    Public Sub GivenDepthFindsTheCriticalDepthOfItsOwnFlow()
+        ' "Equal increment" (method 0) passes each depth and leaves slot 0's flow from the step
+        ' before (0 on the first): the same channel at 2.17 ft carries 100.2 cfs, whose critical
+        ' depth, 100·y³ = 100.2²/32.16, is 1.462, found in 0.01 steps.
+        AllocateArrays()
+        ChType(1) = 0 : ChBWidth(1) = 10 : ChDepthDia(1) = 5 : ChInvEl(1) = 100
+        ChannelManningN(1) = 0.03 : ChSlinv(1) = 0.5 : ChMethod(1) = 0
+        ComputeChCoords()
+        ComputeChannel(2.17)
+        Assert.Equal(100.2, ChannelFlowTable(1, 0), 0.1)
+        Assert.Equal(1.465, ChannelCriticalDepthTable(1, 0), 0.01)
+    End Sub
+
+    <Fact>
     Public Sub UserSectionWithoutNValuesStopsTheRun()
         AllocateArrays()
         ChType(1) = 3 : NPointsCh(1) = 3
