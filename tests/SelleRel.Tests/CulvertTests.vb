@@ -77,6 +77,9 @@ Public Class CulvertTests
         Assert.Equal(1.28, GetScourCs("Width"), 3)
         SLInv(1) = 0.1
         Assert.Equal(1.12, GetScourCs("Depth"), 3)
+        ' An adverse barrel takes the flat-barrel depth coefficient.
+        SLInv(1) = -0.01
+        Assert.Equal(1.0, GetScourCs("Depth"), 3)
         ' The drop is clamped to four rises.
         ScourDropHt(1) = 20
         Assert.Equal(1.34, GetScourCh("Depth"), 3)
