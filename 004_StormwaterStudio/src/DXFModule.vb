@@ -734,7 +734,7 @@ Module DXFModule
                                     ' The value line of the code 70 pair, read here because the
                                     ' loop above stops right after the code.
                                     A1 = LineInput(dxfno)
-                                    If Val(A1) = 1 Then
+                                    If (CInt(Val(A1)) And 1) = 1 Then
                                         Closed = True
                                         FirstX = LineX + 1
                                     End If
@@ -783,7 +783,7 @@ Module DXFModule
                                             ' index.
                                             Case 70
                                                 A1 = LineInput(dxfno)
-                                                If Val(A1) = 1 Then
+                                                If (CInt(Val(A1)) And 1) = 1 Then
                                                     Closed = True
                                                     FirstX = LineX + 1
                                                 End If
