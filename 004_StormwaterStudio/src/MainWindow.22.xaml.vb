@@ -24,9 +24,15 @@ Partial Public Class MainWindow
         If SelCount > 1 Then
             MSg = "Make this edit to " & SelCount.ToString & " selected Lines?"
             Dim Result = System.Windows.MessageBox.Show(MSg, "Global Edit", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
-            ' 7 is MessageBoxResult.No. Declining leaves the data untouched and takes no undo
-            ' snapshot.
-            If Result = 7 Then Exit Sub
+            ' 7 is MessageBoxResult.No. Declining blanks the cell again, as it shows for several
+            ' lines, leaves the data untouched and takes no undo snapshot.
+            If Result = 7 Then
+                Select Case LinesInputGrid.Selection.Row
+                    Case 0, 2 To 8, 11 To 17, 19, 20
+                        LinesInputGrid(LinesInputGrid.Selection.Row, 0) = ""
+                End Select
+                Exit Sub
+            End If
             MultiEdit = True
             ' Clearing the flag forces a fresh undo snapshot for the global edit.
             StillGridEditing = False
