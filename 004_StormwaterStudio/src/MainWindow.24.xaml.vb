@@ -38,6 +38,11 @@ Partial Public Class MainWindow
             Msg = "Make this edit to Lines " & SelSet(1).ToString & " through " & SelSet(Count).ToString & "?"
             R = MessageBox.Show(Msg, "Global Edit", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
             If R = vbNo Then
+                ' Declining blanks the cell again, as it shows for several lines.
+                Select Case InletsInputGrid.Selection.TopRow
+                    Case 0, 5, 6, 8, 9, 10, 12, 14 To 19
+                        InletsInputGrid(InletsInputGrid.Selection.TopRow, 0) = ""
+                End Select
                 Exit Sub
             Else
                 ' Clearing the flag makes the confirmed global edit save its own undo step, even
