@@ -267,6 +267,7 @@ fullSection:
                 'box, chanel
                 'This will cause the energy grade to overtop the box which will flag the jump subroutine
                 ArchAngle = PRise(X)
+                FlowDepth = PRise(X)
             Else
                 'circular conduit, it is assumed that the energy grade is higher than the circular conduit and
                 'thus a full pipe state - restore the pipe to full for next pass
@@ -311,7 +312,7 @@ setHeadLoc:
                     CC = Dep(I) / 3
                     CC = CC * ((PSpan(X) + 2 * aa) / (PSpan(X) + aa))
                 End If 'InSx(X) = 0.0
-                If CC >= 1 Then CC = WSEim1 - Ds
+                If WSEim1 - Ds > Dep(I) Then CC = WSEim1 - Ds
             Else
                 CC = GetCentroid(Dep(I) / PRise(X))
                 CC = CC * PRise(X)
