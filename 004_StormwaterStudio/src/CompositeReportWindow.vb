@@ -250,7 +250,7 @@ Partial Public Class CompositeReportWindow
 
             Dim pImage As New Image
             pImage.Width = newPage.Height - (2 * MarginT)
-            pImage.Height = newPage.Width - (2 * MarginL)
+            pImage.Height = newPage.Width - (2 * MarginL) - 54
             pImage.Source = ProfileImage.Source
             Canvas.SetTop(pImage, MarginT + 54)
             Canvas.SetLeft(pImage, MarginL)
