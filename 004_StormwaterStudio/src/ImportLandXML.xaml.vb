@@ -144,10 +144,11 @@ Partial Public Class ImportLandXML
         Close()
     End Sub
     Private Sub ButImport_Click(sender As Object, e As RoutedEventArgs) Handles ButImport.Click
-        ' With nothing ticked, the path is cleared but the dialog stays open.
+        ' With nothing ticked, the path is cleared and the dialog closes as on Cancel.
         If ParcelCheck.IsChecked = False And AlignCheck.IsChecked = False And PlanFeatureCheck.IsChecked = False Then
             LandXMLFilename = ""
             LandXMLFilePath = ""
+            Close()
         Else
             Dim c As String
             Dim x1, y1, x2, y2 As Double
