@@ -303,20 +303,20 @@ Module LandXML
                                                 ReDim Preserve StructInGw(S)
                                                 ReDim Preserve StructInGs(S)
                                                 SId(S) = EL5.Attributes.GetNamedItem("name").Value
-                                                SRimElev(S) = CSng(EL5.Attributes.GetNamedItem("elevRim").Value)
+                                                SRimElev(S) = ParseInvariant(EL5.Attributes.GetNamedItem("elevRim").Value)
                                                 For Each EL6 In EL5.SelectNodes("*")
                                                     Select Case EL6.Name
                                                         Case "CircStruct"
                                                             SInletType(S) = "Manhole"
                                                             StructShape(S) = "Cir"
-                                                            StructL(S) = CSng(EL6.Attributes.GetNamedItem("diameter").Value)
+                                                            StructL(S) = ParseInvariant(EL6.Attributes.GetNamedItem("diameter").Value)
                                                             StructW(S) = StructL(S)
                                                         Case "RectStruct"
                                                             SInletType(S) = "Generic"
                                                             SLocation(S) = "Sag"
                                                             StructShape(S) = "Rect"
-                                                            StructL(S) = CSng(EL6.Attributes.GetNamedItem("length").Value)
-                                                            StructW(S) = CSng(EL6.Attributes.GetNamedItem("width").Value)
+                                                            StructL(S) = ParseInvariant(EL6.Attributes.GetNamedItem("length").Value)
+                                                            StructW(S) = ParseInvariant(EL6.Attributes.GetNamedItem("width").Value)
                                                         Case "InletStruct"
                                                         Case "Connection"
                                                             SInletType(S) = "None"
@@ -340,16 +340,16 @@ Module LandXML
                                                             ' marks it as an outfall from here on.
                                                             If Prefix = "in" And SCurveCount < 3 And Not CBool(SId(S).Contains("StartNullStruct")) Then                                                        'Flowdir = in for inlet structure and out for outfall struct
                                                                 SCurveCount += 1
-                                                                SInvertIn(SCurveCount, S) = CSng(EL6.Attributes.GetNamedItem("elev").Value)
+                                                                SInvertIn(SCurveCount, S) = ParseInvariant(EL6.Attributes.GetNamedItem("elev").Value)
                                                                 SrefPipeIn(SCurveCount, S) = EL6.Attributes.GetNamedItem("refPipe").Value
                                                             Else
-                                                                SInvertOut(S) = CSng(EL6.Attributes.GetNamedItem("elev").Value)
+                                                                SInvertOut(S) = ParseInvariant(EL6.Attributes.GetNamedItem("elev").Value)
                                                                 SrefPipeOut(S) = EL6.Attributes.GetNamedItem("refPipe").Value
                                                             End If
                                                         Case "StructFlow"
-                                                            StructInlDep(S) = CSng(EL6.Attributes.GetNamedItem("localDepression").Value)
-                                                            StructInGs(S) = CSng(EL6.Attributes.GetNamedItem("slopeGutter").Value)
-                                                            StructInGw(S) = CSng(EL6.Attributes.GetNamedItem("widthGutter").Value)
+                                                            StructInlDep(S) = ParseInvariant(EL6.Attributes.GetNamedItem("localDepression").Value)
+                                                            StructInGs(S) = ParseInvariant(EL6.Attributes.GetNamedItem("slopeGutter").Value)
+                                                            StructInGw(S) = ParseInvariant(EL6.Attributes.GetNamedItem("widthGutter").Value)
                                                         Case "Feature"
                                                             ' Children are read in document order, so whichever
                                                             ' of the shape element and this Inlet Feature comes
@@ -392,24 +392,24 @@ Module LandXML
                                                     Select Case EL6.Name
                                                         Case "CircPipe"
                                                             XLType(P) = "Cir"
-                                                            XRise(P) = CSng(EL6.Attributes.GetNamedItem("diameter").Value)
+                                                            XRise(P) = ParseInvariant(EL6.Attributes.GetNamedItem("diameter").Value)
                                                             XSpan(P) = XRise(P)
-                                                            XNV(P) = CSng(EL6.Attributes.GetNamedItem("mannings").Value)
+                                                            XNV(P) = ParseInvariant(EL6.Attributes.GetNamedItem("mannings").Value)
                                                         Case "ElliPipe"
                                                             XLType(P) = "Ell"
-                                                            XRise(P) = CSng(EL6.Attributes.GetNamedItem("height").Value)
-                                                            XSpan(P) = CSng(EL6.Attributes.GetNamedItem("span").Value)
-                                                            XNV(P) = CSng(EL6.Attributes.GetNamedItem("mannings").Value)
+                                                            XRise(P) = ParseInvariant(EL6.Attributes.GetNamedItem("height").Value)
+                                                            XSpan(P) = ParseInvariant(EL6.Attributes.GetNamedItem("span").Value)
+                                                            XNV(P) = ParseInvariant(EL6.Attributes.GetNamedItem("mannings").Value)
                                                         Case "RectPipe"
                                                             XLType(P) = "Box"
-                                                            XRise(P) = CSng(EL6.Attributes.GetNamedItem("height").Value)
-                                                            XSpan(P) = CSng(EL6.Attributes.GetNamedItem("span").Value)
-                                                            XNV(P) = CSng(EL6.Attributes.GetNamedItem("mannings").Value)
+                                                            XRise(P) = ParseInvariant(EL6.Attributes.GetNamedItem("height").Value)
+                                                            XSpan(P) = ParseInvariant(EL6.Attributes.GetNamedItem("span").Value)
+                                                            XNV(P) = ParseInvariant(EL6.Attributes.GetNamedItem("mannings").Value)
                                                         Case "InletStruct"
                                                         Case "PipeFlow"
-                                                            XA(P) = CSng(EL6.Attributes.GetNamedItem("areaCatchment").Value)
-                                                            XRC(P) = CSng(EL6.Attributes.GetNamedItem("runoffCoeff").Value)
-                                                            XINTM(P) = CSng(EL6.Attributes.GetNamedItem("timeInlet").Value)
+                                                            XA(P) = ParseInvariant(EL6.Attributes.GetNamedItem("areaCatchment").Value)
+                                                            XRC(P) = ParseInvariant(EL6.Attributes.GetNamedItem("runoffCoeff").Value)
+                                                            XINTM(P) = ParseInvariant(EL6.Attributes.GetNamedItem("timeInlet").Value)
                                                     End Select
                                                 Next EL6
                                         End Select
@@ -464,6 +464,13 @@ Module LandXML
             Case Else
                 Return 0
         End Select
+    End Function
+
+    ''' <summary>
+    ''' Reads a LandXML number, which always uses a dot as the decimal separator.
+    ''' </summary>
+    Private Function ParseInvariant(Text As String) As Single
+        Return Single.Parse(Text, System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Private Sub ProcessXML()
@@ -581,6 +588,9 @@ Module LandXML
                     ' A Manning's n of 0 or a missing one is replaced by DPipeNv.
                     If ManningN(LineNo) = Nothing Then ManningN(LineNo) = DPipeNv
                     BaseNodeCount(LineNo) = 1
+                    ' XInchPerFt is still 0 when the file gave a diameterUnit not in the list in
+                    ' OpenLandXML. It then falls back to InchesPerFt.
+                    If XInchPerFt = 0 Then XInchPerFt = InchesPerFt
                     ' Sizes are converted to project length units. For example, an 18 inch
                     ' diameter / 12 = 1.5 ft, and 600 millimeter / 1000 = 0.6 m.
                     PRise(LineNo) = XRise(J) / XInchPerFt
@@ -632,13 +642,10 @@ Module LandXML
                     ReachLengths(LineNo) = Math.Pow(ReachLengths(LineNo), 0.5)
                     SLInv(LineNo) = (InvU(LineNo) - InvD(LineNo)) / ReachLengths(LineNo)         'invert slope
                     Inltype(LineNo) = GetSInlet(LosingOutFall)
-                    ' XInchPerFt is still 0 when the file gave a diameterUnit not in the list in
-                    ' OpenLandXML. It then falls back to InchesPerFt.
-                    If XInchPerFt = 0 Then XInchPerFt = InchesPerFt
                     ' Local depression is read in feet (or meters) and stored scaled by
-                    ' XInchPerFt. For example, 0.25 ft × 12 = 3 inches. ExportNew divides by
+                    ' InchesPerFt. For example, 0.25 ft × 12 = 3 inches. ExportNew divides by
                     ' InchesPerFt to reverse this.
-                    DepInl(LineNo) = StructInlDep(LosingOutFall) * XInchPerFt          'inlet depression
+                    DepInl(LineNo) = StructInlDep(LosingOutFall) * InchesPerFt          'inlet depression
                     InGs(LineNo) = StructInGs(LosingOutFall)                    'gutter slope
                     InGw(LineNo) = StructInGw(LosingOutFall)                    'gutter width
                     InSw(LineNo) = DefaultSw          'set structure defaults
@@ -1102,7 +1109,7 @@ SaveError:
                 ' Blank Ids are replaced by "Pipe" or "Struct" plus the line number. The Pipes
                 ' section uses the same rule, so refStart and refEnd match the structure and
                 ' invert names written here.
-                If LId(CursorX) = Nothing Then NextId = "Pipe" & Format(CursorX, "0") Else NextId = LId(CursorX)
+                If LId(CursorX) = Nothing Then NextId = "Pipe" & Format(CursorX, "0") Else NextId = System.Security.SecurityElement.Escape(LId(CursorX))
                 Prefix = "<Invert refPipe=" & Quote & NextId & Quote & " elev=" & Quote & Format(InvD(CursorX), UnitFormat) & Quote & " flowDir=" & Quote & "in" & Quote & "/>"               'Write the Inverts
                 PrintLine(FileNo, Prefix)
 
@@ -1110,7 +1117,7 @@ SaveError:
                 PrintLine(FileNo, Prefix)
 
                 For ColumnIndex = StartLine To ConnectingScanIndex
-                    If InLid(ColumnIndex) = Nothing Then IDname = "Struct" & Format(ColumnIndex, "0") Else IDname = InLid(ColumnIndex)
+                    If InLid(ColumnIndex) = Nothing Then IDname = "Struct" & Format(ColumnIndex, "0") Else IDname = System.Security.SecurityElement.Escape(InLid(ColumnIndex))
                     Prefix = "<Struct desc=" & Quote & GetInletName(Inltype(ColumnIndex)) & Quote & " name=" & Quote & IDname & Quote & " elevRim=" & Quote & Format(EndElevations(ColumnIndex), UnitFormat) & Quote & " elevSump=" & Quote & Format(InvU(ColumnIndex), UnitFormat) & Quote & ">"
                     PrintLine(FileNo, Prefix)
                     Prefix = "<Center>" & Format(Ycrd(ColumnIndex), UnitFormat) & " " & Format(ReachEndXs(ColumnIndex), UnitFormat) & "</Center>"
@@ -1122,12 +1129,12 @@ SaveError:
                     ' Inflow inverts come from later lines in the run that drain into this line.
                     For CursorX = ColumnIndex + 1 To ConnectingScanIndex
                         If DnsLn(CursorX) = ColumnIndex Then
-                            If LId(CursorX) = Nothing Then NextId = "Pipe" & Format(CursorX, "0") Else NextId = LId(CursorX)
+                            If LId(CursorX) = Nothing Then NextId = "Pipe" & Format(CursorX, "0") Else NextId = System.Security.SecurityElement.Escape(LId(CursorX))
                             Prefix = "<Invert refPipe=" & Quote & NextId & Quote & " elev=" & Quote & Format(InvD(CursorX), UnitFormat) & Quote & " flowDir=" & Quote & "in" & Quote & "/>"                                                   'Write the Inverts
                             PrintLine(FileNo, Prefix)
                         End If
                     Next
-                    If LId(ColumnIndex) = Nothing Then NextId = "Pipe" & Format(ColumnIndex, "0") Else NextId = LId(ColumnIndex)
+                    If LId(ColumnIndex) = Nothing Then NextId = "Pipe" & Format(ColumnIndex, "0") Else NextId = System.Security.SecurityElement.Escape(LId(ColumnIndex))
                     Prefix = "<Invert refPipe=" & Quote & NextId & Quote & " elev=" & Quote & Format(InvU(ColumnIndex), UnitFormat) & Quote & " flowDir=" & Quote & "out" & Quote & "/>"
                     PrintLine(FileNo, Prefix)
 
@@ -1165,8 +1172,8 @@ SaveError:
                 PrintLine(FileNo, Prefix)
                 'Write the Data for each pipe selected 
                 For ColumnIndex = StartLine To ConnectingScanIndex
-                    If LId(ColumnIndex) = Nothing Then NextId = "Pipe" & Format(ColumnIndex, "0") Else NextId = LId(ColumnIndex)
-                    If InLid(ColumnIndex) = Nothing Then IDname = "Struct" & Format(ColumnIndex, "0") Else IDname = InLid(ColumnIndex)
+                    If LId(ColumnIndex) = Nothing Then NextId = "Pipe" & Format(ColumnIndex, "0") Else NextId = System.Security.SecurityElement.Escape(LId(ColumnIndex))
+                    If InLid(ColumnIndex) = Nothing Then IDname = "Struct" & Format(ColumnIndex, "0") Else IDname = System.Security.SecurityElement.Escape(InLid(ColumnIndex))
                     Prefix = "<Pipe name=" & Quote & NextId & Quote & " refStart=" & Quote & IDname & Quote
 
                     ' A pipe ends at the upstream structure of its downstream line, or at this
@@ -1178,7 +1185,7 @@ SaveError:
                             IDname = "Struct" & Format(DnsLn(ColumnIndex), "0")
                         End If
                     Else
-                        IDname = InLid(DnsLn(ColumnIndex))
+                        IDname = System.Security.SecurityElement.Escape(InLid(DnsLn(ColumnIndex)))
                     End If
                     Prefix = Prefix & " refEnd=" & Quote & IDname & Quote & ">"
                     PrintLine(FileNo, Prefix)
