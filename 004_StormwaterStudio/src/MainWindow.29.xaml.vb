@@ -154,8 +154,8 @@ Partial Public Class MainWindow
         ' slope is measured up to the node itself.
         DStrLenJ = DStrLen                'plot at midpoint of nodes unless stubs connect
         DStrLenJm1 = DStrLen
-        If Inltype(DnsLn(JNo)) >= 7 Then DStrLenJm1 = 0
-        If Inltype(JNo) >= 7 Then DStrLenJ = 0
+        If Inltype(DnsLn(SelSet(JNo))) >= 7 Then DStrLenJm1 = 0
+        If Inltype(SelSet(JNo)) >= 7 Then DStrLenJ = 0
 
         Dim dlx, dly As Double
         dlx = XCanvas2(XCord(JNo) - DStrLenJ * 0.5) - XCanvas2(XCord(JNo - 1) + DStrLenJm1 * 0.5)
@@ -227,6 +227,7 @@ Partial Public Class MainWindow
         If result.VisualHit.GetType() Is GetType(Canvas) And IsEditingProfile = True Then
             Canvas2.Cursor = Cursors.ScrollAll
             IsPanningProfile = True
+            Canvas2.CaptureMouse()
             StartX = MousePoint.X
             StartY = MousePoint.Y
             OrigxMax = xMax2
@@ -285,6 +286,7 @@ Partial Public Class MainWindow
                                 ByVal e As System.Windows.Input.MouseButtonEventArgs) _
             Handles Canvas2.MouseUp
         IsPanningProfile = False
+        Canvas2.ReleaseMouseCapture()
         If ImMovingProfLdr Then
             LeaderLabEdited = True
             ImMovingProfLdr = False
@@ -298,7 +300,7 @@ Partial Public Class MainWindow
         result = VisualTreeHelper.HitTest(Canvas2, MousePoint)
 
         ' Picking a line needs a positive SelSet(2).
-        If result.VisualHit.GetType() Is GetType(Path) And SelSet(2) > 0 Then
+        If result IsNot Nothing AndAlso result.VisualHit.GetType() Is GetType(Path) And SelSet(2) > 0 Then
             ID = result.VisualHit.GetValue(FrameworkElement.NameProperty)
 
             If Strings.Left(ID, 4) = "Line" Or ID.StartsWith("Line") Then
