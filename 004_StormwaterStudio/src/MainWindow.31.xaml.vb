@@ -96,8 +96,10 @@ Partial Public Class MainWindow
                     Canvas.SetTop(tsL3, CurrentY - TS1.Height * 0.5)
                     Canvas3.Children.Add(tsL3)
 
-                    ' Leaving here skips the title, UpdateSurfaceData and LabelSurLineNo at the
-                    ' end. Those keep whatever the previous line left in them.
+                    ' Leaving here skips the title at the end, so the grid and line label are
+                    ' refreshed before leaving.
+                    UpdateSurfaceData()
+                    LabelSurLineNo.Content = "Line " & LineNo.ToString
                     Exit Sub
                 End If
         End Select
@@ -587,7 +589,7 @@ Partial Public Class MainWindow
                     ' The grate is split into 11 equal divisions. Bars occupy the even divisions
                     ' 0, 2 … 10, giving six bars and five gaps. Example: GtW 2.2 gives 0.2 per
                     ' division.
-                    Dim GrDv As Single = GtW(LineNo) / 11
+                    Dim GrDv As Single = GrW / 11
                     ' Pnts outlines the grey pavement band drawn 10 px beneath the surface line.
                     ' Its first three points trace the curb corner, which differs by inlet type.
                     Dim Pnts(9) As Windows.Point
@@ -654,11 +656,11 @@ Partial Public Class MainWindow
                         CurrentX = XCanvas3(XZero)
                         CurrentY = YCanvas3(YZero - 1 / InchesPerFt)
                         Ss = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
-                        ' The grate frame line runs to whichever is wider, GuG or GtW(LineNo).
-                        If GuG <= GtW(LineNo) Then
-                            EndX = XCanvas3(XZero + GtW(LineNo))
-                            EndY = YCanvas3(YZero + GtW(LineNo) * StreetX - 1 / InchesPerFt)
-                            CurrentY = YCanvas3(YZero + GtW(LineNo) * StreetX)
+                        ' The grate frame line runs to whichever is wider, GuG or GrW.
+                        If GuG <= GrW Then
+                            EndX = XCanvas3(XZero + GrW)
+                            EndY = YCanvas3(YZero + GrW * StreetX - 1 / InchesPerFt)
+                            CurrentY = YCanvas3(YZero + GrW * StreetX)
                         Else
                             EndX = XCanvas3(XZero + GuG)
                             EndY = YCanvas3(YZero + GuG * StreetX - 1 / InchesPerFt)
@@ -1560,7 +1562,7 @@ Partial Public Class MainWindow
 
                 ' The slots use the same 11-division pattern as the grate, but centred on XZero
                 ' and level.
-                Dim GrDv As Single = GtW(LineNo) / 11
+                Dim GrDv As Single = GrW / 11
                 Dim Pth2 As Windows.Shapes.Path
                 Dim Cnt As Integer = -2
                 Dim Ss As String = ""
@@ -1570,10 +1572,10 @@ Partial Public Class MainWindow
                     Pth2.StrokeThickness = 2
                     Pth2.Fill = Brushes.DimGray
                     Cnt = Cnt + 2
-                    CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5 + Cnt * GrDv)
+                    CurrentX = XCanvas3(XZero - GrW * 0.5 + Cnt * GrDv)
                     CurrentY = YCanvas3(YZero)
                     Ss = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
-                    EndX = XCanvas3(XZero - GtW(LineNo) * 0.5 + Cnt * GrDv + GrDv)
+                    EndX = XCanvas3(XZero - GrW * 0.5 + Cnt * GrDv + GrDv)
                     EndY = CurrentY
                     Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     EndY = YCanvas3(YZero - 1 / InchesPerFt)
@@ -1589,16 +1591,16 @@ Partial Public Class MainWindow
                 Pth2.Stroke = Brushes.DimGray
                 Pth2.StrokeThickness = 2
                 Pth2.Fill = Brushes.DimGray
-                CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5)
+                CurrentX = XCanvas3(XZero - GrW * 0.5)
                 CurrentY = YCanvas3(YZero)
                 Ss = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
-                EndX = XCanvas3(XZero + GtW(LineNo) * 0.5)
+                EndX = XCanvas3(XZero + GrW * 0.5)
                 EndY = CurrentY
                 Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
-                CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5)
+                CurrentX = XCanvas3(XZero - GrW * 0.5)
                 CurrentY = YCanvas3(YZero - 1 / InchesPerFt)
                 Ss = Ss & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
-                EndX = XCanvas3(XZero + GtW(LineNo) * 0.5)
+                EndX = XCanvas3(XZero + GrW * 0.5)
                 EndY = CurrentY
                 Ss = Ss & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                 Pth2.Data = Windows.Media.Geometry.Parse(Ss)
@@ -1614,7 +1616,7 @@ Partial Public Class MainWindow
                         PthI.Fill = Brushes.DodgerBlue
                         PthI.Opacity = 0.6
                         Cnt = Cnt + 2
-                        CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5 + Cnt * GrDv + GrDv * 1.5)
+                        CurrentX = XCanvas3(XZero - GrW * 0.5 + Cnt * GrDv + GrDv * 1.5)
                         CurrentY = YCanvas3(YZero - 2 / InchesPerFt)
                         sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         EndX = CurrentX
@@ -1635,20 +1637,20 @@ Partial Public Class MainWindow
                     Pth1.StrokeThickness = 1
                     Dim InletTW As Single
                     InletTW = 0.33 * SiFeetFactor
-                    CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5)
+                    CurrentX = XCanvas3(XZero - GrW * 0.5)
                     CurrentY = YCanvas3(YZero) - 5
                     sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     EndY = YCanvas3(YZero + InletTW)
                     sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
-                    CurrentX = XCanvas3(XZero + GtW(LineNo) * 0.5)
+                    CurrentX = XCanvas3(XZero + GrW * 0.5)
                     sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                     EndX = CurrentX
                     sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
-                    CurrentX = XCanvas3(XZero - GtW(LineNo) * 0.5) + 5
+                    CurrentX = XCanvas3(XZero - GrW * 0.5) + 5
                     CurrentY = YCanvas3(YZero + InletTW) + 5
                     sData = sData & " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
-                    EndX = XCanvas3(XZero + GtW(LineNo) * 0.5) - 5
+                    EndX = XCanvas3(XZero + GrW * 0.5) - 5
                     EndY = CurrentY
                     sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                     DrawLineArrow(CurrentX, EndX, CurrentY, EndY)
@@ -1656,7 +1658,7 @@ Partial Public Class MainWindow
                     Pth1.Data = Windows.Media.Geometry.Parse(sData)
                     Canvas3.Children.Add(Pth1)
                     TsL = New Label
-                    TsL.Content = Format(GtW(LineNo), UnitFormat) & " " & UnitFeet
+                    TsL.Content = Format(GrW, UnitFormat) & " " & UnitFeet
                     TsL.Foreground = Pth1.Stroke
                     TsL.FontFamily = New FontFamily("Arial")
                     TsL.FontSize = DefaultFontSize
@@ -1668,7 +1670,7 @@ Partial Public Class MainWindow
                     Canvas.SetTop(TsL, CurrentY)
                     Canvas3.Children.Add(TsL)
 
-                    If InGw(LineNo) > GtW(LineNo) Then
+                    If InGw(LineNo) > GrW Then
                         Pth1 = New Windows.Shapes.Path
                         Pth1.Stroke = Brushes.DodgerBlue
                         Pth1.Fill = Brushes.DodgerBlue
@@ -2626,7 +2628,7 @@ Partial Public Class MainWindow
         Canvas.SetTop(TsL, CurrentY - TS1.Height)
         Canvas3.Children.Add(TsL)
 
-        ' The grid is refreshed after drawing, and only when the method reaches this point.
+        ' The grid is refreshed after drawing, as on the early exit for a headwall not drawn.
         UpdateSurfaceData()
         LabelSurLineNo.Content = "Line " & LineNo.ToString
 
