@@ -203,11 +203,11 @@ Partial Public Class MainWindow
                         dc.Close()
 
                         renderTarget.Render(dv)
-                        Dim bitmapFile As FileStream = New FileStream(BGImageFilePath, FileMode.Create)
-                        Dim bmpEncoder As New BmpBitmapEncoder()
-                        bmpEncoder.Frames.Add(BitmapFrame.Create(renderTarget))
-                        bmpEncoder.Save(bitmapFile)
-                        bitmapFile.Close()
+                        Using bitmapFile As FileStream = New FileStream(BGImageFilePath, FileMode.Create)
+                            Dim bmpEncoder As New BmpBitmapEncoder()
+                            bmpEncoder.Frames.Add(BitmapFrame.Create(renderTarget))
+                            bmpEncoder.Save(bitmapFile)
+                        End Using
                     Catch
                     End Try
                 End If
