@@ -42,19 +42,12 @@ Partial Public Class MainWindow
                 Select Case AnswerDumpDA
                     Case MessageBoxResult.No
                         Exit Sub
-                    Case MessageBoxResult.Yes
-                        Area(LineNo) = 0
-                        DAPointCount = 0
-                        For ConnectingScanIndex = 0 To MaxDAPts
-                            DrainArea(LineNo, ConnectingScanIndex).X = 0
-                            DrainArea(LineNo, ConnectingScanIndex).Y = 0
-                        Next
                 End Select
             End If
             If MenuShowDrainage.IsChecked = False Then
                 MenuShowDrainage.IsChecked = True
             Else
-                If LineNo = 0 Or SelSet(2) > 0 Then
+                If LineNo = 0 Then
                     Msg = "You must first select a Line to add this Drainage Area to"
                     MessageBox.Show(Msg, "Draw Drainage Area", MessageBoxButton.OK)
                     Exit Sub
@@ -64,14 +57,22 @@ Partial Public Class MainWindow
                     Exit Sub
                 End If
             End If
+            ' The undo snapshot is taken before any drainage data or graphics change. Undo and
+            ' redo stay disabled while the command runs.
+            SaveUndo()
+            If DrainArea(LineNo, 0).X > 2 Then
+                Area(LineNo) = 0
+                DAPointCount = 0
+                For ConnectingScanIndex = 0 To MaxDAPts
+                    DrainArea(LineNo, ConnectingScanIndex).X = 0
+                    DrainArea(LineNo, ConnectingScanIndex).Y = 0
+                Next
+            End If
             For ConnectingScanIndex = 1 To MaxComposite
                 CompA(LineNo, ConnectingScanIndex) = 0
                 CompRC(LineNo, ConnectingScanIndex) = 0
                 CompDesc(LineNo, ConnectingScanIndex) = ""
             Next
-            ' The undo snapshot is taken before any drainage data or graphics change. Undo and
-            ' redo stay disabled while the command runs.
-            SaveUndo()
             ButRedo.IsEnabled = False
             ButUndo.IsEnabled = False
             ButUndo.ToolTip = "Undo Draw Drainage Area" : ButRedo.ToolTip = "Redo Draw Drainage Area"
@@ -147,6 +148,7 @@ Partial Public Class MainWindow
         ' diversion and drawing-area colours.
         If ShowSurface = DAExist Then
             TempMH.Stroke = Brushes.LightGray : TempMH.Fill = New SolidColorBrush(Colors.LightGray)
+            TempMH.Height = IconHt * 0.5 : TempMH.Width = IconWid * 0.5
         ElseIf IsDiversion(XL) Then
             TempMH.Stroke = Brushes.Orange : TempMH.Fill = Brushes.Orange
             TempMH.Height = IconHt * 0.8 : TempMH.Width = IconWid * 0.8
@@ -406,8 +408,8 @@ Partial Public Class MainWindow
                 wd = 2 + 0.5 * (PSpan(Xx) + 2 * (InSx(Xx) * PRise(Xx))) * Me.Canvas1.Width / (xMax - xMin)
                 ht = 2 + 0.5 * (PSpan(Xx) + 2 * (InSx(Xx) * PRise(Xx))) * Me.Canvas1.Height / (yMax - yMin)
             Else
-                wd = 2 + PSpan(Xx) * BaseNodeCount(Xx) * Me.Canvas1.Width / (xMax - xMin)
-                ht = 2 + PSpan(Xx) * BaseNodeCount(Xx) * Me.Canvas1.Height / (yMax - yMin)
+                wd = 2 + 0.5 * PSpan(Xx) * BaseNodeCount(Xx) * Me.Canvas1.Width / (xMax - xMin)
+                ht = 2 + 0.5 * PSpan(Xx) * BaseNodeCount(Xx) * Me.Canvas1.Height / (yMax - yMin)
             End If
             If wd < 10 Then wd = 10
             If ht < 10 Then ht = 10
