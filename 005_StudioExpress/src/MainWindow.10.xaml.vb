@@ -313,7 +313,6 @@ Partial Public Class MainWindow
                             Shear(ChNo, Jcnt) = Shear(ChNo, 0)
                         Else
                             ErrorCalcStop = False
-                            Jcnt += 1
                             ChCurrentCalc(ChNo) = True
                             NPointsCh(ChNo) = Jcnt
                             Exit While
