@@ -156,6 +156,15 @@ Public Class JobTests
         Assert.True(GwFx(1) > 0)
         Assert.Equal(100 / (4 * 5 * 12 * GwFx(1) ^ 2), GwTimeSat(1), 3)
         Assert.Equal(0.8 + GwTimeSat(1), GwTimeTotal(1), 3)
+        ' A pond 10 ft long and 20 ft wide, a length-to-width ratio under the smallest fitted one,
+        ' is read from the square curve: the mound still forms, across the 20 ft width.
+        Dim FxSquare As Double = Groundwater.GetFx(GwFy(1), 1, Gwf(1))
+        GwBtmLen(1) = 10 : GwBtmWid(1) = 20
+        Groundwater.ComputeGroundwater()
+        Assert.False(ErrorCalcStop)
+        Assert.Equal(4 / 4.5, GwFy(1), 3)
+        Assert.Equal(FxSquare, GwFx(1), 3)
+        Assert.Equal(400 / (4 * 5 * 12 * FxSquare ^ 2), GwTimeSat(1), 3)
     End Sub
 
     <Fact>
