@@ -95,6 +95,18 @@ Public Class JobTests
         Dim T As Double = (2 * 0.016 / (0.56 * 0.02 ^ 1.67 * 0.01 ^ 0.5)) ^ (1 / 2.67)
         Assert.InRange(GutterSpread(1, 0), T * 0.97, T * 1.03)
         Assert.Equal(GutterSpread(1, 0) * 0.02F, GutterDepth(1, 0), 2)
+        ' A curb inlet in a sag with no length given: 0.5 cfs needs 0.5 / (3 x 0.5^1.5) = 0.47 ft
+        ' under a 6 in opening, so the shortest opening, 1 ft, is taken and the weir depth over
+        ' it is (0.5 / 3)^0.67.
+        ReDim InlSag(Max), InL(Max), Clog(Max), DepInl(Max), InTh(Max), GtL(Max), GArea(Max)
+        ReDim CapturedFlow(Max, MaxPts), FlowBypass(Max, MaxPts), InletDepth(Max, MaxPts), InletSpread(Max, MaxPts)
+        WeirCoefficient = 2.3 : WeirCoefficientUS = 3 : SIFeetFactor = 1
+        InNo = 1 : InlSag(1) = 1 : InTh(1) = 6
+        Inlets.ComputeInlet(0.5)
+        Assert.False(ErrorCalcStop)
+        Assert.Equal(1.0F, InL(1))
+        Assert.Equal((0.5 / 3) ^ 0.67, InletDepth(1, 0), 3)
+        Assert.Equal(0.5F, CapturedFlow(1, 0))
     End Sub
 
     <Fact>
