@@ -134,6 +134,18 @@ Public Class JobTests
         ' A Tc shorter than MinTc is read from the curves at MinTc; an empty return period gives 0.
         Assert.Equal(Hydrology.Intensity(RpIndex.Two, 5), Hydrology.Intensity(RpIndex.Two, 2))
         Assert.Equal(0.0F, Hydrology.Intensity(RpIndex.One, 10))
+        ' Modified Rational tries storm durations on a trial hydrograph at one-minute spacing, so a
+        ' 5-min step picks the same duration and storage as a 1-min one; and a coefficient of 0.9
+        ' scaled by 1.25 is capped at 1, as in the hydrograph itself.
+        ReDim MRSDF(Max)
+        HydType(1) = All.ModRational : QT(1) = 5 : RunoffCoefficients(1) = 1
+        Dur = 1 : Hydrology.PreModRat()
+        Dim SDF As Single = MRSDF(1), Stor As Single = MRStor(1)
+        Dur = 5 : Hydrology.PreModRat()
+        Assert.Equal(SDF, MRSDF(1), 3) : Assert.Equal(Stor, MRStor(1), 0)
+        RunoffCoefficients(1) = 0.9 : IdfScaleFactors(RpIndex.Two) = 1.25
+        Hydrology.PreModRat()
+        Assert.Equal(SDF, MRSDF(1), 3) : Assert.Equal(Stor, MRStor(1), 0)
     End Sub
 
     <Fact>
