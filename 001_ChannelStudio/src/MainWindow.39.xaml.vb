@@ -429,6 +429,9 @@ Partial Public Class MainWindow
         sfd.Filter = "Jpeg files (*.jpg)|*.jpg|Bmp files (*.bmp)|*.bmp|Png files (*.png)|*.png"
 
         If sfd.ShowDialog() = True Then
+            Dim pbe1 As BitmapEncoder = New BmpBitmapEncoder
+            If LCase(sfd.FileName).EndsWith(".jpg") Then pbe1 = New JpegBitmapEncoder
+            If LCase(sfd.FileName).EndsWith(".png") Then pbe1 = New PngBitmapEncoder
             Select Case Chartname
                 Case "Model"
                     Dim con As Canvas = Canvas1
@@ -438,7 +441,6 @@ Partial Public Class MainWindow
                     xrtb.Render(con)
                     ' FileMode.Create replaces an existing file of the same name.
                     Dim fs1 As New FileStream(sfd.FileName, FileMode.Create)
-                    Dim pbe1 As New BmpBitmapEncoder
                     pbe1.Frames.Add(BitmapFrame.Create(xrtb))
                     pbe1.Save(fs1)
                     fs1.Close()
@@ -447,7 +449,6 @@ Partial Public Class MainWindow
                     Dim xrtb As New RenderTargetBitmap(CInt(con.ActualWidth), CInt(con.ActualHeight), 96, 96, PixelFormats.Pbgra32)
                     xrtb.Render(con)
                     Dim fs1 As New FileStream(sfd.FileName, FileMode.Create)
-                    Dim pbe1 As New BmpBitmapEncoder
                     pbe1.Frames.Add(BitmapFrame.Create(xrtb))
                     pbe1.Save(fs1)
                     fs1.Close()
@@ -456,7 +457,6 @@ Partial Public Class MainWindow
                     Dim xrtb As New RenderTargetBitmap(CInt(con.ActualWidth), CInt(con.ActualHeight), 96, 96, PixelFormats.Pbgra32)
                     xrtb.Render(con)
                     Dim fs1 As New FileStream(sfd.FileName, FileMode.Create)
-                    Dim pbe1 As New BmpBitmapEncoder
                     pbe1.Frames.Add(BitmapFrame.Create(xrtb))
                     pbe1.Save(fs1)
                     fs1.Close()
@@ -465,7 +465,6 @@ Partial Public Class MainWindow
                     Dim xrtb As New RenderTargetBitmap(CInt(con.ActualWidth), CInt(con.ActualHeight), 96, 96, PixelFormats.Pbgra32)
                     xrtb.Render(con)
                     Dim fs1 As New FileStream(sfd.FileName, FileMode.Create)
-                    Dim pbe1 As New BmpBitmapEncoder
                     pbe1.Frames.Add(BitmapFrame.Create(xrtb))
                     pbe1.Save(fs1)
                     fs1.Close()
