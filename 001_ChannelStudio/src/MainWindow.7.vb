@@ -272,10 +272,16 @@ Partial Public Class MainWindow
         MousePtY(1) = YCanvas(MousePtY(1))
         MousePtY(2) = YCanvas(MousePtY(2))
         ' Abs drops direction, so the extents below only hold when control point 1 lies left of
-        ' and below point 2. Two clicks on the same canvas column or row give a zero divisor, and
-        ' Double division then yields Infinity or NaN instead of throwing.
+        ' and below point 2. Two clicks on the same canvas column or row would give a zero
+        ' divisor, so they are refused like an unset point.
         xReal1 = Math.Abs(MousePtX(2) - MousePtX(1))
         yReal1 = Math.Abs(MousePtY(2) - MousePtY(1))
+        If xReal1 = 0 Or yReal1 = 0 Then
+            Msg = "Invalid control point(s). Georeferencing cannot be completed."
+            MessageBox.Show(Msg, "Georeference Background Map", MessageBoxButton.OK)
+            ControlPtIndex = 0
+            Exit Sub
+        End If
         Dim XCalibrate As Double
         Dim YCalibrate As Double
         Dim xDiff As Double = Math.Abs(ControlPtX(2) - ControlPtX(1))
