@@ -134,10 +134,11 @@ Public Class ImportLandXML
     ''' mismatch listed after a geometry section exits with that section's geometry already stored.
     ''' </summary>
     Private Sub ButImport_Click(sender As Object, e As RoutedEventArgs) Handles ButImport.Click
-        ' With nothing checked, the names are cleared but the dialog stays open.
+        ' With nothing checked, the names are cleared and the dialog closes as on Cancel.
         If Not ParcelCheck.IsChecked And Not AlignCheck.IsChecked And Not PlanFeatureCheck.IsChecked Then
             LandXMLFilename = ""
             LandXMLFilePath = ""
+            Me.Close()
             Exit Sub
         End If
         Dim A, B, C, D, Ec, G As Double
