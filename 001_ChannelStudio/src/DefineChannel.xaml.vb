@@ -123,7 +123,7 @@ Public Class DefineChannel
 		Next X
 		' Row 1's station is always shown as a number, blank becoming a formatted 0, because it is
 		' the reference station on saving.
-		StaElGrid(0, 0) = Format(Val(StaElGrid(0, 0)), UnitFormat)
+		StaElGrid(0, 0) = Format(ParseCell(StaElGrid(0, 0)), UnitFormat)
 	End Sub
 	''' <summary>
 	''' Stations are stored relative to the first row's station, e.g. grid stations 100, 110, 125
@@ -131,10 +131,10 @@ Public Class DefineChannel
 	''' </summary>
 	Private Sub OkBut_Click(sender As Object, e As RoutedEventArgs) Handles OkBut.Click
 		Dim ZL As Single
-		Dim RefSta As Single = Val(StaElGrid(0, 0))
+		Dim RefSta As Single = ParseCell(StaElGrid(0, 0))
         For X = 1 To MaxSecPts
-            StaEl(X, 0, SecNo) = Val(StaElGrid(X - 1, 0)) - RefSta
-            StaEl(X, 1, SecNo) = Val(StaElGrid(X - 1, 1))
+            StaEl(X, 0, SecNo) = ParseCell(StaElGrid(X - 1, 0)) - RefSta
+            StaEl(X, 1, SecNo) = ParseCell(StaElGrid(X - 1, 1))
         Next X
         CLSta(SecNo) = 0
 		ZL = 1000000
@@ -155,6 +155,12 @@ Public Class DefineChannel
 		If ChDepth(SecNo) < 0 Then ChDepth(SecNo) = 0
 		Me.Close()
 	End Sub
+
+	Private Function ParseCell(Text As Object) As Double
+		Dim Result As Double
+		If Double.TryParse(Convert.ToString(Text), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, Result) Then Return Result
+		Return Val(Text)
+	End Function
 
 	Private Sub StaElGrid_Click(sender As Object, e As Input.MouseButtonEventArgs) Handles StaElGrid.Click
 		' SelRow is kept for the context-menu handlers. A negative TopRow means there is no
@@ -243,7 +249,7 @@ Public Class DefineChannel
         '
         '   Paste rectangulare region of cells
         StaElGrid.Paste()
-		StaElGrid(0, 0) = Format(Val(StaElGrid(0, 0)), UnitFormat)
+		StaElGrid(0, 0) = Format(ParseCell(StaElGrid(0, 0)), UnitFormat)
 		IveBeenEdited = True
 		ButTIN.IsEnabled = IveBeenEdited
 	End Sub
