@@ -87,6 +87,7 @@ Partial Public Class WindowIDF
     Private Sub Btn2Finish_Click(sender As Object, e As RoutedEventArgs) Handles Btn2Finish.Click
         FinishMe = True
         ComputeIDFHydro35()
+        If FinishMe Then FinishMe = False : Exit Sub
         IDFMethod()
         RebuildStorms()
     End Sub
@@ -94,6 +95,7 @@ Partial Public Class WindowIDF
     Private Sub Btn3Finish_Click(sender As Object, e As RoutedEventArgs) Handles Btn3Finish.Click
         FinishMe = True
         ComputeWesternIDFCurves()
+        If FinishMe Then FinishMe = False : Exit Sub
         IDFMethod()
         RebuildStorms()
     End Sub
