@@ -33,9 +33,9 @@ Partial Public Class WindowIDF
         Dim LogRatio As Single
         Dim Base As Single
         For X = 1 To Idf
-            ' Return periods with a zero 15-, 30- or 60-minute intensity get all-zero
+            ' Return periods with a zero 5-, 15-, 30- or 60-minute intensity get all-zero
             ' coefficients.
-            If Min15(X) > 0 And Min30(X) > 0 And Min60(X) > 0 Then
+            If Min5(X) > 0 And Min15(X) > 0 And Min30(X) > 0 And Min60(X) > 0 Then
                 MinInput = 0.1F
                 ' Searches the offset D in steps of 0.1 for the smallest value at which the
                 ' 5-to-30-minute log slope reaches the 30-to-60-minute slope. Single-precision
@@ -171,8 +171,8 @@ Partial Public Class WindowIDF
     Private Sub Btn4Apply_Click(sender As Object, e As RoutedEventArgs) Handles Btn4Apply.Click
         For X = 1 To Idf
             ' Grid rows 0 to 3 hold 5, 15, 30 and 60 minutes, and columns hold return periods 1 to
-            ' Idf. Val reads blank or non-numeric cells as 0, and a 0 in the 15-, 30- or 60-minute
-            ' row drops that return period from the fit.
+            ' Idf. Val reads blank or non-numeric cells as 0, and a 0 in any of the four rows drops
+            ' that return period from the fit.
             Min5(X) = Val(ExistingIDFTable(0, X - 1))
             Min15(X) = Val(ExistingIDFTable(1, X - 1))
             Min30(X) = Val(ExistingIDFTable(2, X - 1))
