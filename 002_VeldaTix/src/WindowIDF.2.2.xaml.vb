@@ -160,12 +160,13 @@ Partial Public Class WindowIDF
                         'do nothing, they will remain unsaved
                     Case MessageBoxResult.Yes
                         ' Without both a name and a path the Save dialog is shown; cancelling it
-                        ' leaves the file unsaved and the window still closes.
+                        ' leaves the file unsaved and the window open.
                         If IdfFilename <> Nothing And IDFFilePath <> Nothing Then
                             SaveIDFCurves()
                         Else
                             SaveIDFDialog()
                         End If
+                        If INeedSaved.IDFFile Then e.Cancel = True : Exit Sub
                 End Select
 
             Else
@@ -192,6 +193,7 @@ Partial Public Class WindowIDF
                             SavePrecipDialog()
 
                         End If
+                        If INeedSaved.PrecipFile Then e.Cancel = True : Exit Sub
                 End Select
             Else
                 SavePrecipFile()
@@ -215,6 +217,7 @@ Partial Public Class WindowIDF
                         Else
                             SaveCustomDialog()
                         End If
+                        If INeedSaved.CustomStormFile Then e.Cancel = True : Exit Sub
                 End Select
 
             Else
