@@ -26,13 +26,16 @@ Partial Public Class PondDesignWindow
 
         Dim OK As Boolean? = dlg.ShowDialog()
         If OK = True Then
+            ' The canvases are written in the format the chosen file name ends with, BMP otherwise.
+            Dim encoder1 As BitmapEncoder = New BmpBitmapEncoder
+            If dlg.SafeFileName.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) Then encoder1 = New JpegBitmapEncoder
+            If dlg.SafeFileName.EndsWith(".png", StringComparison.OrdinalIgnoreCase) Then encoder1 = New PngBitmapEncoder
             Select Case Chartname
                 Case "Schematic"
                     Dim bmp As New RenderTargetBitmap(Me.SchematicDiagram.ActualWidth, SchematicDiagram.ActualHeight, 96, 96, PixelFormats.Pbgra32)
                     bmp.Render(Me.SchematicDiagram)
 
                     Dim stream1 As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder1 As New BmpBitmapEncoder
                     encoder1.Frames.Add(BitmapFrame.Create(bmp))
                     encoder1.Save(stream1)
                     stream1.Close()
@@ -43,7 +46,6 @@ Partial Public Class PondDesignWindow
                     bmp.Render(Me.CanvasUGL)
 
                     Dim stream1 As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder1 As New BmpBitmapEncoder
                     encoder1.Frames.Add(BitmapFrame.Create(bmp))
                     encoder1.Save(stream1)
                     stream1.Close()
@@ -54,7 +56,6 @@ Partial Public Class PondDesignWindow
                     bmp.Render(Me.CanvasSch)
 
                     Dim stream1 As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder1 As New BmpBitmapEncoder
                     encoder1.Frames.Add(BitmapFrame.Create(bmp))
                     encoder1.Save(stream1)
                     stream1.Close()
@@ -63,7 +64,6 @@ Partial Public Class PondDesignWindow
                     bmp.Render(Me.CanvasPlPr)
 
                     Dim stream1 As New FileStream(dlg.FileName, FileMode.Create)
-                    Dim encoder1 As New BmpBitmapEncoder
                     encoder1.Frames.Add(BitmapFrame.Create(bmp))
                     encoder1.Save(stream1)
                     stream1.Close()
