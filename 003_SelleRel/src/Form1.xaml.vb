@@ -198,13 +198,13 @@ Partial Public Class MainWindow
                 End If
             End If
         End If
-        ' CInt rounds to nearest, then one tick is added or removed depending on whether the
-        ' axis falls short of TopY. For example, BottomY 93, TopY 107.75 and interval 2 give
-        ' 7.375 → 7; 93 + 14 < 107.75, so 8.
+        ' CInt rounds to nearest, then one tick is added if the axis falls short of TopY, or
+        ' removed if one fewer still reaches it. For example, BottomY 93, TopY 107.75 and
+        ' interval 2 give 7.375 → 7; 93 + 14 < 107.75, so 8.
         YTicks = CInt((TopY - BottomY) / j)
         If (BottomY + (j * YTicks)) < TopY Then
             YTicks += 1
-        ElseIf (BottomY + (j * YTicks)) >= TopY Then
+        ElseIf (BottomY + (j * (YTicks - 1))) >= TopY Then
             YTicks -= 1
         End If
         ScaleY = j
