@@ -104,9 +104,13 @@ Partial Public Class WindowIDF
                     Case vbNo
                         '--- discard changes
                     Case vbYes
-                        ' If this file dialog is cancelled, closing still goes ahead and the
-                        ' changes are not saved.
+                        ' If this file dialog is cancelled, the window stays open with the changes
+                        ' unsaved.
                         Call SaveIDFDialog()
+                        If MainMod.INeedSavedIDF = True Then
+                            e.Cancel = True
+                            Exit Sub
+                        End If
                 End Select
             Else
                 ' Auto-save writes to the current IDFFilePath without asking.
@@ -791,7 +795,7 @@ Partial Public Class WindowIDF
             Case "Idaho-2", "Oregon-1", "Washington-1"
                 Y2A = 0.019 : Y2B = 0.711 : Y2Z = 0.001
                 Y100A = 0.338 : Y100B = 0.67 : Y100Z = 0.001
-                Hr601 = Y2A + Y2B * Hour1Value * (Hour1Value / Hour3Value)
+                Hr601 = Y2A + Y2B * Hour1Value * (Hour1Value / Hour3Value) + Y2Z * (HrElev / 100)
                 Hr606 = Y100A + Y100B * Hour2Value * (Hour2Value / Hour4Value) + Y100Z * (HrElev / 100)     'NOAA 601 and 606
             Case "Idaho-3"
                 Y2A = 0.005 : Y2B = 0.852 : Y2Z = 0.000
@@ -824,8 +828,8 @@ Partial Public Class WindowIDF
         Dim Tc, LnB, Lambda, I60, P60, PH6, Dur, LnSlope, CurveSlope, SlopeE, ITc, BCoeff As Single
         For ItemIndex = 1 To IdfCount
             ' Only the 5-, 30- and 60-min values enter the fit; the 15-min value is the check in
-            ' ComputeAltBDECoeff. A period lacking any of 15, 30 or 60 min gets B = D = E = 0.
-            If Min15(ItemIndex) > 0 And Min30(ItemIndex) > 0 And Min60(ItemIndex) > 0 Then
+            ' ComputeAltBDECoeff. A period lacking any of 5, 15, 30 or 60 min gets B = D = E = 0.
+            If Min5(ItemIndex) > 0 And Min15(ItemIndex) > 0 And Min30(ItemIndex) > 0 And Min60(ItemIndex) > 0 Then
                 Tc = 0.1
                 Do   'solve for durations when curves are parallel
                     ' Exit Sub here leaves earlier return periods already updated and skips
