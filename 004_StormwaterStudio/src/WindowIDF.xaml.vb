@@ -858,7 +858,7 @@ Public Class WindowIDF
             Case "Idaho-2", "Oregon-1", "Washington-1"
                 Y2A = 0.019 : Y2B = 0.711 : Y2Z = 0.001
                 Y100A = 0.338 : Y100B = 0.67 : Y100Z = 0.001
-                Hr601 = Y2A + Y2B * Hr1 * (Hr1 / Hr3)
+                Hr601 = Y2A + Y2B * Hr1 * (Hr1 / Hr3) + Y2Z * (HrElev / 100.0!)
                 Hr606 = Y100A + Y100B * Hr2 * (Hr2 / Hr4) + Y100Z * (HrElev / 100.0!)
             Case "Idaho-3"
                 Y2A = 0.005 : Y2B = 0.852 : Y2Z = 0
@@ -1124,11 +1124,19 @@ Public Class WindowIDF
     Private Sub Btn2Finish_Click(sender As Object, e As RoutedEventArgs) Handles Btn2Finish.Click
         FinishMe = True
         ComputeIDFHydro35()
+        If FinishMe Then
+            FinishMe = False
+            Exit Sub
+        End If
         IDFMethod()
     End Sub
     Private Sub Btn3Finish_Click(sender As Object, e As RoutedEventArgs) Handles Btn3Finish.Click
         FinishMe = True
         ComputeWesternIDFCurves()
+        If FinishMe Then
+            FinishMe = False
+            Exit Sub
+        End If
         IDFMethod()
     End Sub
 
