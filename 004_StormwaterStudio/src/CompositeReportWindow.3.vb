@@ -309,6 +309,7 @@ Partial Public Class CompositeReportWindow
                     kay = kay + 1
                     xMax2 = XCord(1) + 2 * ScaleX
                 End If
+                Exit For
             End If
         Next
 
