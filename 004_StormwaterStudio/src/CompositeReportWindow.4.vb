@@ -352,8 +352,8 @@ Partial Public Class CompositeReportWindow
         DSpan = DStrLen
         ' Inltype 7 and above get no structure width, so the run is measured to the junction
         ' centre.
-        If Inltype(DnsLn(LastJNo)) >= 7 Then LSpan = 0
-        If Inltype(LastJNo) >= 7 Then DSpan = 0            'If the current junct  is a manhole
+        If Inltype(DnsLn(LNo)) >= 7 Then LSpan = 0
+        If Inltype(LNo) >= 7 Then DSpan = 0            'If the current junct  is a manhole
 
         DistX = XCanvas2(XCord(LastJNo) - DSpan * 0.5) - XCanvas2(XCord(LastJNo - 1) + LSpan * 0.5)
         DistY = YCanvas2(InvU(LNo)) - YCanvas2(InvD(LNo))
