@@ -109,8 +109,8 @@ Partial Public Class MainWindow
                             StatusBarDx.Text = "Dx = " & Format(DragDeltaX, UnitFormat)
                             StatusBarDy.Text = "Dy = " & Format(DragDeltaY, UnitFormat)
                             If DAPointCount > 1 Then
-                                Dim areal As Single = 0
-                                Dim areal0 As Single = 0
+                                Dim areal As Double = 0
+                                Dim areal0 As Double = 0
                                 Dim areal1 As Single = 0
                                 ' Shoelace formula over the guide's points: area =
                                 ' |sum(x_i*y_(i+1) - y_i*x_(i+1))| / 2. For a 100 by 100 ft square
@@ -120,7 +120,7 @@ Partial Public Class MainWindow
                                     CurrentY = YWorld(piai(j).Y)
                                     EndX = XWorld(piai(j + 1).X)
                                     EndY = YWorld(piai(j + 1).Y)
-                                    areal = CSng(CurrentX * EndY - CurrentY * EndX)
+                                    areal = CurrentX * EndY - CurrentY * EndX
                                     areal0 = areal0 + areal
                                 Next
                                 CurrentX = XWorld(piai(0).X)
@@ -130,7 +130,7 @@ Partial Public Class MainWindow
                                 ' This is the closing term from the last point to the first. In
                                 ' the two-point case the guide already ends on its first point, so
                                 ' this term is zero.
-                                areal = CSng(EndX * CurrentY - EndY * CurrentX)
+                                areal = EndX * CurrentY - EndY * CurrentX
                                 areal0 = (areal0 + areal) / 2.0F
                                 areal1 = Math.Abs(areal0)
                                 If GoMetric Then
