@@ -371,6 +371,7 @@ Partial Public Class MainWindow
         ElseIf result.VisualHit.GetType() = GetType(Canvas) Then
             Canvas3.Cursor = Cursors.ScrollAll
             IsPanningSurface = True
+            Canvas3.CaptureMouse()
             StartX = MousePoint.X
             StartY = MousePoint.Y
             ' These bounds are saved so the pan in MouseMove is always measured from where the
@@ -422,6 +423,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub Canvas3_MouseUp(sender As Object, e As MouseButtonEventArgs) Handles Canvas3.MouseUp
         IsPanningSurface = False
+        Canvas3.ReleaseMouseCapture()
         Canvas3.Cursor = Cursors.Arrow
         e.Handled = True
     End Sub
