@@ -210,6 +210,17 @@ Public Class JobTests
         ' Tp = (Tc + Dur) / 1.7 to whole 5-min steps = 20 min; base 2.67 Tp = 55 min; qp = 484 x 1 sq mi / (20/60 hr).
         Assert.InRange(Vol(1) / (Runoff * 1452 * 55 * 60 / 2), 0.995, 1.005)
         Assert.InRange(Tpk(1), 720, 780)
+        ' A 1-hr synthetic storm from the IDF curves at CN 60 (S = 6.67 in) rains for a while before
+        ' it reaches 0.2 S; that early rain runs nothing off, so the volume is the full runoff depth.
+        ReDim IdfScaleFactors(Idf), CoeffB(Idf), CoeffD(Idf), CoeffE(Idf), CoeffF(Idf), Min5(Idf), Min15(Idf), Min30(Idf), Min60(Idf)
+        Hydrology.LoadDefaultIDFData()
+        ActiveStorm(4) = False : ActiveStorm(7) = True : RunoffCoefficients(1) = 60
+        StormMod.BuildStormArrays()
+        Hydrology.ComputeSCSHyd()
+        Dim S As Double = 1000 / 60 - 10
+        P = Pt(7, 12)
+        Runoff = (P - 0.2 * S) ^ 2 / (P + 0.8 * S)
+        Assert.InRange(Vol(1) / (Runoff * 1452 * 55 * 60 / 2), 0.995, 1.005)
     End Sub
 
 End Class
