@@ -139,7 +139,7 @@ Partial Public Class WindowIDF
                 Depth100Yr60Min = Year100CoeffA + (Year100CoeffB * HourlyRain2 * (HourlyRain2 / HourlyRain4))
             Case "Idaho-2", "Oregon-1", "Washington-1"
                 Year2CoeffA = 0.019 : Year2CoeffB = 0.711 : Year2CoeffZ = 0.001 : Year100CoeffA = 0.338 : Year100CoeffB = 0.670 : Year100CoeffZ = 0.001
-                Depth2Yr60Min = Year2CoeffA + (Year2CoeffB * HourlyRain1 * (HourlyRain1 / HourlyRain3))
+                Depth2Yr60Min = Year2CoeffA + (Year2CoeffB * HourlyRain1 * (HourlyRain1 / HourlyRain3)) + Year2CoeffZ * (HrElev / 100)
                 Depth100Yr60Min = Year100CoeffA + (Year100CoeffB * HourlyRain2 * (HourlyRain2 / HourlyRain4)) + Year100CoeffZ * (HrElev / 100)
             Case "Idaho-3"
                 Year2CoeffA = 0.005 : Year2CoeffB = 0.852 : Year2CoeffZ = 0.000 : Year100CoeffA = 0.322 : Year100CoeffB = 0.789 : Year100CoeffZ = 0.000
@@ -167,7 +167,7 @@ Partial Public Class WindowIDF
         For SharedIndex = 1 To Idf
             ' A return period lacking any of these durations gets zero coefficients instead of a
             ' fit.
-            If Min15(SharedIndex) > 0 And Min30(SharedIndex) > 0 And Min60(SharedIndex) > 0 Then
+            If Min5(SharedIndex) > 0 And Min15(SharedIndex) > 0 And Min30(SharedIndex) > 0 And Min60(SharedIndex) > 0 Then
                 ' D grows in 0.1 steps until the log-log slope from 5 to 30 minutes no longer
                 ' exceeds the slope from 30 to 60 minutes, so the three points lie near one line
                 ' of I = B/(t+D)^E. Y15 holds the 5-minute value despite its name.
