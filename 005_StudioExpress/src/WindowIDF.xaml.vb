@@ -94,6 +94,8 @@ Partial Public Class WindowIDF
 
                     Case MessageBoxResult.Yes
                         SaveIDFDialog()
+                        ' A cancelled save dialog leaves the changes unsaved, so the window stays open.
+                        If INeedSavedIDF Then e.Cancel = True : Exit Sub
                 End Select
             Else
                 SaveIDFCurves()
@@ -108,6 +110,7 @@ Partial Public Class WindowIDF
 
                         Case MessageBoxResult.Yes
                             SavePrecipDialog()
+                            If INeedSavedPrecip Then e.Cancel = True : Exit Sub
                     End Select
                 Else
                     SavePrecipFile()
