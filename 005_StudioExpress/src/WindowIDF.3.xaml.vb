@@ -81,6 +81,8 @@ Partial Public Class WindowIDF
         ' Finish handlers, they do not switch tabs or redraw here.
         FinishMe = True
         ComputeIDFHydro35()
+        ' A compute that stops on an input error leaves FinishMe set: the method is not recorded.
+        If FinishMe Then FinishMe = False : Exit Sub
         IDFMethod()
     End Sub
 
@@ -88,6 +90,7 @@ Partial Public Class WindowIDF
 
         FinishMe = True
         ComputeWesternIDFCurves()
+        If FinishMe Then FinishMe = False : Exit Sub
         IDFMethod()
 
     End Sub
@@ -276,7 +279,7 @@ Partial Public Class WindowIDF
                             data = LineInput(FreeX)
                             If data = "Data type: Precipitation depth" Then
                                 Msg = "This file is in the wrong format." & vbCr & "Please re-export NOAA Data type as Precipitation intensity and try again."
-                                MsgBox(Msg, vbAbortRetryIgnore + vbYesNo, "Import Error")
+                                MsgBox(Msg, vbOKOnly + vbExclamation, "Import Error")
                                 FileClose(FreeX)
                                 Exit Sub
                             ElseIf data.StartsWith("Location name") Then
@@ -298,7 +301,7 @@ Partial Public Class WindowIDF
                     RItem = data.Split(",")
                     If Val(RItem(0)) = 0 Then
                         Msg = "This file is in the wrong format."
-                        MsgBox(Msg, vbAbortRetryIgnore + vbYesNo, "Import Error")
+                        MsgBox(Msg, vbOKOnly + vbExclamation, "Import Error")
                         FileClose(FreeX)
                         Exit Sub
                     Else
