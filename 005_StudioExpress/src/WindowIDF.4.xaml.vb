@@ -400,7 +400,7 @@ Partial Public Class WindowIDF
                             If Str = "Data type: Precipitation intensity" Then
                                 Msg = "This file is in the wrong format." & CR &
                                 "Please re-export NOAA Data type as Precipitation depth and try again."
-                                MsgBox(Msg, vbAbortRetryIgnore + vbYesNo, "Import Error")
+                                MsgBox(Msg, vbOKOnly + vbExclamation, "Import Error")
                                 FileClose(Chan)
                                 Exit Sub
                             End If
@@ -418,7 +418,7 @@ Partial Public Class WindowIDF
                     Token = Str.Split(",")
                     If Val(Token(0)) = 0 Then
                         Msg = "This file is in the wrong format."
-                        MsgBox(Msg, vbAbortRetryIgnore + vbYesNo, "Import Error")
+                        MsgBox(Msg, vbOKOnly + vbExclamation, "Import Error")
                         FileClose(Chan)
                         Exit Sub
                     End If
