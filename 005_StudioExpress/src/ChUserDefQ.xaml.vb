@@ -41,8 +41,9 @@ Public Class ChUserDefQ
         GetArrays(Qs, Ids, No)
         For ItemIndex = 1 To MaxUserQs
             Ids(ItemIndex, No) = CStr(DefQGrid(ItemIndex - 1, 0))
-            ' Blank or negative flows are stored as zero.
-            Qs(ItemIndex, No) = Val(DefQGrid(ItemIndex - 1, 1))
+            ' Flows are read in the culture they are shown in, other text as Val reads it. Blank or
+            ' negative flows are stored as zero.
+            If Not Single.TryParse(CStr(DefQGrid(ItemIndex - 1, 1)), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, Qs(ItemIndex, No)) Then Qs(ItemIndex, No) = Val(DefQGrid(ItemIndex - 1, 1))
             If Qs(ItemIndex, No) < 0 Then Qs(ItemIndex, No) = 0
         Next
         DialogResult = True
