@@ -128,7 +128,7 @@ Partial Public Class MainWindow
         YTicks = (Sngy - BottomY) / mod0
         If BottomY + mod0 * YTicks < Sngy Then
             YTicks = YTicks + 1
-        ElseIf BottomY + mod0 * YTicks > Sngy Then
+        ElseIf BottomY + mod0 * (YTicks - 1) >= Sngy Then
             YTicks = YTicks - 1
         End If
         _scaleY = mod0
