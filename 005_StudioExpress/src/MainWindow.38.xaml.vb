@@ -125,7 +125,7 @@ Partial Public Class MainWindow
         YTicks = (yFactor - BottomY) / Sc2
         If BottomY + Sc2 * YTicks < yFactor Then
             YTicks = YTicks + 1
-        ElseIf BottomY + Sc2 * YTicks > yFactor Then
+        ElseIf BottomY + Sc2 * (YTicks - 1) >= yFactor Then
             YTicks = YTicks - 1
         End If
 
