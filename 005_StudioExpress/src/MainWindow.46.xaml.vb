@@ -133,7 +133,7 @@ Partial Public Class MainWindow
         YTicks = (BaseY - BottomY) / SScy
         If BottomY + SScy * YTicks < BaseY Then
             YTicks = YTicks + 1
-        ElseIf BottomY + SScy * YTicks > BaseY Then
+        ElseIf BottomY + SScy * (YTicks - 1) >= BaseY Then
             YTicks = YTicks - 1
         End If
         _scaleY = SScy
