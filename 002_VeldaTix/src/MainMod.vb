@@ -1398,6 +1398,7 @@ Module MainMod
                             Uq = (Pt(StormIndex, X, F) - 0.2 * S) ^ 2
                             Tq = Pt(StormIndex, X, F) + 0.8 * S
                             BusyArray(X) = Uq / Tq
+                            If Pt(StormIndex, X, F) <= 0.2 * S Then BusyArray(X) = 0
                             If X = Pts - 1 Then Exit Do
                         Loop
                         If BusyArray(2) = 0 And DistName(StormIndex) <> "Synthetic" Then
@@ -1616,13 +1617,14 @@ Module MainMod
                     X = 0
                     ' Each step's cumulative runoff is (P − 0.2S)² / (P + 0.8S). Reading stops at
                     ' the first step without a positive depth, so trailing zeros end the storm,
-                    ' and it never goes past Pts − 1.
+                    ' and it never goes past Pts − 1. Nothing runs off while P is at or below 0.2S.
                     Do
                         X = X + 1
                         If Pt(StormIndex, X, F) <= 0 Then Exit Do
                         Uq = (Pt(StormIndex, X, F) - 0.2 * T) ^ 2
                         Tq = Pt(StormIndex, X, F) + 0.8 * T
                         BusyArray(X) = Uq / Tq
+                        If Pt(StormIndex, X, F) <= 0.2 * T Then BusyArray(X) = 0
                         If X = Pts - 1 Then Exit Do
                     Loop
 
