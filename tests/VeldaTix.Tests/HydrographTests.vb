@@ -22,6 +22,15 @@ Public Class HydrographTests
         Assert.Equal(0, Hyd(18, 1, 1))
         ' 1.25 in over 64 ac.
         Assert.Equal(1.25 / 12 * 64 * 43560, Vol(1, 1), 1.0)
+        ' Rain below 0.2 S (0.1 and 0.3 in) runs nothing off: the same 1.25 in, one minute later.
+        AllocateArrays()
+        CN(1) = 80 : AR(1) = 64 : TcMethod(1) = "User" : Tc(1) = 10
+        StormIndex = 4 : Pt(4, 1, 1) = 0.1 : Pt(4, 2, 1) = 0.3
+        For x = 3 To 99 : Pt(4, x, 1) = 3 : Next
+        ComputeSCSHyd()
+        Assert.Equal(1.25 * 484, Qpk(1, 1), 2)
+        Assert.Equal(8, Tpk(1, 1))
+        Assert.Equal(1.25 / 12 * 64 * 43560, Vol(1, 1), 1.0)
     End Sub
 
     <Fact>
