@@ -177,23 +177,31 @@ Partial Public Class MainWindow
 
     ' Updates the LandXML file the network came from, or writes a new one.
     Private Sub MenuLandxmlOut_Click(sender As Object, e As RoutedEventArgs) Handles MenuLandxmlOut.Click
-        If XMLFilePath <> "" AndAlso IO.File.Exists(XMLFilePath) Then
-            Msg = "Update " & IO.Path.GetFileName(XMLFilePath) & " with the designed inverts and rims?" & vbCr & vbCr & "Choose No to write a new LandXML file."
-            Select Case MessageBox.Show(Msg, "Export LandXML", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
-                Case MessageBoxResult.Yes
-                    ExportUpdate()
-                    Exit Sub
-                Case MessageBoxResult.Cancel
-                    Exit Sub
-            End Select
-        End If
-        Dim Dlg As New SaveFileDialog()
-        Dlg.Title = "Export LandXML Pipe Network"
-        Dlg.Filter = "LandXML file (*.xml)|*.xml"
-        Dlg.DefaultExt = ".xml"
-        If Dlg.ShowDialog() <> True Then Exit Sub
-        XMLFilePath = Dlg.FileName
-        ExportNew()
+        ' LandXML numbers are written with a decimal point whatever the user's culture, as the
+        ' import reads them.
+        Dim SavedCulture As Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+        Try
+            If XMLFilePath <> "" AndAlso IO.File.Exists(XMLFilePath) Then
+                Msg = "Update " & IO.Path.GetFileName(XMLFilePath) & " with the designed inverts and rims?" & vbCr & vbCr & "Choose No to write a new LandXML file."
+                Select Case MessageBox.Show(Msg, "Export LandXML", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
+                    Case MessageBoxResult.Yes
+                        ExportUpdate()
+                        Exit Sub
+                    Case MessageBoxResult.Cancel
+                        Exit Sub
+                End Select
+            End If
+            Dim Dlg As New SaveFileDialog()
+            Dlg.Title = "Export LandXML Pipe Network"
+            Dlg.Filter = "LandXML file (*.xml)|*.xml"
+            Dlg.DefaultExt = ".xml"
+            If Dlg.ShowDialog() <> True Then Exit Sub
+            XMLFilePath = Dlg.FileName
+            ExportNew()
+        Finally
+            System.Threading.Thread.CurrentThread.CurrentCulture = SavedCulture
+        End Try
     End Sub
 
     Private Sub MenuDXFLinesIn_Click(sender As Object, e As RoutedEventArgs) Handles MenuDXFLinesIn.Click
