@@ -80,16 +80,16 @@ Public Class DefineChannel
     Public Sub UpdateStaElGrid()
         Dim maxPts As Integer = MaxUserPts
         For ItemIndex = 1 To maxPts
-            ' A stored row is shown only when its elevation is above zero; rows at or below zero
-            ' stay blank in the grid.
-            If StaEl(ItemIndex, 1, ChNo) > 0 Then
+            ' A stored row is shown only when its station or elevation is nonzero; rows with both
+            ' at zero stay blank in the grid.
+            If StaEl(ItemIndex, 0, ChNo) <> 0 Or StaEl(ItemIndex, 1, ChNo) <> 0 Then
                 StaElGrid(ItemIndex - 1, 0) = Format(StaEl(ItemIndex, 0, ChNo), UnitFormat)
                 StaElGrid(ItemIndex - 1, 1) = Format(StaEl(ItemIndex, 1, ChNo), UnitFormat)
                 StaElGrid(ItemIndex - 1, 2) = Format(ChUNvc(ItemIndex, ChNo), "0.000")
             End If
         Next
         ' Val of a blank cell gives 0, so the first station always shows a formatted zero.
-        StaElGrid(0, 0) = Format(Val(StaElGrid(0, 0)), UnitFormat) 'to make sure StaElGrid(0,0)=0.000 or 0.00 as applicable for format work
+        StaElGrid(0, 0) = Format(ParseCell(StaElGrid(0, 0)), UnitFormat) 'to make sure StaElGrid(0,0)=0.000 or 0.00 as applicable for format work
         StaElGrid(0, 2) = "n/a"
     End Sub
 
@@ -99,9 +99,9 @@ Public Class DefineChannel
         For ItemIndex = 1 To maxPts
             ' Val turns blank or non-numeric text into 0, so cleared rows and the "n/a" in the
             ' first row store zero.
-            StaEl(ItemIndex, 0, ChNo) = Val(StaElGrid(ItemIndex - 1, 0))
-            StaEl(ItemIndex, 1, ChNo) = Val(StaElGrid(ItemIndex - 1, 1))
-            ChUNvc(ItemIndex, ChNo) = Val(StaElGrid(ItemIndex - 1, 2))
+            StaEl(ItemIndex, 0, ChNo) = ParseCell(StaElGrid(ItemIndex - 1, 0))
+            StaEl(ItemIndex, 1, ChNo) = ParseCell(StaElGrid(ItemIndex - 1, 1))
+            ChUNvc(ItemIndex, ChNo) = ParseCell(StaElGrid(ItemIndex - 1, 2))
         Next
         'define stabar and invel
         Inv = 100000
@@ -120,6 +120,12 @@ Public Class DefineChannel
         Me.Close()
     End Sub
 
+    Friend Shared Function ParseCell(Text As Object) As Double
+        Dim Result As Double
+        If Double.TryParse(Convert.ToString(Text), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, Result) Then Return Result
+        Return Val(Text)
+    End Function
+
     Private Sub StaElGrid_Click(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles StaElGrid.Click
         SelRow = StaElGrid.Selection.TopRow
         If SelRow + 1 < StaElGrid.Rows.Count Then
@@ -136,9 +142,9 @@ Public Class DefineChannel
         Dim Col As Integer = StaElGrid.Selection.Column
         If Col = 2 Then
             If Row > 1 Then
-                ' Grid rows are 0-based and the stored arrays are 1-based, hence Row + 1. When no
-                ' n is stored for this row, the value from the row above is carried down.
-                If ChUNvc(Row + 1, ChNo) = 0 Then StaElGrid(Row, 2) = StaElGrid(Row - 1, 2)
+                ' When this row's n cell is blank or zero, the value from the row above is
+                ' carried down.
+                If ParseCell(StaElGrid(Row, 2)) = 0 Then StaElGrid(Row, 2) = StaElGrid(Row - 1, 2)
             ElseIf Row = 0 Then
                 ' The first row's n is fixed at "n/a", so the selection moves to the next row's
                 ' station.
@@ -211,7 +217,7 @@ Public Class DefineChannel
     Private Sub MenuPasteUDefGrid_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuPasteUDefGrid.Click
         StaElGrid.Paste()
         ' The pasted cells stay as pasted; only the first row's station format and "n/a" are reset.
-        StaElGrid(0, 0) = Format(Val(StaElGrid(0, 0)), UnitFormat)
+        StaElGrid(0, 0) = Format(ParseCell(StaElGrid(0, 0)), UnitFormat)
         StaElGrid(0, 2) = "n/a"
     End Sub
 End Class
