@@ -265,20 +265,20 @@ Public Class ProjectSettings
 
         My.Settings.GoMetric = GoMetric
         ' Val reads only the leading number, so "3.3x" saves 3.3 and text with no number saves 0.
-        My.Settings.WrCSharp = Val(SettingsGrid(6, 0))
-        My.Settings.WrCCipoletti = Val(SettingsGrid(7, 0))
-        My.Settings.WrCBroad = Val(SettingsGrid(8, 0))
-        My.Settings.OrCo = Val(SettingsGrid(10, 0))
+        My.Settings.WrCSharp = DefineChannel.ParseCell(SettingsGrid(6, 0))
+        My.Settings.WrCCipoletti = DefineChannel.ParseCell(SettingsGrid(7, 0))
+        My.Settings.WrCBroad = DefineChannel.ParseCell(SettingsGrid(8, 0))
+        My.Settings.OrCo = DefineChannel.ParseCell(SettingsGrid(10, 0))
         Select Case cmbA.SelectedIndex
             Case 0 : DCurbOpening = "Horiz"
             Case Else : DCurbOpening = "Inclined"
         End Select
         My.Settings.CurbType = DCurbOpening
-        My.Settings.GutterNv = Val(SettingsGrid(13, 0))
-        My.Settings.QIncrement = Val(SettingsGrid(14, 0))
+        My.Settings.GutterNv = DefineChannel.ParseCell(SettingsGrid(13, 0))
+        My.Settings.QIncrement = DefineChannel.ParseCell(SettingsGrid(14, 0))
         ' CInt rounds half to even, so "5.5" saves 6 and "4.5" saves 4.
         My.Settings.MinTc = CInt(Val(SettingsGrid(16, 0)))
-        My.Settings.ShapeFactorSetting = Val(SettingsGrid(17, 0))
+        My.Settings.ShapeFactorSetting = DefineChannel.ParseCell(SettingsGrid(17, 0))
 
         InitializeUnits()
         My.Settings.Save()
