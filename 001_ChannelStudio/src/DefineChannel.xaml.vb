@@ -114,9 +114,9 @@ Public Class DefineChannel
 	End Sub
 	Sub UpdateStaElGrid()
 		For X = 1 To MaxSecPts
-			' Only rows with a positive elevation are written, so other rows keep their current
-			' cell text.
-			If StaEl(X, 1, SecNo) > 0 Then
+			' Only rows with a positive station or a nonzero elevation are written, so other rows
+			' keep their current cell text.
+			If StaEl(X, 0, SecNo) > 0 Or StaEl(X, 1, SecNo) <> 0 Then
 				StaElGrid(X - 1, 0) = Format(StaEl(X, 0, SecNo), UnitFormat)
 				StaElGrid(X - 1, 1) = Format(StaEl(X, 1, SecNo), UnitFormat)
 			End If
@@ -156,7 +156,7 @@ Public Class DefineChannel
 		Me.Close()
 	End Sub
 
-	Private Function ParseCell(Text As Object) As Double
+	Friend Shared Function ParseCell(Text As Object) As Double
 		Dim Result As Double
 		If Double.TryParse(Convert.ToString(Text), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, Result) Then Return Result
 		Return Val(Text)
