@@ -173,39 +173,39 @@ Partial Public Class ProjSettings
         ProfName(1) = SettingsGrid.Item(3, 0)
         ProfName(2) = SettingsGrid.Item(4, 0)
         ProfName(3) = SettingsGrid.Item(5, 0)
-        My.Settings.nvConc = Val(SettingsGrid.Item(7, 0))
+        My.Settings.nvConc = DefineChannel.ParseCell(SettingsGrid.Item(7, 0))
         ' Val returns 0 for blank or non-numeric text, so those entries fall into the reset
         ' branch. It reads a leading number, so "0.013x" is kept as 0.013. Pipe n-values must lie
         ' in (0, 0.05].
         If My.Settings.nvConc <= 0 Or My.Settings.nvConc > 0.05 Then My.Settings.nvConc = 0.012 'reset to default
-        My.Settings.nvCorSteel = Val(SettingsGrid.Item(8, 0))
+        My.Settings.nvCorSteel = DefineChannel.ParseCell(SettingsGrid.Item(8, 0))
         If My.Settings.nvCorSteel <= 0 Or My.Settings.nvCorSteel > 0.05 Then My.Settings.nvCorSteel = 0.024 'reset to default
-        My.Settings.nvCorAlum = Val(SettingsGrid.Item(9, 0))
+        My.Settings.nvCorAlum = DefineChannel.ParseCell(SettingsGrid.Item(9, 0))
         If My.Settings.nvCorAlum <= 0 Or My.Settings.nvCorAlum > 0.05 Then My.Settings.nvCorAlum = 0.031 'reset to default
-        My.Settings.nvPVC = Val(SettingsGrid.Item(10, 0))
+        My.Settings.nvPVC = DefineChannel.ParseCell(SettingsGrid.Item(10, 0))
         If My.Settings.nvPVC <= 0 Or My.Settings.nvPVC > 0.05 Then My.Settings.nvPVC = 0.011 'reset to default
-        My.Settings.nvHDPE = Val(SettingsGrid.Item(11, 0))
+        My.Settings.nvHDPE = DefineChannel.ParseCell(SettingsGrid.Item(11, 0))
         If My.Settings.nvHDPE <= 0 Or My.Settings.nvHDPE > 0.05 Then My.Settings.nvHDPE = 0.012 'reset to default
-        My.Settings.nvCorPoly = Val(SettingsGrid.Item(12, 0))
+        My.Settings.nvCorPoly = DefineChannel.ParseCell(SettingsGrid.Item(12, 0))
         If My.Settings.nvCorPoly <= 0 Or My.Settings.nvCorPoly > 0.05 Then My.Settings.nvCorPoly = 0.024 'reset to default
-        My.Settings.nvOpenBottom = Val(SettingsGrid.Item(13, 0))
+        My.Settings.nvOpenBottom = DefineChannel.ParseCell(SettingsGrid.Item(13, 0))
         ' The open bottom arch allows any n-value in (0, 1), which is wider than the pipe
         ' materials.
         If My.Settings.nvOpenBottom <= 0 Or My.Settings.nvOpenBottom >= 1 Then My.Settings.nvOpenBottom = 0.035 'reset to default
-        My.Settings.ContrCoeff = Val(SettingsGrid.Item(16, 0))
+        My.Settings.ContrCoeff = DefineChannel.ParseCell(SettingsGrid.Item(16, 0))
         ' Zero is accepted for the coefficients; the valid range is [0, 1).
         If My.Settings.ContrCoeff < 0 Or My.Settings.ContrCoeff >= 1 Then My.Settings.ContrCoeff = 0.1 'reset to default
         ' The working copies take the value after range checking, so they never hold a rejected
         ' entry.
         DefCContr = My.Settings.ContrCoeff
-        My.Settings.ExpCoeff = Val(SettingsGrid.Item(17, 0))
+        My.Settings.ExpCoeff = DefineChannel.ParseCell(SettingsGrid.Item(17, 0))
         If My.Settings.ExpCoeff < 0 Or My.Settings.ExpCoeff >= 1 Then My.Settings.ExpCoeff = 0.3 'reset to default
         DefCExp = My.Settings.ExpCoeff
-        My.Settings.ContrRatioCR = Val(SettingsGrid.Item(18, 0))
+        My.Settings.ContrRatioCR = DefineChannel.ParseCell(SettingsGrid.Item(18, 0))
         ' Any positive ratio is kept, with no upper bound.
         If My.Settings.ContrRatioCR <= 0 Then My.Settings.ContrRatioCR = 1 'reset to default
         CR = My.Settings.ContrRatioCR
-        My.Settings.ExpRatioER = Val(SettingsGrid.Item(19, 0))
+        My.Settings.ExpRatioER = DefineChannel.ParseCell(SettingsGrid.Item(19, 0))
         If My.Settings.ExpRatioER <= 0 Then My.Settings.ExpRatioER = 2 'reset to default
         ER = My.Settings.ExpRatioER
         My.Settings.Save()
