@@ -233,7 +233,7 @@ Public Class DefineChannel
 		StaElGrid(Z, 0) = ""
 		StaElGrid(Z, 1) = ""
         '
-        StaElGrid.Select(SelRow - 1, 0, False)
+        StaElGrid.Select(Math.Max(SelRow - 1, 0), 0, False)
         '
         IveBeenEdited = True
 		ButTIN.IsEnabled = IveBeenEdited
