@@ -204,7 +204,7 @@ Public Class DefineChannel
         StaElGrid(ZCoord, 1) = ""
         StaElGrid(ZCoord, 2) = ""
         StaElGrid(0, 2) = "n/a"
-        StaElGrid.Select(SelRow - 1, 0, False)
+        StaElGrid.Select(Math.Max(SelRow - 1, 0), 0, False)
     End Sub
 
     Private Sub MenuCopyUDefGrid_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuCopyUDefGrid.Click
