@@ -90,6 +90,9 @@ Partial Public Class MainWindow
                         ' give 95 to 105.
                         yMax = WrCrestElUp(WrNo) + WrDepthDia(WrNo)
                         yMin = WrCrestEl(WrNo) - (WrDepthDia(WrNo) + (WrCrestElUp(WrNo) - WrCrestEl(WrNo)))
+                    Case 6      'Round weir section
+                        xMax = WrDepthDia(WrNo)
+                        yMax = WrCrestEl(WrNo) + WrDepthDia(WrNo)
                 End Select
 
             Case 2      'Plan view of weir
@@ -129,9 +132,9 @@ Partial Public Class MainWindow
                         GetScx()
                         yMax = WrCrestLen(WrNo) + 2.0! * _scaleX    'Enough to align with PC Animation window
                         xMax = yMax
-                        ' An unset pit length or upstream crest zeroes xMax, and the guard below
+                        ' An unset pit length or upstream crest zeroes xMax and yMax, and the guard below
                         ' turns that into NothingToPlot.
-                        If WrLenX(WrNo) <= 0.0! Or WrCrestElUp(WrNo) <= 0.0! Then xMax = 0.0#   'Don't plot if pit not configured
+                        If WrLenX(WrNo) <= 0.0! Or WrCrestElUp(WrNo) <= 0.0! Then xMax = 0.0# : yMax = 0.0#   'Don't plot if pit not configured
                 End Select
 
                 ' Stretches the shorter axis so the extents match the canvas aspect; xMax keeps
