@@ -60,7 +60,7 @@ Partial Public Class MainWindow
                 End If
             Case 4
                 ' An out-of-range angle is reset to 90 and the run goes on instead of stopping.
-                If WrAngle(WrNo) <= 10 Or WrAngle(WrNo) > 120 Then
+                If WrAngle(WrNo) < 10 Or WrAngle(WrNo) > 120 Then
                     Msg = "Angle must be >= 10 and <= 120"
                     MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Information)
                     WrAngle(WrNo) = 90
@@ -264,8 +264,7 @@ Partial Public Class MainWindow
                             WrYc(WrNo, Nidx) = WrYc(WrNo, 0)
                         Else
                             ErrorCalcStop = False
-                            Nidx += 1
-                            WrCurrentCalc(WrNo) = True
+                            WrCurrentCalc(WrNo) = Nidx > 0
                             NPointsWr(WrNo) = Nidx
                             Exit For
                         End If
@@ -344,8 +343,7 @@ Partial Public Class MainWindow
                             WrYc(WrNo, Nidx) = WrYc(WrNo, 0)
                         Else
                             ErrorCalcStop = False
-                            Nidx += 1
-                            WrCurrentCalc(WrNo) = True
+                            WrCurrentCalc(WrNo) = Nidx > 0
                             NPointsWr(WrNo) = Nidx
                             Exit While
                         End If
