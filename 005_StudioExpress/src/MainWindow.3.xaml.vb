@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Windows
 Imports System.Windows.Controls
@@ -260,9 +261,9 @@ Partial Public Class MainWindow
                 End Select
                 For SharedIndex = 1 To Idf
                     ' There are five comma-joined values per row: scale factor, B, D, E, F. For
-                    ' example, 1, 2.5, 10, 0.8 and 0 give "1,2.5,10,0.8,0". Plain ToString follows
-                    ' the current culture's number format.
-                    idf1 = IdfScaleFactors(SharedIndex).ToString & "," & CoeffB(SharedIndex).ToString & "," & CoeffD(SharedIndex).ToString & "," & CoeffE(SharedIndex).ToString & "," & CoeffF(SharedIndex).ToString
+                    ' example, 1, 2.5, 10, 0.8 and 0 give "1,2.5,10,0.8,0". Values use the invariant
+                    ' number format.
+                    idf1 = IdfScaleFactors(SharedIndex).ToString(CultureInfo.InvariantCulture) & "," & CoeffB(SharedIndex).ToString(CultureInfo.InvariantCulture) & "," & CoeffD(SharedIndex).ToString(CultureInfo.InvariantCulture) & "," & CoeffE(SharedIndex).ToString(CultureInfo.InvariantCulture) & "," & CoeffF(SharedIndex).ToString(CultureInfo.InvariantCulture)
                     outputFile.WriteLine(idf1)
                 Next
 
@@ -271,7 +272,7 @@ Partial Public Class MainWindow
                 ' and 60 minutes.
                 For SharedIndex = 1 To Idf
                     'User could change this after computing IDF.  So must be saved as is, so intermediate intensities are correct when file is re-opened.
-                    idf2 = Min5(SharedIndex).ToString & "," & Min15(SharedIndex).ToString & "," & Min30(SharedIndex).ToString & "," & Min60(SharedIndex).ToString
+                    idf2 = Min5(SharedIndex).ToString(CultureInfo.InvariantCulture) & "," & Min15(SharedIndex).ToString(CultureInfo.InvariantCulture) & "," & Min30(SharedIndex).ToString(CultureInfo.InvariantCulture) & "," & Min60(SharedIndex).ToString(CultureInfo.InvariantCulture)
                     outputFile.WriteLine(idf2)
                 Next
 
