@@ -93,7 +93,7 @@ Partial Public Class MainWindow
         HyInputGrid(7, 0) = DistName(StormIndex) 'Storm name
         CType(HyInputGrid.Rows(7), RowCol).IsReadOnly = True
         HyInputGrid(9, 0) = "Estimate Storage"  'Group row
-        CType(HyInputGrid.Rows(8), RowCol).IsReadOnly = True
+        CType(HyInputGrid.Rows(9), RowCol).IsReadOnly = True
         HyInputGrid(11, 0) = "Modified Rational"  'Group row
         CType(HyInputGrid.Rows(11), RowCol).IsReadOnly = True
 
@@ -384,7 +384,7 @@ Partial Public Class MainWindow
             ' Clear all rows and set up the new set of rows
             HyOutputGrid.Rows.Clear()
             ' Row count covers every index the fill loop below reaches with the same step.
-            For SharedIndex = 0 To NPoints + 1 Step TimeFactor
+            For SharedIndex = 0 To NPoints Step TimeFactor
                 HyOutputGrid.Rows.Add(New Row)
             Next
 
