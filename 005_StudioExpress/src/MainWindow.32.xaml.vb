@@ -194,8 +194,7 @@ Partial Public Class MainWindow
                         Else
                             ErrorCalcStop = False
 
-                            NoOrfPts = NoOrfPts + 1
-                            OrCurrentCalc(OrNo) = True
+                            OrCurrentCalc(OrNo) = NoOrfPts > 0
 
                             NPointsOr(OrNo) = NoOrfPts
 
@@ -276,8 +275,7 @@ Partial Public Class MainWindow
                         Else
                             ErrorCalcStop = False
 
-                            NoOrfPts = NoOrfPts + 1
-                            OrCurrentCalc(OrNo) = True
+                            OrCurrentCalc(OrNo) = NoOrfPts > 0
                             NPointsOr(OrNo) = NoOrfPts
 
                             Exit While
