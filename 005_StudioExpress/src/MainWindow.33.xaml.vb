@@ -597,46 +597,46 @@ Partial Public Class MainWindow
                         ' Choose the fewest columns, from 1 to 10, for which the row pitch (OrHt -
                         ' RefDia)/(rows - 1) exceeds one diameter. Example: OrHt 2, RefDia 0.25,
                         ' 20 holes. One column gives 1.75/19 = 0.09, two give 1.75/9 = 0.19, and
-                        ' three columns of Fix(20/3) = 6 rows give 1.75/5 = 0.35, which is
-                        ' accepted.
+                        ' three columns of 7 rows (the last partly filled) give 1.75/6 = 0.29,
+                        ' which is accepted.
                         Dim xHoles As Integer = OrHoles(OrNo)
                         Dim NumberCols As Integer = 1
                         ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                         If ColWidth <= RefDia Then
                             NumberCols = 2
-                            xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                            xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                             ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                             If ColWidth <= RefDia Then
                                 NumberCols = 3
-                                xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                                xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                                 ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                                 If ColWidth <= RefDia Then
                                     NumberCols = 4
-                                    xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                                    xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                                     ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                                     If ColWidth <= RefDia Then
                                         NumberCols = 5
-                                        xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                                        xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                                         ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                                         If ColWidth <= RefDia Then
                                             NumberCols = 6
-                                            xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                                            xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                                             ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                                             If ColWidth <= RefDia Then
                                                 NumberCols = 7
-                                                xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                                                xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                                                 ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                                                 If ColWidth <= RefDia Then
                                                     NumberCols = 8
-                                                    xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                                                    xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                                                     ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                                                     If ColWidth <= RefDia Then
                                                         NumberCols = 9
-                                                        xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                                                        xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                                                         ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                                                         If ColWidth <= RefDia Then
                                                             NumberCols = 10
-                                                            xHoles = CInt(Fix(OrHoles(OrNo) / NumberCols))
+                                                            xHoles = CInt(Math.Ceiling(OrHoles(OrNo) / NumberCols))
                                                             ColWidth = (OrHt(OrNo) - RefDia) / (xHoles - 1)
                                                         End If
                                                     End If
@@ -710,7 +710,7 @@ Partial Public Class MainWindow
                                 asHole.Width = SpanEndX - SpanStartX
                                 Canvas.SetLeft(asHole, SpanStartX)
                                 Canvas.SetTop(asHole, SpanEndY)
-                                CanvasOr.Children.Add(asHole)
+                                If SharedIndex * NumberCols + Col <= OrHoles(OrNo) Then CanvasOr.Children.Add(asHole)
 
                             Next
                         Next SharedIndex
