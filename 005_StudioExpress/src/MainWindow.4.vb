@@ -90,7 +90,7 @@ Partial Public Class MainWindow
                         End If
                     Case 4
                         WrAngle(WrNo) = Val(WrInputGrid(ri, 0))
-                        If WrAngle(WrNo) <= 10.0# Or WrAngle(WrNo) > 120.0# Then
+                        If WrAngle(WrNo) < 10.0# Or WrAngle(WrNo) > 120.0# Then
                             Msg = "Angle must be >= 10 and <= 120"
                             MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Information)
                             WrAngle(WrNo) = 90.0#
@@ -105,7 +105,7 @@ Partial Public Class MainWindow
                         WrCoeff(WrNo) = Val(WrInputGrid(7, 0))
                     Case 5
                         WrLenX(WrNo) = Val(WrInputGrid(ri, 0)) 'lx
-                        If WrLenX(WrNo) <= 0.0# Or WrLenX(WrNo) > WrCrestLen(WrNo) Then
+                        If WrLenX(WrNo) <= 0.0# Or WrLenX(WrNo) >= WrCrestLen(WrNo) Then
                             Msg = "Lower Crest Length must be > 0 and Less than Total Crest Length"
                             MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Information)
                             WrInputGrid.Select(ri - 1, 0, False)
@@ -157,9 +157,10 @@ Partial Public Class MainWindow
             Case = 8
                 WrCoeff(WrNo) = Val(WrInputGrid(ri, 0))
                 If WrType(WrNo) = 4 Then
-                    ' For type 4, a value of zero or less redisplays the angle-derived value in
-                    ' the cell.
+                    ' For type 4, a value of zero or less is replaced by the angle-derived value,
+                    ' in the cell and in WrCoeff.
                     If WrCoeff(WrNo) <= 0.0 Then WrInputGrid(ri, 0) = Format(2.54 * Math.Tan(WrAngle(WrNo) / 2.0 * Math.PI / 180.0), UnitFormat)
+                    If WrCoeff(WrNo) <= 0.0 Then WrCoeff(WrNo) = Val(WrInputGrid(ri, 0))
                 Else
                     If WrCoeff(WrNo) <= 0.0# Then
                         Select Case WrType(WrNo)
@@ -247,6 +248,7 @@ Partial Public Class MainWindow
         ' The combo index is used directly as the method number.
         WrMethod(WrNo) = WrMethodcmb.SelectedIndex
         WrCurrentCalc(WrNo) = False
+        INeedSaved = True
         ' The input grid is rebuilt before row 11 is selected, because what row 11 holds depends
         ' on the method.
         UpdateWrInputGrid()
