@@ -41,6 +41,7 @@ Partial Public Class MainWindow
                 ProjTitle = ""
                 STXFilename = ""
                 SetWindowTitle()
+                Mouse.OverrideCursor = Nothing
                 Exit Sub
             Else : GoMetric = bType
             End If
@@ -285,7 +286,7 @@ Partial Public Class MainWindow
             ItemSel = LineInput(iFile)
             TabCount = MainTab.Items.Count
             ' A negative or too large saved tab index falls back to the first tab.
-            If ItemSel > TabCount Or ItemSel < 0 Then ItemSel = 0
+            If ItemSel >= TabCount Or ItemSel < 0 Then ItemSel = 0
             ' This section and the next are optional, so files saved without them still open. When
             ' a section is absent, its arrays keep whatever values they already held.
             If Not EOF(iFile) Then
