@@ -40,9 +40,9 @@ Partial Public Class MainWindow
                         If X * Dur > Tpk(SecondaryIndex) And HydrographFlows(X, SecondaryIndex) < 0.005 * Qpk(SecondaryIndex) Then Exit For
                 End Select
             Next
-            ' If no cutoff is found, the For loop leaves X at Pts + 1. Pulling X back to Pts - 1
-            ' leaves room for the HyStor(I + 1) look-ahead below.
-            If X > Pts Then X = Pts - 1
+            ' If no cutoff is found, the For loop leaves X at Pts + 1. That, or a cutoff at Pts,
+            ' is pulled back to Pts - 1 to leave room for the HyStor(I + 1) look-ahead below.
+            If X >= Pts Then X = Pts - 1
             If X > IHyd Then
                 IHyd = X
             End If
@@ -329,8 +329,8 @@ Partial Public Class MainWindow
         End If
 
         RunoffCoefficients(HyNo) = Val(HyInputGrid.Item(4, 0))
-        ' C must lie from 0 to 1 for types 1 and 2, and the curve number from 0 to 100 for type 3.
-        ' A value outside its range is reset to 0.
+        ' C must lie from 0 to 1 for types 1 and 2, and the curve number above 0 and up to 100
+        ' for type 3. A value outside its range is reset to 0.
         Select Case HydType(HyNo)
             Case 1, 2
                 If RunoffCoefficients(HyNo) < 0 Or RunoffCoefficients(HyNo) > 1 Then
@@ -342,7 +342,7 @@ Partial Public Class MainWindow
                 End If
 
             Case 3
-                If RunoffCoefficients(HyNo) < 0 Or RunoffCoefficients(HyNo) > 100 Then
+                If RunoffCoefficients(HyNo) <= 0 Or RunoffCoefficients(HyNo) > 100 Then
                     RunoffCoefficients(HyNo) = 0
                     Msg = "Invalid Curve Number"
                     MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
@@ -407,6 +407,9 @@ Partial Public Class MainWindow
                 Next
                 If StormIndex = 0 Then
                     MessageBox.Show("There are no activated storms.", "Input Error", MessageBoxButton.OK, MessageBoxImage.Error)
+                    HyCurrentCalc(HyNo) = False
+                    PlotHy()
+                    UpdateHyOutputGrid()
                     Exit Sub
 
                 Else
@@ -514,9 +517,9 @@ Partial Public Class MainWindow
 
         End Select
 
-        ' Only rows 1 to 9 make the result stale and trigger a replot. Edits to the ID (0), target
-        ' Q (10) and MRSDF (12) do not.
-        If I > 0 And I < 10 Then
+        ' Only rows 1 to 10 make the result stale and trigger a replot. Edits to the ID (0) and
+        ' MRSDF (12) do not.
+        If I > 0 And I <= 10 Then
             'mark for evaluation
             HyCurrentCalc(HyNo) = False
 
