@@ -171,7 +171,7 @@ Partial Public Class MainWindow
         If CopyHyNo = HyNo Then Exit Sub
         'Paste list item
         HyId(HyNo) = HyId(CopyHyNo)
-        HyCurrentCalc(HyNo) = HyCurrentCalc(CopyHyNo)
+        HyCurrentCalc(HyNo) = False
 
         HydType(HyNo) = HydType(CopyHyNo)
         DArea(HyNo) = DArea(CopyHyNo)
