@@ -54,6 +54,7 @@ Partial Public Class MainWindow
                     Msg = "Pond Voids must be > 0 and <=100"
                     MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Information)
                     GwInputGrid.Item(SelRow, 0) = "100"
+                    GwPondVoids(GwNo) = 100
                     GwInputGrid.Select(SelRow - 1, 0, False)
                 End If
             Case 9 'SHGW
