@@ -26,7 +26,7 @@ Partial Public Class MainWindow
 
         'pond bottom cannot be below water table
         GwBtmElev(GwNo) = Val(GwInputGrid(2, 0))
-        If GwBtmElev(GwNo) < GwSHGWElev(GwNo) Then
+        If GwBtmElev(GwNo) < Val(GwInputGrid(9, 0)) Then
             Msg = "Bottom of Pond cannot be below Water Table"
             MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Information)
             Exit Sub
@@ -81,7 +81,7 @@ Partial Public Class MainWindow
 
         GwSHGWElev(GwNo) = Val(GwInputGrid(9, 0))
         ' An impervious elevation of 0 skips this check.
-        If GwSHGWElev(GwNo) <= GwImpElev(GwNo) And GwImpElev(GwNo) <> 0 Then
+        If GwSHGWElev(GwNo) <= Val(GwInputGrid(10, 0)) And Val(GwInputGrid(10, 0)) <> 0 Then
             Msg = "Water Table elevation must be above Impervious Layer"
             MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Information)
             Exit Sub
