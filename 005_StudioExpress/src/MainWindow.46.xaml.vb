@@ -108,7 +108,7 @@ Partial Public Class MainWindow
 
                                         Else
 
-                                            SScy = 0.5
+                                            SScy = 0.2
 
                                         End If
 
