@@ -348,6 +348,8 @@ Partial Public Class MainWindow
                     Case 3
                         units += Format(OrHoles(SharedIndex), "0") & " @ " & Format(OrDia(SharedIndex), UnitFormatB) & " " & UnitIn & " dia)"
                         If OrDia(SharedIndex) = 0 Then units = ""
+                    Case Else
+                        units = ""
                 End Select
                 line += "      " & Orifice.GetOrShape(OrType(SharedIndex)) & units
             Else
