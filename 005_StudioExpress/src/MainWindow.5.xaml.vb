@@ -31,6 +31,9 @@ Partial Public Class MainWindow
         ' overwrites it.
         SaveProjectDialog()
 
+        Dim PrevFilePath As String = STXFilePath
+        Dim PrevFilename As String = STXFilename
+
         Select Case RecentProjList.SelectedIndex
             Case 0
                 STXFilePath = My.Settings.MrfFilePath0
@@ -52,6 +55,14 @@ Partial Public Class MainWindow
                 RecentProjList.SelectedIndex = -1
                 Exit Sub
         End Select
+
+        ' A blank slot loads nothing and keeps the current project.
+        If String.IsNullOrEmpty(STXFilePath) Then
+            STXFilePath = PrevFilePath
+            STXFilename = PrevFilename
+            RecentProjList.SelectedIndex = -1
+            Exit Sub
+        End If
 
         Mouse.OverrideCursor = Cursors.Wait
 
