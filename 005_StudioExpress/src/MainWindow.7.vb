@@ -1737,7 +1737,7 @@ Partial Public Class MainWindow
         If InId(InNo) = "" Then
             lId1 = lId1 + " - " + StudioExpress.Inlets.GetInletName(Inltype(InNo))
         Else
-            lId1 = lId1 + " - " + InId(InNo)
+            lId1 = lId1 + " - " + StudioExpress.Inlets.GetInletName(Inltype(InNo))
         End If
         ' Only types 1–3 have both sections, so only they name the one shown.
         Select Case Inltype(InNo)
