@@ -148,6 +148,12 @@ Partial Public Class MainWindow
             ChUNvc(SharedIndex, ChNo) = 0
         Next SharedIndex
 
+        n = MaxUserQs
+        For SharedIndex = 1 To n
+            ChUserQsID(SharedIndex, ChNo) = ""
+            ChUserQs(SharedIndex, ChNo) = 0
+        Next SharedIndex
+
         ChInvEl(ChNo) = 0
         CompNV(ChNo) = 0
 
