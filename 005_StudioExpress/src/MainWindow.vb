@@ -95,7 +95,7 @@ Partial Public Class MainWindow
                 Else
                     TotalY = TotalX / cr
                 End If
-                xMax = CInt(TotalX)
+                xMax = TotalX
             Case 7, 8, 9
                 xMin = 0
                 xMax = ChBWidth(ChNo) / InchesPerFt
@@ -556,6 +556,10 @@ Partial Public Class MainWindow
                                         StaUp = StaEl(SharedIndex, 0, ChNo)
                                         FoundFinal = True
                                     End If
+                                ElseIf LW > StaEl(SharedIndex, 1, ChNo) And SharedIndex = 1 Then
+                                    DiaUp = StaEl(SharedIndex, 1, ChNo)
+                                    StaUp = StaEl(SharedIndex, 0, ChNo)
+                                    FoundAnchor = True
                                 ElseIf LW = StaEl(SharedIndex, 1, ChNo) Then
                                     DiaUp = StaEl(SharedIndex, 1, ChNo)
                                     StaUp = StaEl(SharedIndex, 0, ChNo)
@@ -872,7 +876,7 @@ Partial Public Class MainWindow
                         SpanEndX = StaEl(SharedIndex, 0, ChNo) + _scaleX
                         SpanEndY = StaEl(SharedIndex, 1, ChNo)
 
-                        If SpanEndX > 0 Or SpanEndY > 0 Then
+                        If StaEl(SharedIndex, 0, ChNo) > 0 Or SpanEndY > 0 Then
                             Dim MarkerPath As New Ellipse()
                             MarkerPath = New Ellipse()
                             MarkerPath.Stroke = Brushes.DarkRed
