@@ -683,7 +683,7 @@ Partial Public Class ReportViewerWindow
                 ' picked for types 6 to 9 above. A depth of 1.5 prints as 1.5 × InchesPerFt. Types
                 ' 1 to 5 keep a factor of 1, so they print in feet.
                 If ChType(ChNo) > 5 Then LenFactor = InchesPerFt
-                Dim sValue As String() = {Format(ChQ(ChNo, 0), UnitFormat), Format(ChDepth(ChNo, 0) * LenFactor, aFormat), Format(ChArea(ChNo, 0), UnitFormat), Format(ChVel(ChNo, 0), UnitFormat), Format(ChWp(ChNo, 0), UnitFormat), Format(NV, "0.000"), Format(ChYc(ChNo, 0) * LenFactor, aFormat), Format(ChDepth(ChNo, 0) + ChInvEl(ChNo), aFormat), Format(ChEGL(ChNo, 0) + ChInvEl(ChNo), UnitFormat), Format(Shear(ChNo, 0), UnitFormat), Format(ChTopWid(ChNo, 0), UnitFormat)}
+                Dim sValue As String() = {Format(ChQ(ChNo, 0), UnitFormat), Format(ChDepth(ChNo, 0) * LenFactor, aFormat), Format(ChArea(ChNo, 0), UnitFormat), Format(ChVel(ChNo, 0), UnitFormat), Format(ChWp(ChNo, 0), UnitFormat), Format(NV, "0.000"), Format(ChYc(ChNo, 0) * LenFactor, aFormat), Format(ChDepth(ChNo, 0) + ChInvEl(ChNo), UnitFormat), Format(ChEGL(ChNo, 0) + ChInvEl(ChNo), UnitFormat), Format(Shear(ChNo, 0), UnitFormat), Format(ChTopWid(ChNo, 0), UnitFormat)}
                 For SharedIndex = 0 To UBound(Xpos) - SkipCount
                     Label = New Label
                     Label.FontFamily = New System.Windows.Media.FontFamily("Arial")
