@@ -1316,7 +1316,7 @@ Partial Public Class ReportViewerWindow
                         SharedIndex = SharedIndex + 2
                     Loop Until SharedIndex > ((3 * 3) + 1)
 
-                    Dim PeakLine As Single = 0
+                    Dim PeakLine As Single = -1
                     ' Starts one step before the first index because the row loop increments
                     ' before printing. On later pages PeakPoint has already been moved past the
                     ' last printed index, so each page continues where the previous one stopped.
