@@ -26,7 +26,7 @@ Partial Public Class ReportViewerWindow
         HydroChart.Reset(True)
         HydroChart.BeginUpdate()
 
-        SecondaryIndex = HyNo
+        SecondaryIndex = HydNo
 
         If SecondaryIndex > 0 And Qpk(SecondaryIndex) > 0 Then
             For i = 1 To Pts
@@ -87,7 +87,7 @@ Partial Public Class ReportViewerWindow
                 End If
             Next
 
-            If QT(HyNo) > 0 And MRStor(HyNo) > 0 Then
+            If QT(SecondaryIndex) > 0 And MRStor(SecondaryIndex) > 0 Then
 
                 For j = 1 To i
                     MES(j) = j * Dur / TimeUnits
