@@ -220,11 +220,9 @@ Partial Public Class MainWindow
                                 ChannelEglTable(ChannelNumber, PtCount) = ChannelEglTable(ChannelNumber, 0)
 
                             Else
-                                ' A failing step still counts as a point: its row keeps the zeros
-                                ' written above, the channel stays marked current, and the loop
-                                ' ends.
+                                ' A failing step adds no row: the channel stays marked current, the
+                                ' loop ends and the rows already computed are kept.
                                 ErrorCalcStop = False
-                                PtCount += 1
                                 ChCurrentCalc(ChannelNumber) = True
                                 NPointsCh(ChannelNumber) = PtCount
                                 Exit For
@@ -234,7 +232,7 @@ Partial Public Class MainWindow
 
                     ' Min and max are taken from the first and last rows written.
                     ChQMin(ChannelNumber) = ChannelFlowTable(ChannelNumber, 1)
-                    ChQMax(ChannelNumber) = ChannelFlowTable(ChannelNumber, PtCount)
+                    ChQMax(ChannelNumber) = ChannelFlowTable(ChannelNumber, Math.Max(PtCount, 1))
 
                 Case 1  '//specified Q
                     ' Flow-driven cases put the flow in slot 0 and pass 0 as the depth argument.
@@ -335,7 +333,6 @@ Partial Public Class MainWindow
 
                             Else
                                 ErrorCalcStop = False
-                                PtCount += 1
                                 ChCurrentCalc(ChannelNumber) = True
                                 NPointsCh(ChannelNumber) = PtCount
                                 Exit Do
