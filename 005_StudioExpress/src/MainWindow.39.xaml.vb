@@ -256,8 +256,7 @@ Partial Public Class MainWindow
                         ' InletDepth is normally same as GutterDepth for our inlets. This is better check as we don't always go downstream
                     Else
                         ErrorCalcStop = False
-                        imax += 1
-                        InCurrentCalc(InNo) = True
+                        InCurrentCalc(InNo) = imax > 0
                         NPointsIn(InNo) = imax
                         Exit Do
                     End If
@@ -265,7 +264,7 @@ Partial Public Class MainWindow
                 ' The range is reported from the first and last stored rows, not from the step
                 ' settings.
                 InQMin(InNo) = QIn(InNo, 1)
-                InQMax(InNo) = QIn(InNo, imax)
+                InQMax(InNo) = QIn(InNo, Math.Max(imax, 1))
             Case 1     ' QKnown
                 ' InQMax already equals InQMin from the check above, so this is the single user
                 ' flow.
@@ -314,8 +313,7 @@ Partial Public Class MainWindow
                             GutterDepth(InNo, imax) = GutterDepth(InNo, 0)
                         Else
                             ErrorCalcStop = False
-                            imax += 1
-                            InCurrentCalc(InNo) = True
+                            InCurrentCalc(InNo) = imax > 0
                             NPointsIn(InNo) = imax
                             Exit Do
                         End If
