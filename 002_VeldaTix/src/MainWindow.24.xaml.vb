@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Input
 Imports C1.WPF.FlexGrid
@@ -72,7 +73,7 @@ Partial Public Class MainWindow
                         outStream.WriteLine("SCS Method =========================")
                         ' The four SCS values share one comma-separated line, so this part takes
                         ' one line, not four.
-                        FString = AR(X).ToString & "," & BS(X).ToString & "," & Hyl(X).ToString & "," & CN(X).ToString 'Convert to string separated by commas
+                        FString = AR(X).ToString(CultureInfo.InvariantCulture) & "," & BS(X).ToString(CultureInfo.InvariantCulture) & "," & Hyl(X).ToString(CultureInfo.InvariantCulture) & "," & CN(X).ToString(CultureInfo.InvariantCulture) 'Convert to string separated by commas
                         outStream.WriteLine(FString)
                         outStream.WriteLine("Rational Method =========================")
                         outStream.WriteLine(ALF(X))
@@ -352,12 +353,12 @@ Partial Public Class MainWindow
                 For X = 1 To Idf
                     ' Each line holds five comma-separated values, Cf then CoeffB, CoeffD, CoeffE
                     ' and CoeffF, so a reader must split it into five fields.
-                    FString2 = Cf(X).ToString & "," & CoeffB(X).ToString & "," & CoeffD(X).ToString & "," & CoeffE(X).ToString & "," & CoeffF(X).ToString 'Convert to string separated by commas
+                    FString2 = Cf(X).ToString(CultureInfo.InvariantCulture) & "," & CoeffB(X).ToString(CultureInfo.InvariantCulture) & "," & CoeffD(X).ToString(CultureInfo.InvariantCulture) & "," & CoeffE(X).ToString(CultureInfo.InvariantCulture) & "," & CoeffF(X).ToString(CultureInfo.InvariantCulture) 'Convert to string separated by commas
                     outStream.WriteLine(FString2)
                 Next
                 outStream.WriteLine("Intermediate Intensity Values = 5-min, 15-min, 30-min, 60-min")
                 For X = 1 To Idf
-                    FString2 = Min5(X).ToString & "," & Min15(X).ToString & "," & Min30(X).ToString & "," & Min60(X).ToString 'Convert to string separated by commas
+                    FString2 = Min5(X).ToString(CultureInfo.InvariantCulture) & "," & Min15(X).ToString(CultureInfo.InvariantCulture) & "," & Min30(X).ToString(CultureInfo.InvariantCulture) & "," & Min60(X).ToString(CultureInfo.InvariantCulture) 'Convert to string separated by commas
                     outStream.WriteLine(FString2)
                 Next
                 outStream.WriteLine("VeldaTix Custom Design Storm")
