@@ -74,8 +74,8 @@ Partial Public Class MainWindow
         If GwPondVoids(GwNo) <= 0 Or GwPondVoids(GwNo) > 100 Then
             Msg = "Pond Voids must be > 0 and <=100"
             MessageBox.Show(Msg, "Input Error", MessageBoxButton.OK, MessageBoxImage.Information)
-            ' Only the grid cell is reset to 100 percent; the rejected value stays in GwPondVoids.
             GwInputGrid(7, 0) = "100"
+            GwPondVoids(GwNo) = 100
             Exit Sub
         End If
 
