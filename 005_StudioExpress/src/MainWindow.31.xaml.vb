@@ -264,6 +264,7 @@ Partial Public Class MainWindow
     Private Sub OrMethodcmb_DropDownClosed(sender As Object, e As EventArgs) Handles OrMethodcmb.DropDownClosed
         OrMethod(OrNo) = OrMethodcmb.SelectedIndex
         OrCurrentCalc(OrNo) = False
+        INeedSaved = True
         UpdateOrifInputGrid()
         NPointsOr(OrNo) = 0
         UpdateOrifOutputGrid()
