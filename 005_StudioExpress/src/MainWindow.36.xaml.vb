@@ -233,6 +233,7 @@ Partial Public Class MainWindow
     Private Sub InMethodcmb_DropDownClosed(sender As Object, e As EventArgs) Handles InMethodcmb.DropDownClosed
         InMethod(InNo) = InMethodcmb.SelectedIndex
         InCurrentCalc(InNo) = False
+        INeedSaved = True
         UpdateInInputGrid()
         ' Zeroed before the output refresh, as with a type change, so stale rows disappear.
         NPointsIn(InNo) = 0
