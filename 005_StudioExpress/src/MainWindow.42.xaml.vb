@@ -330,6 +330,7 @@ Partial Public Class MainWindow
         End If
         TcMethod(HyNo) = Tccmb.SelectedIndex
         HyCurrentCalc(HyNo) = False
+        INeedSaved = True
         UpdateHyInputGrid()
         NPointsHy(HyNo) = 0
         UpdateHyOutputGrid()
