@@ -101,6 +101,9 @@ Partial Public Class MainWindow
         ' entry.
         SaveProjectDialog()
 
+        Dim PrevFilePath As String = HysFilePath
+        Dim PrevFilename As String = HysFilename
+
         'Open Project
         Select Case RecentProjList.SelectedIndex
             Case 0
@@ -124,6 +127,14 @@ Partial Public Class MainWindow
                 RecentProjList.SelectedIndex = -1
                 Exit Sub
         End Select
+
+        ' A blank slot loads nothing and keeps the current project.
+        If String.IsNullOrEmpty(HysFilePath) Then
+            HysFilePath = PrevFilePath
+            HysFilename = PrevFilename
+            RecentProjList.SelectedIndex = -1
+            Exit Sub
+        End If
 
         Mouse.OverrideCursor = Cursors.Wait ' Wait cursor 'This could be worthwhile in other procedures.
         RecentProjList.SelectedIndex = -1 'Force Open event 'Adding .Refresh doesn't release control from the items
