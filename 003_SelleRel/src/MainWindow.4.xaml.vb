@@ -364,6 +364,8 @@ Partial Public Class MainWindow
             ' This runs while CSTFilePath still names the current project, before it is replaced
             ' below.
             SaveProjectDialog()
+            Dim PrevFilePath As String = CSTFilePath
+            Dim PrevFilename As String = CSTFilename
             Select Case RecentProjList.SelectedIndex
                 Case 0
                     CSTFilePath = My.Settings.MrfFilePath0
@@ -385,6 +387,13 @@ Partial Public Class MainWindow
                     RecentProjList.SelectedIndex = -1
                     Exit Sub
             End Select
+            ' A blank slot loads nothing and keeps the current project.
+            If String.IsNullOrEmpty(CSTFilePath) Then
+                CSTFilePath = PrevFilePath
+                CSTFilename = PrevFilename
+                RecentProjList.SelectedIndex = -1
+                Exit Sub
+            End If
             Mouse.OverrideCursor = Cursors.Wait
             RecentProjList.SelectedIndex = -1
             ' OpenProjectFile only overwrites what the file contains and skips the optional
