@@ -459,6 +459,10 @@ Partial Public Class MainWindow
             StationElevation(ItemIndex, 1, ChannelNumber) = 0.0!
             ChannelUserManningN(ItemIndex, ChannelNumber) = 0.0!
         Next ItemIndex
+        For ItemIndex = 0 To MaxUserQs
+            ChUserQsID(ItemIndex, ChannelNumber) = ""
+            ChUserQs(ItemIndex, ChannelNumber) = 0.0!
+        Next ItemIndex
         ChInvEl(ChannelNumber) = 0.0!
         CompNV(ChannelNumber) = 0.0!
 
