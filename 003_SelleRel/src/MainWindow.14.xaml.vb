@@ -449,6 +449,10 @@ Partial Public Class MainWindow
                                 Xw = StationElevation(ItemIndex, 0, ChannelNumber)
                                 EGLFound = True
                             End If
+                        ElseIf Yr > StationElevation(ItemIndex, 1, ChannelNumber) And ItemIndex = 1 Then
+                            Yw = StationElevation(ItemIndex, 1, ChannelNumber)
+                            Xw = StationElevation(ItemIndex, 0, ChannelNumber)
+                            HGLFound = True
                         ElseIf Yr = StationElevation(ItemIndex, 1, ChannelNumber) Then
                             Yw = StationElevation(ItemIndex, 1, ChannelNumber)
                             Xw = StationElevation(ItemIndex, 0, ChannelNumber)
