@@ -123,6 +123,7 @@ Partial Public Class ReportViewerWindow
             SpanStartX = MarginL + 3 * _gridSpacing : SpanStartY = MarginT + 3 * Dth : SpanEndX = SpanStartX : SpanEndY = SpanStartY + 38 * Dth
             sData &= " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture) : sData &= " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
+            panel.Children.Add(gridLines)
 
             gridLines = New Path
             gridLines.StrokeThickness = 1
