@@ -42,9 +42,9 @@ Partial Public Class ReportViewerWindow
                 End Select
 
             Next i
-            ' The loop leaves i at Pts + 1 when no cutoff is found, so it is brought back inside
-            ' the data.
-            If i > Pts Then i = Pts - 1
+            ' The loop leaves i at Pts + 1 when no cutoff is found, or at Pts when the cutoff is
+            ' the last step. Pulling i back to Pts - 1 leaves room for the HyStor(j + 1) look-ahead.
+            If i >= Pts Then i = Pts - 1
             If i > PMax Then PMax = i
         End If
         ' T is 180 minutes: a span of 36 steps of 5 minutes stays in minutes, while 40 steps (200)
