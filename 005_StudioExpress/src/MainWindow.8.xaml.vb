@@ -268,6 +268,7 @@ Partial Public Class MainWindow
         End If
 
         ChCurrentCalc(ChNo) = False
+        INeedSaved = True
         UpdateChInputGrid()
         NPointsCh(ChNo) = 0
         UpdateChOutputGrid()
