@@ -87,7 +87,7 @@ Partial Public Class MainWindow
             Else
                 TotalY = TotalX / CanvasWHRatio
             End If
-            xMax = CInt(TotalX)
+            xMax = TotalX
 
         End If
 
