@@ -99,10 +99,10 @@ Partial Public Class MainWindow
                         ' The coefficient comes from the notch angle as 2.54 * tan(angle / 2). For
                         ' example, 90 degrees gives 2.54 * tan 45 = 2.54, and 60 degrees gives
                         ' about 1.466.
-                        WrInputGrid(7, 0) = Format(2.54 * Math.Tan(WrAngle(WrNo) / 2.0# * Math.PI / 180.0#), UnitFormat)
+                        WrInputGrid(8, 0) = Format(2.54 * Math.Tan(WrAngle(WrNo) / 2.0# * Math.PI / 180.0#), UnitFormat)
                         ' The coefficient is read back from the formatted cell, so it keeps only
                         ' the precision of UnitFormat.
-                        WrCoeff(WrNo) = Val(WrInputGrid(7, 0))
+                        WrCoeff(WrNo) = Val(WrInputGrid(8, 0))
                     Case 5
                         WrLenX(WrNo) = Val(WrInputGrid(ri, 0)) 'lx
                         If WrLenX(WrNo) <= 0.0# Or WrLenX(WrNo) >= WrCrestLen(WrNo) Then
