@@ -2553,9 +2553,9 @@ Partial Public Class PondReportWindow
                 m += 1
             End If
 
-            ' When the chart is drawn, the summary page is saved at the end of this block. When it
-            ' is not drawn, the summary canvas stays open and is saved with the first discharge
-            ' table page, which reuses it, or on its own when no table is printed.
+            ' When the chart is drawn, or no table follows, the summary page is saved after the
+            ' chart block. Otherwise the summary canvas stays open and is saved with the first
+            ' discharge table page, which reuses it.
             If Report.Graphic Then
                 Dim TmpY As Single = m + 1
                 ''~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
@@ -2595,6 +2595,8 @@ Partial Public Class PondReportWindow
                 End With
                 myCanvas.Children.Add(lbl)
 
+            End If
+            If Report.Graphic Or Not Report.Numeric Then
                 ' The chart page is closed here, so m drops to 0. The sizing below then treats
                 ' every table page as a full page of 36 rows, and the page loop resets m to 1 on
                 ' each new canvas.
@@ -2986,27 +2988,6 @@ Partial Public Class PondReportWindow
                     savedpagecontent(pagecounter) = pastecontent
                     PageNo += 1
                 Next i
-            ElseIf Not Report.Graphic Then
-                If Report.PageNos Then
-                    lbl = New Label
-                    With lbl
-                        .FontFamily = New FontFamily("Arial Bold")
-                        .FontSize = 12
-                        .Content = Report.Prefix & Format(PageNo, "##0")
-                        .Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
-                        Dim size As Size = lbl.DesiredSize
-                        Canvas.SetTop(lbl, MarginT + 40.5 * _gridScale - size.Height * 0.5)
-                        Canvas.SetLeft(lbl, MarginL + 15 * _gridScale - size.Width * 0.5)
-                    End With
-                    myCanvas.Children.Add(lbl)
-                End If
-                If My.Settings.IsReg = False Then AddWatermark(myCanvas)
-                Dim pastecontent = New PageContent
-                DirectCast(pastecontent, IAddChild).AddChild(Page)
-                pagecounter += 1
-                ReDim Preserve savedpagecontent(pagecounter)
-                savedpagecontent(pagecounter) = pastecontent
-                PageNo += 1
             End If
 
         Catch ex As Exception
