@@ -114,22 +114,7 @@ Partial Public Class MainWindow
                     ' Bridge, culvert and weir sections start with the geometry, roughness and
                     ' profile of the section upstream, slot 0 when Z = 1.
                     If SectionType(Z) = "Bridge" Or SectionType(Z) = "Culvert" Or SectionType(Z) = "Weir" Then
-                        ChType(Z) = ChType(Z - 1)
-                        CLSta(Z) = CLSta(Z - 1)
-                        ChBWidth(Z) = ChBWidth(Z - 1)
-                        SideSlopeL(Z) = SideSlopeL(Z - 1)
-                        SideSlopeR(Z) = SideSlopeR(Z - 1)
-                        ChDepth(Z) = ChDepth(Z - 1)
-                        NvCh(Z) = NvCh(Z - 1)
-                        NvLOB(Z) = NvLOB(Z - 1)
-                        NvROB(Z) = NvROB(Z - 1)
-                        BStaL(Z) = BStaL(Z - 1)
-                        BStaR(Z) = BStaR(Z - 1)
-                        For X = 1 To MaxSecPts
-                            StaEl(X, 0, Z) = StaEl(X, 0, Z - 1)
-                            StaEl(X, 1, Z) = StaEl(X, 1, Z - 1)
-                        Next
-                        ChInvEl(Z) = ChInvEl(Z - 1)
+                        CopyUpstreamSection(Z)
                     End If
                     For X = 1 To 3
                         ChFlow(X, Z) = ChFlow(X, Z - 1)
@@ -163,22 +148,7 @@ Partial Public Class MainWindow
                 If SectionType(TotSec) = "Channel" Then GetGroundProfPts(TotSec, False)
             End If
             If SectionType(TotSec) = "Bridge" Or SectionType(TotSec) = "Culvert" Or SectionType(TotSec) = "Weir" Then
-                ChType(TotSec) = ChType(TotSec - 1)
-                CLSta(TotSec) = CLSta(TotSec - 1)
-                ChBWidth(TotSec) = ChBWidth(TotSec - 1)
-                SideSlopeL(TotSec) = SideSlopeL(TotSec - 1)
-                SideSlopeR(TotSec) = SideSlopeR(TotSec - 1)
-                ChDepth(TotSec) = ChDepth(TotSec - 1)
-                NvCh(TotSec) = NvCh(TotSec - 1)
-                NvLOB(TotSec) = NvLOB(TotSec - 1)
-                NvROB(TotSec) = NvROB(TotSec - 1)
-                BStaL(TotSec) = BStaL(TotSec - 1)
-                BStaR(TotSec) = BStaR(TotSec - 1)
-                For X = 1 To MaxSecPts
-                    StaEl(X, 0, TotSec) = StaEl(X, 0, TotSec - 1)
-                    StaEl(X, 1, TotSec) = StaEl(X, 1, TotSec - 1)
-                Next
-                ChInvEl(TotSec) = ChInvEl(TotSec - 1)
+                CopyUpstreamSection(TotSec)
                 For X = 1 To 3
                     ChFlow(X, TotSec) = ChFlow(X, TotSec - 1)
                 Next
@@ -411,6 +381,28 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Gives section Z the channel geometry, roughness and profile of the section upstream.
+    ''' </summary>
+    Private Sub CopyUpstreamSection(ByVal Z As Integer)
+        ChType(Z) = ChType(Z - 1)
+        CLSta(Z) = CLSta(Z - 1)
+        ChBWidth(Z) = ChBWidth(Z - 1)
+        SideSlopeL(Z) = SideSlopeL(Z - 1)
+        SideSlopeR(Z) = SideSlopeR(Z - 1)
+        ChDepth(Z) = ChDepth(Z - 1)
+        NvCh(Z) = NvCh(Z - 1)
+        NvLOB(Z) = NvLOB(Z - 1)
+        NvROB(Z) = NvROB(Z - 1)
+        BStaL(Z) = BStaL(Z - 1)
+        BStaR(Z) = BStaR(Z - 1)
+        For X = 1 To MaxSecPts
+            StaEl(X, 0, Z) = StaEl(X, 0, Z - 1)
+            StaEl(X, 1, Z) = StaEl(X, 1, Z - 1)
+        Next
+        ChInvEl(Z) = ChInvEl(Z - 1)
     End Sub
 
 End Class
