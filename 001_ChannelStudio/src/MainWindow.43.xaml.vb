@@ -266,39 +266,7 @@ Partial Public Class MainWindow
         ComputeReachLength(RchNo)
         ComputeBearingAngle(RchNo, RchNo)
 
-        Dim Ang1 As Double
-        ' Deflection between this reach's chord and the PT bearing of its downstream reach, in
-        ' radians. The difference is folded into 0 to 180 degrees, so bearings of 350 and 10 give
-        ' 20 degrees.
-        Ang1 = Math.Abs(BearingR(RchNo) - BearingRPt(DnsRn(RchNo))) * Math.PI / 180
-        If Ang1 > Math.PI Then Ang1 = 2 * Math.PI - Ang1
-        ' Reach 1 and reaches with no deflection stay straight with no PI. This also keeps Sin(0)
-        ' out of the divisor below.
-        If Ang1 = 0 Or RchNo = 1 Then
-            BearingRPt(RchNo) = BearingR(RchNo)
-            AngRPt(RchNo) = 0
-            XCrdRPI(RchNo) = 0
-            YCrdRPI(RchNo) = 0
-        Else
-            If Ang1 > Math.PI / 4 Then
-                Ang1 = Math.PI / 4
-            End If
-
-            Dim Rad As Double
-            ' Rad is the radius for chord Rlc and Dis is the tangent length back to the PI. With a
-            ' 100 ft chord and 30 degrees, Rad = 100 / (2 * 0.5) = 100 and Dis = 100 * tan 30 =
-            ' 57.7 ft.
-            Rad = Math.Abs(Rlc(RchNo) / (2 * Math.Sin(Ang1)))
-            Dim Dis As Double
-            Dis = Math.Abs(Rad * Math.Tan(Ang1))
-            Dim Bear As Double
-            Bear = BearingRPt(DnsRn(RchNo))
-            ' The PI lies Dis along the downstream PT bearing from this reach's downstream end.
-            ' Because the sine term is negated, bearings grow clockwise from +x.
-            XCrdRPI(RchNo) = XcrdRD(RchNo) + (Dis * Math.Cos(Bear * Math.PI / 180))
-            YCrdRPI(RchNo) = YcrdRD(RchNo) + (Dis * Math.Sin(Bear * Math.PI / 180) * -1)
-            ComputePTBearingAngle(RchNo)
-        End If
+        ComputeReachPI(RchNo)
 
         ComputeChannelReachLengths()
 
@@ -442,6 +410,45 @@ Partial Public Class MainWindow
 
     End Sub
 
+    ''' <summary>
+    ''' Places the PI of reach RchNo from the deflection to its downstream reach's PT bearing.
+    ''' </summary>
+    Private Sub ComputeReachPI(ByVal RchNo As Integer)
+        Dim Ang1 As Double
+        ' Deflection between this reach's chord and the PT bearing of its downstream reach, in
+        ' radians. The difference is folded into 0 to 180 degrees, so bearings of 350 and 10 give
+        ' 20 degrees.
+        Ang1 = Math.Abs(BearingR(RchNo) - BearingRPt(DnsRn(RchNo))) * Math.PI / 180
+        If Ang1 > Math.PI Then Ang1 = 2 * Math.PI - Ang1
+        ' Reach 1 and reaches with no deflection stay straight with no PI. This also keeps Sin(0)
+        ' out of the divisor below.
+        If Ang1 = 0 Or RchNo = 1 Then
+            BearingRPt(RchNo) = BearingR(RchNo)
+            AngRPt(RchNo) = 0
+            XCrdRPI(RchNo) = 0
+            YCrdRPI(RchNo) = 0
+        Else
+            If Ang1 > Math.PI / 4 Then
+                Ang1 = Math.PI / 4
+            End If
+
+            Dim Rad As Double
+            ' Rad is the radius for chord Rlc and Dis is the tangent length back to the PI. With a
+            ' 100 ft chord and 30 degrees, Rad = 100 / (2 * 0.5) = 100 and Dis = 100 * tan 30 =
+            ' 57.7 ft.
+            Rad = Math.Abs(Rlc(RchNo) / (2 * Math.Sin(Ang1)))
+            Dim Dis As Double
+            Dis = Math.Abs(Rad * Math.Tan(Ang1))
+            Dim Bear As Double
+            Bear = BearingRPt(DnsRn(RchNo))
+            ' The PI lies Dis along the downstream PT bearing from this reach's downstream end.
+            ' Because the sine term is negated, bearings grow clockwise from +x.
+            XCrdRPI(RchNo) = XcrdRD(RchNo) + (Dis * Math.Cos(Bear * Math.PI / 180))
+            YCrdRPI(RchNo) = YcrdRD(RchNo) + (Dis * Math.Sin(Bear * Math.PI / 180) * -1)
+            ComputePTBearingAngle(RchNo)
+        End If
+    End Sub
+
     Public Sub ConvertReachestoCurves()
 
         ' Reach 1 stays straight. Ascending order handles a downstream reach, which has a lower
@@ -451,31 +458,7 @@ Partial Public Class MainWindow
             ComputeReachLength(RchNo)
             ComputeBearingAngle(RchNo, RchNo)
 
-            Dim Ang1 As Double
-            Ang1 = Math.Abs(BearingR(RchNo) - BearingRPt(DnsRn(RchNo))) * Math.PI / 180 'radians
-            If Ang1 > Math.PI Then Ang1 = 2 * Math.PI - Ang1
-            If Ang1 = 0 Then
-                BearingRPt(RchNo) = BearingR(RchNo)
-                AngRPt(RchNo) = 0
-                XCrdRPI(RchNo) = 0
-                YCrdRPI(RchNo) = 0
-            Else
-                If Ang1 > Math.PI / 4 Then
-                    Ang1 = Math.PI / 4
-                End If
-
-                Dim Rad As Double
-                Rad = Math.Abs(Rlc(RchNo) / (2 * Math.Sin(Ang1)))
-                Dim Dis As Double
-                Dis = Math.Abs(Rad * Math.Tan(Ang1))
-                Dim Bear As Double
-
-                Bear = BearingRPt(DnsRn(RchNo))
-
-                XCrdRPI(RchNo) = XcrdRD(RchNo) + (Dis * Math.Cos(Bear * Math.PI / 180))
-                YCrdRPI(RchNo) = YcrdRD(RchNo) + (Dis * Math.Sin(Bear * Math.PI / 180) * -1)
-                ComputePTBearingAngle(RchNo)
-            End If
+            ComputeReachPI(RchNo)
 
             ComputeChannelReachLengths()
             UpdateReachInputGrid()
