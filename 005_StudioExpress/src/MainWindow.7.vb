@@ -1728,17 +1728,13 @@ Partial Public Class MainWindow
 
         'Header
         tlabel = New Label()
-        ' With an empty InId the header reads "Inlet 3 - " followed by the type name.
+        ' The header reads the id, or "Inlet 3" when InId is empty, followed by the type name.
         If InId(InNo) = "" Then
             lId1 = "Inlet " + InNo.ToString
         Else
             lId1 = InId(InNo)
         End If
-        If InId(InNo) = "" Then
-            lId1 = lId1 + " - " + StudioExpress.Inlets.GetInletName(Inltype(InNo))
-        Else
-            lId1 = lId1 + " - " + StudioExpress.Inlets.GetInletName(Inltype(InNo))
-        End If
+        lId1 = lId1 + " - " + StudioExpress.Inlets.GetInletName(Inltype(InNo))
         ' Only types 1–3 have both sections, so only they name the one shown.
         Select Case Inltype(InNo)
             Case 1, 2, 3
