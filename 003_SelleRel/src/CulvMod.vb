@@ -739,11 +739,11 @@ NextAngle:  TCrown = TCrown + 0.01
             SAvg = (EnergySlopeUp(CulvNo) + EnergySlopeDown(CulvNo)) / 2
 
             'Compute the hydraulic grade at the culvert inlet
-            SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
-            ' Energy balance over the barrel: upstream grade = outlet grade + RoadwayLevel × mean
-            ' friction slope + outlet velocity head − upstream velocity head. RoadwayLevel is used
+            SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
+            ' Energy balance over the barrel: upstream grade = outlet grade + CulvLength × mean
+            ' friction slope + outlet velocity head − upstream velocity head. CulvLength is used
             ' as the barrel length here and in SLInv.
-            D22 = RoadwayLevel(CulvNo) * SAvg + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
+            D22 = CulvLength(CulvNo) * SAvg + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
             ' The first angle tried is Tcr + 0.01, so equality holds only after the fallback at
             ' label 422, and it ends the search at critical depth.
             If TCrown = Tcr Then GoTo 424
@@ -1188,7 +1188,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
     ''' </summary>
     Public Sub NormalDepth()
         Dim S As Single
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
         If SLInv(CulvNo) <= 0 Then 'Flat or adverse slope--use full pipe flow
             NDepth(CulvNo) = PRise(CulvNo)
             Exit Sub
@@ -1221,7 +1221,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         Dim Vol_ch, Embed_ch As Single
         Vol_ch = PRise(CulvNo)
         Embed_ch = PSpan(CulvNo) - PRise(CulvNo)
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
         If SLInv(CulvNo) <= 0 Then 'Flat or adverse slope--use full pipe flow
             NDepth(CulvNo) = PRise(CulvNo)
             Exit Sub
@@ -1261,7 +1261,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
 
         H = PRise(CulvNo)
         TB = PSpan(CulvNo)
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
         Area_ch = Math.PI / 4.0# * PRise(CulvNo) * PSpan(CulvNo)
         WP_ch = Math.PI * (PRise(CulvNo) + PSpan(CulvNo)) / 2
         ' UseB is the full-flow hydraulic radius: area over the approximate perimeter π·(a + b),
@@ -1355,7 +1355,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         EnergySlopeUp(CulvNo) = (EnergySlopeUp(CulvNo)) ^ 2
         VelocityHeadUp(CulvNo) = VelocityUp(CulvNo) * VelocityUp(CulvNo) / (2 * Gravity)
         S = (EnergySlopeUp(CulvNo) + EnergySlopeDown(CulvNo)) / 2
-        D22 = RoadwayLevel(CulvNo) * S + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
+        D22 = CulvLength(CulvNo) * S + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
         ' Retry = -1 marks the critical-depth fallback from label 34, which is accepted as is.
         If Retry = -1 Then GoTo 35
         ' The tolerance scales with the rise: a rise of 3 allows 0.075.
@@ -1471,8 +1471,8 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         S = (EnergySlopeUp(CulvNo) + EnergySlopeDown(CulvNo)) / 2.0#
 
         'Compute the hydraulic grade at the culvert inlet
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
-        D22 = RoadwayLevel(CulvNo) * S + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
+        D22 = CulvLength(CulvNo) * S + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
         If TCrown = Tcr Then GoTo 22
         If Math.Abs(HglUp(CulvNo) - D22) < Tol And Fin = 1 Then GoTo 22
         If Fin = 1 Then GoTo 53
@@ -1576,8 +1576,8 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         VelocityHeadUp(CulvNo) = (VelocityUp(CulvNo)) ^ 2 / (2 * Gravity)
 
         S = (EnergySlopeUp(CulvNo) + EnergySlopeDown(CulvNo)) / 2
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
-        D22 = RoadwayLevel(CulvNo) * S + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
+        D22 = CulvLength(CulvNo) * S + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
 
         ' T equals Tcr only after the fallback at label 19, which ends the search at critical
         ' depth.
@@ -1718,7 +1718,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
     ''' rise and area are used.
     ''' </summary>
     Public Sub NormalDepthBox()
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
         If SLInv(CulvNo) <= 0 Then 'Flat or adverse slope--use full pipe flow
             NDepth(CulvNo) = PRise(CulvNo)
             AreaDown(CulvNo) = PRise(CulvNo) * PSpan(CulvNo)
@@ -1752,7 +1752,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
     ''' composite n changes with the wall-to-bed perimeter ratio.
     ''' </summary>
     Public Sub NormalDepthBoxEmbed()
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
         If SLInv(CulvNo) <= 0 Then 'Flat or adverse slope--use full pipe flow
             NDepth(CulvNo) = PRise(CulvNo)
             AreaDown(CulvNo) = PRise(CulvNo) * PSpan(CulvNo)
@@ -1890,8 +1890,8 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         VelocityHeadUp(CulvNo) = VelocityUp(CulvNo) ^ 2 / (2 * Gravity)
 
         S = (EnergySlopeUp(CulvNo) + EnergySlopeDown(CulvNo)) / 2
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
-        D22 = RoadwayLevel(CulvNo) * S + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
+        D22 = CulvLength(CulvNo) * S + HglDown(CulvNo) + VelocityHeadDown(CulvNo) - VelocityHeadUp(CulvNo)
 
         If T = Tcr Then GoTo 22
         If Math.Abs(HglUp(CulvNo) - D22) < dc And Fin = 1 Then GoTo 22
@@ -1997,8 +1997,8 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         ' each interval it solves the energy balance for the depth at the upper end, building the
         ' outlet-side profile Y, M and HV, indexed from the outlet.
         For J = 1 To Cv 'Loop computing points along the pipe
-            BotEl = InvD(X) + SLInv(X) * (J - 1) / Cv * RoadwayLevel(X)
-            TartEl = InvD(X) + SLInv(X) * J / Cv * RoadwayLevel(X)
+            BotEl = InvD(X) + SLInv(X) * (J - 1) / Cv * CulvLength(X)
+            TartEl = InvD(X) + SLInv(X) * J / Cv * CulvLength(X)
             VINTA = Y(J - 1)
 
             Select Case CuShape(X)
@@ -2084,7 +2084,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
             HvUpX = VelUp ^ 2 / (2 * Gravity)
             SfAvg = (SfUp + SfDn) * 0.5
             'Energy balance over the interval
-            D22 = RoadwayLevel(X) / Cv * SfAvg + ElA + HvDnX - HvUpX
+            D22 = CulvLength(X) / Cv * SfAvg + ElA + HvDnX - HvUpX
             ' T equals Tcr only after the fallback at label 52, so this accepts critical depth for
             ' the interval.
             If T = Tcr Then GoTo 22
@@ -2143,8 +2143,8 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         ' below Tcr - 0.01. It builds the supercritical inlet-side profile YJ, MJ and HJ, indexed
         ' from the inlet.
         For J = 1 To Cv 'Loop computing points along the pipe
-            TartEl = InvU(X) - SLInv(X) * (J - 1) / Cv * RoadwayLevel(X)
-            BotEl = InvU(X) - SLInv(X) * J / Cv * RoadwayLevel(X)
+            TartEl = InvU(X) - SLInv(X) * (J - 1) / Cv * CulvLength(X)
+            BotEl = InvU(X) - SLInv(X) * J / Cv * CulvLength(X)
             VINTA = YJ(J - 1)
             Select Case CuShape(X)
                 Case 0 'Circular
@@ -2221,8 +2221,8 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
             HvDnX = VelDn ^ 2 / (2 * Gravity)
             SfAvg = (SfDn + SfUp) * 0.5
             ' Energy balance going downstream: the lower end carries the upper-end energy less the
-            ' friction loss over one tenth of RoadwayLevel.
-            D22 = ElB + HvUpX - HvDnX - RoadwayLevel(X) / Cv * SfAvg
+            ' friction loss over one tenth of CulvLength.
+            D22 = ElB + HvUpX - HvDnX - CulvLength(X) / Cv * SfAvg
             If T = Tcr Then GoTo 122
             ' The inlet-side pass accepts the closest value found, without a tolerance test.
             If Fin = 1 Then GoTo 122
@@ -2275,11 +2275,11 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
             If M(J) >= MJ(KJ) Then
                 ' JumpLocation is measured from the outlet along the barrel. The jump length is
                 ' five times the outlet-side depth there, so a depth of 1.2 gives a length of 6.0.
-                JumpLocation(X) = J / Cv * RoadwayLevel(X)
+                JumpLocation(X) = J / Cv * CulvLength(X)
                 JmpLen(X) = Y(J) * 5
                 ' A jump that would end inside the last interval below the inlet is not recorded,
                 ' and the search stops with no jump.
-                If JumpLocation(X) + JmpLen(X) > RoadwayLevel(X) - RoadwayLevel(X) / Cv Then
+                If JumpLocation(X) + JmpLen(X) > CulvLength(X) - CulvLength(X) / Cv Then
                     JumpLocation(X) = 0
                     JmpLen(X) = 0
                     Exit For
@@ -2316,9 +2316,9 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
 
                 'Find where the depth first equals critical depth
                 If Math.Abs(Y(J) - DischargeCoefficient(X)) <= 0.01 * SIFeetFactor Then
-                    JumpLocation(X) = J / Cv * RoadwayLevel(X)
+                    JumpLocation(X) = J / Cv * CulvLength(X)
                     JmpLen(X) = Y(J) * 5
-                    If JumpLocation(X) + JmpLen(X) > RoadwayLevel(X) - 2 * SIFeetFactor Then JmpLen(X) = RoadwayLevel(X) - JumpLocation(X) - 2 * SIFeetFactor
+                    If JumpLocation(X) + JmpLen(X) > CulvLength(X) - 2 * SIFeetFactor Then JmpLen(X) = CulvLength(X) - JumpLocation(X) - 2 * SIFeetFactor
                     If JmpLen(X) < 0 Then JmpLen(X) = 0
                     HglJunction2(X) = InvD(X) + SLInv(X) * JumpLocation(X) + Y(J)
                     VelocityHeadJunction2(X) = HV(J)

@@ -18,7 +18,7 @@ Module MainMod
     Friend MinPipeSlope As Single
     Friend CulvId() As String
     'Geometric
-    Friend InvD(), InvU(), RoadwayLevel(), SLInv(), PRise(), PSpan() As Single
+    Friend InvD(), InvU(), CulvLength(), SLInv(), PRise(), PSpan() As Single
     Friend CuShape(), BarrelCount(), SkewAng(), CulvMat() As Integer
     Friend CulvertManningN() As Single
     Friend InlEdge() As Integer
@@ -147,7 +147,7 @@ Module MainMod
         End If
 
         'Allocate array sizes
-        ReDim CulvId(Max), InvD(Max), InvU(Max), RoadwayLevel(Max), BarrelCount(Max), SLInv(Max), CulvertManningN(Max), CrestLength(Max)
+        ReDim CulvId(Max), InvD(Max), InvU(Max), CulvLength(Max), BarrelCount(Max), SLInv(Max), CulvertManningN(Max), CrestLength(Max)
         ReDim CuShape(Max), PSpan(Max), PRise(Max), TopType(Max), TopElev(Max), TopWidth(Max), InlEdge(Max), SkewAng(Max)
         ReDim ScourDropHt(Max), ScourSoilType(Max), ScourStdDev(Max), ScourShear(Max), ScourPI(Max)
         ReDim CuQMethod(Max), CulvMat(Max), QMin(Max), QMax(Max), QIncr(Max), KnownElev(Max), StartHG(Max)
@@ -224,7 +224,7 @@ Module MainMod
         PRise(CulvNo) = 2
         PSpan(CulvNo) = 2
         InvD(CulvNo) = 100
-        RoadwayLevel(CulvNo) = 50
+        CulvLength(CulvNo) = 50
         InvU(CulvNo) = 100.5
         BarrelCount(CulvNo) = 1
         SkewAng(CulvNo) = 0

@@ -70,10 +70,10 @@ Partial Public Class MainWindow
                 CulvInputGrid(row, 0) = Format(InvD(CulvNo), UnitFormat)
 
             Case 8 'Rim Length
-                RoadwayLevel(CulvNo) = Val(CulvInputGrid(row, 0))
+                CulvLength(CulvNo) = Val(CulvInputGrid(row, 0))
                 ' A blank or short entry is raised to MinLineLength.
-                If RoadwayLevel(CulvNo) < MinLineLength Then RoadwayLevel(CulvNo) = MinLineLength
-                CulvInputGrid(row, 0) = Format(RoadwayLevel(CulvNo), FormatL(RoadwayLevel(CulvNo)))
+                If CulvLength(CulvNo) < MinLineLength Then CulvLength(CulvNo) = MinLineLength
+                CulvInputGrid(row, 0) = Format(CulvLength(CulvNo), FormatL(CulvLength(CulvNo)))
 
             Case 9 'Pipe invert (US)
                 InvU(CulvNo) = Val(CulvInputGrid(row, 0))
@@ -95,10 +95,10 @@ Partial Public Class MainWindow
 
             Case 13 'weir top width
                 TopWidth(CulvNo) = Val(CulvInputGrid(row, 0))
-                ' Top width stays at least 1 ft (scaled by SIFeetFactor) less than RoadwayLevel.
-                ' For example, with RoadwayLevel 40 and factor 1, the most allowed is 39.
-                If TopWidth(CulvNo) > RoadwayLevel(CulvNo) - 1.0! * SIFeetFactor Then
-                    TopWidth(CulvNo) = RoadwayLevel(CulvNo) - 1.0! * SIFeetFactor
+                ' Top width stays at least 1 ft (scaled by SIFeetFactor) less than CulvLength.
+                ' For example, with CulvLength 40 and factor 1, the most allowed is 39.
+                If TopWidth(CulvNo) > CulvLength(CulvNo) - 1.0! * SIFeetFactor Then
+                    TopWidth(CulvNo) = CulvLength(CulvNo) - 1.0! * SIFeetFactor
                 End If
                 CulvInputGrid(row, 0) = Format(TopWidth(CulvNo), UnitFormat)
 
@@ -397,7 +397,7 @@ Partial Public Class MainWindow
             Case 7
                 If InvD(CulvNo) = Nothing Then PlotCulvProfDiagram()
             Case 8
-                If RoadwayLevel(CulvNo) = Nothing Then PlotCulvProfDiagram()
+                If CulvLength(CulvNo) = Nothing Then PlotCulvProfDiagram()
             Case 9
                 If InvU(CulvNo) = Nothing Then PlotCulvProfDiagram()
             Case 10

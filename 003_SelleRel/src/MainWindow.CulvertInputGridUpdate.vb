@@ -84,8 +84,8 @@ Partial Public Class MainWindow
             CulvInputGrid(7, 0) = ""
         End If
 
-        If RoadwayLevel(CulvNo) > 0.0 Then
-            CulvInputGrid(8, 0) = Format(RoadwayLevel(CulvNo), FormatL(RoadwayLevel(CulvNo)))
+        If CulvLength(CulvNo) > 0.0 Then
+            CulvInputGrid(8, 0) = Format(CulvLength(CulvNo), FormatL(CulvLength(CulvNo)))
         Else
             CulvInputGrid(8, 0) = ""
         End If

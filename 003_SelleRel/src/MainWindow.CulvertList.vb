@@ -17,7 +17,7 @@ Partial Public Class MainWindow
         PRise(C) = 0
         PSpan(C) = 0
         InvD(C) = 0
-        RoadwayLevel(C) = 0
+        CulvLength(C) = 0
         InvU(C) = 0
         BarrelCount(C) = 1
         SkewAng(C) = 0
@@ -164,7 +164,7 @@ Partial Public Class MainWindow
                 PRise(CulvNo) = PRise(CopyCulvNo)
                 PSpan(CulvNo) = PSpan(CopyCulvNo)
                 InvD(CulvNo) = InvD(CopyCulvNo)
-                RoadwayLevel(CulvNo) = RoadwayLevel(CopyCulvNo)
+                CulvLength(CulvNo) = CulvLength(CopyCulvNo)
                 InvU(CulvNo) = InvU(CopyCulvNo)
                 BarrelCount(CulvNo) = BarrelCount(CopyCulvNo)
                 SkewAng(CulvNo) = SkewAng(CopyCulvNo)

@@ -12,16 +12,16 @@ Partial Public Class MainWindow
     ''' stripes, waterway lines, the end piece for each barrel, and last the hydraulic grade line.
     ''' Besides the canvas it writes shared state: xMin, xMax, yMin and yMax (unless zooming),
     ''' DeltaX, DeltaY, DepthOfEmbed, QIndex, ItemIndex, ZCoord, sData and the Chart coordinates. It
-    ''' can also raise RoadwayLevel(CulvNo).
+    ''' can also raise CulvLength(CulvNo).
     ''' </summary>
     Private Sub PlotCulvPlan()
         Dim Tp As Single
         Dim D As Single
 
         StatusBar.Visibility = Visibility.Collapsed 'hide status bar
-        ' The clamp writes back into RoadwayLevel, so the stored length itself is raised to
+        ' The clamp writes back into CulvLength, so the stored length itself is raised to
         ' MinLineLength, not only the drawn one.
-        If RoadwayLevel(CulvNo) <= MinLineLength Then RoadwayLevel(CulvNo) = MinLineLength
+        If CulvLength(CulvNo) <= MinLineLength Then CulvLength(CulvNo) = MinLineLength
         Dim AspectRatio As Single
         ' Before layout the canvas reports a zero size, so the window's Width / Height ratio is
         ' used until then.
@@ -54,17 +54,17 @@ Partial Public Class MainWindow
         HalfOfExs = (PRise(CulvNo) + DepthOfEmbed) * (PipeWallThickness - 1) * 0.5
         ' Slopes exist only when the roadway is longer than the crown. Each slope is the height
         ' from mid-barrel up to TopElev over half the run outside the crown. For example, TopElev
-        ' 110, InvD 100, RiseHeight 4, RoadwayLevel 80 and TopWidth 40 give 8 / 20 = 0.4.
+        ' 110, InvD 100, RiseHeight 4, CulvLength 80 and TopWidth 40 give 8 / 20 = 0.4.
         ' SideSlope uses InvD and serves the left end (x below 0); SlopeX uses InvU and serves the
         ' right end.
-        If RoadwayLevel(CulvNo) > 0.0 And RoadwayLevel(CulvNo) > TopWidth(CulvNo) Then
+        If CulvLength(CulvNo) > 0.0 And CulvLength(CulvNo) > TopWidth(CulvNo) Then
             SideSlope = (TopElev(CulvNo) - InvD(CulvNo) - RiseHeight / 2)
-            SideSlope /= (RoadwayLevel(CulvNo) - TopWidth(CulvNo)) / 2
+            SideSlope /= (CulvLength(CulvNo) - TopWidth(CulvNo)) / 2
             ' The 0.167 floor caps each sloped reach RiseHeight / slope at about six rises, so low
             ' fills or high inverts cannot push the ends far out of view.
             If SideSlope < 0.167 Then SideSlope = 0.167
             SlopeX = (TopElev(CulvNo) - InvU(CulvNo) - RiseHeight / 2)
-            SlopeX /= (RoadwayLevel(CulvNo) - TopWidth(CulvNo)) / 2
+            SlopeX /= (CulvLength(CulvNo) - TopWidth(CulvNo)) / 2
             If SlopeX < 0.167 Then SlopeX = 0.167
         Else
             ' With both slopes zero, every branch that needs a positive slope is skipped,
@@ -81,10 +81,10 @@ Partial Public Class MainWindow
             yMax = -10000
             yMin = 0.0
             ' This estimates the vertical extent: the roadway length turned by the skew, plus half
-            ' the barrel stack. RoadwayLevel 60, skew 30° and two barrels of span 6 give 60 × 0.5
+            ' the barrel stack. CulvLength 60, skew 30° and two barrels of span 6 give 60 × 0.5
             ' + 6 = 36. The stack alone is 12, so yMax becomes Fix(36 × 1.5 + 1) = 55. QIndex is
             ' only scratch here; the barrel loop reuses it.
-            QIndex = RoadwayLevel(CulvNo) * Math.Sin(Math.Abs(SkewAng(CulvNo) * Math.PI / 180)) + BarrelCount(CulvNo) / 2 * PSpan(CulvNo)
+            QIndex = CulvLength(CulvNo) * Math.Sin(Math.Abs(SkewAng(CulvNo) * Math.PI / 180)) + BarrelCount(CulvNo) / 2 * PSpan(CulvNo)
             If QIndex > yMax Then yMax = QIndex
             If BarrelCount(CulvNo) * PSpan(CulvNo) > yMax Then yMax = BarrelCount(CulvNo) * PSpan(CulvNo)
             yMax = Fix(yMax * 1.5 + 1)
@@ -94,10 +94,10 @@ Partial Public Class MainWindow
             ' slopes positive, matching the barrel outline drawn below.
             If InlEdge(CulvNo) = 2 And SideSlope > 0.0 And SlopeX > 0.0 Then
                 xMin = -RiseHeight / SideSlope
-                xMax = RoadwayLevel(CulvNo) + RiseHeight / SlopeX
+                xMax = CulvLength(CulvNo) + RiseHeight / SlopeX
             Else
                 xMin = 0.00
-                xMax = RoadwayLevel(CulvNo)
+                xMax = CulvLength(CulvNo)
             End If
             If xMax < MinLineLength Then xMax = MinLineLength
             DeltaX = (xMax - xMin)
@@ -173,10 +173,10 @@ Partial Public Class MainWindow
                 Select Case CuShape(CulvNo)
                     Case 2, 3, 4
                         ChartX1 = XCanvas(-RiseHeight / SideSlope)
-                        ChartX2 = XCanvas(RoadwayLevel(CulvNo) + RiseHeight / SlopeX)
+                        ChartX2 = XCanvas(CulvLength(CulvNo) + RiseHeight / SlopeX)
                     Case Else
                         ChartX1 = XCanvas(-RiseHeight * 0.5 / SideSlope)
-                        ChartX2 = XCanvas(RoadwayLevel(CulvNo) + RiseHeight * 0.5 / SlopeX)
+                        ChartX2 = XCanvas(CulvLength(CulvNo) + RiseHeight * 0.5 / SlopeX)
                 End Select
                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - HalfOfExs + Tp)
                 ChartY2 = ChartY1
@@ -189,7 +189,7 @@ Partial Public Class MainWindow
                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             Else
                 ChartX1 = XCanvas(0.0)
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo))
+                ChartX2 = XCanvas(CulvLength(CulvNo))
                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - HalfOfExs + Tp)
                 ChartY2 = ChartY1
                 sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
@@ -203,7 +203,7 @@ Partial Public Class MainWindow
             'end of invert soffit
 
             If SkewAng(CulvNo) <> 0 Then
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                 Dim myGroup = New TransformGroup()
                 Dim mySkew = New SkewTransform()
@@ -237,7 +237,7 @@ Partial Public Class MainWindow
         ChartX2 = ChartX1
         ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-        ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
+        ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -252,15 +252,15 @@ Partial Public Class MainWindow
         myEmb.IsHitTestVisible = False
         myEmb.Opacity = 0.9
         sData = ""
-        ' The right embankment mirrors the left, running from the right crown edge to RoadwayLevel
+        ' The right embankment mirrors the left, running from the right crown edge to CulvLength
         ' + XsExs.
-        ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
+        ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
         ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
         sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-        ChartX2 = XCanvas(RoadwayLevel(CulvNo) + XsExs)
+        ChartX2 = XCanvas(CulvLength(CulvNo) + XsExs)
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -269,7 +269,7 @@ Partial Public Class MainWindow
         CanvasCu.Children.Add(myEmb)
 
 
-        ' The crown strip lies between the two embankments, centred on RoadwayLevel / 2.
+        ' The crown strip lies between the two embankments, centred on CulvLength / 2.
         Dim myFlag = New System.Windows.Shapes.Path()
         myFlag.Stroke = Brushes.DarkGreen
         myFlag.StrokeThickness = 1.0
@@ -277,13 +277,13 @@ Partial Public Class MainWindow
         myFlag.Opacity = 0.9
         myFlag.IsHitTestVisible = False
         sData = ""
-        ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
+        ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
         ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
         sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         ChartX2 = ChartX1
         ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-        ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
+        ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
         ChartY2 = ChartY1
         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -302,13 +302,13 @@ Partial Public Class MainWindow
             myFlag.Opacity = 0.9
             myFlag.IsHitTestVisible = False
             sData = ""
-            ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.42)
+            ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.42)
             ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
             sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
             ChartX2 = ChartX1
             ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
             sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-            ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.42)
+            ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.42)
             sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             ChartY2 = ChartY1
             sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -331,13 +331,13 @@ Partial Public Class MainWindow
                 myFlag.Opacity = 0.9
                 myFlag.IsHitTestVisible = False
                 sData = ""
-                ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.42 + 0.5 * SIFeetFactor)
+                ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.42 + 0.5 * SIFeetFactor)
                 ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
                 sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
                 ChartY2 = YCanvas(yMax + 0.05 * DeltaY)
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.42 - 0.5 * SIFeetFactor)
+                ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.42 - 0.5 * SIFeetFactor)
                 ' The second stripe begins with a move, so the two edge lines stay separate
                 ' instead of being joined across the pavement.
                 sData &= " M " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -362,7 +362,7 @@ Partial Public Class MainWindow
                 myFlag.Opacity = 0.9
                 myFlag.IsHitTestVisible = False
                 sData = ""
-                ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5)
                 ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
                 sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
@@ -380,7 +380,7 @@ Partial Public Class MainWindow
                 If myFlag.StrokeThickness > 6 Then myFlag.StrokeThickness = 6
                 If myFlag.StrokeThickness < 3 Then myFlag.StrokeThickness = 3
                 sData = ""
-                ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5)
                 ChartY1 = YCanvas(yMin - 0.05 * DeltaY)
                 sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 ChartX2 = ChartX1
@@ -403,23 +403,23 @@ Partial Public Class MainWindow
             myEmb.Opacity = 0.9
             myEmb.IsHitTestVisible = False
             sData = ""
-            ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
+            ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
             ChartY1 = YCanvas(yMin + DeltaY * 0.5 - CrestLength(CulvNo) * 0.5)
             sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
-            ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
+            ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
             ChartY2 = ChartY1
             sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-            ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
+            ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5 - TopWidth(CulvNo) * 0.5)
             ChartY1 = YCanvas(yMin + DeltaY * 0.5 + CrestLength(CulvNo) * 0.5)
             ' These are two separate lines at ±CrestLength / 2 across the crown; the move keeps
             ' them from being joined.
             sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
-            ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
+            ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5 + TopWidth(CulvNo) * 0.5)
             ChartY2 = ChartY1
             sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             myEmb.Data = Geometry.Parse(sData)
             If SkewAng(CulvNo) <> 0 Then
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                 ' Tp still holds the offset of the last barrel from the loop above, so this skew
                 ' centre sits at that barrel's offset, not on the crossing axis.
                 ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
@@ -487,7 +487,7 @@ Partial Public Class MainWindow
                         sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
                         If SkewAng(CulvNo) <> 0 Then
-                            ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                            ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                             ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                             Dim myGroup = New TransformGroup()
                             Dim mySkew = New SkewTransform()
@@ -511,13 +511,13 @@ Partial Public Class MainWindow
                         myExs.Stroke = Brushes.LightGray
                         myExs.StrokeThickness = 1
                         myExs.IsHitTestVisible = False
-                        ChartX1 = XCanvas(RoadwayLevel(CulvNo))
+                        ChartX1 = XCanvas(CulvLength(CulvNo))
                         ChartY1 = YCanvas(yMin + DeltaY * 0.5 - PSpan(CulvNo) * 0.5 - 3 * HalfOfExs + Tp)
                         ChartX2 = ChartX1
                         ChartY2 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + 3 * HalfOfExs + Tp)
                         sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-                        ChartX2 = XCanvas(RoadwayLevel(CulvNo) - 0.5 * SIFeetFactor)
+                        ChartX2 = XCanvas(CulvLength(CulvNo) - 0.5 * SIFeetFactor)
                         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         ChartY2 = ChartY1
                         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -525,7 +525,7 @@ Partial Public Class MainWindow
                         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                         If SkewAng(CulvNo) <> 0 Then
-                            ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                            ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                             ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                             Dim myGroup = New TransformGroup()
                             Dim mySkew = New SkewTransform()
@@ -548,7 +548,7 @@ Partial Public Class MainWindow
                             ' For shapes 1 and 7, an outer wall-coloured block reaches the sloped
                             ' end plus one wall margin. A light-gray block of exactly span width
                             ' goes on top, leaving a wall-margin rim around the opening. The right
-                            ' end repeats this from RoadwayLevel.
+                            ' end repeats this from CulvLength.
                             Case 1, 7   'frame or arch
                                 'upstream huw
                                 myExs = New System.Windows.Shapes.Path()
@@ -577,7 +577,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -616,7 +616,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -641,7 +641,7 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 0.0
                                 myExs.IsHitTestVisible = False
                                 CenterY = yMin + DeltaY * 0.5
-                                CenterX = RoadwayLevel(CulvNo)
+                                CenterX = CulvLength(CulvNo)
                                 'left huw
                                 myExs = New System.Windows.Shapes.Path()
                                 sData = ""
@@ -661,7 +661,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -680,7 +680,7 @@ Partial Public Class MainWindow
                                 CanvasCu.Children.Add(myExs)
 
                                 CenterY = yMin + DeltaY * 0.5
-                                CenterX = RoadwayLevel(CulvNo)
+                                CenterX = CulvLength(CulvNo)
                                 'right huw
                                 myExs = New System.Windows.Shapes.Path()
                                 sData = ""
@@ -700,7 +700,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -773,7 +773,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
 
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -837,7 +837,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
 
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -862,7 +862,7 @@ Partial Public Class MainWindow
                                 ReDim xs(Casenes)
                                 ReDim ys(Casenes)
                                 CenterY = yMin + DeltaY * 0.5 + Tp
-                                CenterX = RoadwayLevel(CulvNo) + ExsRight
+                                CenterX = CulvLength(CulvNo) + ExsRight
                                 sXs = PSpan(CulvNo) * 0.5 + HalfOfExs
                                 sHuw = ExsRight + HalfOfExs
                                 ItemIndex = -1
@@ -898,7 +898,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
 
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -922,7 +922,7 @@ Partial Public Class MainWindow
                                 ReDim xs(Casenes)
                                 ReDim ys(Casenes)
                                 CenterY = yMin + DeltaY * 0.5 + Tp
-                                CenterX = RoadwayLevel(CulvNo) + ExsRight - HalfOfExs
+                                CenterX = CulvLength(CulvNo) + ExsRight - HalfOfExs
                                 sXs = PSpan(CulvNo) * 0.5
                                 sHuw = ExsRight - HalfOfExs
                                 ItemIndex = -1
@@ -960,7 +960,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
 
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1021,7 +1021,7 @@ Partial Public Class MainWindow
                                 Next
                                 myExs.Data = Geometry.Parse(sData)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1076,7 +1076,7 @@ Partial Public Class MainWindow
                                 Next
                                 myExs.Data = Geometry.Parse(sData)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1099,7 +1099,7 @@ Partial Public Class MainWindow
                                     ExsRight = 0.0
                                 End If
                                 CenterY = yMin + DeltaY * 0.5 + Tp
-                                CenterX = RoadwayLevel(CulvNo) + ExsRight
+                                CenterX = CulvLength(CulvNo) + ExsRight
                                 sXs = PSpan(CulvNo) * 0.5 + HalfOfExs
                                 sHuw = ExsRight + HalfOfExs
                                 ItemIndex = -1
@@ -1124,7 +1124,7 @@ Partial Public Class MainWindow
                                     sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1148,7 +1148,7 @@ Partial Public Class MainWindow
                                     ExsRight = 0.0
                                 End If
                                 CenterY = yMin + DeltaY * 0.5 + Tp
-                                CenterX = RoadwayLevel(CulvNo) + ExsRight
+                                CenterX = CulvLength(CulvNo) + ExsRight
                                 sXs = PSpan(CulvNo) * 0.5
                                 sHuw = ExsRight
                                 ItemIndex = -1
@@ -1177,7 +1177,7 @@ Partial Public Class MainWindow
                                     sData &= " L " & Convert.ToString(XCanvas(xs(ItemIndex)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(ItemIndex)), CultureInfo.InvariantCulture)
                                 Next
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1198,7 +1198,7 @@ Partial Public Class MainWindow
                         End Select
 
                     ' For any other edge type, end pieces lie inside the barrel ends, from x = 0
-                    ' and from x = RoadwayLevel inward. They are sized from half of ExsLeft or
+                    ' and from x = CulvLength inward. They are sized from half of ExsLeft or
                     ' ExsRight plus a wall margin.
                     Case Else
                         Select Case CuShape(CulvNo)
@@ -1226,7 +1226,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1246,7 +1246,7 @@ Partial Public Class MainWindow
 
                                 'invert upstream
                                 CenterY = yMin + DeltaY * 0.5
-                                CenterX = RoadwayLevel(CulvNo) - ExsRight * 0.5 - HalfOfExs
+                                CenterX = CulvLength(CulvNo) - ExsRight * 0.5 - HalfOfExs
                                 myExs = New System.Windows.Shapes.Path()
                                 sData = ""
                                 myExs.Fill = Brushes.LightGray
@@ -1254,7 +1254,7 @@ Partial Public Class MainWindow
                                 myExs.StrokeThickness = 0
                                 myExs.IsHitTestVisible = False
                                 ChartX1 = XCanvas(CenterX)
-                                ChartX2 = XCanvas(RoadwayLevel(CulvNo))
+                                ChartX2 = XCanvas(CulvLength(CulvNo))
                                 ChartY1 = YCanvas(yMin + DeltaY * 0.5 + PSpan(CulvNo) * 0.5 + HalfOfExs + Tp)
                                 ChartY2 = ChartY1
                                 sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
@@ -1265,7 +1265,7 @@ Partial Public Class MainWindow
                                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1329,7 +1329,7 @@ Partial Public Class MainWindow
                                 Next
                                 sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1350,7 +1350,7 @@ Partial Public Class MainWindow
                                 ReDim xs(Casenes)
                                 ReDim ys(Casenes)
                                 CenterY = yMin + DeltaY * 0.5 + Tp
-                                CenterX = RoadwayLevel(CulvNo)
+                                CenterX = CulvLength(CulvNo)
                                 sXs = PSpan(CulvNo) * 0.5 + HalfOfExs
                                 If ExsRight > 0.0 Then
                                     sHuw = ExsRight * 0.5 + HalfOfExs
@@ -1386,7 +1386,7 @@ Partial Public Class MainWindow
                                 Next
                                 sData &= " L " & Convert.ToString(XCanvas(xs(0)), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ys(0)), CultureInfo.InvariantCulture)
                                 If SkewAng(CulvNo) <> 0 Then
-                                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                                     ChartY2 = YCanvas(yMin + DeltaY * 0.5 + Tp)
                                     Dim myGroup = New TransformGroup()
                                     Dim mySkew = New SkewTransform()
@@ -1422,7 +1422,7 @@ Partial Public Class MainWindow
 
             Dim YCrest As Single
             YCrest = yMin + DeltaY * 0.5
-            CenterX = RoadwayLevel(CulvNo) - ExsRight
+            CenterX = CulvLength(CulvNo) - ExsRight
             Dim HGLtop As Single, HGLbottom As Single
             HGLtop = 0.0
             HGLbottom = 0.0
@@ -1438,9 +1438,9 @@ Partial Public Class MainWindow
                 myFlag.StrokeThickness = 0
                 myFlag.Fill = HGLBrush
                 myFlag.IsHitTestVisible = False
-                ' The right band starts at RoadwayLevel + XsExs and runs back to where each
+                ' The right band starts at CulvLength + XsExs and runs back to where each
                 ' shape's end piece meets the barrel.
-                ChartX1 = XCanvas(RoadwayLevel(CulvNo) + XsExs)
+                ChartX1 = XCanvas(CulvLength(CulvNo) + XsExs)
                 ChartY1 = YCanvas(YCrest - PSpan(CulvNo) * 0.5 + Tp)
                 If Barrel = BarrelCount(CulvNo) Then
                     HGLtop = CSng(YCrest - PSpan(CulvNo) * 0.5 + Tp)
@@ -1452,17 +1452,17 @@ Partial Public Class MainWindow
                 If (InlEdge(CulvNo) = 2 And SlopeX > 0.0) Then
                     Select Case CuShape(CulvNo)
                         Case 0, 5 'Circle, 42" - 60" RCP
-                            ChartX2 = XCanvas(RoadwayLevel(CulvNo) + RiseHeight * 0.5 / SlopeX)
+                            ChartX2 = XCanvas(CulvLength(CulvNo) + RiseHeight * 0.5 / SlopeX)
                         Case 6  'RCB
-                            ChartX2 = XCanvas(RoadwayLevel(CulvNo) + RiseHeight * 0.5 / SlopeX)
+                            ChartX2 = XCanvas(CulvLength(CulvNo) + RiseHeight * 0.5 / SlopeX)
 
                         Case 1, 7   'frame or arch
-                            ChartX2 = XCanvas(RoadwayLevel(CulvNo))
+                            ChartX2 = XCanvas(CulvLength(CulvNo))
                         Case 2, 3, 4
-                            ChartX2 = XCanvas(RoadwayLevel(CulvNo) + RiseHeight / SlopeX - HalfOfExs)
+                            ChartX2 = XCanvas(CulvLength(CulvNo) + RiseHeight / SlopeX - HalfOfExs)
                     End Select
                 Else
-                    ChartX2 = XCanvas(RoadwayLevel(CulvNo))
+                    ChartX2 = XCanvas(CulvLength(CulvNo))
                 End If
                 ChartY2 = ChartY1
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -1472,7 +1472,7 @@ Partial Public Class MainWindow
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 If SkewAng(CulvNo) <> 0 Then
-                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                     ChartY2 = YCanvas(YCrest + Tp)
                     Dim myGroup = New TransformGroup()
                     Dim mySkew = New SkewTransform()
@@ -1587,7 +1587,7 @@ Partial Public Class MainWindow
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 sData &= " L " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
                 If SkewAng(CulvNo) <> 0 Then
-                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                     ChartY2 = YCanvas(YCrest + Tp)
                     Dim myGroup = New TransformGroup()
                     Dim mySkew = New SkewTransform()
@@ -1627,30 +1627,30 @@ Partial Public Class MainWindow
                 ' each.
                 ChartY1 = HGLtop - HalfOfExs
                 If InlEdge(CulvNo) = 2 And SlopeX > 0.0 Then
-                    ChartX1 = RoadwayLevel(CulvNo) + RiseHeight / SlopeX + HalfOfExs
+                    ChartX1 = CulvLength(CulvNo) + RiseHeight / SlopeX + HalfOfExs
                 Else
-                    ChartX1 = RoadwayLevel(CulvNo)
+                    ChartX1 = CulvLength(CulvNo)
                 End If
                 sData = " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
-                ChartX2 = 0.5 * (RoadwayLevel(CulvNo) + TopWidth(CulvNo))
+                ChartX2 = 0.5 * (CulvLength(CulvNo) + TopWidth(CulvNo))
                 ChartY2 = YCrest - 0.5 * CrDepth
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
-                ChartX2 = 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo))
+                ChartX2 = 0.5 * (CulvLength(CulvNo) - TopWidth(CulvNo))
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartX2 = -XsExs
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartY2 = YCrest + 0.5 * CrDepth
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
-                ChartX2 = 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo))
+                ChartX2 = 0.5 * (CulvLength(CulvNo) - TopWidth(CulvNo))
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
-                ChartX2 = 0.5 * (RoadwayLevel(CulvNo) + TopWidth(CulvNo))
+                ChartX2 = 0.5 * (CulvLength(CulvNo) + TopWidth(CulvNo))
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartY2 = HGLbottom + HalfOfExs
                 ChartX2 = ChartX1
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 sData &= " L " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 If SkewAng(CulvNo) <> 0 Then
-                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                     ' Tp still holds the offset of the last barrel from the HGL loop, so the skew
                     ' centre sits at that barrel's offset.
                     ChartY2 = YCanvas(YCrest + Tp)
@@ -1681,7 +1681,7 @@ Partial Public Class MainWindow
                 ' out to the crest edge over half the run. A spread of 8 over a half run of 20
                 ' gives 0.4.
                 DpY = (ChartY1 - HGLtop) * -1
-                XJut = 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo))
+                XJut = 0.5 * (CulvLength(CulvNo) - TopWidth(CulvNo))
                 If XJut > 0.0 Then
                     YJut = DpY / XJut
                 Else
@@ -1689,20 +1689,20 @@ Partial Public Class MainWindow
                 End If
                 ' For edge type 2 the slope is measured from TopElev down to the soffit at InvU;
                 ' otherwise SlopeX is used.
-                SID1 = If(InlEdge(CulvNo) = 2, CSng(TopElev(CulvNo) - InvU(CulvNo) - RiseHeight) / (0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo))), SlopeX)
+                SID1 = If(InlEdge(CulvNo) = 2, CSng(TopElev(CulvNo) - InvU(CulvNo) - RiseHeight) / (0.5 * (CulvLength(CulvNo) - TopWidth(CulvNo))), SlopeX)
                 ChartY1 = HGLtop - HalfOfExs
                 If InlEdge(CulvNo) = 2 And SlopeX > 0.0 Then
-                    ChartX1 = RoadwayLevel(CulvNo) + RiseHeight / SlopeX + HalfOfExs
+                    ChartX1 = CulvLength(CulvNo) + RiseHeight / SlopeX + HalfOfExs
                 Else
-                    ChartX1 = RoadwayLevel(CulvNo)
+                    ChartX1 = CulvLength(CulvNo)
                 End If
                 sData = " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 If SID1 > 0.0 Then
                     ' This is the distance beyond the right crown edge where the HGL meets the
                     ' slope. TopElev 110, HglJunction 106 and a slope of 0.4 give 10, so with
-                    ' RoadwayLevel 80 and TopWidth 40 the wedge reaches x = 70.
+                    ' CulvLength 80 and TopWidth 40 the wedge reaches x = 70.
                     ChartX2 = (TopElev(CulvNo) - HglJunction(CulvNo)) / SID1
-                    ChartX2 = 0.5 * (RoadwayLevel(CulvNo) + TopWidth(CulvNo)) + ChartX2
+                    ChartX2 = 0.5 * (CulvLength(CulvNo) + TopWidth(CulvNo)) + ChartX2
                 Else
                     ' With no usable slope, the wedge collapses onto the right end.
                     ChartX2 = ChartX1
@@ -1710,7 +1710,7 @@ Partial Public Class MainWindow
                 XJut = ChartX1 - ChartX2
                 ' XJut is held to the half run outside the crown, so the wedge never grows wider
                 ' than it is at the crest edge.
-                If XJut > 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo)) Then XJut = 0.5 * (RoadwayLevel(CulvNo) - TopWidth(CulvNo))
+                If XJut > 0.5 * (CulvLength(CulvNo) - TopWidth(CulvNo)) Then XJut = 0.5 * (CulvLength(CulvNo) - TopWidth(CulvNo))
                 ChartY2 = HGLtop - XJut * YJut
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 ChartY2 = HGLbottom + XJut * YJut
@@ -1720,7 +1720,7 @@ Partial Public Class MainWindow
                 sData &= " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 sData &= " L " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 If SkewAng(CulvNo) <> 0 Then
-                    ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5)
+                    ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5)
                     ' Tp still holds the offset of the last barrel from the HGL loop, so the skew
                     ' centre sits at that barrel's offset.
                     ChartY2 = YCanvas(YCrest + Tp)

@@ -18,12 +18,12 @@ Partial Public Class MainWindow
         'This check might lead to a blank graph so that one knows something is up.
         If TopElev(CulvNo) = 0 Or InvD(CulvNo) = 0 Or InvU(CulvNo) = 0 Or
             PRise(CulvNo) = 0 Or PSpan(CulvNo) = 0 Or CrestLength(CulvNo) = 0 Or
-            RoadwayLevel(CulvNo) = 0 Then
-            ' Leaving here also keeps the slope below from dividing by a zero RoadwayLevel.
+            CulvLength(CulvNo) = 0 Then
+            ' Leaving here also keeps the slope below from dividing by a zero CulvLength.
             NothingToPlot("Culvert") : Exit Sub
         End If
         'Culvert profile slope.
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
         'Need to read the material that is currently input.
         GetCulvWallColor()
         'Now run the director.

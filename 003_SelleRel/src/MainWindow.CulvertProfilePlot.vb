@@ -91,7 +91,7 @@ Partial Public Class MainWindow
             Exit Sub
         End If
         xMin = 0
-        xMax = RoadwayLevel(CulvNo)
+        xMax = CulvLength(CulvNo)
         'add a minimum line length to this graph so that the graph dimensions make more sense
         'for culverts with very short lengths
         If xMax < MinLineLength Then xMax = MinLineLength
@@ -344,7 +344,7 @@ Partial Public Class MainWindow
         ' This writes the clamped value back into TopWidth(CulvNo), so the stored top width
         ' changes, not just the drawing. At least ExcavWidth of slope is kept at each end of the
         ' crossing.
-        If TopWidth(CulvNo) > RoadwayLevel(CulvNo) - 2.0 * ExcavWidth Then TopWidth(CulvNo) = RoadwayLevel(CulvNo) - 2.0 * ExcavWidth
+        If TopWidth(CulvNo) > CulvLength(CulvNo) - 2.0 * ExcavWidth Then TopWidth(CulvNo) = CulvLength(CulvNo) - 2.0 * ExcavWidth
         ' For shape 6, DepthOfEmbed (span minus rise) raises every drawn invert. Other shapes use
         ' 0.
         If CuShape(CulvNo) = 6 Then DepthOfEmbed = PSpan(CulvNo) - PRise(CulvNo) Else DepthOfEmbed = 0
@@ -354,13 +354,13 @@ Partial Public Class MainWindow
         If SkewAng(CulvNo) <> 0 And SkewAng(CulvNo) >= -MaxSkew And SkewAng(CulvNo) <= MaxSkew Then EffTW = (TopWidth(CulvNo) / Math.Cos(SkewAng(CulvNo) * Math.PI / 180)) Else EffTW = TopWidth(CulvNo)
         ' slpV (downstream side) and slpH (upstream side) are embankment slopes: the rise from the
         ' crown (invert + Ph) to the road top, over half the length not taken by the top width.
-        ' Example: TopElev 110, InvD 100, Ph 4, RoadwayLevel 60, EffTW 20 gives 6 / 20 = 0.3. When
+        ' Example: TopElev 110, InvD 100, Ph 4, CulvLength 60, EffTW 20 gives 6 / 20 = 0.3. When
         ' there is no room they stay 0, and Pw and Pv below are then never set.
-        If RoadwayLevel(CulvNo) > 0.0 And RoadwayLevel(CulvNo) > EffTW Then
+        If CulvLength(CulvNo) > 0.0 And CulvLength(CulvNo) > EffTW Then
             slpV = TopElev(CulvNo) - InvD(CulvNo) - Ph
-            slpV = slpV / ((RoadwayLevel(CulvNo) - EffTW) * 0.5)
+            slpV = slpV / ((CulvLength(CulvNo) - EffTW) * 0.5)
             slpH = TopElev(CulvNo) - InvU(CulvNo) - Ph
-            slpH = slpH / ((RoadwayLevel(CulvNo) - EffTW) * 0.5)
+            slpH = slpH / ((CulvLength(CulvNo) - EffTW) * 0.5)
         Else
             slpV = 0
             slpH = 0
@@ -375,9 +375,9 @@ Partial Public Class MainWindow
         'Wsel
         chrWsel = New Shapes.Path
         ' PD is the downstream face and PU the upstream face. The culvert runs left to right from
-        ' PD to PU over RoadwayLevel.
+        ' PD to PU over CulvLength.
         PD = 0.0 + 2.0 * ScaleX
-        PU = PD + RoadwayLevel(CulvNo)
+        PU = PD + CulvLength(CulvNo)
         Dim Opaqueness As Double = 0.6
         ' The water fills are drawn before the embankment and culvert body, so any part of a fill
         ' inside the embankment is painted over by it. The 0.6 opacity lets the grid show through
@@ -404,7 +404,7 @@ Partial Public Class MainWindow
             ' above the crown there.
             If ChartY1 > InvD(CulvNo) + Ph Then
                 'go right to CULVERT inlet internal face
-                ChartX2 = XCanvas(2.0 * ScaleX + RoadwayLevel(CulvNo) * 0.5 + EffTW * 0.5)
+                ChartX2 = XCanvas(2.0 * ScaleX + CulvLength(CulvNo) * 0.5 + EffTW * 0.5)
                 ChartY1 = YCanvas(ChartY1)
                 ChartY2 = ChartY1
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -439,12 +439,12 @@ Partial Public Class MainWindow
             If HglJunction(CulvNo) >= InvU(CulvNo) + Ph Then
                 If slpH <> 0 Then
                     'go left to end of embank deck
-                    ChartX2 = XCanvas(PU - (RoadwayLevel(CulvNo) - EffTW) * 0.5)
+                    ChartX2 = XCanvas(PU - (CulvLength(CulvNo) - EffTW) * 0.5)
                     ' When the junction HGL is above the road top, the water crosses the road.
                     ' Hderiv is a third of the depth over the road: 112 over 110 gives 0.66.
                     If HglJunction(CulvNo) > TopElev(CulvNo) Then
                         If TopWidth(CulvNo) < ScaleX Then intup = TopWidth(CulvNo) Else intup = ScaleX
-                        ChartX2 = XCanvas(PU - (RoadwayLevel(CulvNo) - EffTW) * 0.5)
+                        ChartX2 = XCanvas(PU - (CulvLength(CulvNo) - EffTW) * 0.5)
                         ChartY2 = ChartY1
                         sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                         'M-22=add the elliptic curve here for HGL under road
@@ -486,7 +486,7 @@ Partial Public Class MainWindow
                 If HglJunction(CulvNo) < InvU(CulvNo) + Ph Then
                     ChartY2 = YCanvas(HglJunction(CulvNo)) 'go down to bottom of road
                 End If
-                ChartX2 = XCanvas(PU - (RoadwayLevel(CulvNo) - EffTW) * 0.5)
+                ChartX2 = XCanvas(PU - (CulvLength(CulvNo) - EffTW) * 0.5)
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'go down to HGL at upstream culvert face
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph)
@@ -515,12 +515,12 @@ Partial Public Class MainWindow
             ChartX1 = XCanvas(2.0 * ScaleX + ExcavWidth)
             ChartY1 = YCanvas(InvD(CulvNo) + Ph)
             sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
-            ChartX2 = XCanvas(2.0 * ScaleX + (RoadwayLevel(CulvNo) - EffTW) * 0.5)
+            ChartX2 = XCanvas(2.0 * ScaleX + (CulvLength(CulvNo) - EffTW) * 0.5)
             ChartY2 = YCanvas(TopElev(CulvNo))
             sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-            ChartX2 = XCanvas(2.0 * ScaleX + (RoadwayLevel(CulvNo) - EffTW) * 0.5 + EffTW)
+            ChartX2 = XCanvas(2.0 * ScaleX + (CulvLength(CulvNo) - EffTW) * 0.5 + EffTW)
             sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-            ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX - ExcavWidth)
+            ChartX2 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX - ExcavWidth)
             ChartY2 = YCanvas(InvU(CulvNo) + Ph)
             sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             'go back to start
@@ -535,10 +535,10 @@ Partial Public Class MainWindow
                 chrPave.StrokeThickness = 5
                 chrPave.Fill = PavementColor
                 sData = ""
-                ChartX1 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + 2.0 * ScaleX - EffTW * 0.42)
+                ChartX1 = XCanvas(CulvLength(CulvNo) * 0.5 + 2.0 * ScaleX - EffTW * 0.42)
                 ChartY1 = YCanvas(TopElev(CulvNo))
                 sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) * 0.5 + 2.0 * ScaleX + EffTW * 0.42)
+                ChartX2 = XCanvas(CulvLength(CulvNo) * 0.5 + 2.0 * ScaleX + EffTW * 0.42)
                 ChartY2 = ChartY1
                 sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 chrPave.Data = Geometry.Parse(sData)
@@ -665,27 +665,27 @@ Partial Public Class MainWindow
         Select Case InlEdge(CulvNo)
             Case 1
                 'LEFT SIDE   LEFT 'BLUE' WALL from upstream face yellow (invert)   ****FIRST
-                ChartX1 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
+                ChartX1 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX)
+                ChartX2 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX)
                 ChartY1 = YCanvas(InvU(CulvNo) - dWalL)
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph + 3.0 * dWalL)
                 sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture) 'TOP coping
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX - 1.0 * SIFeetFactor)
+                ChartX2 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX - 1.0 * SIFeetFactor)
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph + dWalL)
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Case 2
                 'LEFT SIDE   LEFT 'BLUE' WALL from upstream face yellow (invert)   ****FIRST
-                ChartX1 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX + Pw + dWalL / WallSlopeL)
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX - dWalL / WallSlopeL)
+                ChartX1 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX + Pw + dWalL / WallSlopeL)
+                ChartX2 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX - dWalL / WallSlopeL)
                 ChartY1 = YCanvas(InvU(CulvNo) + Pw * SLInv(CulvNo) - dWalL)
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph + dWalL)
                 sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture) 'TOP coping end
                 sData &= " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
             Case Else
-                ChartX1 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
+                ChartX1 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX)
+                ChartX2 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX)
                 ChartY1 = YCanvas(InvU(CulvNo) - dWalL)
                 ChartY2 = YCanvas(InvU(CulvNo) + Ph + dWalL)
                 sData &= " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
@@ -743,13 +743,13 @@ Partial Public Class MainWindow
         Select Case InlEdge(CulvNo)
             Case 1
                 'then across to upper left of 'blue' wall
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX - 1.0 * SIFeetFactor)
+                ChartX2 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX - 1.0 * SIFeetFactor)
                 ChartY2 = YCanvas(InvU(CulvNo) - dWalL)
                 sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvU(CulvNo) - 2.0 * dWalL)
                 sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 'top left 'blue' wall corner
-                ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
+                ChartX2 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX)
                 sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 ChartY2 = YCanvas(InvU(CulvNo) - dWalL)
                 sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -776,16 +776,16 @@ Partial Public Class MainWindow
         sData = ""
 
         If InlEdge(CulvNo) = 2 Then
-            ChartX1 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX + Pw)
+            ChartX1 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX + Pw)
             ChartY1 = YCanvas(InvU(CulvNo) + Pw * SLInv(CulvNo))
         Else
             'go to start of inlet wall invert (upstream Invert)
-            ChartX1 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
+            ChartX1 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX)
             ChartY1 = YCanvas(InvU(CulvNo))
         End If
 
         'Add in top coping
-        ChartX2 = XCanvas(RoadwayLevel(CulvNo) + 2.0 * ScaleX)
+        ChartX2 = XCanvas(CulvLength(CulvNo) + 2.0 * ScaleX)
         ChartY2 = YCanvas(InvU(CulvNo) + Ph)
         sData = " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
         sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -1008,7 +1008,7 @@ Partial Public Class MainWindow
                     ' This finds where a line from HglDown at slope tembSlope meets the crown line
                     ' at slope SLInv. Example: 105 over crown 104, SLInv 0.02, tembSlope -0.01
                     ' gives 1 / 0.03 = 33.3 past PD.
-                    tembSlope = (HglJunction2(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
+                    tembSlope = (HglJunction2(CulvNo) - HglDown(CulvNo)) / CulvLength(CulvNo)
                     ChartX2 = HglDown(CulvNo) - (InvD(CulvNo) + Ph)
                     ChartX2 = ChartX2 / (SLInv(CulvNo) - tembSlope) 'length along normal line til depth crosses overall height
                     ChartY2 = InvD(CulvNo) + Ph + ChartX2 * SLInv(CulvNo)
@@ -1034,7 +1034,7 @@ Partial Public Class MainWindow
                     sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                 Else
                     'go to eg at jump
-                    tembSlope = (HglUp(CulvNo) - HglJunction1(CulvNo)) / (RoadwayLevel(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
+                    tembSlope = (HglUp(CulvNo) - HglJunction1(CulvNo)) / (CulvLength(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
                     ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                     ChartX2 = XCanvas(PU - ScaleX)
                     sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -1064,12 +1064,12 @@ Partial Public Class MainWindow
             Else
                 If HglUp(CulvNo) > InvU(CulvNo) + Ph Then
                     'go to upstream HW line include hgup
-                    tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
+                    tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / CulvLength(CulvNo)
                     ChartX2 = HglDown(CulvNo) - (InvD(CulvNo) + Ph)
                     ChartX2 = ChartX2 / (SLInv(CulvNo) - tembSlope)
                     ' A crossing point beyond the culvert length is replaced by the upstream crown
                     ' at PU.
-                    If Math.Abs(ChartX2) > RoadwayLevel(CulvNo) Then
+                    If Math.Abs(ChartX2) > CulvLength(CulvNo) Then
                         ChartX2 = XCanvas(PU)
 
                         ChartY2 = YCanvas(InvU(CulvNo) + Ph)
@@ -1089,13 +1089,13 @@ Partial Public Class MainWindow
                 Else
                     If InlControl(CulvNo) Or HglJunction(CulvNo) > InvU(CulvNo) + Ph Then
                         If HglDown(CulvNo) > InvD(CulvNo) + Ph Then
-                            tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
+                            tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / CulvLength(CulvNo)
                             ChartX2 = HglDown(CulvNo) - (InvD(CulvNo) + Ph)
                             ChartX2 = ChartX2 / (SLInv(CulvNo) - tembSlope)
                             ChartY2 = InvD(CulvNo) + Ph + ChartX2 * SLInv(CulvNo)
                             sData = sData & " L " & Convert.ToString(XCanvas(ChartX2 + PD), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                         End If
-                        tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
+                        tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / CulvLength(CulvNo)
                         ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                         ChartX2 = XCanvas(PU - ScaleX)
                         sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -1120,7 +1120,7 @@ Partial Public Class MainWindow
                         End If
                     Else
                         'go to upstream HW line
-                        tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
+                        tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / CulvLength(CulvNo)
                         ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                         ChartX2 = XCanvas(PU - ScaleX)
                         sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -1242,7 +1242,7 @@ Partial Public Class MainWindow
                         ChartY2 = YCanvas(InvU(CulvNo) + Ph)
                         sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
                     Else
-                        tembSlope = (HglUp(CulvNo) - HglJunction1(CulvNo)) / (RoadwayLevel(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
+                        tembSlope = (HglUp(CulvNo) - HglJunction1(CulvNo)) / (CulvLength(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
                         ChartX2 = XCanvas(PU - ScaleX)
                         ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                         sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -1286,7 +1286,7 @@ Partial Public Class MainWindow
                         'can go into the road and continue
                         'add slope at crossing for down
                         If InlControl(CulvNo) Or HglJunction(CulvNo) > InvU(CulvNo) + Ph Then
-                            tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / RoadwayLevel(CulvNo)
+                            tembSlope = (HglUp(CulvNo) - HglDown(CulvNo)) / CulvLength(CulvNo)
                             ChartY2 = YCanvas(HglUp(CulvNo) - ScaleX * tembSlope)
                             ChartX2 = XCanvas(PU - ScaleX)
                             sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
@@ -1378,7 +1378,7 @@ Partial Public Class MainWindow
                     ChartY2 = YCanvas(HglJunction1(CulvNo) + VelocityHeadJunction1(CulvNo))
                     Rtmp = XCanvas(PD + JumpLocation(CulvNo) + JmpLen(CulvNo))
                     sData = sData & " L " & Convert.ToString(Rtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
-                    tembSlope = (EglUp(CulvNo) - (HglJunction1(CulvNo) + VelocityHeadJunction1(CulvNo))) / (RoadwayLevel(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
+                    tembSlope = (EglUp(CulvNo) - (HglJunction1(CulvNo) + VelocityHeadJunction1(CulvNo))) / (CulvLength(CulvNo) - JumpLocation(CulvNo) - JmpLen(CulvNo))
                     ChartY2 = YCanvas(EglUp(CulvNo) - ScaleX * tembSlope)
                     ChartX2 = XCanvas(PU - ScaleX)
 
@@ -1412,7 +1412,7 @@ Partial Public Class MainWindow
 
                     Else
                         If InlControl(CulvNo) Or HglJunction(CulvNo) > InvU(CulvNo) + Ph Then
-                            tembSlope = (EglUp(CulvNo) - EglDown(CulvNo)) / RoadwayLevel(CulvNo)
+                            tembSlope = (EglUp(CulvNo) - EglDown(CulvNo)) / CulvLength(CulvNo)
                             ChartY2 = YCanvas(EglUp(CulvNo) - ScaleX * tembSlope)
                             ChartX2 = XCanvas(PU - ScaleX)
                             sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)

@@ -44,7 +44,7 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
-        If RoadwayLevel(CulvNo) <= 0 Then
+        If CulvLength(CulvNo) <= 0 Then
             Msg = "Culvert Length must be > " + Format(MinLineLength, "0")
             MessageBox.Show(Msg, "Data Error", MessageBoxButton.OK)
             Exit Sub
@@ -55,9 +55,9 @@ Partial Public Class MainWindow
             MessageBox.Show(Msg, "Data Error", MessageBoxButton.OK)
             Exit Sub
         End If
-        ' Slope of the invert. RoadwayLevel was checked > 0 above, so the divisor is never zero.
+        ' Slope of the invert. CulvLength was checked > 0 above, so the divisor is never zero.
         ' For example, (102 - 100) / 100 = 0.02.
-        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / RoadwayLevel(CulvNo)
+        SLInv(CulvNo) = (InvU(CulvNo) - InvD(CulvNo)) / CulvLength(CulvNo)
 
         ' A negative rise is treated as zero, which forces shape 0 on the next lines.
         If PRise(CulvNo) < 0 Then PRise(CulvNo) = 0
@@ -91,8 +91,8 @@ Partial Public Class MainWindow
 
         ' The top width is clamped instead of rejected, and the calculation continues after the
         ' message.
-        If TopWidth(CulvNo) > (RoadwayLevel(CulvNo) - (1 * SIFeetFactor)) Then
-            TopWidth(CulvNo) = (RoadwayLevel(CulvNo) - (1 * SIFeetFactor))
+        If TopWidth(CulvNo) > (CulvLength(CulvNo) - (1 * SIFeetFactor)) Then
+            TopWidth(CulvNo) = (CulvLength(CulvNo) - (1 * SIFeetFactor))
             Msg = ("Top Width must be =< Culvert Length - " + Format(SIFeetFactor, "0.###") +
                    "(" + UnitFeet + ")")
             MessageBox.Show(Msg, "Data Error", MessageBoxButton.OK)

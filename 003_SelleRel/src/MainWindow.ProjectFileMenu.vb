@@ -36,7 +36,7 @@ Partial Public Class MainWindow
                 WriteLine(OutputFileNum, CulvMat(ItemIndex))
                 WriteLine(OutputFileNum, CulvertManningN(ItemIndex))
                 WriteLine(OutputFileNum, PRise(ItemIndex))
-                WriteLine(OutputFileNum, RoadwayLevel(ItemIndex))
+                WriteLine(OutputFileNum, CulvLength(ItemIndex))
                 WriteLine(OutputFileNum, SLInv(ItemIndex))
                 WriteLine(OutputFileNum, PSpan(ItemIndex))
                 WriteLine(OutputFileNum, InvD(ItemIndex))

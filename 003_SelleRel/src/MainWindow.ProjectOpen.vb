@@ -70,7 +70,7 @@ Partial Public Class MainWindow
                 '--Pipe Rise
                 PRise(ItemIndex) = LineInput(Cid)
                 '--Span
-                RoadwayLevel(ItemIndex) = LineInput(Cid)
+                CulvLength(ItemIndex) = LineInput(Cid)
                 '--Slope
                 SLInv(ItemIndex) = LineInput(Cid)
                 '--Pipe Span

@@ -1004,7 +1004,7 @@ Partial Public Class ReportWindow
             lbl.Foreground = Brushes.Black
             lbl.FontFamily = New System.Windows.Media.FontFamily("Arial")
             lbl.FontSize = 14
-            lbl.Content = "= " & Format(RoadwayLevel(CulvNo), FormatL(RoadwayLevel(CulvNo))) & " " & UnitFeet
+            lbl.Content = "= " & Format(CulvLength(CulvNo), FormatL(CulvLength(CulvNo))) & " " & UnitFeet
             lbl.Measure(New System.Windows.Size(Double.PositiveInfinity, Double.PositiveInfinity))
             size = lbl.DesiredSize
             Canvas.SetTop(lbl, MarginT + y * gs - size.Height * 0.5)

@@ -6,7 +6,7 @@ Public Class CulvertTests
     Private Shared Sub RoundPipe(rise As Single, q As Single)
         AllocateArrays()
         CuShape(1) = 0 : PRise(1) = rise : PSpan(1) = rise : ChannelFlow(1) = q
-        InvU(1) = 100.5 : InvD(1) = 100 : RoadwayLevel(1) = 50 : CulvertManningN(1) = 0.012
+        InvU(1) = 100.5 : InvD(1) = 100 : CulvLength(1) = 50 : CulvertManningN(1) = 0.012
     End Sub
 
     <Fact>
@@ -50,7 +50,7 @@ Public Class CulvertTests
         ' The momentum Q²/(g·A) + ȳ·A of the 3 ft tailwater, 18.5 with centroid depth ȳ = 1.34, is
         ' below that of the supercritical stream, 21.6, so no jump stands in the barrel.
         RoundPipe(4, 40)
-        InvU(1) = 105 : RoadwayLevel(1) = 100
+        InvU(1) = 105 : CulvLength(1) = 100
         StartHG(1) = "Known Elevation" : KnownElev(1) = 103
         ComputeJunctionLoss()
         ComputeCulv()
