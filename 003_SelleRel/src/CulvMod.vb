@@ -537,7 +537,7 @@ Module CulvMod
         Froude(CulvNo) = 0
         DepthDown(CulvNo) = 0
         DepthUp(CulvNo) = 0
-        DischargeCoefficient(CulvNo) = 0
+        CritDepth(CulvNo) = 0
         NDepth(CulvNo) = 0
         InletControl(CulvNo) = 0
         InlControl(CulvNo) = False
@@ -623,29 +623,28 @@ Module CulvMod
                     Call EllipCalc()
                 Case 1, 7 'Box culverts
                     QBC = (ChannelFlow(CulvNo) / PSpan(CulvNo)) ^ 2
-                    ' DischargeCoefficient holds the critical depth throughout this module. Here
-                    ' it is (q²/g)^(1/3), capped at the rise. Example with Gravity 32.2: Q = 100
-                    ' and span 5 give q² = 400 and a depth of 2.32.
-                    DischargeCoefficient(CulvNo) = (QBC / Gravity) ^ 0.333
-                    If DischargeCoefficient(CulvNo) > PRise(CulvNo) Then DischargeCoefficient(CulvNo) = PRise(CulvNo)
+                    ' Here the critical depth is (q²/g)^(1/3), capped at the rise. Example with
+                    ' Gravity 32.2: Q = 100 and span 5 give q² = 400 and a depth of 2.32.
+                    CritDepth(CulvNo) = (QBC / Gravity) ^ 0.333
+                    If CritDepth(CulvNo) > PRise(CulvNo) Then CritDepth(CulvNo) = PRise(CulvNo)
                     ' HcOvrD is (critical depth + critical velocity head) / rise. Continuing the
                     ' example, the velocity head is 1.16, so with a rise of 4 it is (2.32 + 1.16)
                     ' / 4 = 0.87.
-                    HcOvrD = ((ChannelFlow(CulvNo) / (PSpan(CulvNo) * DischargeCoefficient(CulvNo))) ^ 2 / (2 * Gravity))
-                    HcOvrD = (HcOvrD + DischargeCoefficient(CulvNo)) / PRise(CulvNo)
+                    HcOvrD = ((ChannelFlow(CulvNo) / (PSpan(CulvNo) * CritDepth(CulvNo))) ^ 2 / (2 * Gravity))
+                    HcOvrD = (HcOvrD + CritDepth(CulvNo)) / PRise(CulvNo)
                     Ndas = 0
 
                     ' Each shape branch sets the two critical-depth starts once the depth is
                     ' known, and raises any start below critical depth up to it.
-                    If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + DischargeCoefficient(CulvNo)
-                    If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + (DischargeCoefficient(CulvNo) + PRise(CulvNo)) / 2.0#
-                    If HglDown(CulvNo) < InvD(CulvNo) + DischargeCoefficient(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + DischargeCoefficient(CulvNo)
+                    If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + CritDepth(CulvNo)
+                    If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + (CritDepth(CulvNo) + PRise(CulvNo)) / 2.0#
+                    If HglDown(CulvNo) < InvD(CulvNo) + CritDepth(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + CritDepth(CulvNo)
                     Call BoxCalc()
                 Case 2, 3, 4
                     Call CriticalArch()
-                    If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + DischargeCoefficient(CulvNo)
-                    If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + (DischargeCoefficient(CulvNo) + PRise(CulvNo)) / 2.0#
-                    If HglDown(CulvNo) < InvD(CulvNo) + DischargeCoefficient(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + DischargeCoefficient(CulvNo)
+                    If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + CritDepth(CulvNo)
+                    If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + (CritDepth(CulvNo) + PRise(CulvNo)) / 2.0#
+                    If HglDown(CulvNo) < InvD(CulvNo) + CritDepth(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + CritDepth(CulvNo)
                     Call ArchCalc()
                 Case 6
                     ' For embedded pipes PSpan is the pipe diameter and PRise the clear height
@@ -655,9 +654,9 @@ Module CulvMod
                     EmbedDepth = PSpan(CulvNo) - PRise(CulvNo)
                     Call CriticalDepthCirEmbed()
 
-                    If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + EmbedDepth + DischargeCoefficient(CulvNo)
-                    If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + EmbedDepth + (DischargeCoefficient(CulvNo) + PRise(CulvNo)) / 2.0#
-                    If HglDown(CulvNo) < InvD(CulvNo) + EmbedDepth + DischargeCoefficient(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + EmbedDepth + DischargeCoefficient(CulvNo)
+                    If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + EmbedDepth + CritDepth(CulvNo)
+                    If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + EmbedDepth + (CritDepth(CulvNo) + PRise(CulvNo)) / 2.0#
+                    If HglDown(CulvNo) < InvD(CulvNo) + EmbedDepth + CritDepth(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + EmbedDepth + CritDepth(CulvNo)
 
                     Call CircEmbedCalc()
             End Select
@@ -666,9 +665,9 @@ Module CulvMod
             ' their outlet-control work in the branch above and go straight to inlet control.
             If CuShape(CulvNo) <> 0 Then GoTo 429
             Call CriticalDepth()
-            If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + DischargeCoefficient(CulvNo)
-            If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + (DischargeCoefficient(CulvNo) + PRise(CulvNo)) / 2.0#
-            If HglDown(CulvNo) < InvD(CulvNo) + DischargeCoefficient(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + DischargeCoefficient(CulvNo)
+            If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + CritDepth(CulvNo)
+            If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + (CritDepth(CulvNo) + PRise(CulvNo)) / 2.0#
+            If HglDown(CulvNo) < InvD(CulvNo) + CritDepth(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + CritDepth(CulvNo)
 
             'Get area and energy slope at the outlet
 325:        ShellA = (HglDown(CulvNo) - InvD(CulvNo))
@@ -1089,7 +1088,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
                 ' Only circular and box culverts get the supercritical profile, and only when the
                 ' upstream grade ended within 0.01·SIFeetFactor of critical depth.
                 If CuShape(CulvNo) <= 1 Then
-                    If Math.Abs(HglUp(CulvNo) - (InvU(CulvNo) + DischargeCoefficient(CulvNo))) < 0.01 * SIFeetFactor Then
+                    If Math.Abs(HglUp(CulvNo) - (InvU(CulvNo) + CritDepth(CulvNo))) < 0.01 * SIFeetFactor Then
                         ' CriticalDepth is run again so that Tcr holds the critical angle on entry
                         ' to SuperCrit. It also overwrites AreaDown and HcOvrD.
                         If CuShape(CulvNo) = 0 Then CriticalDepth()
@@ -1134,14 +1133,14 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         GoTo 1
 3:
 
-        DischargeCoefficient(CulvNo) = PRise(CulvNo)
+        CritDepth(CulvNo) = PRise(CulvNo)
         AreaDown(CulvNo) = Math.PI * PRise(CulvNo) ^ 2 * 0.25
 2:
         Ndas = 0
-        DischargeCoefficient(CulvNo) = ea
+        CritDepth(CulvNo) = ea
         ' HcOvrD = (Vc²/2g + dc)/D, using the area at the chosen angle.
         HcOvrD = ((ChannelFlow(CulvNo) / AreaDown(CulvNo)) ^ 2 / (2 * Gravity))
-        HcOvrD = (HcOvrD + DischargeCoefficient(CulvNo)) / PRise(CulvNo)
+        HcOvrD = (HcOvrD + CritDepth(CulvNo)) / PRise(CulvNo)
         Exit Sub
     End Sub
     ''' <summary>
@@ -1172,14 +1171,14 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         GoTo 1
 3:
 
-        DischargeCoefficient(CulvNo) = PRise(CulvNo)
+        CritDepth(CulvNo) = PRise(CulvNo)
         AreaDown(CulvNo) = Math.PI * vol_ch ^ 2 * 0.25
         AreaDown(CulvNo) -= AreaOfEmbed
 2:
         Ndas = 0
-        DischargeCoefficient(CulvNo) = ea
+        CritDepth(CulvNo) = ea
         HcOvrD = ((ChannelFlow(CulvNo) / AreaDown(CulvNo)) ^ 2 / (2 * Gravity))
-        HcOvrD = (HcOvrD + DischargeCoefficient(CulvNo)) / PRise(CulvNo)
+        HcOvrD = (HcOvrD + CritDepth(CulvNo)) / PRise(CulvNo)
     End Sub
     ''' <summary>
     ''' Finds the first central angle, stepping 0.01 rad from 0.05, whose A·R^0.667 reaches Check =
@@ -1273,12 +1272,12 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         ' Critical depth 0.84·Span^0.22·(Q²/(g·Rise²))^0.25. With Gravity 32.2, Q = 50, rise 3 and
         ' span 4 it gives 1.95.
         dc = (Fee / (PRise(CulvNo) ^ 2)) ^ 0.25
-        DischargeCoefficient(CulvNo) = 0.84 * PSpan(CulvNo) ^ 0.22 * dc
+        CritDepth(CulvNo) = 0.84 * PSpan(CulvNo) ^ 0.22 * dc
 
-        If DischargeCoefficient(CulvNo) > PRise(CulvNo) Then DischargeCoefficient(CulvNo) = PRise(CulvNo)
-        If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + DischargeCoefficient(CulvNo)
-        If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + (DischargeCoefficient(CulvNo) + PRise(CulvNo)) / 2.0#
-        If HglDown(CulvNo) < InvD(CulvNo) + DischargeCoefficient(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + DischargeCoefficient(CulvNo)
+        If CritDepth(CulvNo) > PRise(CulvNo) Then CritDepth(CulvNo) = PRise(CulvNo)
+        If StartHG(CulvNo) = "Critical Depth" Then HglDown(CulvNo) = InvD(CulvNo) + CritDepth(CulvNo)
+        If StartHG(CulvNo) = "(dc+D)/2" Then HglDown(CulvNo) = InvD(CulvNo) + (CritDepth(CulvNo) + PRise(CulvNo)) / 2.0#
+        If HglDown(CulvNo) < InvD(CulvNo) + CritDepth(CulvNo) Then HglDown(CulvNo) = InvD(CulvNo) + CritDepth(CulvNo)
         If HglDown(CulvNo) >= PRise(CulvNo) + InvD(CulvNo) Then
             AreaDown(CulvNo) = Area_ch
             HrDn = UseB
@@ -1325,7 +1324,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         T = HglDown(CulvNo) - InvU(CulvNo)
         ' The search starts at the tailwater depth over the upstream invert, never below critical
         ' depth.
-        If T < DischargeCoefficient(CulvNo) Then T = DischargeCoefficient(CulvNo)
+        If T < CritDepth(CulvNo) Then T = CritDepth(CulvNo)
 
         T = T + 0.001
         GoTo 26
@@ -1383,7 +1382,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         Fin = 0
         GoTo 28
 34:
-        T = DischargeCoefficient(CulvNo)
+        T = CritDepth(CulvNo)
         Retry = -1
         GoTo 25
 35:
@@ -1540,13 +1539,13 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         TLess = 0
         D14 = 1000000
         ' Tcr takes the critical depth so it can be compared with T, which is a depth here.
-        Tcr = DischargeCoefficient(CulvNo)
+        Tcr = CritDepth(CulvNo)
 
         If HglDown(CulvNo) >= PRise(CulvNo) + InvU(CulvNo) Then Stp = 1 Else Stp = 0
         If HglDown(CulvNo) >= PRise(CulvNo) + InvU(CulvNo) Then GoTo 15
 
         d_ch = HglDown(CulvNo) - InvU(CulvNo)
-        If d_ch < DischargeCoefficient(CulvNo) Then d_ch = DischargeCoefficient(CulvNo)
+        If d_ch < CritDepth(CulvNo) Then d_ch = CritDepth(CulvNo)
         ' The first depth evaluated is 0.011 above the larger of the tailwater depth and critical
         ' depth. The search then steps by 0.01 up to PRise.
         T = d_ch + 0.001
@@ -1864,11 +1863,11 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         TLess = 0
         D14 = 1000000
         ' Tcr takes the critical depth, so the fallback test on T compares depths.
-        Tcr = DischargeCoefficient(CulvNo)
+        Tcr = CritDepth(CulvNo)
         If HglDown(CulvNo) >= PRise(CulvNo) + InvU(CulvNo) Then Stp = 1 Else Stp = 0
         If HglDown(CulvNo) >= PRise(CulvNo) + InvU(CulvNo) Then GoTo 15
         e = HglDown(CulvNo) - InvU(CulvNo)
-        If e < DischargeCoefficient(CulvNo) Then e = DischargeCoefficient(CulvNo)
+        If e < CritDepth(CulvNo) Then e = CritDepth(CulvNo)
         T = e + 0.001
         GoTo 14
 16:     T = T + 0.01
@@ -1925,7 +1924,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
     ''' <summary>
     ''' Searches from just past π, the springline, upward by 0.01 until specific energy rises.
     ''' Subtracting PRise makes ea zero at T = π, and subtracting HalfArea keeps only the
-    ''' area above the springline. Tcr and DischargeCoefficient both end holding the depth ea.
+    ''' area above the springline. Tcr and CritDepth both end holding the depth ea.
     ''' </summary>
     Public Sub CriticalArch()
 
@@ -1950,10 +1949,10 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
             T = T + 0.01
         Loop While T <= 6.283
 2:      Ndas = 0
-        DischargeCoefficient(CulvNo) = ea
-        Tcr = DischargeCoefficient(CulvNo)
+        CritDepth(CulvNo) = ea
+        Tcr = CritDepth(CulvNo)
         HcOvrD = ((ChannelFlow(CulvNo) / AreaDown(CulvNo)) ^ 2 / (2 * Gravity))
-        HcOvrD = (HcOvrD + DischargeCoefficient(CulvNo)) / PRise(CulvNo)
+        HcOvrD = (HcOvrD + CritDepth(CulvNo)) / PRise(CulvNo)
     End Sub
 
     ''' <summary>
@@ -2035,7 +2034,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
                     ' For boxes the search variable is a depth bounded by PRise, and Tcr becomes
                     ' the critical depth. For round pipes it is the central angle bounded by 6.28,
                     ' and Tcr stays the critical angle passed in.
-                    Tcr = DischargeCoefficient(X)
+                    Tcr = CritDepth(X)
             End Select
             VelDn = ChannelFlow(X) / ADn
             SfDn = ChannelFlow(X) * CulvertManningN(X) / (ManningEquationConstant * ADn * HrDn ^ 0.667)
@@ -2137,7 +2136,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         YJ(0) = HglUp(X) - InvU(X)
         AUp = AreaUp(X)
         VelUp = VelocityUp(X)
-        ElB = DischargeCoefficient(X) + InvU(X)
+        ElB = CritDepth(X) + InvU(X)
 
         ' The second pass walks downstream from critical depth at the inlet and tries only values
         ' below Tcr - 0.01. It builds the supercritical inlet-side profile YJ, MJ and HJ, indexed
@@ -2177,7 +2176,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
                         Wp = 2 * VINTA + PSpan(X)
                     End If
                     HrUp = AUp / Wp
-                    Tcr = DischargeCoefficient(X)
+                    Tcr = CritDepth(X)
             End Select
 
             VelUp = ChannelFlow(X) / AUp
@@ -2300,7 +2299,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
         ' Reaching here means no crossing was found. ElA and VelDn still hold the last point of
         ' the inlet-side pass, which lies at the outlet invert, so the outlet values are replaced
         ' by that supercritical profile.
-        If StartHG(X) = "Critical Depth" Or StartHG(X) = "Normal Depth" Or ElA - InvD(X) <= DischargeCoefficient(X) Then
+        If StartHG(X) = "Critical Depth" Or StartHG(X) = "Normal Depth" Or ElA - InvD(X) <= CritDepth(X) Then
             'No jump: use the supercritical profile at the outlet
             HglDown(X) = ElA
             VelocityDown(X) = VelDn
@@ -2315,7 +2314,7 @@ TestAngle:  If TCrown <= 6.28 Then GoTo NextAngle
             For J = 1 To Cv - 1
 
                 'Find where the depth first equals critical depth
-                If Math.Abs(Y(J) - DischargeCoefficient(X)) <= 0.01 * SIFeetFactor Then
+                If Math.Abs(Y(J) - CritDepth(X)) <= 0.01 * SIFeetFactor Then
                     JumpLocation(X) = J / Cv * CulvLength(X)
                     JmpLen(X) = Y(J) * 5
                     If JumpLocation(X) + JmpLen(X) > CulvLength(X) - 2 * SIFeetFactor Then JmpLen(X) = CulvLength(X) - JumpLocation(X) - 2 * SIFeetFactor

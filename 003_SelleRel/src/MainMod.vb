@@ -44,7 +44,7 @@ Module MainMod
     Friend JunctionLoss(), ChannelHgl(), ChannelEgl(), ChannelVelocity() As Single
     'Results
     Friend HglDown(), HglUp(), HglJunction(), EglDown(), EglUp(), EglJunction(), VelocityHeadDown(), VelocityHeadUp(), EnergySlopeUp(), EnergySlopeDown() As Single
-    Friend AreaDown(), AreaUp(), VelocityDown(), Froude(), VelocityUp(), NDepth(), DepthDown(), DepthUp(), DischargeCoefficient() As Single
+    Friend AreaDown(), AreaUp(), VelocityDown(), Froude(), VelocityUp(), NDepth(), DepthDown(), DepthUp(), CritDepth() As Single
     Friend HeadDropDelta As Single
     Friend FindNormal As Boolean            'true to find normal flow line
     'Jump section
@@ -155,7 +155,7 @@ Module MainMod
         ReDim QTop(Max), ChannelFlow(Max), QTotal(Max), ChannelEgl(Max), ChannelHgl(Max), ChannelVelocity(Max)
         ReDim HglJunction(Max), VelocityHeadDown(Max), VelocityHeadUp(Max), EglJunction(Max), EglDown(Max), EglUp(Max), EnergySlopeDown(Max), EnergySlopeUp(Max), AreaDown(Max)
         ReDim AreaUp(Max), VelocityDown(Max), Froude(Max), VelocityUp(Max), Jump(Max), NDepth(Max), DepthDown(Max), DepthUp(Max), HglDown(Max), HglUp(Max)
-        ReDim DischargeCoefficient(Max), JmpLen(Max), JumpLocation(Max), JunctionLoss(Max), HglJunction1(Max), HglJunction2(Max), VelocityHeadJunction1(Max), VelocityHeadJunction2(Max)
+        ReDim CritDepth(Max), JmpLen(Max), JumpLocation(Max), JunctionLoss(Max), HglJunction1(Max), HglJunction2(Max), VelocityHeadJunction1(Max), VelocityHeadJunction2(Max)
         ReDim ScourDepth(Max), ScourWidth(Max), ScourLength(Max), ScourVol(Max), ScourLoc(Max)
         Scour = False
         ReDim ScourApronD50(Max), ScourApronL(Max), ScourApronD(Max), ScourApronW(Max), ScourApronVel(Max), ScourApronClass(Max)

@@ -21,7 +21,7 @@ Partial Public Class MainWindow
 
         Dpth = DepthDown(CulvNo)
         TW = PRise(CulvNo)
-        If DepthDown(CulvNo) < DischargeCoefficient(CulvNo) Then TW = (TW + DepthDown(CulvNo)) * 0.5
+        If DepthDown(CulvNo) < CritDepth(CulvNo) Then TW = (TW + DepthDown(CulvNo)) * 0.5
 
         If Dpth < (TW * 0.4) Then Dpth = (TW * 0.4)
 

@@ -200,7 +200,7 @@ Partial Public Class MainWindow
         VelocityUp(CulvNo) = UpstreamVelocityTable(CulvNo, row)
         DepthDown(CulvNo) = DownstreamDepthTable(CulvNo, row)
         DepthUp(CulvNo) = UpstreamDepthTable(CulvNo, row)
-        DischargeCoefficient(CulvNo) = CriticalDepthTable(CulvNo, row)
+        CritDepth(CulvNo) = CriticalDepthTable(CulvNo, row)
         NDepth(CulvNo) = NormalDepthTable(CulvNo, row)
         ChannelHgl(CulvNo) = HglDownDepthTable(CulvNo, row)
         HglDown(CulvNo) = HglDownTable(CulvNo, row)

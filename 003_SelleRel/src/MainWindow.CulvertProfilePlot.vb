@@ -914,9 +914,9 @@ Partial Public Class MainWindow
                 Case "Known Elevation"
                     Ylbase = KnownElev(CulvNo)
                 Case "(dc+D)/2"
-                    Ylbase = InvD(CulvNo) + DepthOfEmbed + (DischargeCoefficient(CulvNo) + PRise(CulvNo)) * 0.5
+                    Ylbase = InvD(CulvNo) + DepthOfEmbed + (CritDepth(CulvNo) + PRise(CulvNo)) * 0.5
                 Case "Critical Depth"
-                    Ylbase = InvD(CulvNo) + DepthOfEmbed + DischargeCoefficient(CulvNo)
+                    Ylbase = InvD(CulvNo) + DepthOfEmbed + CritDepth(CulvNo)
                 Case "Normal Depth"
                     Ylbase = InvD(CulvNo) + DepthOfEmbed + NDepth(CulvNo)
                 Case Else
@@ -1450,10 +1450,10 @@ Partial Public Class MainWindow
                 chrKnot.StrokeDashArray = LineDashArray
                 sData = ""
                 ChartX1 = PD
-                ChartY1 = InvD(CulvNo) + DepthOfEmbed + DischargeCoefficient(CulvNo)
+                ChartY1 = InvD(CulvNo) + DepthOfEmbed + CritDepth(CulvNo)
                 sData = " M " & Convert.ToString(XCanvas(ChartX1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY1), CultureInfo.InvariantCulture)
                 ChartX2 = PU
-                ChartY2 = InvU(CulvNo) + DepthOfEmbed + DischargeCoefficient(CulvNo)
+                ChartY2 = InvU(CulvNo) + DepthOfEmbed + CritDepth(CulvNo)
                 sData = sData & " L " & Convert.ToString(XCanvas(ChartX2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(ChartY2), CultureInfo.InvariantCulture)
                 chrKnot.Data = Geometry.Parse(sData)
                 CanvasCu.Children.Add(chrKnot)

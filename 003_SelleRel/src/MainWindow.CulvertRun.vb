@@ -470,7 +470,7 @@ Partial Public Class MainWindow
                     UpstreamVelocityTable(CulvNo, n) = VelocityUp(CulvNo)
                     DownstreamDepthTable(CulvNo, n) = DepthDown(CulvNo)
                     UpstreamDepthTable(CulvNo, n) = DepthUp(CulvNo)
-                    CriticalDepthTable(CulvNo, n) = DischargeCoefficient(CulvNo)
+                    CriticalDepthTable(CulvNo, n) = CritDepth(CulvNo)
                     NormalDepthTable(CulvNo, n) = NDepth(CulvNo)
                     HglDownDepthTable(CulvNo, n) = ChannelHgl(CulvNo)
                     HglDownTable(CulvNo, n) = HglDown(CulvNo)

@@ -20,7 +20,7 @@ Public Class CulvertTests
         ' Manning A·R^(2/3) = 20·0.012/(1.486·0.1) gives yn = 1.079 and the minimum specific
         ' energy yc = 1.435, both found in 0.01 rad steps of the central angle.
         Assert.Equal(1.079, NDepth(1), 0.01)
-        Assert.Equal(1.435, DischargeCoefficient(1), 0.02)
+        Assert.Equal(1.435, CritDepth(1), 0.02)
         ' 20 cfs, outlet control: A = 0.78525·9 = 7.067, V = 2.830, hv = 0.1245,
         ' Sf = (20·0.012/(1.486·7.067·0.75^0.667))² = 0.000767, HW = 104 + 50·Sf + 0.5·hv
         ' (entrance loss 0.5) = 104.10; inlet control, 100.5 + 3·(0.0317·1.634² + 0.69 - 0.005),
