@@ -375,19 +375,19 @@ Partial Public Class MainWindow
     Public Sub UpdateChList()
         Dim ChIdArray As New System.Collections.ArrayList
         ChIdArray.Clear()
-        Dim ChHurr As String
+        Dim ChStr As String
         For ItemIndex = 1 To Max
             If ChannelId(ItemIndex) <> "" Then
                 ' Chr(13) splits each entry over two lines: number and name, then the indented
                 ' shape.
-                ChHurr = Format(ItemIndex, "#0") + " - " + ChannelId(ItemIndex) + Chr(13)
-                ChHurr = ChHurr + "      " + Channel.GetChShape(ChType(ItemIndex))
+                ChStr = Format(ItemIndex, "#0") + " - " + ChannelId(ItemIndex) + Chr(13)
+                ChStr = ChStr + "      " + Channel.GetChShape(ChType(ItemIndex))
             Else
                 ' Empty slots are still listed so list positions keep matching channel numbers.
                 ' For example, slot 3 gives "3 -", a line break and a space.
-                ChHurr = Format(ItemIndex, "0") + " -" + Chr(13) + " "
+                ChStr = Format(ItemIndex, "0") + " -" + Chr(13) + " "
             End If
-            ChIdArray.Add(ChHurr)
+            ChIdArray.Add(ChStr)
         Next
         ChlList.ItemsSource = ChIdArray
     End Sub
