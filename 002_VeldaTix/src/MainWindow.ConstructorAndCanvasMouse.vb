@@ -44,7 +44,7 @@ Partial Public Class MainWindow
     Private DoNotRefresh As Boolean = False
     Private PlanViewPond As Boolean = False
     Private UpperPondView As Boolean = True
-    ' State that this version shares with the window's oldest piece (MainWindow.3.xaml.vb, not built).
+    ' State that this version shares with the window's oldest piece (MainWindow.LifecycleAndCanvasMouse.vb, not built).
     Public ExitFromMenu As Boolean = False
     Public LetsCancel As Boolean = False
     Private WorkHt As Double = SystemParameters.WorkArea.Height
