@@ -340,7 +340,7 @@ Partial Public Class MainWindow
             For X = 1 To MaxHyd
                 GridTable.Rows.Add(New Row)
                 ' Rows are zero-based while X starts at 1.
-                GridTable.Rows(X - 1).Height = CDbl("28")
+                GridTable.Rows(X - 1).Height = 28
             Next
 
             ' Relies on the 12 columns and MaxHyd data rows created above.
@@ -368,7 +368,7 @@ Partial Public Class MainWindow
             Next
 
             ' Add Header with Flood Frequencies (year events)
-            RatModTable.ColumnHeaders.Rows(0).Height = CDbl("30")
+            RatModTable.ColumnHeaders.Rows(0).Height = 30
             RatModTable.ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
             RatModTable.ColumnHeaders.Rows(0).FontFamily = New Windows.Media.FontFamily("Arial Bold")
 
@@ -420,7 +420,7 @@ Partial Public Class MainWindow
 
             'Add Column Header Row, set row height
             GridQuickResults.ColumnHeaders.Rows.Add(New Row)
-            GridQuickResults.ColumnHeaders.Rows(0).Height = CDbl("28")
+            GridQuickResults.ColumnHeaders.Rows(0).Height = 28
             GridQuickResults.ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
             GridQuickResults.ColumnHeaders.Rows(0).FontFamily = New Windows.Media.FontFamily("Arial Bold")
             ' The same text in all three header cells, together with header merging on both the
@@ -457,7 +457,7 @@ Partial Public Class MainWindow
 
             'Add Column Header Row, set row height
             FPOptGrid.ColumnHeaders.Rows.Add(New Row)
-            FPOptGrid.ColumnHeaders.Rows(0).Height = CDbl("28")
+            FPOptGrid.ColumnHeaders.Rows(0).Height = 28
             FPOptGrid.ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
             FPOptGrid.ColumnHeaders.Rows(0).FontFamily = New Windows.Media.FontFamily("Arial Bold")
             FPOptGrid.ColumnHeaders.Rows(0).AllowMerging = True
