@@ -1,8 +1,0 @@
-Imports System.Windows
-Imports System.Windows.Controls
-
-Partial Public Class MainWindow
-
-    Inherits System.Windows.Window
-
-End Class
