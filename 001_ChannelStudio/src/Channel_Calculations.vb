@@ -166,7 +166,7 @@ Partial Public Class ReportViewer
             X3 = X2 : Y3 = Y1
             sData = sData & " L " & PtCh(X3, Y3)
             sData = sData & " L " & PtCh(X1, Y1)
-            WFP.Data = System.Windows.Media.Geometry.Parse(CStr(sData))
+            WFP.Data = System.Windows.Media.Geometry.Parse(sData)
             CanvasCh.Children.Add(WFP)
         End If
         '----------------------right side
@@ -251,7 +251,7 @@ Partial Public Class ReportViewer
                 X3 = StaInEffR(0, SNo) + Scx : Y3 = zM
                 sData = sData & " L " & PtCh(X3, Y3)
                 sData = sData & " L " & PtCh(X1, Y1)
-                WFP.Data = System.Windows.Media.Geometry.Parse(CStr(sData))
+                WFP.Data = System.Windows.Media.Geometry.Parse(sData)
                 CanvasCh.Children.Add(WFP)
                 IneffFlow = True
             End If

@@ -81,13 +81,13 @@ Partial Public Class ReportViewer
             For X = 1 To MaxSecPts
                 ' Slots with an elevation of zero or below are treated as empty and do not affect
                 ' the extents.
-                If CSng(StaEl(X, 1, Z)) > 0! Then
+                If StaEl(X, 1, Z) > 0! Then
 
-                    If CSng(StaEl(X, 0, Z)) > xMaxS Then xMaxS = CSng(StaEl(X, 0, Z))
+                    If StaEl(X, 0, Z) > xMaxS Then xMaxS = StaEl(X, 0, Z)
 
-                    If CSng(StaEl(X, 0, Z)) < xMinS Then xMinS = CSng(StaEl(X, 0, Z))
+                    If StaEl(X, 0, Z) < xMinS Then xMinS = StaEl(X, 0, Z)
 
-                    If CSng(StaEl(X, 1, Z)) > yMaxS Then yMaxS = CSng(StaEl(X, 1, Z))
+                    If StaEl(X, 1, Z) > yMaxS Then yMaxS = StaEl(X, 1, Z)
 
                 End If
 
@@ -113,7 +113,7 @@ Partial Public Class ReportViewer
                     If GrndSta(X) > xMaxS Then xMaxS = GrndSta(X)
                     If GrndEl(X) > yMaxS Then yMaxS = GrndEl(X)
                     If GrndEl(X) < yMinS Then yMinS = GrndEl(X)
-                    If Math.Abs(CSng(StaEl(X + 1, 1, SecNo)) - GrndEl(X)) > (0.5 * SIFt) Then GRNDSURF = True
+                    If Math.Abs(StaEl(X + 1, 1, SecNo) - GrndEl(X)) > (0.5 * SIFt) Then GRNDSURF = True
                 End If
             Next
         End If
@@ -176,7 +176,7 @@ Partial Public Class ReportViewer
                         If tHtMn = 0! Then
                             tHtMn = Fix(Scy)
                             If tHtMn = 0! Then
-                                Scy = (CSng(YMx) - CSng(BeginY)) / TICS
+                                Scy = (YMx - CSng(BeginY)) / TICS
                                 tHtMn = CSng(Fix(Scy / 0.5) * 0.5)
                                 If tHtMn = 0! Then
                                     tHtMn = 0.25
@@ -523,42 +523,42 @@ Partial Public Class ReportViewer
                     ' LastEmergedPoint and EmergePointR keep the left and right water edges of the
                     ' last stretch for the energy line and for bridge scour.
                     For X = 1 To MaxSecPts
-                        If CSng(StaEl(X, 0, SNo)) > 0! Or CSng(StaEl(X, 1, SNo)) > 0! Then
-                            If YL > CSng(StaEl(X, 1, SNo)) And X > 1 Then
-                                If YL <= CSng(StaEl(X - 1, 1, SNo)) Then
+                        If StaEl(X, 0, SNo) > 0! Or StaEl(X, 1, SNo) > 0! Then
+                            If YL > StaEl(X, 1, SNo) And X > 1 Then
+                                If YL <= StaEl(X - 1, 1, SNo) Then
                                     ' Crossing on a falling bank, measured back from point X.
                                     ' Example: (100, 52) to (110, 48) with YL 50 gives dX = 10 *
                                     ' (50 - 48) / 4 = 5, so the water edge is at station 105.
-                                    dX = CSng(StaEl(X, 0, SNo)) - CSng(StaEl(X - 1, 0, SNo))
-                                    dX = dX * (YL - CSng(StaEl(X, 1, SNo)))
-                                    dX = dX / Math.Abs((CSng(StaEl(X, 1, SNo))) - CSng(StaEl(X - 1, 1, SNo)))
+                                    dX = StaEl(X, 0, SNo) - StaEl(X - 1, 0, SNo)
+                                    dX = dX * (YL - StaEl(X, 1, SNo))
+                                    dX = dX / Math.Abs((StaEl(X, 1, SNo)) - StaEl(X - 1, 1, SNo))
                                     LY1 = YL
-                                    LX1 = CSng(StaEl(X, 0, SNo)) - dX
+                                    LX1 = StaEl(X, 0, SNo) - dX
                                     LimitSecFlow = True
                                 Else
-                                    LY1 = CSng(StaEl(X, 1, SNo))
-                                    LX1 = CSng(StaEl(X, 0, SNo))
+                                    LY1 = StaEl(X, 1, SNo)
+                                    LX1 = StaEl(X, 0, SNo)
                                     If LY1 = YL Then LimitSecFlow = True
                                 End If
-                            ElseIf YL <= CSng(StaEl(X, 1, SNo)) And X > 1 And YL > CSng(StaEl(X - 1, 1, SNo)) Then
-                                If YL < CSng(StaEl(X, 1, SNo)) Then
+                            ElseIf YL <= StaEl(X, 1, SNo) And X > 1 And YL > StaEl(X - 1, 1, SNo) Then
+                                If YL < StaEl(X, 1, SNo) Then
                                     ' Crossing on a rising bank, measured forward from point X -
                                     ' 1. Example: (200, 48) to (210, 52) with YL 50 gives dX = 5,
                                     ' so the water edge is at station 205.
-                                    dX = CSng(StaEl(X, 0, SNo)) - CSng(StaEl(X - 1, 0, SNo))
-                                    dX = dX * (YL - CSng(StaEl(X - 1, 1, SNo)))
-                                    dX = dX / ((CSng(StaEl(X, 1, SNo))) - CSng(StaEl(X - 1, 1, SNo)))
+                                    dX = StaEl(X, 0, SNo) - StaEl(X - 1, 0, SNo)
+                                    dX = dX * (YL - StaEl(X - 1, 1, SNo))
+                                    dX = dX / ((StaEl(X, 1, SNo)) - StaEl(X - 1, 1, SNo))
                                     LY1 = YL
-                                    LX1 = CSng(StaEl(X - 1, 0, SNo)) + dX
+                                    LX1 = StaEl(X - 1, 0, SNo) + dX
                                     NewFlagA = True
                                 Else
-                                    LY1 = CSng(StaEl(X, 1, SNo))
-                                    LX1 = CSng(StaEl(X, 0, SNo))
+                                    LY1 = StaEl(X, 1, SNo)
+                                    LX1 = StaEl(X, 0, SNo)
                                     NewFlagA = True
                                 End If
-                            ElseIf YL = CSng(StaEl(X, 1, SNo)) Then
-                                LY1 = CSng(StaEl(X, 1, SNo))
-                                LX1 = CSng(StaEl(X, 0, SNo))
+                            ElseIf YL = StaEl(X, 1, SNo) Then
+                                LY1 = StaEl(X, 1, SNo)
+                                LX1 = StaEl(X, 0, SNo)
                                 LimitSecFlow = True
                             End If
 
@@ -569,8 +569,8 @@ Partial Public Class ReportViewer
                                     Y1 = LY1
                                     sData = sData + " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
                                     LastEmergedPoint = LX1
-                                    LY1 = CSng(StaEl(X, 1, SNo))
-                                    LX1 = CSng(StaEl(X, 0, SNo))
+                                    LY1 = StaEl(X, 1, SNo)
+                                    LX1 = StaEl(X, 0, SNo)
                                     LimitSecFlow = False
                                 End If
 
@@ -772,8 +772,8 @@ Partial Public Class ReportViewer
         ' The move goes to the first point at its raw station, while every vertex is drawn at
         ' station + Scx. The result is a flat lead-in one Scx long at the left end. The matching
         ' lead-out is the final segment, which ends one Scx past the last shifted point.
-        X1 = CSng(StaEl(1, 0, SNo))
-        Y1 = CSng(StaEl(1, 1, SNo))
+        X1 = StaEl(1, 0, SNo)
+        Y1 = StaEl(1, 1, SNo)
         sData = " M " & Convert.ToString(XCanvasCh(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasCh(Y1), CultureInfo.InvariantCulture)
         For X = 1 To MaxSecPts
             X2 = StaEl(X, 0, SNo)
@@ -1134,13 +1134,13 @@ Partial Public Class ReportViewer
         ' positive. This is the last step, so the early exit skips nothing else.
         MaxPoints = 0
         For X = 1 To MaxSecPts
-            If CSng(StaEl(X, 0, SNo)) > 0! And CSng(StaEl(X, 1, SNo)) > 0! Then MaxPoints += 1
+            If StaEl(X, 0, SNo) > 0! And StaEl(X, 1, SNo) > 0! Then MaxPoints += 1
         Next
         If MaxPoints > 25 Then Exit Sub
         For X = 1 To MaxSecPts
-            X2 = CSng(StaEl(X, 0, SNo)) + Scx
-            Y2 = CSng(StaEl(X, 1, SNo))
-            If CSng(StaEl(X, 0, SNo)) > 0! Or Y2 > 0! Then
+            X2 = StaEl(X, 0, SNo) + Scx
+            Y2 = StaEl(X, 1, SNo)
+            If StaEl(X, 0, SNo) > 0! Or Y2 > 0! Then
                 PathXY = New Windows.Shapes.Ellipse
                 PathXY = New Windows.Shapes.Ellipse
                 PathXY.Stroke = Windows.Media.Brushes.DarkRed

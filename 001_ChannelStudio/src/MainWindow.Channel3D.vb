@@ -83,7 +83,7 @@ Partial Public Class MainWindow
 
             ' TotDist3D is the river-station span of the range. Stations 100 and 1250 give 1150.
             For X = StartSec3D To EndSec3D
-                TotDist3D = CSng(RiverSta(EndSec3D) - RiverSta(StartSec3D))
+                TotDist3D = RiverSta(EndSec3D) - RiverSta(StartSec3D)
             Next
 
             For X = StartSec3D To EndSec3D
@@ -626,10 +626,10 @@ JumpRight:
                             Select Case K
                                 Case 1
                                     WSEl = HgJ1(MainMod.X)
-                                    JmpSta = CSng(RiverSta(XDn) + JmpLoc(MainMod.X) + JmpLen(MainMod.X))
+                                    JmpSta = RiverSta(XDn) + JmpLoc(MainMod.X) + JmpLen(MainMod.X)
                                 Case 2
                                     WSEl = HgJ2(MainMod.X)
-                                    JmpSta = CSng(RiverSta(XDn) + JmpLoc(MainMod.X))
+                                    JmpSta = RiverSta(XDn) + JmpLoc(MainMod.X)
                             End Select
 
                             For Z = 1 To MaxSecPts
@@ -659,10 +659,10 @@ JumpRight:
                             Select Case K
                                 Case 3
                                     WSEl = HgJ2(MainMod.X)
-                                    JmpSta = CSng(RiverSta(XDn) + JmpLoc(MainMod.X))
+                                    JmpSta = RiverSta(XDn) + JmpLoc(MainMod.X)
                                 Case 4
                                     WSEl = HgJ1(MainMod.X)
-                                    JmpSta = CSng(RiverSta(XDn) + JmpLoc(MainMod.X) + JmpLen(MainMod.X))
+                                    JmpSta = RiverSta(XDn) + JmpLoc(MainMod.X) + JmpLen(MainMod.X)
                             End Select
 
                             WSSta = 0

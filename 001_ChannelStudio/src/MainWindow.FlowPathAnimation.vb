@@ -35,30 +35,30 @@ Partial Public Class MainWindow
                     Case "Channel"
                         ' The plotted line sits below the hydraulic grade line by the section's
                         ' centroid depth.
-                        EndHGL = CSng(ChHGL(s) - CentroidY(s))
-                        StartHGL = CSng(ChHGL(s + 1) - CentroidY(s + 1))
+                        EndHGL = ChHGL(s) - CentroidY(s)
+                        StartHGL = ChHGL(s + 1) - CentroidY(s + 1)
 
-                        X1 = XCanvasPr(CSng(RiverSta(s + 1)))
+                        X1 = XCanvasPr(RiverSta(s + 1))
                         Y1 = YCanvasPr(StartHGL)
                         Ch4 = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
                         If Jump(s + 1) = True Then
                             ' Bed slope of the reach. Inverts of 101.0 and 100.0 at stations 1100
                             ' and 1000 give 0.01.
-                            Grade = CSng(ChInvEl(s + 1) - ChInvEl(s))
-                            Grade = CSng(Grade / (RiverSta(s + 1) - RiverSta(s)))
-                            NewHGL = CSng(ChInvEl(s) + Grade * (JmpLoc(s + 1) + JmpLen(s + 1)))
+                            Grade = ChInvEl(s + 1) - ChInvEl(s)
+                            Grade = Grade / (RiverSta(s + 1) - RiverSta(s))
+                            NewHGL = ChInvEl(s) + Grade * (JmpLoc(s + 1) + JmpLen(s + 1))
                             ' Takes the point midway between the bed at the jump end and HgJ1. A
                             ' bed of 100.2 and an HgJ1 of 102.2 give 101.2.
                             NewHGL = CSng((NewHGL) + (HgJ1(s + 1) - (NewHGL)) * 0.5)   'Half of the hyd jump
                             ' The straight part ends at the downstream end of the jump, measured
                             ' from station s.
-                            X2 = XCanvasPr(CSng(RiverSta(s) + JmpLoc(s + 1) + JmpLen(s + 1)))
+                            X2 = XCanvasPr(RiverSta(s) + JmpLoc(s + 1) + JmpLen(s + 1))
                             Y2 = YCanvasPr(NewHGL)
 
                             Ch4 = Ch4 + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
-                            X2 = XCanvasPr(CSng(RiverSta(s)))
-                            Y2 = YCanvasPr(CSng(ChHGL(s) - CentroidY(s)))
+                            X2 = XCanvasPr(RiverSta(s))
+                            Y2 = YCanvasPr(ChHGL(s) - CentroidY(s))
                             ' Both control points share one X, halfway between station s and the
                             ' jump end, so the curve bends there before it meets section s.
                             EndX = XCanvasPr(CSng(RiverSta(s) + (JmpLoc(s + 1) + JmpLen(s + 1)) * 0.5))
@@ -68,7 +68,7 @@ Partial Public Class MainWindow
                             ' Cubic Bezier that ends at section s, on that section's own line.
                             Ch4 = Ch4 + " C " + Convert.ToString(EndX, CultureInfo.InvariantCulture) + "," + Convert.ToString(StartY, CultureInfo.InvariantCulture) + "," + Convert.ToString(StartX, CultureInfo.InvariantCulture) + "," + Convert.ToString(EndY, CultureInfo.InvariantCulture) + "," + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Else
-                            X2 = XCanvasPr(CSng(RiverSta(s)))
+                            X2 = XCanvasPr(RiverSta(s))
                             Y2 = YCanvasPr(EndHGL)
                             Ch4 = Ch4 + " L " + Convert.ToString(X2, CultureInfo.InvariantCulture) + "," + Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         End If

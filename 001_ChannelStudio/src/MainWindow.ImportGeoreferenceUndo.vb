@@ -475,8 +475,8 @@ Partial Public Class MainWindow
         If n = 1 Then
             ' Special case: Bezier curve is a straight line.
             ReDim firstControlPoints(0)
-            firstControlPoints(0).X = CDbl((2 * knots(0).X + knots(1).X)) / 3
-            firstControlPoints(0).Y = CDbl((2 * knots(0).Y + knots(1).Y)) / 3
+            firstControlPoints(0).X = (2 * knots(0).X + knots(1).X) / 3
+            firstControlPoints(0).Y = (2 * knots(0).Y + knots(1).Y) / 3
             ReDim secondControlPoints(0)
             secondControlPoints(0).X = 2 * firstControlPoints(0).X - knots(0).X
             secondControlPoints(0).Y = 2 * firstControlPoints(0).Y - knots(0).Y
@@ -493,7 +493,7 @@ Partial Public Class MainWindow
         ' The first row is the free-end condition at the start knot. The last row's
         ' (8K(n-1)+K(n))/2 pairs with the 3.5 diagonal in GetFirstControlPoints.
         rhs(0) = knots(0).X + 2 * knots(1).X
-        rhs(n - 1) = CDbl((8 * knots(n - 1).X + knots(n).X)) / 2.0
+        rhs(n - 1) = (8 * knots(n - 1).X + knots(n).X) / 2.0
         ' Get first control points X-values
         Dim x As Double() = GetFirstControlPoints(rhs)
 
@@ -502,7 +502,7 @@ Partial Public Class MainWindow
             rhs(i) = 4 * knots(i).Y + 2 * knots(i + 1).Y
         Next
         rhs(0) = knots(0).Y + 2 * knots(1).Y
-        rhs(n - 1) = CDbl((8 * knots(n - 1).Y + knots(n).Y)) / 2.0
+        rhs(n - 1) = (8 * knots(n - 1).Y + knots(n).Y) / 2.0
         ' Get first control points Y-values
         Dim y As Double() = GetFirstControlPoints(rhs)
 
@@ -518,7 +518,7 @@ Partial Public Class MainWindow
             Else
                 ' The last segment's second control point is the midpoint of the end knot and its
                 ' first control point.
-                secondControlPoints(i) = New Point(CDbl((knots(n).X + x(n - 1))) / 2, CDbl((knots(n).Y + y(n - 1))) / 2)
+                secondControlPoints(i) = New Point((knots(n).X + x(n - 1)) / 2, (knots(n).Y + y(n - 1)) / 2)
             End If
         Next
     End Sub

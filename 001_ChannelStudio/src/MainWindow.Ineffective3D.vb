@@ -104,14 +104,14 @@ Partial Public Class MainWindow
                                 ' Dy -10, Dist -5 and ZPos 95.
                                 Dy = CSng(StaEl(X - 1, 1, SNo) - StaEl(X, 1, SNo))
                                 Dx = CSng(Math.Abs(StaEl(X, 0, SNo) - StaEl(X - 1, 0, SNo)))
-                                Dist = CSng(StaEl(X, 0, SNo) - StaInEffL(0, SNo))
+                                Dist = StaEl(X, 0, SNo) - StaInEffL(0, SNo)
                                 Dist = CSng((Dist * Dy) / Dx)
-                                ZPos = CSng(StaEl(X, 1, SNo) + Dist)
+                                ZPos = StaEl(X, 1, SNo) + Dist
                                 If ZPos > YPlot Then
                                     X2 = X1
                                     Y2 = Y1
                                 Else
-                                    XPos = CSng(StaInEffL(0, SNo))
+                                    XPos = StaInEffL(0, SNo)
                                     X2 = XPos
                                     Y2 = ZPos
                                 End If
@@ -122,8 +122,8 @@ Partial Public Class MainWindow
                             Else
                                 ' Reached when the point before X is also right of the ineffective
                                 ' station, so X's own elevation is used without interpolation.
-                                ZPos = CSng(StaEl(X, 1, SNo))
-                                XPos = CSng(StaInEffL(0, SNo))
+                                ZPos = StaEl(X, 1, SNo)
+                                XPos = StaInEffL(0, SNo)
                                 PC += 1
                                 PBack(PC).X = XPos
                                 PBack(PC).Y = ZPos
@@ -161,11 +161,11 @@ Partial Public Class MainWindow
                                     Dist *= YPlot - StaEl(X, 1, SNo - 1)
                                     Dist /= Math.Abs(StaEl(X, 1, SNo - 1) - StaEl(X - 1, 1, SNo - 1))
                                     ZPos = YPlot
-                                    XPos = CSng(StaEl(X, 0, SNo - 1) - Dist)
+                                    XPos = StaEl(X, 0, SNo - 1) - Dist
                                     Exit For
                                 Else 'Left abutment is a ray
                                     ZPos = YPlot
-                                    XPos = CSng(StaEl(X, 0, SNo - 1))
+                                    XPos = StaEl(X, 0, SNo - 1)
                                     Exit For
                                 End If
                             End If
@@ -181,14 +181,14 @@ Partial Public Class MainWindow
                                 If StaEl(X - 1, 0, SNo - 1) <= StaInEffL(0, SNo - 1) Then
                                     Dy = CSng(StaEl(X - 1, 1, SNo - 1) - StaEl(X, 1, SNo - 1))
                                     Dx = CSng(Math.Abs(StaEl(X, 0, SNo - 1) - StaEl(X - 1, 0, SNo - 1)))
-                                    Dist = CSng(StaEl(X, 0, SNo - 1) - StaInEffL(0, SNo - 1))
+                                    Dist = StaEl(X, 0, SNo - 1) - StaInEffL(0, SNo - 1)
                                     Dist = CSng((Dist * Dy) / Dx)
-                                    ZPos = CSng(StaEl(X, 1, SNo - 1) + Dist)
+                                    ZPos = StaEl(X, 1, SNo - 1) + Dist
                                     If ZPos > YPlot Then
                                         X2 = X1
                                         Y2 = Y1
                                     Else
-                                        XPos = CSng(StaInEffL(0, SNo - 1))
+                                        XPos = StaInEffL(0, SNo - 1)
                                         X2 = XPos
                                         Y2 = ZPos
                                     End If
@@ -196,8 +196,8 @@ Partial Public Class MainWindow
                                     AbutPoints(2).Y = ZPos
                                     Exit For
                                 Else
-                                    ZPos = CSng(StaEl(X, 1, SNo - 1))
-                                    XPos = CSng(StaInEffL(0, SNo - 1))
+                                    ZPos = StaEl(X, 1, SNo - 1)
+                                    XPos = StaInEffL(0, SNo - 1)
                                     AbutPoints(2).X = XPos
                                     AbutPoints(2).Y = ZPos
                                     X2 = XPos
@@ -343,16 +343,16 @@ Partial Public Class MainWindow
                             If StaEl(X - 1, 0, SNo) <= StaInEffR(0, SNo) Then
                                 Dy = CSng(StaEl(X - 1, 1, SNo) - StaEl(X, 1, SNo))
                                 Dx = CSng(Math.Abs(StaEl(X, 0, SNo) - StaEl(X - 1, 0, SNo)))
-                                Dist = CSng(StaEl(X, 0, SNo) - StaInEffR(0, SNo))
+                                Dist = StaEl(X, 0, SNo) - StaInEffR(0, SNo)
                                 Dist = CSng((Dist * Dy) / Dx)
-                                ZPos = CSng(StaEl(X, 1, SNo) + Dist)
+                                ZPos = StaEl(X, 1, SNo) + Dist
                                 ' Ground at the ineffective station lies above the block top, so
                                 ' no start point is added. PC stays 0 and the ground-point loop is
                                 ' skipped.
                                 If ZPos > YPlot Then
                                     Exit For
                                 End If
-                                XPos = CSng(StaInEffR(0, SNo))
+                                XPos = StaInEffR(0, SNo)
                                 X1 = XPos
                                 Y1 = ZPos
                                 PC += 1
@@ -360,8 +360,8 @@ Partial Public Class MainWindow
                                 PBack(PC).Y = ZPos
                                 Exit For
                             Else
-                                ZPos = CSng(StaEl(X, 1, SNo))
-                                XPos = CSng(StaInEffR(0, SNo))
+                                ZPos = StaEl(X, 1, SNo)
+                                XPos = StaInEffR(0, SNo)
                                 X1 = XPos
                                 Y1 = ZPos
                                 PC += 1
@@ -380,8 +380,8 @@ Partial Public Class MainWindow
                     For X = Z To MaxSecPts
                         If StaEl(X, 0, SNo) > 0 Or StaEl(X, 1, SNo) > 0 Then
                             If YPlot > StaEl(X, 1, SNo) And StaEl(X, 0, SNo) > StaInEffR(0, SNo) Then
-                                ZPos = CSng(StaEl(X, 1, SNo))
-                                XPos = CSng(StaEl(X, 0, SNo))
+                                ZPos = StaEl(X, 1, SNo)
+                                XPos = StaEl(X, 0, SNo)
                                 X2 = XPos
                                 Y2 = ZPos
                                 PC += 1
@@ -407,10 +407,10 @@ Partial Public Class MainWindow
                                 ' Interpolates forward from point X - 1 to elevation YPlot. For
                                 ' example, (80,95) to (90,105) with YPlot 100 gives Dist 5 and
                                 ' XPos 85.
-                                Dist = CSng(StaEl(X, 0, SNo) - StaEl(X - 1, 0, SNo))
-                                Dist = CSng((Dist * (YPlot - StaEl(X - 1, 1, SNo))) / Math.Abs(StaEl(X, 1, SNo) - StaEl(X - 1, 1, SNo)))
-                                ZPos = CSng(YPlot)
-                                XPos = CSng(StaEl(X - 1, 0, SNo) + Dist)
+                                Dist = StaEl(X, 0, SNo) - StaEl(X - 1, 0, SNo)
+                                Dist = (Dist * (YPlot - StaEl(X - 1, 1, SNo))) / Math.Abs(StaEl(X, 1, SNo) - StaEl(X - 1, 1, SNo))
+                                ZPos = YPlot
+                                XPos = StaEl(X - 1, 0, SNo) + Dist
                                 PC += 1
                                 PBack(PC).X = XPos
                                 PBack(PC).Y = ZPos
@@ -418,8 +418,8 @@ Partial Public Class MainWindow
                             Else
                                 ' Point X - 1 is already above the block top, so X's station is
                                 ' used as the water edge.
-                                ZPos = CSng(YPlot)
-                                XPos = CSng(StaEl(X, 0, SNo))
+                                ZPos = YPlot
+                                XPos = StaEl(X, 0, SNo)
                                 PC += 1
                                 PBack(PC).X = XPos
                                 PBack(PC).Y = ZPos
@@ -456,21 +456,21 @@ Partial Public Class MainWindow
                                 If StaEl(X - 1, 0, SNo - 1) <= StaInEffR(0, SNo - 1) Then
                                     Dy = CSng(StaEl(X - 1, 1, SNo - 1) - StaEl(X, 1, SNo - 1))
                                     Dx = CSng(Math.Abs(StaEl(X, 0, SNo - 1) - StaEl(X - 1, 0, SNo - 1)))
-                                    Dist = CSng(StaEl(X, 0, SNo - 1) - StaInEffR(0, SNo - 1))
+                                    Dist = StaEl(X, 0, SNo - 1) - StaInEffR(0, SNo - 1)
                                     Dist = CSng((Dist * Dy) / Dx)
-                                    ZPos = CSng(StaEl(X, 1, SNo - 1) + Dist)
+                                    ZPos = StaEl(X, 1, SNo - 1) + Dist
                                     If ZPos > YPlot Then
                                         Exit For
                                     End If
-                                    XPos = CSng(StaInEffR(0, SNo - 1))
+                                    XPos = StaInEffR(0, SNo - 1)
                                     X1 = XPos
                                     Y1 = ZPos
                                     AbutPoints(1).X = XPos
                                     AbutPoints(1).Y = ZPos
                                     Exit For
                                 Else
-                                    ZPos = CSng(StaEl(X, 1, SNo - 1))
-                                    XPos = CSng(StaInEffR(0, SNo - 1))
+                                    ZPos = StaEl(X, 1, SNo - 1)
+                                    XPos = StaInEffR(0, SNo - 1)
                                     X1 = XPos
                                     Y1 = ZPos
                                     AbutPoints(1).X = XPos
@@ -492,16 +492,16 @@ Partial Public Class MainWindow
                         If StaEl(X, 0, SNo - 1) >= AbL3D And StaEl(X, 1, SNo - 1) > 0 Then
                             If YPlot <= StaEl(X, 1, SNo - 1) And X > 1 Then
                                 If YPlot >= StaEl(X - 1, 1, SNo - 1) Then
-                                    Dist = CSng(StaEl(X, 0, SNo - 1) - StaEl(X - 1, 0, SNo - 1))
-                                    Dist = CSng((Dist * (YPlot - StaEl(X - 1, 1, SNo - 1))) / Math.Abs(StaEl(X, 1, SNo - 1) - StaEl(X - 1, 1, SNo - 1)))
-                                    ZPos = CSng(YPlot)
-                                    XPos = CSng(StaEl(X - 1, 0, SNo - 1) + Dist)
+                                    Dist = StaEl(X, 0, SNo - 1) - StaEl(X - 1, 0, SNo - 1)
+                                    Dist = (Dist * (YPlot - StaEl(X - 1, 1, SNo - 1))) / Math.Abs(StaEl(X, 1, SNo - 1) - StaEl(X - 1, 1, SNo - 1))
+                                    ZPos = YPlot
+                                    XPos = StaEl(X - 1, 0, SNo - 1) + Dist
                                     AbutPoints(2).X = XPos
                                     AbutPoints(2).Y = ZPos
                                     Exit For
                                 Else
-                                    ZPos = CSng(YPlot)
-                                    XPos = CSng(StaEl(X, 0, SNo - 1))
+                                    ZPos = YPlot
+                                    XPos = StaEl(X, 0, SNo - 1)
                                     AbutPoints(2).X = XPos
                                     AbutPoints(2).Y = ZPos
                                     Exit For

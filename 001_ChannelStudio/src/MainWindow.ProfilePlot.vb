@@ -406,13 +406,13 @@ Partial Public Class MainWindow
                 If StaEl(Y, 0, StartSecProf) = BStaL(StartSecProf) Then
                     Select Case SectionType(StartSecProf)
                         Case "Channel"
-                            X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+                            X1 = XCanvasPr(RiverSta(StartSecProf))
                             Y1 = YCanvasPr(StaEl(Y, 1, StartSecProf))
                             ' Only a Channel or Bridge start section writes the opening M command
                             ' that the later L segments build on.
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Case "Bridge"
-                            X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+                            X1 = XCanvasPr(RiverSta(StartSecProf))
                             Y1 = YCanvasPr(StaEl(Y, 1, StartSecProf))
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             X2 = XCanvasPr(CSng(RiverSta(StartSecProf) + 0.5 * BrWid(StartSecProf)))
@@ -429,7 +429,7 @@ Partial Public Class MainWindow
                     If StaEl(Y, 0, Z) = BStaL(Z) Then
                         Select Case SectionType(Z)
                             Case "Channel"
-                                X2 = XCanvasPr(CSng(RiverSta(Z)))
+                                X2 = XCanvasPr(RiverSta(Z))
                                 Y2 = YCanvasPr(StaEl(Y, 1, Z))
                                 If SectionType(Z - 1) = "Culvert" Then
                                     sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -461,11 +461,11 @@ Partial Public Class MainWindow
                 If StaEl(Y, 0, StartSecProf) = BStaR(StartSecProf) Then
                     Select Case SectionType(StartSecProf)
                         Case "Channel"
-                            X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+                            X1 = XCanvasPr(RiverSta(StartSecProf))
                             Y1 = YCanvasPr(StaEl(Y, 1, StartSecProf))
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                         Case "Bridge"
-                            X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+                            X1 = XCanvasPr(RiverSta(StartSecProf))
                             Y1 = YCanvasPr(StaEl(Y, 1, StartSecProf))
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             X2 = XCanvasPr(CSng(RiverSta(StartSecProf) + 0.5 * BrWid(StartSecProf)))
@@ -482,7 +482,7 @@ Partial Public Class MainWindow
                     If StaEl(Y, 0, Z) = BStaR(Z) Then
                         Select Case SectionType(Z)
                             Case "Channel"
-                                X2 = XCanvasPr(CSng(RiverSta(Z)))
+                                X2 = XCanvasPr(RiverSta(Z))
                                 Y2 = YCanvasPr(StaEl(Y, 1, Z))
                                 If SectionType(Z - 1) = "Culvert" Then
                                     sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -523,7 +523,7 @@ Partial Public Class MainWindow
         ' its plus half.
         If SectionType(StartSecProf) = "Bridge" Or SectionType(StartSecProf) = "Culvert" Or SectionType(StartSecProf) = "Weir" Then
             If SectionType(StartSecProf) = "Culvert" Then
-                X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+                X1 = XCanvasPr(RiverSta(StartSecProf))
                 Y1 = YCanvasPr(CSng(InvD(StartSecProf) + 0.5 * BrWid(StartSecProf) * SLInv(StartSecProf)))
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 NN = NN + 1
@@ -542,7 +542,7 @@ Partial Public Class MainWindow
                 VX(NN) = X2
                 VY(NN) = Y2
             Else
-                X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+                X1 = XCanvasPr(RiverSta(StartSecProf))
                 Y1 = YCanvasPr(ChInvEl(StartSecProf))
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 NN = NN + 1
@@ -561,7 +561,7 @@ Partial Public Class MainWindow
             End If
 
         Else
-            X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+            X1 = XCanvasPr(RiverSta(StartSecProf))
             Y1 = YCanvasPr(ChInvEl(StartSecProf))
             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             NN = NN + 1
@@ -577,7 +577,7 @@ Partial Public Class MainWindow
                     ' The last plotted section stops at its own station, so the band does not run
                     ' past the right end of the range.
                     If Z = EndSecProf Then
-                        X2 = XCanvasPr(CSng(RiverSta(Z)))
+                        X2 = XCanvasPr(RiverSta(Z))
                     Else
                         X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                     End If
@@ -602,7 +602,7 @@ Partial Public Class MainWindow
                     VX(NN) = X2
                     VY(NN) = Y2
                     If Z = EndSecProf Then
-                        X2 = XCanvasPr(CSng(RiverSta(Z)))
+                        X2 = XCanvasPr(RiverSta(Z))
                         Y2 = YCanvasPr(CSng(InvD(Z) + 0.5 * BrWid(Z) * SLInv(Z)))
                     Else
                         X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
@@ -616,7 +616,7 @@ Partial Public Class MainWindow
                     VY(NN) = Y2
 
                 Case Else
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                     Y2 = YCanvasPr(ChInvEl(Z))
                     sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                     NN = NN + 1
@@ -659,15 +659,15 @@ Partial Public Class MainWindow
                 End Select
                 CulvBorderPath.Stroke = System.Windows.Media.Brushes.Gray
                 If Z = StartSecProf Then
-                    X1 = XCanvasPr(CSng(RiverSta(Z)))
+                    X1 = XCanvasPr(RiverSta(Z))
                     Y1 = YCanvasPr(CSng(InvD(Z) + SLInv(Z) * BrWid(Z) * 0.5 + PRise(Z)))
                 Else
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
-                    Y1 = YCanvasPr(CSng(InvD(Z) + PRise(Z)))
+                    Y1 = YCanvasPr(InvD(Z) + PRise(Z))
                 End If
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                     Y2 = YCanvasPr(CSng(InvD(Z) + SLInv(Z) * BrWid(Z) * 0.5 + PRise(Z)))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
@@ -675,7 +675,7 @@ Partial Public Class MainWindow
                 End If
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                     Y2 = YCanvasPr(CSng(InvD(Z) + SLInv(Z) * BrWid(Z) * 0.5))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
@@ -723,7 +723,7 @@ Partial Public Class MainWindow
             Dim p2 As Single
             Dim Bth As Single
             Dim SLeft As Single
-            X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+            X1 = XCanvasPr(RiverSta(StartSecProf))
             Y1 = YCanvasPr(ChHGL(StartSecProf))
             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For Z = StartSecProf + 1 To EndSecProf
@@ -783,7 +783,7 @@ Partial Public Class MainWindow
                             X3 = XCanvasPr(CSng(SLeft + (RiverSta(Z) - SLeft) * 0.5))
                             Wid2 = YCanvasPr(ChHGL(Z))
                             X4 = X3
-                            X2 = XCanvasPr(CSng(RiverSta(Z)))
+                            X2 = XCanvasPr(RiverSta(Z))
                             Y2 = Wid2
                             sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Else
@@ -795,10 +795,10 @@ Partial Public Class MainWindow
                                 Wid2 = YCanvasPr(ChHGL(Z))
                                 X4 = XCanvasPr(CSng(RiverSta(Z - 1) + (RiverSta(Z) - RiverSta(Z - 1)) * 0.5))
                                 Y2 = Wid2
-                                X2 = XCanvasPr(CSng(RiverSta(Z)))
+                                X2 = XCanvasPr(RiverSta(Z))
                                 sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Else
-                                X2 = XCanvasPr(CSng(RiverSta(Z)))
+                                X2 = XCanvasPr(RiverSta(Z))
                                 Y2 = YCanvasPr(ChHGL(Z))
                                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             End If
@@ -841,7 +841,7 @@ Partial Public Class MainWindow
                             sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ElseIf HgUp(Z) <= HCrdEl(Z) Then
                             Y3 = YCanvasPr(HgDn(Z))
-                            X3 = XCanvasPr(CSng(RiverSta(Z)))
+                            X3 = XCanvasPr(RiverSta(Z))
                             Wid2 = YCanvasPr(HgUp(Z))
                             X4 = X3
                             Y2 = YCanvasPr(HgUp(Z))
@@ -849,7 +849,7 @@ Partial Public Class MainWindow
                             sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         ElseIf HgDn(Z) > HCrdEl(Z) And HgUp(Z) > HCrdEl(Z) Then
                             Y3 = YCanvasPr(HgDn(Z))
-                            X3 = XCanvasPr(CSng(RiverSta(Z)))
+                            X3 = XCanvasPr(RiverSta(Z))
                             Wid2 = YCanvasPr(HgUp(Z))
                             X4 = X3
                             Y2 = YCanvasPr(HgUp(Z))
@@ -928,7 +928,7 @@ Partial Public Class MainWindow
                                 End If
                             ElseIf HgDn(Z) > HCrdEl(Z) And HgUp(Z) > HCrdEl(Z) Then ' Both headwater and tailwater are above the roadway
                                 Y3 = YCanvasPr(HgDn(Z))
-                                X3 = XCanvasPr(CSng(RiverSta(Z)))
+                                X3 = XCanvasPr(RiverSta(Z))
                                 Wid2 = YCanvasPr(HgJ(Z))
                                 X4 = X3
                                 Y2 = Wid2
@@ -1092,7 +1092,7 @@ Partial Public Class MainWindow
             GridPath11.Stroke = System.Windows.Media.Brushes.Red
             GridPath11.StrokeThickness = 1
             GridPath11.StrokeDashArray = LineDashArray
-            X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+            X1 = XCanvasPr(RiverSta(StartSecProf))
             Y1 = YCanvasPr(Cd(StartSecProf) + ChInvEl(StartSecProf))
             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For Z = StartSecProf + 1 To EndSecProf
@@ -1115,7 +1115,7 @@ Partial Public Class MainWindow
                         End If
                     Case "Weir"
                     Case Else
-                        X2 = XCanvasPr(CSng(RiverSta(Z)))
+                        X2 = XCanvasPr(RiverSta(Z))
                         Y2 = YCanvasPr(Cd(Z) + ChInvEl(Z))
                         sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 End Select
@@ -1137,14 +1137,14 @@ Partial Public Class MainWindow
                 BridgeDeck.StrokeThickness = 1.0
                 BridgeDeck.ToolTip = "Bridge Deck at Section " & Z.ToString
                 If Z = StartSecProf Then
-                    X1 = XCanvasPr(CSng(RiverSta(Z)))
+                    X1 = XCanvasPr(RiverSta(Z))
                 Else
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                 End If
                 Y1 = YCanvasPr(HCrdEl(Z))
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                 End If
@@ -1165,7 +1165,7 @@ Partial Public Class MainWindow
                 GridPath6.Opacity = 0.8
                 sData = ""
                 If Z = StartSecProf Then
-                    X1 = XCanvasPr(CSng(RiverSta(Z)))
+                    X1 = XCanvasPr(RiverSta(Z))
                 Else
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.45 * BrWid(Z)))
                 End If
@@ -1174,7 +1174,7 @@ Partial Public Class MainWindow
                 ' of the deck length (0.45 each side).
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1 + 4, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.45 * BrWid(Z)))
                 End If
@@ -1201,21 +1201,21 @@ Partial Public Class MainWindow
                 BridgeDeck.Fill = ChannelBottomBrush
                 BridgeDeck.ToolTip = "Culvert at Section " & Z.ToString
                 If Z = StartSecProf Then
-                    X1 = XCanvasPr(CSng(RiverSta(Z)))
+                    X1 = XCanvasPr(RiverSta(Z))
                 Else
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
                 End If
                 Y1 = YCanvasPr(HCrdEl(Z))
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                 End If
                 Y2 = Y1
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                     Y2 = YCanvasPr(CSng(InvU(Z) - 0.5 * BrWid(Z) * SLInv(Z) + PRise(Z)))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
@@ -1225,7 +1225,7 @@ Partial Public Class MainWindow
                 ' the border does not cover the barrel top.
                 sData = sData & " L " & Convert.ToString(X2 - BridgeDeck.StrokeThickness * 0.5, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2 + BridgeDeck.StrokeThickness, CultureInfo.InvariantCulture)
                 If Z = StartSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                     Y2 = YCanvasPr(CSng(InvD(Z) + SLInv(Z) * BrWid(Z) * 0.5 + PRise(Z)))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
@@ -1242,14 +1242,14 @@ Partial Public Class MainWindow
                 GridPath7.IsHitTestVisible = False
                 sData = ""
                 If Z = StartSecProf Then
-                    X1 = XCanvasPr(CSng(RiverSta(Z)))
+                    X1 = XCanvasPr(RiverSta(Z))
                 Else
                     X1 = XCanvasPr(CSng(RiverSta(Z) - 0.4 * BrWid(Z)))
                 End If
                 Y1 = YCanvasPr(HCrdEl(Z))
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1 + 4, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + 0.4 * BrWid(Z)))
                 End If
@@ -1287,15 +1287,15 @@ Partial Public Class MainWindow
 
                 'Upper Culv Wall
                 X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
-                Y1 = YCanvasPr(CSng(InvD(Z) + PRise(Z) - Thk))
+                Y1 = YCanvasPr(InvD(Z) + PRise(Z) - Thk)
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 X2 = X1
-                Y2 = YCanvasPr(CSng(InvD(Z) + PRise(Z)))
+                Y2 = YCanvasPr(InvD(Z) + PRise(Z))
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                 Y2 = YCanvasPr(InvU(Z) + PRise(Z))
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
-                Y2 = YCanvasPr(CSng(InvU(Z) + PRise(Z) - Thk))
+                Y2 = YCanvasPr(InvU(Z) + PRise(Z) - Thk)
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
@@ -1308,15 +1308,15 @@ Partial Public Class MainWindow
                 GridPath13B.Fill = CulvWallColor
                 'Lower Culv Wall
                 X1 = XCanvasPr(CSng(RiverSta(Z) - 0.5 * BrWid(Z)))
-                Y1 = YCanvasPr(CSng(InvD(Z) - Thk))
+                Y1 = YCanvasPr(InvD(Z) - Thk)
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 X2 = X1
-                Y2 = YCanvasPr(CSng(InvD(Z)))
+                Y2 = YCanvasPr(InvD(Z))
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 X2 = XCanvasPr(CSng(RiverSta(Z) + 0.5 * BrWid(Z)))
                 Y2 = YCanvasPr(InvU(Z))
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
-                Y2 = YCanvasPr(CSng(InvU(Z) - Thk))
+                Y2 = YCanvasPr(InvU(Z) - Thk)
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 sData = sData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
@@ -1342,21 +1342,21 @@ Partial Public Class MainWindow
                 GridPath15.Fill = System.Windows.Media.Brushes.Gray
                 GridPath15.ToolTip = "Inline Weir at Section " & Z.ToString
                 If Z = StartSecProf Then
-                    X1 = XCanvasPr(CSng(RiverSta(Z)))
+                    X1 = XCanvasPr(RiverSta(Z))
                 Else
                     X1 = XCanvasPr(CSng(RiverSta(Z) - WeirWid * 0.5))
                 End If
                 Y1 = YCanvasPr(HCrdEl(Z))
                 sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + WeirWid * 0.5))
                 End If
                 Y2 = Y1
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = EndSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                     Y2 = YCanvasPr(ChInvEl(Z))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) + WeirWid * 0.5))
@@ -1364,7 +1364,7 @@ Partial Public Class MainWindow
                 End If
                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                 If Z = StartSecProf Then
-                    X2 = XCanvasPr(CSng(RiverSta(Z)))
+                    X2 = XCanvasPr(RiverSta(Z))
                     Y2 = YCanvasPr(ChInvEl(Z))
                 Else
                     X2 = XCanvasPr(CSng(RiverSta(Z) - WeirWid * 0.5))
@@ -1403,7 +1403,7 @@ Partial Public Class MainWindow
             GridPath12.Stroke = System.Windows.Media.Brushes.DimGray
             GridPath12.StrokeThickness = 2
             GridPath12.StrokeDashArray = LineDashArray
-            X1 = XCanvasPr(CSng(RiverSta(StartSecProf)))
+            X1 = XCanvasPr(RiverSta(StartSecProf))
             Y1 = YCanvasPr(ChEGL(StartSecProf))
             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             For Z = StartSecProf + 1 To EndSecProf
@@ -1446,7 +1446,7 @@ Partial Public Class MainWindow
                             X3 = XCanvasPr(CSng(SLeft + (RiverSta(Z) - SLeft) * 0.5))
                             Y3 = YCanvasPr(ChEGL(Z))
                             X4 = X3
-                            X2 = XCanvasPr(CSng(RiverSta(Z)))
+                            X2 = XCanvasPr(RiverSta(Z))
                             Y2 = Y3
                             sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                         Else
@@ -1456,10 +1456,10 @@ Partial Public Class MainWindow
                                 Y3 = YCanvasPr(ChEGL(Z))
                                 X4 = XCanvasPr(CSng(RiverSta(Z - 1) + (RiverSta(Z) - RiverSta(Z - 1)) * 0.5))
                                 Y2 = Y3
-                                X2 = XCanvasPr(CSng(RiverSta(Z)))
+                                X2 = XCanvasPr(RiverSta(Z))
                                 sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             Else
-                                X2 = XCanvasPr(CSng(RiverSta(Z)))
+                                X2 = XCanvasPr(RiverSta(Z))
                                 Y2 = YCanvasPr(ChEGL(Z))
                                 sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             End If
@@ -1474,7 +1474,7 @@ Partial Public Class MainWindow
                         sData = sData & " C " & Convert.ToString(X3, CultureInfo.InvariantCulture) & "," & Convert.ToString(Wid2, CultureInfo.InvariantCulture) & "," & Convert.ToString(X4, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y3, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
                         Wid2 = YCanvasPr(EgD(Z))
-                        X3 = XCanvasPr(CSng(RiverSta(Z)))
+                        X3 = XCanvasPr(RiverSta(Z))
                         Y3 = YCanvasPr(EgU(Z))
                         X4 = X3
                         Y2 = YCanvasPr(EgU(Z))
@@ -1569,7 +1569,7 @@ Partial Public Class MainWindow
                 GridPath13.Fill = System.Windows.Media.Brushes.White
                 GridPath13.StrokeStartLineCap = PenLineCap.Triangle
                 GridPath13.StrokeEndLineCap = PenLineCap.Triangle
-                X1 = XCanvasPr(CSng(RiverSta(X)))
+                X1 = XCanvasPr(RiverSta(X))
                 Y1 = YCanvasPr(BottomY) - 5
                 X2 = X1
                 Y2 = YCanvasPr(TopY) - 5

@@ -132,7 +132,7 @@ Partial Public Class MainWindow
 
             ResultsGrid(J, 0) = Format(X, "#0")
 
-            Dim LngSta = CSng(RiverSta(X))
+            Dim LngSta = RiverSta(X)
             Dim StaKM As Integer
             ' The station is split into hundreds and remainder, so 1234 becomes 12 and 34 and
             ' shows as "12+34".

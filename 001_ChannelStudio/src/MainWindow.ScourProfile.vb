@@ -632,7 +632,7 @@ Partial Public Class MainWindow
             cb1x = XCanvasCh(CSng(LOCHX + 0.5 * LOCHY))
             cb2y = YCanvasCh(ChHGL(Z + 1))
             cb2x = cb1x
-            X2 = XCanvasCh(CSng(LOCHX + LOCHY))
+            X2 = XCanvasCh(LOCHX + LOCHY)
             Y2 = cb2y
 
             sData = sData & " C " & Convert.ToString(cb1x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb1y, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2x, CultureInfo.InvariantCulture) & "," & Convert.ToString(cb2y, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -693,7 +693,7 @@ Partial Public Class MainWindow
 
             ' The bed fill repeats the exact scour curve of the water fill, so the two shapes
             ' share an edge with no gap.
-            X1 = XCanvasCh(CSng(AxisOffsetStaX - LOBOBbr))
+            X1 = XCanvasCh(AxisOffsetStaX - LOBOBbr)
             Y1 = YCanvasCh(ChInvEl(Z))
             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
@@ -705,7 +705,7 @@ Partial Public Class MainWindow
 
             sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
-            X2 = XCanvasCh(CSng(LOCHX + LOCHY))
+            X2 = XCanvasCh(LOCHX + LOCHY)
 
             sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 

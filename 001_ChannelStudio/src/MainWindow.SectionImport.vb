@@ -203,7 +203,7 @@ Partial Public Class MainWindow
             For Y = 2 To TotSec
                 ' Abs keeps the length positive whatever the station order; stations 1250 and 1000
                 ' give 250.
-                RlCh(Y) = CSng(Math.Abs(RiverSta(Y) - RiverSta(Y - 1)))
+                RlCh(Y) = Math.Abs(RiverSta(Y) - RiverSta(Y - 1))
                 RlLOB(Y) = RlCh(Y)
                 RlROB(Y) = RlCh(Y)
             Next Y

@@ -220,7 +220,7 @@ Partial Public Class MainWindow
         End If
         ' Adding stops once TotSec reaches MaxSec - 1, one below MaxSec.
         If TotSec >= MaxSec - 1 Then
-            Msg = "The total number of sections cannot exceed " + CStr(Format(MaxSec, "0")) + "."
+            Msg = "The total number of sections cannot exceed " + Format(MaxSec, "0") + "."
             MessageBox.Show(Msg, "Add New Sections", MessageBoxButton.OK)
             Exit Sub
         End If

@@ -337,7 +337,7 @@ Partial Public Class ReportViewer
             Lbl.Content &= " - " & SecId(SNo)
         End If
 
-        Dim RivSta As Single = CSng(RiverSta(SNo))
+        Dim RivSta As Single = RiverSta(SNo)
         Dim Stat As Integer = CInt(Fix(RivSta / 100))
         Dim StaFt As Single = RivSta - (Stat * 100)
 

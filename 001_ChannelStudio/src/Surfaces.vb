@@ -319,9 +319,9 @@ Module Surfaces
                     Select Case edcrdb
                         Case Is < 0
                             If ((dya >= 0)) Then
-                                ntrst = CDbl(Math.PI) + ntrst
+                                ntrst = Math.PI + ntrst
                             Else
-                                ntrst = -CDbl(Math.PI) + ntrst
+                                ntrst = -Math.PI + ntrst
                             End If
                         Case Is = 0
                             'not executed

@@ -297,7 +297,7 @@ Partial Public Class ReportViewer
                         Dim sRS As String = ""
                         Dim dStation As Single
 
-                        dStation = CSng(RiverSta(Z))
+                        dStation = RiverSta(Z)
                         ' The station is shown as hundreds+remainder, so 1234 becomes "12+34".
                         Dim iOne As Integer = Fix(dStation / 100)
                         Dim dTwo As Single = dStation - iOne * 100
