@@ -180,8 +180,7 @@ Partial Public Class MainWindow
     End Function
     Function GetCurrentX(ByVal element As UIElement) As Double
         ' Canvas.Left defaults to NaN when the element was never positioned.
-        Dim leftPos As Double = element.GetValue(Canvas.LeftProperty)
-        Return leftPos
+        Return element.GetValue(Canvas.LeftProperty)
     End Function
 
     ''' <summary>
