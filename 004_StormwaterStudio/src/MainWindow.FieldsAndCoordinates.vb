@@ -123,7 +123,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Dim ProfName(MaxSavedProfiles) As String 'profiles
     Dim SurfWaterOn As Boolean = True
-    Dim HGLBrush As New SolidColorBrush(Color.FromRgb(CByte(37), CByte(141), CByte(218)))
+    Dim HGLBrush As New SolidColorBrush(Color.FromRgb(37, 141, 218))
     Dim ApronSectionView As Boolean = True  'Section Views
     'Storm Report
     Dim ReportNumber As Integer = 0

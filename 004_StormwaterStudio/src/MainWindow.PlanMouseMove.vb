@@ -79,27 +79,27 @@ Partial Public Class MainWindow
                             Case = 1
                                 CurrentX = XCanvas(DrainArea(LineNo, DAPointCount).X)
                                 CurrentY = YCanvas(DrainArea(LineNo, DAPointCount).Y)
-                                PL.Points.Add(New Point(CDbl(CurrentX), CDbl(CurrentY)))
+                                PL.Points.Add(New Point(CurrentX, CurrentY))
                                 PL.Points.Add(New Point(MousePoint.X, MousePoint.Y))
                                 piai = PL.Points.ToArray
                             Case = 2
                                 CurrentX = XCanvas(DrainArea(LineNo, 1).X)
                                 CurrentY = YCanvas(DrainArea(LineNo, 1).Y)
-                                PL.Points.Add(New Point(CDbl(CurrentX), CDbl(CurrentY)))
+                                PL.Points.Add(New Point(CurrentX, CurrentY))
                                 EndX = XCanvas(DrainArea(LineNo, 2).X)
                                 EndY = YCanvas(DrainArea(LineNo, 2).Y)
-                                PL.Points.Add(New Point(CDbl(EndX), CDbl(EndY)))
+                                PL.Points.Add(New Point(EndX, EndY))
                                 PL.Points.Add(New Point(MousePoint.X, MousePoint.Y))
-                                PL.Points.Add(New Point(CDbl(CurrentX), CDbl(CurrentY)))
+                                PL.Points.Add(New Point(CurrentX, CurrentY))
                                 piai = PL.Points.ToArray
                             Case Else
                                 CurrentX = XCanvas(DrainArea(LineNo, DAPointCount).X)
                                 CurrentY = YCanvas(DrainArea(LineNo, DAPointCount).Y)
-                                PL.Points.Add(New Point(CDbl(CurrentX), CDbl(CurrentY)))
+                                PL.Points.Add(New Point(CurrentX, CurrentY))
                                 PL.Points.Add(New Point(MousePoint.X, MousePoint.Y))
                                 CurrentX = XCanvas(DrainArea(LineNo, 1).X)
                                 CurrentY = YCanvas(DrainArea(LineNo, 1).Y)
-                                PL.Points.Add(New Point(CDbl(CurrentX), CDbl(CurrentY)))
+                                PL.Points.Add(New Point(CurrentX, CurrentY))
                                 piai = PL.Points.ToArray
                         End Select
                         ' Dx and Dy are world distances from StartX and StartY to the cursor.
@@ -341,7 +341,7 @@ Partial Public Class MainWindow
                                 Dim dist As Single = CSng(DragDeltaX ^ 2)
                                 dist = CSng(dist + DragDeltaY ^ 2)
                                 dist = CSng(dist ^ 0.5)
-                                ReachLengths(LineNo) = CSng(dist)
+                                ReachLengths(LineNo) = dist
                                 ' The end is redrawn along the rounded angle, so the reach steps
                                 ' in whole degrees while its length stays the drag distance.
                                 L.X2 = XCanvas(ReachStartXs(LineNo) + dist * Math.Cos(Ijk * Math.PI / 180.0))
