@@ -579,7 +579,7 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Private Sub RadHEC22_Click(sender As Object, e As RoutedEventArgs) Handles Hec22Radio.Click
+    Private Sub Hec22Radio_Click(sender As Object, e As RoutedEventArgs) Handles Hec22Radio.Click
         ResultsAreCurrent = False
         UseAASHTO = False
 
@@ -609,7 +609,7 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Private Sub HWWeircmb_DropDownClosed(sender As Object, e As EventArgs) Handles HeadwallWeirComboBox.DropDownClosed
+    Private Sub HeadwallWeirComboBox_DropDownClosed(sender As Object, e As EventArgs) Handles HeadwallWeirComboBox.DropDownClosed
 
         ' DropDownClosed fires even when nothing changed. The comparison skips the stale flag and
         ' the redraw in that case.

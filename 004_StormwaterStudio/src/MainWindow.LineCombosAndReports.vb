@@ -90,7 +90,7 @@ Partial Public Class MainWindow
             UpdateResultsGrids()
         End If
     End Sub
-    Private Sub LScmb_DropDownClosed(sender As Object, e As EventArgs) Handles LineTypeSelector.DropDownClosed
+    Private Sub LineTypeSelector_DropDownClosed(sender As Object, e As EventArgs) Handles LineTypeSelector.DropDownClosed
         Dim I As Integer
         Dim OldLT As Integer
         ' The old type is kept so the check below can tell when the line moves into or out of type
@@ -209,11 +209,11 @@ Partial Public Class MainWindow
             UpdateResultsGrids()
         End If
     End Sub
-    Private Sub LScmb_DropDownOpened(sender As Object, e As EventArgs) Handles LineTypeSelector.DropDownOpened
+    Private Sub LineTypeSelector_DropDownOpened(sender As Object, e As EventArgs) Handles LineTypeSelector.DropDownOpened
         EditingSection = True
         SetLineHelpImage(10)
     End Sub
-    Private Sub InlBypcmb_DropDownClosed(sender As Object, e As EventArgs) Handles InletBypassComboBox.DropDownClosed
+    Private Sub InletBypassComboBox_DropDownClosed(sender As Object, e As EventArgs) Handles InletBypassComboBox.DropDownClosed
 
         ' The check runs before the undo snapshot and before any value is written, so a rejected
         ' choice changes no data.
@@ -266,7 +266,7 @@ Partial Public Class MainWindow
             UpdateResultsGrids()
         End If
     End Sub
-    Private Sub Tccmb_DropDownClosed(sender As Object, e As EventArgs) Handles TcComboBox.DropDownClosed
+    Private Sub TcComboBox_DropDownClosed(sender As Object, e As EventArgs) Handles TcComboBox.DropDownClosed
         If StillGridEditing = False Then
             SaveUndo()
             ButRedo.IsEnabled = False
@@ -289,7 +289,7 @@ Partial Public Class MainWindow
         ' Row 6 is locked exactly while the TR-55 button is enabled.
         RunoffInputGrid.Rows(6).IsReadOnly = Tr55Button.IsEnabled 'make input time readonly if using TR-55 method
     End Sub
-    Private Sub ButTR55_Click(sender As Object, e As RoutedEventArgs) Handles Tr55Button.Click
+    Private Sub Tr55Button_Click(sender As Object, e As RoutedEventArgs) Handles Tr55Button.Click
         Dim TR55Form As New TR55
         TR55Form.ShowDialog()
         ' The TR55 dialog writes InTm. A value of 0 is left as is, and only positive values below
