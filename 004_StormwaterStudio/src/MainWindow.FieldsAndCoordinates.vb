@@ -41,9 +41,10 @@ Partial Public Class MainWindow
     Dim EditingSection As Boolean = False
     Dim StillCrossEditing As Boolean = False
     ''' <summary>
-    ''' Fixed row indices into the crossing edit grid; they must match that grid's row order.
+    ''' Rows of the lines input grid that hold the invert and surface elevations, down and up;
+    ''' ButReversePipes_Click swaps each pair (13/15, 19/20) and SetupPipesInputGrid heads them.
     ''' </summary>
-    Dim IeDnRow As Integer = 13 'for crossing edit data grid
+    Dim IeDnRow As Integer = 13 'for lines input data grid
     Dim IeUpRow As Integer = 15
     Dim GeDnRow As Integer = 19
     Dim GeUpRow As Integer = 20
