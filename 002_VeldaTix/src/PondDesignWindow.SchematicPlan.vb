@@ -616,12 +616,12 @@ Partial Public Class PondDesignWindow
                         ElseIf Not RiserOnly And StorageType(2, Rno) Then
                             ' Outer chamber box, larger than the inner box by ChamberWall on
                             ' every side.
-                            Dim RdIdxp4rrow As New Windows.Shapes.Path
-                            RdIdxp4rrow.ToolTip = "Chamber Outlet Structure"
-                            RdIdxp4rrow.StrokeThickness = 2
-                            RdIdxp4rrow.Opacity = 0.8
-                            RdIdxp4rrow.Fill = Brushes.LightGray
-                            RdIdxp4rrow.Stroke = Brushes.DarkGray
+                            Dim StructShape As New Windows.Shapes.Path
+                            StructShape.ToolTip = "Chamber Outlet Structure"
+                            StructShape.StrokeThickness = 2
+                            StructShape.Opacity = 0.8
+                            StructShape.Fill = Brushes.LightGray
+                            StructShape.Stroke = Brushes.DarkGray
                             Y1 = CenterY + (RiserWid * 0.5) + ChamberWall
                             Y2 = CenterY - (RiserWid * 0.5) - ChamberWall
                             X1 = MidX - (ExtW * 0.5) - ChamberWall
@@ -631,15 +631,15 @@ Partial Public Class PondDesignWindow
                             sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                             sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                             sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
-                            RdIdxp4rrow.Data = Media.Geometry.Parse(sData)
-                            SchematicDiagram.Children.Add(RdIdxp4rrow)
+                            StructShape.Data = Media.Geometry.Parse(sData)
+                            SchematicDiagram.Children.Add(StructShape)
 
                             'Gab inside
-                            RdIdxp4rrow = New Windows.Shapes.Path
-                            RdIdxp4rrow.StrokeThickness = 2
-                            RdIdxp4rrow.Opacity = 0.8
-                            RdIdxp4rrow.Fill = Brushes.WhiteSmoke
-                            RdIdxp4rrow.Stroke = Brushes.DarkGray
+                            StructShape = New Windows.Shapes.Path
+                            StructShape.StrokeThickness = 2
+                            StructShape.Opacity = 0.8
+                            StructShape.Fill = Brushes.WhiteSmoke
+                            StructShape.Stroke = Brushes.DarkGray
                             Y1 = CenterY + (RiserWid * 0.5)
                             Y2 = CenterY - (RiserWid * 0.5)
                             X1 = MidX - (ExtW * 0.5)
@@ -649,8 +649,8 @@ Partial Public Class PondDesignWindow
                             sData += " L " & Convert.ToString(XCanvas(X2), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                             sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2), CultureInfo.InvariantCulture)
                             sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1), CultureInfo.InvariantCulture)
-                            RdIdxp4rrow.Data = Media.Geometry.Parse(sData)
-                            SchematicDiagram.Children.Add(RdIdxp4rrow)
+                            StructShape.Data = Media.Geometry.Parse(sData)
+                            SchematicDiagram.Children.Add(StructShape)
 
                             ' X is a shared field that is also used as a loop counter, so it
                             ' is reloaded with IdfIndex before each water-surface test.
@@ -683,12 +683,12 @@ Partial Public Class PondDesignWindow
                             Next
 
                             If HasInnerOutlets Then
-                                RdIdxp4rrow = New Windows.Shapes.Path()
-                                RdIdxp4rrow.ToolTip = "Inside Weir Wall"
-                                RdIdxp4rrow.StrokeThickness = 2
-                                RdIdxp4rrow.Opacity = 1
-                                RdIdxp4rrow.Fill = Brushes.LightGray
-                                RdIdxp4rrow.Stroke = Brushes.DarkGray
+                                StructShape = New Windows.Shapes.Path()
+                                StructShape.ToolTip = "Inside Weir Wall"
+                                StructShape.StrokeThickness = 2
+                                StructShape.Opacity = 1
+                                StructShape.Fill = Brushes.LightGray
+                                StructShape.Stroke = Brushes.DarkGray
                                 ' The inner wall is ChamberWall wide, centred on MidX, and
                                 ' spans the full inner chamber height.
                                 X1 = XCanvas(MidX - (0.5 * ChamberWall))
@@ -700,8 +700,8 @@ Partial Public Class PondDesignWindow
                                 sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                                 sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                                RdIdxp4rrow.Data = Media.Geometry.Parse(sData)
-                                SchematicDiagram.Children.Add(RdIdxp4rrow)
+                                StructShape.Data = Media.Geometry.Parse(sData)
+                                SchematicDiagram.Children.Add(StructShape)
 
                                 For Y = 2 To MaxOutlets
                                     'weir
@@ -960,11 +960,11 @@ Partial Public Class PondDesignWindow
                             Y1 = YCanvas(Y1)
                             Y2 = YCanvas(Y2)
 
-                            Dim RdIdxpRrow As New Windows.Shapes.Path()
-                            RdIdxpRrow.ToolTip = ChChartTitle
-                            RdIdxpRrow.Opacity = 0.75
+                            Dim ChamberPath As New Windows.Shapes.Path()
+                            ChamberPath.ToolTip = ChChartTitle
+                            ChamberPath.Opacity = 0.75
 
-                            RdIdxpRrow.Fill = ChamberBrush
+                            ChamberPath.Fill = ChamberBrush
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) 'in ft
 
                             sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
@@ -972,8 +972,8 @@ Partial Public Class PondDesignWindow
                             sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) 'back in ft
 
-                            RdIdxpRrow.Data = Media.Geometry.Parse(sData)
-                            SchematicDiagram.Children.Add(RdIdxpRrow)
+                            ChamberPath.Data = Media.Geometry.Parse(sData)
+                            SchematicDiagram.Children.Add(ChamberPath)
 
                             'Discharge PIpe
                             X1 = XCanvas(XStart + xMajorScaling)
@@ -986,13 +986,13 @@ Partial Public Class PondDesignWindow
                                 Y2 = YCanvas(CenterY - (UGRise(Rno) * 0.25))
                             End If
 
-                            RdIdxpRrow = New Windows.Shapes.Path()
+                            ChamberPath = New Windows.Shapes.Path()
                             ' vbCr puts the second part of the tooltip on its own line.
-                            RdIdxpRrow.ToolTip = "Chamber Outlet Pipe" & vbCr & "Size TBD"
+                            ChamberPath.ToolTip = "Chamber Outlet Pipe" & vbCr & "Size TBD"
 
-                            RdIdxpRrow.Fill = BarBrush
-                            RdIdxpRrow.StrokeThickness = 0
-                            RdIdxpRrow.Opacity = 0.75
+                            ChamberPath.Fill = BarBrush
+                            ChamberPath.StrokeThickness = 0
+                            ChamberPath.Opacity = 0.75
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) 'in ft
 
                             sData += " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
@@ -1000,8 +1000,8 @@ Partial Public Class PondDesignWindow
                             sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
                             sData += " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture) 'back in ft
 
-                            RdIdxpRrow.Data = Media.Geometry.Parse(sData)
-                            SchematicDiagram.Children.Add(RdIdxpRrow)
+                            ChamberPath.Data = Media.Geometry.Parse(sData)
+                            SchematicDiagram.Children.Add(ChamberPath)
 
                         ElseIf RiserOnly Then
                             Select Case RiserShape(Rno)
@@ -1407,16 +1407,16 @@ Partial Public Class PondDesignWindow
 
                                 Case "Circular"
                                     StopTime = False
-                                    Dim RdIdxp4rrow As New Windows.Shapes.Ellipse
-                                    RdIdxp4rrow.Name = "Riser"
-                                    RdIdxp4rrow.Cursor = Cursors.Hand
+                                    Dim StructShape As New Windows.Shapes.Ellipse
+                                    StructShape.Name = "Riser"
+                                    StructShape.Cursor = Cursors.Hand
 
-                                    RdIdxp4rrow.ToolTip = WType(z, Rno) & " Structure"
-                                    RdIdxp4rrow.IsHitTestVisible = True
-                                    RdIdxp4rrow.StrokeThickness = 2
-                                    RdIdxp4rrow.Opacity = 0.8
-                                    RdIdxp4rrow.Fill = Brushes.LightGray
-                                    RdIdxp4rrow.Stroke = Brushes.DarkGray
+                                    StructShape.ToolTip = WType(z, Rno) & " Structure"
+                                    StructShape.IsHitTestVisible = True
+                                    StructShape.StrokeThickness = 2
+                                    StructShape.Opacity = 0.8
+                                    StructShape.Fill = Brushes.LightGray
+                                    StructShape.Stroke = Brushes.DarkGray
 
                                     ' Outer circle: the inner width plus one wall on each
                                     ' side.
@@ -1428,31 +1428,31 @@ Partial Public Class PondDesignWindow
                                     ' Height is Y2 - Y1, which is non-negative only if YCanvas
                                     ' maps larger plan Y to smaller canvas Y. WPF rejects a
                                     ' negative Height.
-                                    RdIdxp4rrow.Height = Y2 - Y1
-                                    RdIdxp4rrow.Width = X2 - X1
-                                    Canvas.SetLeft(RdIdxp4rrow, X1)
-                                    Canvas.SetTop(RdIdxp4rrow, Y1)
+                                    StructShape.Height = Y2 - Y1
+                                    StructShape.Width = X2 - X1
+                                    Canvas.SetLeft(StructShape, X1)
+                                    Canvas.SetTop(StructShape, Y1)
 
-                                    SchematicDiagram.Children.Add(RdIdxp4rrow)
+                                    SchematicDiagram.Children.Add(StructShape)
 
                                     'INNER ARCS
-                                    RdIdxp4rrow = New Windows.Shapes.Ellipse
-                                    RdIdxp4rrow.StrokeThickness = 2
-                                    RdIdxp4rrow.Opacity = 0.8
-                                    RdIdxp4rrow.Fill = Brushes.WhiteSmoke
+                                    StructShape = New Windows.Shapes.Ellipse
+                                    StructShape.StrokeThickness = 2
+                                    StructShape.Opacity = 0.8
+                                    StructShape.Fill = Brushes.WhiteSmoke
 
-                                    RdIdxp4rrow.Stroke = Brushes.DarkGray
+                                    StructShape.Stroke = Brushes.DarkGray
                                     Y1 = YCanvas(CenterY + (RiserWid * 0.5))
                                     Y2 = YCanvas(CenterY - (RiserWid * 0.5))
                                     X1 = XCanvas(MidX - (ExtW * 0.5))
                                     X2 = XCanvas(MidX + (ExtW * 0.5))
 
-                                    RdIdxp4rrow.Height = Y2 - Y1
-                                    RdIdxp4rrow.Width = X2 - X1
-                                    Canvas.SetLeft(RdIdxp4rrow, X1)
-                                    Canvas.SetTop(RdIdxp4rrow, Y1)
+                                    StructShape.Height = Y2 - Y1
+                                    StructShape.Width = X2 - X1
+                                    Canvas.SetLeft(StructShape, X1)
+                                    Canvas.SetTop(StructShape, Y1)
 
-                                    SchematicDiagram.Children.Add(RdIdxp4rrow)
+                                    SchematicDiagram.Children.Add(StructShape)
 
                                     Dim Rbracket As New Windows.Shapes.Path()
                                     Rbracket.Stroke = Brushes.Gray
@@ -1801,18 +1801,18 @@ Partial Public Class PondDesignWindow
 
                                 Case "Sloped"
 
-                                    Dim RdIdxp4rrow As New Windows.Shapes.Path
-                                    RdIdxp4rrow.Name = "Riser"
-                                    RdIdxp4rrow.Cursor = Cursors.Hand
+                                    Dim StructShape As New Windows.Shapes.Path
+                                    StructShape.Name = "Riser"
+                                    StructShape.Cursor = Cursors.Hand
 
-                                    RdIdxp4rrow.ToolTip = WType(z, Rno) & " Structure"
+                                    StructShape.ToolTip = WType(z, Rno) & " Structure"
                                     ' The outline is not hit-testable while Resize is set.
-                                    If Resize = True Then RdIdxp4rrow.IsHitTestVisible = False Else RdIdxp4rrow.IsHitTestVisible = True
+                                    If Resize = True Then StructShape.IsHitTestVisible = False Else StructShape.IsHitTestVisible = True
 
-                                    RdIdxp4rrow.StrokeThickness = 12
-                                    RdIdxp4rrow.Opacity = 0.9
-                                    RdIdxp4rrow.Fill = Brushes.WhiteSmoke
-                                    RdIdxp4rrow.Stroke = Brushes.DarkGray
+                                    StructShape.StrokeThickness = 12
+                                    StructShape.Opacity = 0.9
+                                    StructShape.Fill = Brushes.WhiteSmoke
+                                    StructShape.Stroke = Brushes.DarkGray
                                     Y1 = CenterY + (RiserWid * 0.5)
                                     Y2 = CenterY - (RiserWid * 0.5)
                                     X1 = MidX - (ExtW * 0.5)
@@ -1826,8 +1826,8 @@ Partial Public Class PondDesignWindow
                                     sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y2) + 6, CultureInfo.InvariantCulture)
                                     sData += " L " & Convert.ToString(XCanvas(X1), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvas(Y1) - 12, CultureInfo.InvariantCulture)
 
-                                    RdIdxp4rrow.Data = Media.Geometry.Parse(sData)
-                                    SchematicDiagram.Children.Add(RdIdxp4rrow)
+                                    StructShape.Data = Media.Geometry.Parse(sData)
+                                    SchematicDiagram.Children.Add(StructShape)
 
                                     X = IdfIndex
                                     If (MaxRiser(0, X) > 0 And HGLOn And StructHGCheck.IsChecked) And ActiveP(X) Then
