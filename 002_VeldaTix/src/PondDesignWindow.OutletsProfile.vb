@@ -801,7 +801,7 @@ Partial Public Class PondDesignWindow
                 ' active Perf. For the Perf case, the loop after the culvert block draws the
                 ' structure.
                 Dim HdWl As New Path()
-                Dim HdWlTists As String = ""
+                Dim HdWlData As String = ""
                 Dim HdWl_Y2 As Single = 0
                 HdWl.ToolTip = CulvType(1, Rno) & " Headwall"
                 HdWl.Stroke = Brushes.Gray
@@ -816,13 +816,13 @@ Partial Public Class PondDesignWindow
                 Dim HdWlThick As Single = 1 * SIFeetFactor
                 X1 = XCanvasPlPr(CulvDelta + TextX - HdWlThick)
                 X2 = XCanvasPlPr(CulvDelta + TextX)
-                HdWlTists = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                HdWlTists = HdWlTists & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
-                HdWlTists = HdWlTists & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
-                HdWlTists = HdWlTists & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
-                HdWlTists = HdWlTists & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                HdWlData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                HdWlData = HdWlData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                HdWlData = HdWlData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
+                HdWlData = HdWlData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
+                HdWlData = HdWlData & " L " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
 
-                HdWl.Data = Geometry.Parse(HdWlTists)
+                HdWl.Data = Geometry.Parse(HdWlData)
                 CanvasPlPr.Children.Add(HdWl)
             End If
 
