@@ -705,36 +705,36 @@ Partial Public Class PondDesignWindow
 
         End If
 
-        Dim t107 As New TextBlock
-        t107.Text = "Profile"
-        t107.Name = "PondProfile"
-        t107.Cursor = Cursors.Hand
-        t107.IsHitTestVisible = True
-        t107.Foreground = Brushes.LightGray
-        t107.FontFamily = New FontFamily("Arial Bold")
-        t107.FontSize = 18
-        t107.Measure(New System.Windows.Size(Double.PositiveInfinity, Double.PositiveInfinity))
-        sz = t107.DesiredSize
+        Dim ProfileText As New TextBlock
+        ProfileText.Text = "Profile"
+        ProfileText.Name = "PondProfile"
+        ProfileText.Cursor = Cursors.Hand
+        ProfileText.IsHitTestVisible = True
+        ProfileText.Foreground = Brushes.LightGray
+        ProfileText.FontFamily = New FontFamily("Arial Bold")
+        ProfileText.FontSize = 18
+        ProfileText.Measure(New System.Windows.Size(Double.PositiveInfinity, Double.PositiveInfinity))
+        sz = ProfileText.DesiredSize
         X1 = CanvasSch.Width * 0.5 : Y1 = CanvasSch.Height * 0.95
         ' Profile's right edge sits at the canvas centre. Plan starts one Plan-width to the right
         ' of it, leaving a gap of that width.
-        Canvas.SetLeft(t107, X1 - 1 * sz.Width)
-        Canvas.SetTop(t107, Y1)
-        CanvasSch.Children.Add(t107)
+        Canvas.SetLeft(ProfileText, X1 - 1 * sz.Width)
+        Canvas.SetTop(ProfileText, Y1)
+        CanvasSch.Children.Add(ProfileText)
 
-        Dim t108 As New TextBlock
-        t108.Text = "Plan"
-        t108.Name = "PondPlan"
-        t108.Cursor = Cursors.Hand
-        t108.IsHitTestVisible = True
-        t108.Foreground = Brushes.Gray
-        t108.FontFamily = New FontFamily("Arial Bold")
-        t108.FontSize = 18
-        t108.Measure(New System.Windows.Size(Double.PositiveInfinity, Double.PositiveInfinity))
-        sz = t108.DesiredSize
-        Canvas.SetLeft(t108, X1 + 1 * sz.Width)
-        Canvas.SetTop(t108, Y1)
-        CanvasSch.Children.Add(t108)
+        Dim PlanText As New TextBlock
+        PlanText.Text = "Plan"
+        PlanText.Name = "PondPlan"
+        PlanText.Cursor = Cursors.Hand
+        PlanText.IsHitTestVisible = True
+        PlanText.Foreground = Brushes.Gray
+        PlanText.FontFamily = New FontFamily("Arial Bold")
+        PlanText.FontSize = 18
+        PlanText.Measure(New System.Windows.Size(Double.PositiveInfinity, Double.PositiveInfinity))
+        sz = PlanText.DesiredSize
+        Canvas.SetLeft(PlanText, X1 + 1 * sz.Width)
+        Canvas.SetTop(PlanText, Y1)
+        CanvasSch.Children.Add(PlanText)
 
     End Sub
 
