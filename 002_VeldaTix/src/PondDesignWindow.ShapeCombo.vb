@@ -8,7 +8,7 @@ Partial Public Class PondDesignWindow
             ' Selecting Circular copies the value in row 2 into row 4 of the grid. Focus then
             ' moves to row 5.
             PondGrid(4, 0) = PondGrid(2, 0)
-            CType(Me.PondGrid, System.Windows.UIElement).Focus()
+            PondGrid.Focus()
             PondGrid.Select(5, 0, True)
         End If
     End Sub
