@@ -1,4 +1,0 @@
-Partial Public Class WindowIDF
-    Inherits System.Windows.Window
-
-End Class
