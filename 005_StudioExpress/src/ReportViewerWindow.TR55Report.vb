@@ -29,7 +29,7 @@ Partial Public Class ReportViewerWindow
             Dim pc As PageContent
             cv.Width = MyReport.DocumentPaginator.PageSize.Width
             cv.Height = MyReport.DocumentPaginator.PageSize.Height
-            fp.Children.Add(CType(cv, UIElement))
+            fp.Children.Add(cv)
             Dim L1 As New Label
             L1.Foreground = Brushes.Black
             L1.FontFamily = New FontFamily("Arial")
@@ -39,7 +39,7 @@ Partial Public Class ReportViewerWindow
             ' Left-aligned header text starts a quarter grid left of MarginL. The right-aligned
             ' labels add the same quarter grid on the right to mirror it.
             Canvas.SetLeft(L1, MarginL - 0.25 * _gridSpacing)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
             L1 = New Label
             L1.FontSize = 10
             L1.Content = "Project Name: " & ProjTitle
@@ -49,7 +49,7 @@ Partial Public Class ReportViewerWindow
             Dim sz As Size = L1.DesiredSize
             Canvas.SetTop(L1, MarginT)
             Canvas.SetLeft(L1, cv.Width() - MarginR - sz.Width + 0.25 * _gridSpacing)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
             L1 = New Label
             L1.FontSize = 10
             L1.Content = "Studio Express by Riverbend Engineering " & AppVersion
@@ -57,7 +57,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 2 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL - 0.25 * _gridSpacing)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
             L1 = New Label
             L1.FontSize = 10
             L1.Content = DateString
@@ -65,7 +65,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 2 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, cv.Width() - MarginR - sz.Width + 0.25 * _gridSpacing)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             gridLines = New Windows.Shapes.Path()
             gridLines.Stroke = Brushes.Black
@@ -77,7 +77,7 @@ Partial Public Class ReportViewerWindow
             sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
-            cv.Children.Add(CType(gridLines, UIElement))
+            cv.Children.Add(gridLines)
 
             L1 = New Label
             L1.Foreground = Brushes.Black
@@ -86,7 +86,7 @@ Partial Public Class ReportViewerWindow
             L1.Content = HyId(HydNo)
             Canvas.SetTop(L1, MarginT + 3 * _gridSpacing)
             Canvas.SetLeft(L1, MarginL - 0.25 * _gridSpacing)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.Foreground = Brushes.Black
@@ -99,7 +99,7 @@ Partial Public Class ReportViewerWindow
             ' This label adds no quarter-grid shift, so its right edge sits a quarter grid further
             ' in than the project name above.
             Canvas.SetLeft(L1, cv.Width() - MarginR - sz.Width)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.Foreground = Brushes.Black
@@ -110,7 +110,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 4 * _gridSpacing)
             Canvas.SetLeft(L1, MarginL - 0.25 * _gridSpacing)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             ' A path stroke is centred on its line, so a stroke one grid thick at row 9.5 fills
             ' rows 9 to 10. These three bands shade the Sheet, Shallow and Channel header rows
@@ -129,7 +129,7 @@ Partial Public Class ReportViewerWindow
             sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
-            cv.Children.Add(CType(gridLines, UIElement))
+            cv.Children.Add(gridLines)
 
             ' A two-grid stroke centred on row 7 shades rows 6 to 8 across the whole table width,
             ' behind the column headers.
@@ -141,7 +141,7 @@ Partial Public Class ReportViewerWindow
             sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
-            cv.Children.Add(CType(gridLines, UIElement))
+            cv.Children.Add(gridLines)
 
             ' This lighter band covers rows 6 to 7 from column 7 to 26, behind the "Segments"
             ' caption.
@@ -153,7 +153,7 @@ Partial Public Class ReportViewerWindow
             sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
-            cv.Children.Add(CType(gridLines, UIElement))
+            cv.Children.Add(gridLines)
 
             ' An eight-grid vertical stroke centred on column 4 shades columns 0 to 8 for the full
             ' table height. This is the row-label column.
@@ -165,7 +165,7 @@ Partial Public Class ReportViewerWindow
             sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
-            cv.Children.Add(CType(gridLines, UIElement))
+            cv.Children.Add(gridLines)
 
             gridLines = New Windows.Shapes.Path()
             gridLines.StrokeThickness = 1
@@ -186,7 +186,7 @@ Partial Public Class ReportViewerWindow
                 sData = sData & " V " & Convert.ToString(SpanEndY, CultureInfo.InvariantCulture)
             Next
             gridLines.Data = Geometry.Parse(sData)
-            cv.Children.Add(CType(gridLines, UIElement))
+            cv.Children.Add(gridLines)
 
             gridLines = New Windows.Shapes.Path()
             gridLines.StrokeThickness = 1
@@ -204,7 +204,7 @@ Partial Public Class ReportViewerWindow
             sData = sData & " M " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture) & "," & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             sData = sData & " H " & Convert.ToString(SpanEndX, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
-            cv.Children.Add(CType(gridLines, UIElement))
+            cv.Children.Add(gridLines)
 
             gridLines = New Windows.Shapes.Path()
             gridLines.Stroke = Brushes.DarkGray
@@ -218,7 +218,7 @@ Partial Public Class ReportViewerWindow
             sData = sData & " H " & Convert.ToString(SpanStartX, CultureInfo.InvariantCulture)
             sData = sData & " V " & Convert.ToString(SpanStartY, CultureInfo.InvariantCulture)
             gridLines.Data = Geometry.Parse(sData)
-            cv.Children.Add(CType(gridLines, UIElement))
+            cv.Children.Add(gridLines)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -229,7 +229,7 @@ Partial Public Class ReportViewerWindow
             ' Centred on row 7 and column 4, the middle of the merged Description cell.
             Canvas.SetTop(L1, MarginT + 7 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 4 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -239,7 +239,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 6.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 17 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -251,7 +251,7 @@ Partial Public Class ReportViewerWindow
             ' Column headers A, B and C are centred on columns 11, 17 and 23. These match 5 + 6 *
             ' k for segments k = 1 to 3 below.
             Canvas.SetLeft(L1, MarginL + 11 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -261,7 +261,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 7.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 17 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -271,7 +271,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 7.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 23 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -281,7 +281,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 7.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 28 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -292,7 +292,7 @@ Partial Public Class ReportViewerWindow
             Canvas.SetTop(L1, MarginT + 9.5 * _gridSpacing - sz.Height * 0.5)
             ' Row labels are right-aligned to column 7.75, just inside the divider at column 8.
             Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             For SharedIndex = 1 To 5
                 L1 = New Label
@@ -316,7 +316,7 @@ Partial Public Class ReportViewerWindow
                 ' empty, and the travel time goes on row 16.
                 Canvas.SetTop(L1, MarginT + (9.5 + SharedIndex) * _gridSpacing - sz.Height * 0.5)
                 Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-                cv.Children.Add(CType(L1, UIElement))
+                cv.Children.Add(L1)
 
             Next
             L1 = New Label
@@ -327,7 +327,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 16.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             ' P accumulates the sheet-flow travel times of the three segments in minutes.
             Dim P As Single = 0.0#, V As Single
@@ -354,7 +354,7 @@ Partial Public Class ReportViewerWindow
                     sz = L1.DesiredSize
                     Canvas.SetTop(L1, MarginT + (9.5 + SharedIndex) * _gridSpacing - sz.Height * 0.5)
                     Canvas.SetLeft(L1, MarginL + (5 + SecondaryIndex * 6) * _gridSpacing - sz.Width * 0.5)
-                    cv.Children.Add(CType(L1, UIElement))
+                    cv.Children.Add(L1)
                 Next
                 ' Zero or negative precipitation or slope gives a travel time of 0 instead of
                 ' dividing by zero. Only the values entered decide this, so a blank segment adds
@@ -380,7 +380,7 @@ Partial Public Class ReportViewerWindow
                 sz = L1.DesiredSize
                 Canvas.SetTop(L1, MarginT + 16.5 * _gridSpacing - sz.Height * 0.5)
                 Canvas.SetLeft(L1, MarginL + (5 + SecondaryIndex * 6) * _gridSpacing - sz.Width * 0.5)
-                cv.Children.Add(CType(L1, UIElement))
+                cv.Children.Add(L1)
             Next
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -390,7 +390,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 16.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 28 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -400,7 +400,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 18.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             For SharedIndex = 1 To 4
                 L1 = New Label
@@ -420,7 +420,7 @@ Partial Public Class ReportViewerWindow
                 sz = L1.DesiredSize
                 Canvas.SetTop(L1, MarginT + (18.5 + SharedIndex) * _gridSpacing - sz.Height * 0.5)
                 Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-                cv.Children.Add(CType(L1, UIElement))
+                cv.Children.Add(L1)
             Next
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -430,7 +430,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 24.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             ' T is reused in the channel section. Tc here holds only the shallow-flow subtotal.
             Dim T As Single, Tc As Single = 0.0#
@@ -470,7 +470,7 @@ Partial Public Class ReportViewerWindow
                     sz = L1.DesiredSize
                     Canvas.SetTop(L1, MarginT + (18.5 + SharedIndex) * _gridSpacing - sz.Height * 0.5)
                     Canvas.SetLeft(L1, MarginL + (5 + SecondaryIndex * 6) * _gridSpacing - sz.Width * 0.5)
-                    cv.Children.Add(CType(L1, UIElement))
+                    cv.Children.Add(L1)
                 Next
                 L1 = New Label
                 L1.FontFamily = New FontFamily("Arial Bold")
@@ -480,7 +480,7 @@ Partial Public Class ReportViewerWindow
                 sz = L1.DesiredSize
                 Canvas.SetTop(L1, MarginT + 24.5 * _gridSpacing - sz.Height * 0.5)
                 Canvas.SetLeft(L1, MarginL + (5 + SecondaryIndex * 6) * _gridSpacing - sz.Width * 0.5)
-                cv.Children.Add(CType(L1, UIElement))
+                cv.Children.Add(L1)
             Next
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -490,7 +490,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 24.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 28 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -500,7 +500,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 26.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             For SharedIndex = 1 To 6
                 L1 = New Label
@@ -524,7 +524,7 @@ Partial Public Class ReportViewerWindow
                 sz = L1.DesiredSize
                 Canvas.SetTop(L1, MarginT + (26.5 + SharedIndex) * _gridSpacing - sz.Height * 0.5)
                 Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-                cv.Children.Add(CType(L1, UIElement))
+                cv.Children.Add(L1)
             Next
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -534,7 +534,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 34.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             Dim Rh As Single, Vel As Single, Tcc As Single = 0.0#
             For SecondaryIndex = 1 To 3
@@ -574,7 +574,7 @@ Partial Public Class ReportViewerWindow
                     sz = L1.DesiredSize
                     Canvas.SetTop(L1, MarginT + (26.5 + SharedIndex) * _gridSpacing - sz.Height * 0.5)
                     Canvas.SetLeft(L1, MarginL + (5 + SecondaryIndex * 6) * _gridSpacing - sz.Width * 0.5)
-                    cv.Children.Add(CType(L1, UIElement))
+                    cv.Children.Add(L1)
                 Next
                 L1 = New Label
                 L1.FontFamily = New FontFamily("Arial Bold")
@@ -584,7 +584,7 @@ Partial Public Class ReportViewerWindow
                 sz = L1.DesiredSize
                 Canvas.SetTop(L1, MarginT + 34.5 * _gridSpacing - sz.Height * 0.5)
                 Canvas.SetLeft(L1, MarginL + (5 + SecondaryIndex * 6) * _gridSpacing - sz.Width * 0.5)
-                cv.Children.Add(CType(L1, UIElement))
+                cv.Children.Add(L1)
             Next
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -594,7 +594,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 34.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 28 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -604,7 +604,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 36.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 7.75 * _gridSpacing - sz.Width)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -616,7 +616,7 @@ Partial Public Class ReportViewerWindow
             sz = L1.DesiredSize
             Canvas.SetTop(L1, MarginT + 36.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 28 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             L1 = New Label
             L1.FontFamily = New FontFamily("Arial Bold")
@@ -628,7 +628,7 @@ Partial Public Class ReportViewerWindow
             ' 30-column width.
             Canvas.SetTop(L1, MarginT + 40.5 * _gridSpacing - sz.Height * 0.5)
             Canvas.SetLeft(L1, MarginL + 15 * _gridSpacing - sz.Width * 0.5)
-            cv.Children.Add(CType(L1, UIElement))
+            cv.Children.Add(L1)
 
             ' The watermark is added last so that it is the topmost child of the canvas.
             If My.Settings.IsReg = False Then AddWatermark(cv)
