@@ -319,7 +319,7 @@ Partial Public Class MainWindow
         ' sData is shared by every path below and is reset before each one is built.
         sData = ""
 
-        Minor_Path.Stroke = CType(System.Windows.Media.Brushes.LightGray, Brush)
+        Minor_Path.Stroke = System.Windows.Media.Brushes.LightGray
         Minor_Path.StrokeThickness = 1.0#
         Minor_Path.IsHitTestVisible = False
 
@@ -354,7 +354,7 @@ Partial Public Class MainWindow
         Dim XLab As Integer = 0
         sData = ""
 
-        Path.Stroke = CType(System.Windows.Media.Brushes.DarkSlateGray, Brush)
+        Path.Stroke = System.Windows.Media.Brushes.DarkSlateGray
         Path.StrokeThickness = 1.0#
         Path.IsHitTestVisible = False
 
@@ -387,7 +387,7 @@ Partial Public Class MainWindow
             Else
                 lab.Content = Format(Elev, "0.0")
             End If
-            lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+            lab.Foreground = System.Windows.Media.Brushes.Black
             lab.FontFamily = New FontFamily("Arial")
             lab.FontSize = Font
             ' Measuring with an unbounded size gives DesiredSize before layout, so the label can
@@ -404,7 +404,7 @@ Partial Public Class MainWindow
         lab = New Label
         lab.IsHitTestVisible = False
         lab.Content = "X (" & UnitFeet & ")"
-        lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+        lab.Foreground = System.Windows.Media.Brushes.Black
         lab.FontFamily = New FontFamily("Arial")
         lab.FontSize = Font
         lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -420,7 +420,7 @@ Partial Public Class MainWindow
             lab = New Label
             lab.IsHitTestVisible = False
             lab.Content = "Looking upstream"
-            lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+            lab.Foreground = System.Windows.Media.Brushes.Black
             lab.FontFamily = New FontFamily("Arial Italic")
             lab.FontSize = 10.0#
             lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -435,7 +435,7 @@ Partial Public Class MainWindow
         Path = New Shapes.Path
         sData = ""
 
-        Path.Stroke = CType(System.Windows.Media.Brushes.DarkSlateGray, Brush)
+        Path.Stroke = System.Windows.Media.Brushes.DarkSlateGray
         Path.StrokeThickness = 1.0#
         Path.IsHitTestVisible = False
         For Y As Integer = 0 To YTicks
@@ -458,7 +458,7 @@ Partial Public Class MainWindow
                     lab.Content = Format((Fix((0.0F + (Y * _scaleY)) * 100.0F) / 100.0F), UnitFormat)
             End Select
 
-            lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+            lab.Foreground = System.Windows.Media.Brushes.Black
             lab.FontFamily = New FontFamily("Arial")
             lab.FontSize = Font
             lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -478,7 +478,7 @@ Partial Public Class MainWindow
                     lab.Content = Format((Fix((0.0F + (Y * _scaleY)) * 100.0F) / 100.0F), UnitFormat)
             End Select
 
-            lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+            lab.Foreground = System.Windows.Media.Brushes.Black
             lab.FontFamily = New FontFamily("Arial")
             lab.FontSize = Font
             lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -499,7 +499,7 @@ Partial Public Class MainWindow
             Case 2
                 lab.Content = "Y (" & UnitFeet & ")"
         End Select
-        lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+        lab.Foreground = System.Windows.Media.Brushes.Black
         lab.FontFamily = New FontFamily("Arial")
         lab.FontSize = Font
         lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -518,7 +518,7 @@ Partial Public Class MainWindow
             Case 2
                 lab.Content = "Y (" & UnitFeet & ")"
         End Select
-        lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+        lab.Foreground = System.Windows.Media.Brushes.Black
         lab.FontFamily = New FontFamily("Arial")
         lab.FontSize = Font
         lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -695,7 +695,7 @@ Partial Public Class MainWindow
                 PathX1 = 0.0# : PathX2 = 0.0#
                 Dim PathW As New Shapes.Path
                 PathW = New Shapes.Path
-                PathW.Stroke = CType(System.Windows.Media.Brushes.Gray, Brush)
+                PathW.Stroke = System.Windows.Media.Brushes.Gray
                 PathW.StrokeThickness = 2.0#
                 PathW.IsHitTestVisible = False
 
@@ -978,7 +978,7 @@ Partial Public Class MainWindow
                         If WrType(WrNo) = 5 Then    'Gate weir
                             'Lower adjustment for gate weir
                             WeirPath = New Shapes.Path
-                            WeirPath.Stroke = CType(System.Windows.Media.Brushes.Gray, Brush)
+                            WeirPath.Stroke = System.Windows.Media.Brushes.Gray
                             WeirPath.StrokeThickness = 1.0#
                             SpanStartX = MiddleX - HalfThick * 0.5
                             SpanStartY = WrCrestElUp(WrNo)
@@ -1164,7 +1164,7 @@ Partial Public Class MainWindow
                         If WrDepth(WrNo, 0) > 0.0! Then
                             WeirPath.ToolTip = WeirPath.ToolTip & vbCr & "Maximum thickness at this depth = " & Format(HalfThick * InchesPerFt, "0.#") & " (" & UnitIn & ")"
                         End If
-                        WeirPath.Stroke = CType(System.Windows.Media.Brushes.Gray, Brush)
+                        WeirPath.Stroke = System.Windows.Media.Brushes.Gray
                         WeirPath.StrokeThickness = 1.0#
                         WeirPath.Fill = WeirBrush
                         WeirPath.Opacity = 1.0#
@@ -1344,7 +1344,7 @@ Partial Public Class MainWindow
                         If WrDepth(WrNo, 0) > 0.0! Then
                             WeirPath.ToolTip = WeirPath.ToolTip & vbCr & "Minimum thickness at this depth = " & Format(HalfThick * InchesPerFt, "0.#") & " (" & UnitIn & ")"
                         End If
-                        WeirPath.Stroke = CType(System.Windows.Media.Brushes.Gray, Brush)
+                        WeirPath.Stroke = System.Windows.Media.Brushes.Gray
                         WeirPath.StrokeThickness = 1.0#
                         WeirPath.Fill = WeirBrush
                         WeirPath.Opacity = 1.0#
@@ -1424,7 +1424,7 @@ Partial Public Class MainWindow
                         End If
 
                         Dim WeirPath As Shapes.Path = New Shapes.Path
-                        WeirPath.Stroke = CType(System.Windows.Media.Brushes.Gray, Brush)
+                        WeirPath.Stroke = System.Windows.Media.Brushes.Gray
                         WeirPath.ToolTip = "Sharp-crested weir structure"
                         If WrDepth(WrNo, 0) > 0.0! Then
                             WeirPath.ToolTip = WeirPath.ToolTip & vbCr & "Maximum thickness at this depth = " & Format(HalfThick * InchesPerFt, "0.#") & " (" & UnitIn & ")"
@@ -1568,7 +1568,7 @@ Partial Public Class MainWindow
                         HalfThick = WeirThickness * 2.0F
 
                         Dim WeirPath As Shapes.Path = New Shapes.Path
-                        WeirPath.Stroke = CType(System.Windows.Media.Brushes.Gray, Brush)
+                        WeirPath.Stroke = System.Windows.Media.Brushes.Gray
                         WeirPath.ToolTip = "Broad-crested weir structure"
                         If WrDepth(WrNo, 0) > 0.0! Then
                             WeirPath.ToolTip = WeirPath.ToolTip & vbCr & "Minimum thickness at this depth = " & Format(HalfThick * InchesPerFt, "0.#") & " (" & UnitIn & ")"
@@ -1793,7 +1793,7 @@ Partial Public Class MainWindow
         If CheckEGLWr.IsChecked = True And (WeirView = 0 Or WeirView = 1) Then
             lab = New Label
             lab.Content = "EGL "
-            lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+            lab.Foreground = System.Windows.Media.Brushes.Black
             lab.FontFamily = New FontFamily("Arial")
             lab.FontSize = Font
             lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -1822,7 +1822,7 @@ Partial Public Class MainWindow
         If WrTw(WrNo) > BottomY And WeirView = 0 Then
             lab = New Label
             lab.Content = "  Tailwater "
-            lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+            lab.Foreground = System.Windows.Media.Brushes.Black
             lab.FontFamily = New FontFamily("Arial")
             lab.FontSize = Font
             lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -1848,7 +1848,7 @@ Partial Public Class MainWindow
         If WrTw(WrNo) > WrCrestEl(WrNo) Then
             lab = New Label
             lab.Content = "  Submerged Weir "
-            lab.Foreground = CType(System.Windows.Media.Brushes.Black, Brush)
+            lab.Foreground = System.Windows.Media.Brushes.Black
             lab.FontFamily = New FontFamily("Arial Italic")
             lab.FontSize = Font
             lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
@@ -1866,11 +1866,11 @@ Partial Public Class MainWindow
         WrTB.Cursor = Cursors.Hand : WrTB.IsHitTestVisible = True
         Select Case WeirView
             Case 0
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.LightGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.LightGray
             Case 1
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.DarkGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.DarkGray
             Case 2
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.DarkGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.DarkGray
         End Select
         WrTB.FontFamily = New FontFamily("Arial Bold")
         WrTB.FontSize = 20.0#
@@ -1889,11 +1889,11 @@ Partial Public Class MainWindow
         WrTB.Cursor = Cursors.Hand : WrTB.IsHitTestVisible = True
         Select Case WeirView
             Case 0
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.DarkGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.DarkGray
             Case 1
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.LightGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.LightGray
             Case 2
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.DarkGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.DarkGray
         End Select
         WrTB.FontFamily = New FontFamily("Arial Bold")
         WrTB.FontSize = 20.0#
@@ -1908,11 +1908,11 @@ Partial Public Class MainWindow
         WrTB.Cursor = Cursors.Hand : WrTB.IsHitTestVisible = True
         Select Case WeirView
             Case 0
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.DarkGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.DarkGray
             Case 1
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.DarkGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.DarkGray
             Case 2
-                WrTB.Foreground = CType(System.Windows.Media.Brushes.LightGray, Brush)
+                WrTB.Foreground = System.Windows.Media.Brushes.LightGray
         End Select
         WrTB.FontFamily = New FontFamily("Arial Bold")
         WrTB.FontSize = 20.0#
@@ -1933,7 +1933,7 @@ Partial Public Class MainWindow
             Case 2
                 lab.Content = WrId(WrNo) & " - Plan"
         End Select
-        lab.Foreground = CType(System.Windows.Media.Brushes.Gray, Brush)
+        lab.Foreground = System.Windows.Media.Brushes.Gray
         lab.FontFamily = New FontFamily("Arial Bold")
         lab.FontSize = 18.0#
         lab.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
