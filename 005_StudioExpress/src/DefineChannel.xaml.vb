@@ -41,7 +41,7 @@ Public Class DefineChannel
         StaElGrid.Rows.Clear()
         With StaElGrid.RowHeaders
             .Columns(0).Width = New GridLength(30)
-            DirectCast(.Columns(0), RowCol).HorizontalAlignment = HorizontalAlignment.Center
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Center
         End With
 
         Dim maxPts As Integer = MaxUserPts
@@ -55,19 +55,19 @@ Public Class DefineChannel
 
         With StaElGrid
             .ColumnHeaders.Rows(0).Height = "22"  '20 pt+ forces 1 row of text on 18pt font
-            DirectCast(.ColumnHeaders.Rows(0), RowCol).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
             .ColumnHeaders(0, 0) = "Station"
             .ColumnHeaders(0, 1) = "Elevation"
             .ColumnHeaders(0, 2) = "Manning's n"
 
             .ColumnHeaders.Rows(1).Height = "22"  '20 pt+ forces 1 row of text on 18pt font
-            DirectCast(.ColumnHeaders.Rows(1), RowCol).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders.Rows(1).HorizontalAlignment = HorizontalAlignment.Center
             .ColumnHeaders(1, 0) = "(" & UnitFeet & ")"
             .ColumnHeaders(1, 1) = "(" & UnitFeet & ")"
             .ColumnHeaders(1, 2) = ""
             For ItemIndex = 0 To StaElGrid.Columns.Count - 1
                 .Columns(ItemIndex).Width = New GridLength(110)
-                DirectCast(.Columns(ItemIndex), RowCol).HorizontalAlignment = HorizontalAlignment.Center
+                .Columns(ItemIndex).HorizontalAlignment = HorizontalAlignment.Center
             Next
         End With
         StaElGrid.Columns(StaElGrid.Columns.Count - 1).MinWidth = 50 'otherwise error

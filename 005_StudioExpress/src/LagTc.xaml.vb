@@ -47,21 +47,21 @@ Public Class LagTc
     Sub SetupInputGrid()
         With LagGrid.RowHeaders
             .Columns(0).Width = New GridLength(172)
-            CType(.Columns(0), C1.WPF.FlexGrid.RowCol).HorizontalAlignment = HorizontalAlignment.Right
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Right
         End With
         LagGrid.Columns(0).Width = New GridLength(85)
-        CType(LagGrid.Columns(0), C1.WPF.FlexGrid.RowCol).HorizontalAlignment = HorizontalAlignment.Center
+        LagGrid.Columns(0).HorizontalAlignment = HorizontalAlignment.Center
         LagGrid.TopLeftCells(0, 0) = "Hydrograph Number "
         '-- Style the cell header
-        CType(LagGrid.TopLeftCells.Columns(0), C1.WPF.FlexGrid.RowCol).HeaderHorizontalAlignment = HorizontalAlignment.Right
-        CType(LagGrid.TopLeftCells.Columns(0), C1.WPF.FlexGrid.RowCol).HeaderFontFamily = New FontFamily("Arial Bold")
+        LagGrid.TopLeftCells.Columns(0).HeaderHorizontalAlignment = HorizontalAlignment.Right
+        LagGrid.TopLeftCells.Columns(0).HeaderFontFamily = New FontFamily("Arial Bold")
         LagGrid.Marquee.StrokeThickness = 1
 
         '-- ColumnHeaders Setup (ROW 0)
         With LagGrid
             .ColumnHeaders.Rows(0).Height = "30"
-            CType(.ColumnHeaders.Rows(0), C1.WPF.FlexGrid.RowCol).HorizontalAlignment = HorizontalAlignment.Center
-            CType(.Columns(0), C1.WPF.FlexGrid.RowCol).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Center
             .RowHeaders(0, 0) = "Basin Slope (%)"
             .RowHeaders(1, 0) = "Hydraulic Length (" & UnitFeet & ")"
             ' Row 2 stays blank as a spacer between the inputs and the result row.
@@ -71,15 +71,15 @@ Public Class LagTc
 
         With LagGrid.ColumnHeaders
             .Rows(0).Height = 25.0
-            CType(.Rows(0), C1.WPF.FlexGrid.RowCol).HorizontalAlignment = HorizontalAlignment.Center
-            CType(.Rows(0), C1.WPF.FlexGrid.RowCol).FontFamily = New FontFamily("Arial Bold")
+            .Rows(0).HorizontalAlignment = HorizontalAlignment.Center
+            .Rows(0).FontFamily = New FontFamily("Arial Bold")
             .Item(0, 0) = Format(HyNo, "#0")
         End With
 
         ' Row 3 is the computed result and must not be typed into.
-        CType(LagGrid.Rows(3), C1.WPF.FlexGrid.RowCol).IsReadOnly = True
-        CType(LagGrid.Rows(3), C1.WPF.FlexGrid.RowCol).FontWeight = FontWeights.Bold
-        CType(LagGrid.Rows(3), C1.WPF.FlexGrid.RowCol).Background = New SolidColorBrush(Colors.WhiteSmoke)
+        LagGrid.Rows(3).IsReadOnly = True
+        LagGrid.Rows(3).FontWeight = FontWeights.Bold
+        LagGrid.Rows(3).Background = New SolidColorBrush(Colors.WhiteSmoke)
         LagGrid.GridLinesVisibility = C1.WPF.FlexGrid.GridLinesVisibility.Vertical Or C1.WPF.FlexGrid.GridLinesVisibility.Horizontal
 
         ' BasinStorage holds the basin slope in percent, as the row label states.

@@ -24,15 +24,15 @@ Partial Public Class MainWindow
         'Format the column (row header) properly
         gp = HyInputGrid.RowHeaders
         gp.Columns(0).Width = New GridLength(140)
-        CType(gp.Columns(0), RowCol).HorizontalAlignment = HorizontalAlignment.Right
+        gp.Columns(0).HorizontalAlignment = HorizontalAlignment.Right
 
         'Format the 1st input column
         HyInputGrid.Columns(0).Width = New GridLength(110)
-        CType(HyInputGrid.Columns(0), RowCol).HorizontalAlignment = HorizontalAlignment.Left
+        HyInputGrid.Columns(0).HorizontalAlignment = HorizontalAlignment.Left
 
         'Format the 2nd input column
         HyInputGrid.Columns(1).Width = New GridLength(50)
-        CType(HyInputGrid.Columns(1), RowCol).HorizontalAlignment = HorizontalAlignment.Center
+        HyInputGrid.Columns(1).HorizontalAlignment = HorizontalAlignment.Center
 
         'Adjust thickness of the current cell marquee;
         HyInputGrid.Marquee.StrokeThickness = 1
@@ -40,15 +40,15 @@ Partial Public Class MainWindow
         'Format the column header
         gp = HyInputGrid.ColumnHeaders
         gp.Rows(0).Height = 25
-        CType(gp.Rows(0), RowCol).HorizontalAlignment = HorizontalAlignment.Center
-        CType(gp.Rows(0), RowCol).FontFamily = New FontFamily("Arial Bold")
+        gp.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
+        gp.Rows(0).FontFamily = New FontFamily("Arial Bold")
         ' The column header shows the hydrograph number as a whole number.
         gp(0, 0) = Format(HyNo, "#0")
 
         'Format the row header 
         HyInputGrid.TopLeftCells(0, 0) = "Hydrograph Number "
-        CType(HyInputGrid.TopLeftCells.Columns(0), RowCol).HeaderHorizontalAlignment = HorizontalAlignment.Right
-        CType(HyInputGrid.TopLeftCells.Columns(0), RowCol).HeaderFontFamily = New FontFamily("Arial Bold")
+        HyInputGrid.TopLeftCells.Columns(0).HeaderHorizontalAlignment = HorizontalAlignment.Right
+        HyInputGrid.TopLeftCells.Columns(0).HeaderFontFamily = New FontFamily("Arial Bold")
 
         'Rows ===============
         ' Clear all row and set up the new set of rows
@@ -74,9 +74,9 @@ Partial Public Class MainWindow
 
         'Format all columns and row headers
         With HyInputGrid
-            CType(.Columns(0), RowCol).HorizontalAlignment = HorizontalAlignment.Left
-            CType(.Columns(0), RowCol).IsReadOnly = False
-            CType(.Columns(1), RowCol).IsReadOnly = True
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Left
+            .Columns(0).IsReadOnly = False
+            .Columns(1).IsReadOnly = True
             .RowHeaders(0, 0) = "Name "
             .RowHeaders(1, 0) = "Hydrograph Type "
             .RowHeaders(3, 0) = "Drainage Area ( " & UnitAcre & ") "
@@ -89,13 +89,13 @@ Partial Public Class MainWindow
         End With
 
         HyInputGrid(2, 0) = "Drainage Basin" 'Group row
-        CType(HyInputGrid.Rows(2), RowCol).IsReadOnly = True
+        HyInputGrid.Rows(2).IsReadOnly = True
         HyInputGrid(7, 0) = DistName(StormIndex) 'Storm name
-        CType(HyInputGrid.Rows(7), RowCol).IsReadOnly = True
+        HyInputGrid.Rows(7).IsReadOnly = True
         HyInputGrid(9, 0) = "Estimate Storage"  'Group row
-        CType(HyInputGrid.Rows(9), RowCol).IsReadOnly = True
+        HyInputGrid.Rows(9).IsReadOnly = True
         HyInputGrid(11, 0) = "Modified Rational"  'Group row
-        CType(HyInputGrid.Rows(11), RowCol).IsReadOnly = True
+        HyInputGrid.Rows(11).IsReadOnly = True
 
         'Hydrograph type choice
         HyTypecmb = New ComboBox
@@ -112,7 +112,7 @@ Partial Public Class MainWindow
         ' the HydType codes.
         HyTypecmb.SelectedIndex = 0
         HyInputGrid(1, 0) = HyTypecmb
-        CType(HyInputGrid.Rows(1), RowCol).IsReadOnly = True
+        HyInputGrid.Rows(1).IsReadOnly = True
 
         'Button for compositing C
         ButCompC = New Button
@@ -139,7 +139,7 @@ Partial Public Class MainWindow
         ButLagTR55.Margin = New Thickness(-3, 1, -2, 1)
         ButLagTR55.ToolTip = "Compute Tc"
         HyInputGrid(5, 1) = ButLagTR55
-        CType(HyInputGrid.Rows(5), RowCol).IsReadOnly = True
+        HyInputGrid.Rows(5).IsReadOnly = True
 
         'Return period frequency choice
         HyFrequencycmb = New ComboBox
@@ -155,7 +155,7 @@ Partial Public Class MainWindow
         ' equals RtnPd.
         HyFrequencycmb.SelectedIndex = 1
         HyInputGrid(8, 0) = HyFrequencycmb
-        CType(HyInputGrid.Rows(8), RowCol).IsReadOnly = True
+        HyInputGrid.Rows(8).IsReadOnly = True
 
         ' Mimic "real" width settings
         HyInputGrid.Columns(HyInputGrid.Columns.Count - 1).MinWidth = 1
@@ -227,20 +227,20 @@ Partial Public Class MainWindow
         Select Case TcMethod(HyNo)
             Case All.TcUser
                 ButLagTR55.IsEnabled = False
-                CType(HyInputGrid.Rows(6), RowCol).IsReadOnly = False
+                HyInputGrid.Rows(6).IsReadOnly = False
             Case Else
                 ButLagTR55.IsEnabled = True
-                CType(HyInputGrid.Rows(6), RowCol).IsReadOnly = True
+                HyInputGrid.Rows(6).IsReadOnly = True
         End Select
 
         ' Area and C are editable unless a composite entry has both area and C above zero. One
         ' such entry locks both rows.
-        CType(HyInputGrid.Rows(3), RowCol).IsReadOnly = False   ' Basin Data 
-        CType(HyInputGrid.Rows(4), RowCol).IsReadOnly = False   ' Basin Data 
+        HyInputGrid.Rows(3).IsReadOnly = False   ' Basin Data 
+        HyInputGrid.Rows(4).IsReadOnly = False   ' Basin Data 
         For SharedIndex = 1 To MaxComposite
             If CompA(HyNo, SharedIndex) > 0 And CompC(HyNo, SharedIndex) > 0 Then
-                CType(HyInputGrid.Rows(3), RowCol).IsReadOnly = True   ' Basin Data 
-                CType(HyInputGrid.Rows(4), RowCol).IsReadOnly = True   ' Basin Data 
+                HyInputGrid.Rows(3).IsReadOnly = True   ' Basin Data 
+                HyInputGrid.Rows(4).IsReadOnly = True   ' Basin Data 
                 Exit For
             End If
         Next
@@ -283,18 +283,18 @@ Partial Public Class MainWindow
             Case 0, All.Rational
                 HyInputGrid.RowHeaders(4, 0) = "Runoff Coeff (C) "
                 HyInputGrid(4, 0) = Format(RunoffCoefficients(HyNo), "0.00")
-                CType(HyInputGrid.Rows(11), RowCol).Visible = False   ' Modified Rational
-                CType(HyInputGrid.Rows(12), RowCol).Visible = False   ' SDF
+                HyInputGrid.Rows(11).Visible = False   ' Modified Rational
+                HyInputGrid.Rows(12).Visible = False   ' SDF
             Case All.ModRational
                 HyInputGrid.RowHeaders(4, 0) = "Runoff Coeff (C) "
                 HyInputGrid(4, 0) = Format(RunoffCoefficients(HyNo), "0.00")
-                CType(HyInputGrid.Rows(11), RowCol).Visible = True   ' Modified Rational
-                CType(HyInputGrid.Rows(12), RowCol).Visible = True  ' SDF
+                HyInputGrid.Rows(11).Visible = True   ' Modified Rational
+                HyInputGrid.Rows(12).Visible = True  ' SDF
             Case All.NRCS
                 HyInputGrid.RowHeaders(4, 0) = "Curve Number (CN) "
                 HyInputGrid(4, 0) = Format(RunoffCoefficients(HyNo), "0")
-                CType(HyInputGrid.Rows(11), RowCol).Visible = False   ' Modified Rational
-                CType(HyInputGrid.Rows(12), RowCol).Visible = False   ' SDF
+                HyInputGrid.Rows(11).Visible = False   ' Modified Rational
+                HyInputGrid.Rows(12).Visible = False   ' SDF
         End Select
 
         HyInputGrid.Select(0, 0, False)
@@ -325,21 +325,21 @@ Partial Public Class MainWindow
 
         With HyOutputGrid
             .ColumnHeaders.Rows(0).Height = "22"
-            CType(.ColumnHeaders.Rows(0), RowCol).AllowMerging = True
-            CType(.ColumnHeaders.Rows(0), RowCol).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders.Rows(0).AllowMerging = True
+            .ColumnHeaders.Rows(0).HorizontalAlignment = HorizontalAlignment.Center
             .ColumnHeaders(0, 0) = "Time"
             .ColumnHeaders(0, 1) = "Q"
             .ColumnHeaders(0, 2) = "Volume"
 
             .ColumnHeaders.Rows(1).Height = "22"
-            CType(.ColumnHeaders.Rows(1), RowCol).HorizontalAlignment = HorizontalAlignment.Center
+            .ColumnHeaders.Rows(1).HorizontalAlignment = HorizontalAlignment.Center
             .ColumnHeaders(1, 0) = "(min)"
             .ColumnHeaders(1, 1) = "(" & UnitQ & ")"
             .ColumnHeaders(1, 2) = "(" & UnitVol & ")"
 
             'Center all columns
             For SharedIndex = 0 To .Columns.Count - 1
-                CType(.Columns(SharedIndex), RowCol).HorizontalAlignment = HorizontalAlignment.Center
+                .Columns(SharedIndex).HorizontalAlignment = HorizontalAlignment.Center
                 .Columns(SharedIndex).Width = New GridLength(100)
             Next
         End With

@@ -55,8 +55,8 @@ Partial Public Class MainWindow
             InTvLabel.Visibility = Visibility.Hidden
         End If
         ' These are reset here so only the types that hide rows 3 and 6 need to set them.
-        CType(InInputGrid.Rows(3), RowCol).Visible = True
-        CType(InInputGrid.Rows(6), RowCol).Visible = True
+        InInputGrid.Rows(3).Visible = True
+        InInputGrid.Rows(6).Visible = True
 
         Select Case Inltype(InNo)
             Case 0 'None
@@ -64,142 +64,142 @@ Partial Public Class MainWindow
                     row.IsCollapsed = True
                 Next
             Case 1 'Curb
-                CType(InInputGrid.Rows(3), RowCol).Visible = True
-                CType(InInputGrid.Rows(4), RowCol).Visible = True
-                CType(InInputGrid.Rows(5), RowCol).Visible = True
+                InInputGrid.Rows(3).Visible = True
+                InInputGrid.Rows(4).Visible = True
+                InInputGrid.Rows(5).Visible = True
 
-                CType(InInputGrid.Rows(6), RowCol).Visible = False
-                CType(InInputGrid.Rows(7), RowCol).Visible = False
-                CType(InInputGrid.Rows(8), RowCol).Visible = False
-                CType(InInputGrid.Rows(9), RowCol).Visible = False
+                InInputGrid.Rows(6).Visible = False
+                InInputGrid.Rows(7).Visible = False
+                InInputGrid.Rows(8).Visible = False
+                InInputGrid.Rows(9).Visible = False
 
-                CType(InInputGrid.Rows(12), RowCol).Visible = True
-                CType(InInputGrid.Rows(13), RowCol).Visible = True
+                InInputGrid.Rows(12).Visible = True
+                InInputGrid.Rows(13).Visible = True
                 InInputGrid(12, 0) = Format(InSw(InNo), "0.000")
                 InInputGrid(13, 0) = Format(InGw(InNo), UnitFormat)
 
                 ' Inclined openings have no depression, so row 14 is hidden for them.
                 If DCurbOpening = "Inclined" Then
-                    CType(InInputGrid.Rows(14), RowCol).Visible = False
+                    InInputGrid.Rows(14).Visible = False
                 Else
-                    CType(InInputGrid.Rows(14), RowCol).Visible = True
+                    InInputGrid.Rows(14).Visible = True
                     InInputGrid(14, 0) = Format(DepInl(InNo), InchmmFormat)
                 End If
 
                 ' A zero or negative roughness is replaced by DGutterNv and stored back.
                 If GutterNv(InNo) <= 0 Then GutterNv(InNo) = DGutterNv
                 InInputGrid(16, 0) = Format(GutterNv(InNo), "0.000")
-                CType(InInputGrid.Rows(16), RowCol).Visible = True
+                InInputGrid.Rows(16).Visible = True
 
                 ' InlSag 0 means on grade, where the slope row 15 applies. In sag, rows 15 and 16
                 ' are hidden, which overrides the earlier Visible = True on row 16.
                 If InlSag(InNo) = 0 Then
                     InInputGrid(15, 0) = Format(InGs(InNo), "0.000")
-                    CType(InInputGrid.Rows(15), RowCol).Visible = True
-                    CType(InInputGrid.Rows(16), RowCol).Visible = True
+                    InInputGrid.Rows(15).Visible = True
+                    InInputGrid.Rows(16).Visible = True
                 Else
-                    CType(InInputGrid.Rows(15), RowCol).Visible = False
-                    CType(InInputGrid.Rows(16), RowCol).Visible = False
+                    InInputGrid.Rows(15).Visible = False
+                    InInputGrid.Rows(16).Visible = False
                 End If
             Case 2 'Gutter
-                CType(InInputGrid.Rows(3), RowCol).Visible = False
-                CType(InInputGrid.Rows(4), RowCol).Visible = False
-                CType(InInputGrid.Rows(5), RowCol).Visible = False
+                InInputGrid.Rows(3).Visible = False
+                InInputGrid.Rows(4).Visible = False
+                InInputGrid.Rows(5).Visible = False
 
-                CType(InInputGrid.Rows(6), RowCol).Visible = True
-                CType(InInputGrid.Rows(7), RowCol).Visible = True
-                CType(InInputGrid.Rows(8), RowCol).Visible = True
-                CType(InInputGrid.Rows(9), RowCol).Visible = True
+                InInputGrid.Rows(6).Visible = True
+                InInputGrid.Rows(7).Visible = True
+                InInputGrid.Rows(8).Visible = True
+                InInputGrid.Rows(9).Visible = True
 
                 InInputGrid(12, 0) = Format(InSw(InNo), "0.000")
                 InInputGrid(13, 0) = Format(InGw(InNo), UnitFormat)
-                CType(InInputGrid.Rows(14), RowCol).Visible = True
+                InInputGrid.Rows(14).Visible = True
                 InInputGrid(14, 0) = Format(DepInl(InNo), InchmmFormat)
 
 
                 If GutterNv(InNo) <= 0 Then GutterNv(InNo) = DGutterNv
                 InInputGrid(16, 0) = Format(GutterNv(InNo), "0.000")
-                CType(InInputGrid.Rows(12), RowCol).Visible = True
-                CType(InInputGrid.Rows(13), RowCol).Visible = True
-                CType(InInputGrid.Rows(16), RowCol).Visible = True
+                InInputGrid.Rows(12).Visible = True
+                InInputGrid.Rows(13).Visible = True
+                InInputGrid.Rows(16).Visible = True
 
                 If InlSag(InNo) = 0 Then
                     InInputGrid(15, 0) = Format(InGs(InNo), "0.000")
-                    CType(InInputGrid.Rows(15), RowCol).Visible = True
+                    InInputGrid.Rows(15).Visible = True
                     ' Row 7 (grate area) is shown only for sag inlets.
-                    CType(InInputGrid.Rows(7), RowCol).Visible = False
-                    CType(InInputGrid.Rows(16), RowCol).Visible = True
+                    InInputGrid.Rows(7).Visible = False
+                    InInputGrid.Rows(16).Visible = True
                 Else
-                    CType(InInputGrid.Rows(15), RowCol).Visible = False
-                    CType(InInputGrid.Rows(7), RowCol).Visible = True
-                    CType(InInputGrid.Rows(16), RowCol).Visible = False
+                    InInputGrid.Rows(15).Visible = False
+                    InInputGrid.Rows(7).Visible = True
+                    InInputGrid.Rows(16).Visible = False
                 End If
             Case 3 'Curb & Gutter
-                CType(InInputGrid.Rows(3), RowCol).Visible = True
-                CType(InInputGrid.Rows(4), RowCol).Visible = True
-                CType(InInputGrid.Rows(5), RowCol).Visible = True
-                CType(InInputGrid.Rows(6), RowCol).Visible = True
-                CType(InInputGrid.Rows(8), RowCol).Visible = True
-                CType(InInputGrid.Rows(9), RowCol).Visible = True
+                InInputGrid.Rows(3).Visible = True
+                InInputGrid.Rows(4).Visible = True
+                InInputGrid.Rows(5).Visible = True
+                InInputGrid.Rows(6).Visible = True
+                InInputGrid.Rows(8).Visible = True
+                InInputGrid.Rows(9).Visible = True
                 InInputGrid(12, 0) = Format(InSw(InNo), "0.000")
                 InInputGrid(13, 0) = Format(InGw(InNo), UnitFormat)
-                CType(InInputGrid.Rows(14), RowCol).Visible = True
+                InInputGrid.Rows(14).Visible = True
                 InInputGrid(14, 0) = Format(DepInl(InNo), InchmmFormat)
 
                 If GutterNv(InNo) <= 0 Then GutterNv(InNo) = DGutterNv
                 InInputGrid(16, 0) = Format(GutterNv(InNo), "0.000")
-                CType(InInputGrid.Rows(12), RowCol).Visible = True
-                CType(InInputGrid.Rows(13), RowCol).Visible = True
-                CType(InInputGrid.Rows(16), RowCol).Visible = True
+                InInputGrid.Rows(12).Visible = True
+                InInputGrid.Rows(13).Visible = True
+                InInputGrid.Rows(16).Visible = True
                 If InlSag(InNo) = 0 Then
                     InInputGrid(15, 0) = Format(InGs(InNo), "0.000")
-                    CType(InInputGrid.Rows(15), RowCol).Visible = True
-                    CType(InInputGrid.Rows(7), RowCol).Visible = False
-                    CType(InInputGrid.Rows(16), RowCol).Visible = True
+                    InInputGrid.Rows(15).Visible = True
+                    InInputGrid.Rows(7).Visible = False
+                    InInputGrid.Rows(16).Visible = True
                 Else
-                    CType(InInputGrid.Rows(15), RowCol).Visible = False
-                    CType(InInputGrid.Rows(7), RowCol).Visible = True
-                    CType(InInputGrid.Rows(16), RowCol).Visible = False
+                    InInputGrid.Rows(15).Visible = False
+                    InInputGrid.Rows(7).Visible = True
+                    InInputGrid.Rows(16).Visible = False
                 End If
             Case 4 'Median
                 ' A median inlet is always treated as sag. The value is stored back, so the next
                 ' refresh selects sag in the location combo.
                 InlSag(InNo) = 1
-                CType(InInputGrid.Rows(3), RowCol).Visible = True
-                CType(InInputGrid.Rows(4), RowCol).Visible = True
-                CType(InInputGrid.Rows(5), RowCol).Visible = True
-                CType(InInputGrid.Rows(6), RowCol).Visible = False
-                CType(InInputGrid.Rows(7), RowCol).Visible = False
-                CType(InInputGrid.Rows(8), RowCol).Visible = False
-                CType(InInputGrid.Rows(9), RowCol).Visible = False
-                CType(InInputGrid.Rows(12), RowCol).Visible = False
-                CType(InInputGrid.Rows(13), RowCol).Visible = False
-                CType(InInputGrid.Rows(14), RowCol).Visible = False
-                CType(InInputGrid.Rows(15), RowCol).Visible = False
-                CType(InInputGrid.Rows(16), RowCol).Visible = False
+                InInputGrid.Rows(3).Visible = True
+                InInputGrid.Rows(4).Visible = True
+                InInputGrid.Rows(5).Visible = True
+                InInputGrid.Rows(6).Visible = False
+                InInputGrid.Rows(7).Visible = False
+                InInputGrid.Rows(8).Visible = False
+                InInputGrid.Rows(9).Visible = False
+                InInputGrid.Rows(12).Visible = False
+                InInputGrid.Rows(13).Visible = False
+                InInputGrid.Rows(14).Visible = False
+                InInputGrid.Rows(15).Visible = False
+                InInputGrid.Rows(16).Visible = False
             Case 5 'Shoulder
-                CType(InInputGrid.Rows(3), RowCol).Visible = False
-                CType(InInputGrid.Rows(4), RowCol).Visible = False
-                CType(InInputGrid.Rows(5), RowCol).Visible = False
-                CType(InInputGrid.Rows(6), RowCol).Visible = True
-                CType(InInputGrid.Rows(8), RowCol).Visible = True
-                CType(InInputGrid.Rows(9), RowCol).Visible = True
-                CType(InInputGrid.Rows(12), RowCol).Visible = False
-                CType(InInputGrid.Rows(13), RowCol).Visible = True
-                CType(InInputGrid.Rows(14), RowCol).Visible = False
-                CType(InInputGrid.Rows(16), RowCol).Visible = True
+                InInputGrid.Rows(3).Visible = False
+                InInputGrid.Rows(4).Visible = False
+                InInputGrid.Rows(5).Visible = False
+                InInputGrid.Rows(6).Visible = True
+                InInputGrid.Rows(8).Visible = True
+                InInputGrid.Rows(9).Visible = True
+                InInputGrid.Rows(12).Visible = False
+                InInputGrid.Rows(13).Visible = True
+                InInputGrid.Rows(14).Visible = False
+                InInputGrid.Rows(16).Visible = True
                 InInputGrid(13, 0) = Format(InGw(InNo), UnitFormat)
                 If GutterNv(InNo) <= 0 Then GutterNv(InNo) = DGutterNv
                 InInputGrid(16, 0) = Format(GutterNv(InNo), "0.000")
                 If InlSag(InNo) = 0 Then
                     InInputGrid(15, 0) = Format(InGs(InNo), "0.000")
-                    CType(InInputGrid.Rows(15), RowCol).Visible = True
-                    CType(InInputGrid.Rows(7), RowCol).Visible = False
-                    CType(InInputGrid.Rows(16), RowCol).Visible = True
+                    InInputGrid.Rows(15).Visible = True
+                    InInputGrid.Rows(7).Visible = False
+                    InInputGrid.Rows(16).Visible = True
                 Else
-                    CType(InInputGrid.Rows(15), RowCol).Visible = False
-                    CType(InInputGrid.Rows(7), RowCol).Visible = True
-                    CType(InInputGrid.Rows(16), RowCol).Visible = False
+                    InInputGrid.Rows(15).Visible = False
+                    InInputGrid.Rows(7).Visible = True
+                    InInputGrid.Rows(16).Visible = False
                 End If
         End Select
 
@@ -210,7 +210,7 @@ Partial Public Class MainWindow
         InMethodcmb.SelectedIndex = InMethod(InNo)
         ' The discharge-table case sets this row read-only, so it must be unlocked here. Otherwise
         ' the row would stay locked after switching to another method.
-        CType(InInputGrid.Rows(21), RowCol).IsReadOnly = False
+        InInputGrid.Rows(21).IsReadOnly = False
         Select Case InMethod(InNo)
             Case 0
                 InInputGrid.RowHeaders(21, 0) = "Maximum Depth (" & UnitIn & ") "
@@ -250,7 +250,7 @@ Partial Public Class MainWindow
                     .Content = "Define..."
                 }
                 InInputGrid(21, 0) = InUserDefQ
-                CType(InInputGrid.Rows(21), RowCol).IsReadOnly = True
+                InInputGrid.Rows(21).IsReadOnly = True
         End Select
 
         InInputGrid.Select(0, 0, False)

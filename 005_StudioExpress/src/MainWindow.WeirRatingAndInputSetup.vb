@@ -259,22 +259,22 @@ Partial Public Class MainWindow
         End If
         Dim RowPanel As GridPanel = WrInputGrid.RowHeaders
         RowPanel.Columns(0).Width = New System.Windows.GridLength(140)
-        CType(RowPanel.Columns(0), Global.C1.WPF.FlexGrid.RowCol).HorizontalAlignment = System.Windows.HorizontalAlignment.Right
+        RowPanel.Columns(0).HorizontalAlignment = System.Windows.HorizontalAlignment.Right
         WrInputGrid.Columns(0).Width = New System.Windows.GridLength(180)
-        CType(WrInputGrid.Columns(0), Global.C1.WPF.FlexGrid.RowCol).HorizontalAlignment = System.Windows.HorizontalAlignment.Left
+        WrInputGrid.Columns(0).HorizontalAlignment = System.Windows.HorizontalAlignment.Left
         WrInputGrid.Marquee.StrokeThickness = 1
 
         'Text for column header
         Dim ColPanel As GridPanel = WrInputGrid.ColumnHeaders
         ColPanel.Rows(0).Height = 25.0
-        CType(ColPanel.Rows(0), Global.C1.WPF.FlexGrid.RowCol).HorizontalAlignment = System.Windows.HorizontalAlignment.Center
-        CType(ColPanel.Rows(0), Global.C1.WPF.FlexGrid.RowCol).FontFamily = New System.Windows.Media.FontFamily("Arial Bold")
+        ColPanel.Rows(0).HorizontalAlignment = System.Windows.HorizontalAlignment.Center
+        ColPanel.Rows(0).FontFamily = New System.Windows.Media.FontFamily("Arial Bold")
         ColPanel(0, 0) = Format(WrNo, "#0")
 
         'Text for upper left corner
         WrInputGrid.TopLeftCells(0, 0) = "Weir Number "
-        CType(WrInputGrid.TopLeftCells.Columns(0), Global.C1.WPF.FlexGrid.RowCol).HeaderHorizontalAlignment = System.Windows.HorizontalAlignment.Right
-        CType(WrInputGrid.TopLeftCells.Columns(0), Global.C1.WPF.FlexGrid.RowCol).HeaderFontFamily = New System.Windows.Media.FontFamily("Arial Bold")
+        WrInputGrid.TopLeftCells.Columns(0).HeaderHorizontalAlignment = System.Windows.HorizontalAlignment.Right
+        WrInputGrid.TopLeftCells.Columns(0).HeaderFontFamily = New System.Windows.Media.FontFamily("Arial Bold")
 
         ' Rows are rebuilt in a fixed order: 14 rows, with group rows at 1, 9 and 12. The
         ' RowHeaders and cell indices below depend on that order.
@@ -297,8 +297,8 @@ Partial Public Class MainWindow
         WrInputGrid.Rows.Add(New C1.WPF.FlexGrid.Row())
 
         With WrInputGrid
-            CType(.Columns(0), RowCol).HorizontalAlignment = HorizontalAlignment.Left
-            CType(.Columns(0), RowCol).IsReadOnly = False
+            .Columns(0).HorizontalAlignment = HorizontalAlignment.Left
+            .Columns(0).IsReadOnly = False
             .RowHeaders(0, 0) = "Name "
             .RowHeaders(2, 0) = "Weir Type "
             .RowHeaders(3, 0) = "Crest Length (" & UnitFeet & ") "
@@ -313,11 +313,11 @@ Partial Public Class MainWindow
         End With
 
         WrInputGrid(1, 0) = "Weir"
-        CType(WrInputGrid.Rows(1), RowCol).IsReadOnly = True
+        WrInputGrid.Rows(1).IsReadOnly = True
         WrInputGrid(9, 0) = "Discharge"
-        CType(WrInputGrid.Rows(9), RowCol).IsReadOnly = True
+        WrInputGrid.Rows(9).IsReadOnly = True
         WrInputGrid(12, 0) = "Tailwater"
-        CType(WrInputGrid.Rows(12), RowCol).IsReadOnly = True
+        WrInputGrid.Rows(12).IsReadOnly = True
 
         '''''''''''Shape combobox requires special treatment.  ''''''''''
         WrShapecmb = New System.Windows.Controls.ComboBox
@@ -334,7 +334,7 @@ Partial Public Class MainWindow
         WrShapecmb.Items.Add("Compound")
         WrShapecmb.SelectedIndex = 0
         WrInputGrid(2, 0) = WrShapecmb
-        CType(WrInputGrid.Rows(2), RowCol).IsReadOnly = True
+        WrInputGrid.Rows(2).IsReadOnly = True
 
         WrMethodcmb = New System.Windows.Controls.ComboBox
         WrMethodcmb.Margin = New Thickness(-2, 1.5, -2, 1.5)
@@ -348,7 +348,7 @@ Partial Public Class MainWindow
         WrMethodcmb.Items.Add("User-defined")
         WrMethodcmb.SelectedIndex = 0
         WrInputGrid(10, 0) = WrMethodcmb
-        CType(WrInputGrid.Rows(10), RowCol).IsReadOnly = True
+        WrInputGrid.Rows(10).IsReadOnly = True
 
         '--------------Need this code to resolve problem of Cell Combobox
         '                   selection bug. This works fine.

@@ -83,7 +83,7 @@ Public Class ProjectSettings
 
         With SettingsGrid.RowHeaders
             .Columns(0).Width = New GridLength(175)
-            CType(.Columns(0), RowCol).HorizontalAlignment = New HorizontalAlignment?(System.Windows.HorizontalAlignment.Right)
+            .Columns(0).HorizontalAlignment = New HorizontalAlignment?(System.Windows.HorizontalAlignment.Right)
         End With
 
         SettingsGrid(0, 0) = "This Project Only"
@@ -95,7 +95,7 @@ Public Class ProjectSettings
 
         'Size column
         SettingsGrid.Columns(0).Width = New GridLength(80)
-        CType(SettingsGrid.Columns(0), RowCol).HorizontalAlignment = New HorizontalAlignment?(System.Windows.HorizontalAlignment.Center)
+        SettingsGrid.Columns(0).HorizontalAlignment = New HorizontalAlignment?(System.Windows.HorizontalAlignment.Center)
 
         'Selected cell border thickness
         SettingsGrid.Marquee.StrokeThickness = 1
@@ -104,8 +104,8 @@ Public Class ProjectSettings
         With SettingsGrid
             ' A zero height hides the column header while keeping the column.
             .ColumnHeaders.Rows(0).Height = "0" 'hide the first row
-            CType(.ColumnHeaders.Rows(0), RowCol).HorizontalAlignment = New HorizontalAlignment?(System.Windows.HorizontalAlignment.Center)
-            CType(.Columns(0), RowCol).HorizontalAlignment = New HorizontalAlignment?(System.Windows.HorizontalAlignment.Center)
+            .ColumnHeaders.Rows(0).HorizontalAlignment = New HorizontalAlignment?(System.Windows.HorizontalAlignment.Center)
+            .Columns(0).HorizontalAlignment = New HorizontalAlignment?(System.Windows.HorizontalAlignment.Center)
             .ColumnHeaders(0, 0) = "Input"
 
             .RowHeaders(1, 0) = "Title"
@@ -125,12 +125,12 @@ Public Class ProjectSettings
         End With
 
         'Set uneditable rows
-        CType(SettingsGrid.Rows(0), RowCol).IsReadOnly = True
-        CType(SettingsGrid.Rows(3), RowCol).IsReadOnly = True
-        CType(SettingsGrid.Rows(5), RowCol).IsReadOnly = True
-        CType(SettingsGrid.Rows(9), RowCol).IsReadOnly = True
-        CType(SettingsGrid.Rows(11), RowCol).IsReadOnly = True
-        CType(SettingsGrid.Rows(15), RowCol).IsReadOnly = True
+        SettingsGrid.Rows(0).IsReadOnly = True
+        SettingsGrid.Rows(3).IsReadOnly = True
+        SettingsGrid.Rows(5).IsReadOnly = True
+        SettingsGrid.Rows(9).IsReadOnly = True
+        SettingsGrid.Rows(11).IsReadOnly = True
+        SettingsGrid.Rows(15).IsReadOnly = True
 
         SettingsGrid.GridLinesVisibility = C1.WPF.FlexGrid.GridLinesVisibility.All
 
@@ -161,7 +161,7 @@ Public Class ProjectSettings
             Case Else
                 cmbA.SelectedIndex = 0
         End Select
-        CType(SettingsGrid.Rows(12), RowCol).IsReadOnly = True
+        SettingsGrid.Rows(12).IsReadOnly = True
 
         'Get current values
         SettingsGrid(6, 0) = Format(SharpCrestedWeirCoeff, "0.00#")

@@ -79,7 +79,7 @@ Partial Public Class WindowIDF
                 .Height = "30"
                 .HorizontalAlignment = Windows.HorizontalAlignment.Center
             End With
-            CType(.Columns(0), RowCol).HorizontalAlignment = Windows.HorizontalAlignment.Center
+            .Columns(0).HorizontalAlignment = Windows.HorizontalAlignment.Center
             '   row 1
             .ColumnHeaders(0, 0) = "Active"
             .ColumnHeaders(0, 1) = "1-yr"
