@@ -1,0 +1,6 @@
+Imports System
+
+Partial Public Class MainWindow
+    Inherits System.Windows.Window
+
+End Class
