@@ -302,7 +302,7 @@ Partial Public Class MainWindow
             TextFix.FontSize = LblFntSize
             TextFix.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
             sizeoflabel = TextFix.DesiredSize
-            Canvas.SetLeft(TextFix, CDbl(X1 - 0.5 * sizeoflabel.Width))
+            Canvas.SetLeft(TextFix, X1 - 0.5 * sizeoflabel.Width)
             Canvas.SetTop(TextFix, Y1)
             CanvasPlPr.Children.Add(TextFix)
         Next
@@ -349,8 +349,8 @@ Partial Public Class MainWindow
             TextFix.FontSize = LblFntSize
             TextFix.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
             sizeoflabel = TextFix.DesiredSize
-            Canvas.SetLeft(TextFix, CDbl(X1 - 1.2 * sizeoflabel.Width))
-            Canvas.SetTop(TextFix, CDbl(Y1 - 0.5 * sizeoflabel.Height))
+            Canvas.SetLeft(TextFix, X1 - 1.2 * sizeoflabel.Width)
+            Canvas.SetTop(TextFix, Y1 - 0.5 * sizeoflabel.Height)
             CanvasPlPr.Children.Add(TextFix)
 
             TextFix = New Label
@@ -360,8 +360,8 @@ Partial Public Class MainWindow
             TextFix.FontSize = LblFntSize
             TextFix.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
             sizeoflabel = TextFix.DesiredSize
-            Canvas.SetLeft(TextFix, CDbl(X2 + 0.01 * CanvasPlPr.Width))
-            Canvas.SetTop(TextFix, CDbl(Y1 - 0.5 * sizeoflabel.Height))
+            Canvas.SetLeft(TextFix, X2 + 0.01 * CanvasPlPr.Width)
+            Canvas.SetTop(TextFix, Y1 - 0.5 * sizeoflabel.Height)
             CanvasPlPr.Children.Add(TextFix)
         Next YNdx
         ThePath.Data = Geometry.Parse(sData)
@@ -377,8 +377,8 @@ Partial Public Class MainWindow
         sizeoflabel = TextFix.DesiredSize
         X1 = CSng(XCanvasPlPr(xLow) - 0.01 * CanvasPlPr.Width)
         Y1 = YCanvasPlPr(yHigh)
-        Canvas.SetLeft(TextFix, CDbl(X1 - 1.1 * sizeoflabel.Width))
-        Canvas.SetTop(TextFix, CDbl(Y1 - 1.5 * sizeoflabel.Height))
+        Canvas.SetLeft(TextFix, X1 - 1.1 * sizeoflabel.Width)
+        Canvas.SetTop(TextFix, Y1 - 1.5 * sizeoflabel.Height)
         CanvasPlPr.Children.Add(TextFix)
         '-------------------------------------
         'Right-side vertical axis
@@ -391,8 +391,8 @@ Partial Public Class MainWindow
         sizeoflabel = TextFix.DesiredSize
         X1 = CSng(XCanvasPlPr(xLow + xMajorPts * Xtick) + 0.01 * CanvasPlPr.Width)
         Y1 = YCanvasPlPr(yHigh)
-        Canvas.SetLeft(TextFix, CDbl(X1 - 0 * sizeoflabel.Width))
-        Canvas.SetTop(TextFix, CDbl(Y1 - 1.5 * sizeoflabel.Height))
+        Canvas.SetLeft(TextFix, X1 - 0 * sizeoflabel.Width)
+        Canvas.SetTop(TextFix, Y1 - 1.5 * sizeoflabel.Height)
         CanvasPlPr.Children.Add(TextFix)
         '-------------------------------------
         'Chart title
@@ -410,8 +410,8 @@ Partial Public Class MainWindow
         sizeoflabel = TextFix.DesiredSize
         X1 = XCanvasPlPr(CSng(xLow + (xMajorPts * Xtick) * 0.5))
         Y1 = YCanvasPlPr(yHigh)
-        Canvas.SetLeft(TextFix, CDbl(X1 - 0.5 * sizeoflabel.Width))
-        Canvas.SetTop(TextFix, CDbl(Y1 - 1.5 * sizeoflabel.Height))
+        Canvas.SetLeft(TextFix, X1 - 0.5 * sizeoflabel.Width)
+        Canvas.SetTop(TextFix, Y1 - 1.5 * sizeoflabel.Height)
         CanvasPlPr.Children.Add(TextFix)
         '------------------------------------------------------------
         'Draw the weir structure on the pond profile
@@ -1101,7 +1101,7 @@ Partial Public Class MainWindow
             X1 = X2 + 5
             TailSiftX = CSng(TailSiftX + sizeoflabel.Width + 20.0 + 5.0 + 12.0)
             Canvas.SetLeft(TextFix, CDbl(X1))
-            Canvas.SetTop(TextFix, CDbl(Y1 - sizeoflabel.Height * 0.5))
+            Canvas.SetTop(TextFix, Y1 - sizeoflabel.Height * 0.5)
             CanvasPlPr.Children.Add(TextFix)
 
         End If
@@ -1200,7 +1200,7 @@ Partial Public Class MainWindow
                 X1 = X2 + 5
                 TailSiftX = CSng(TailSiftX + sizeoflabel.Width + 20.0 + 5.0 + 12.0)
                 Canvas.SetLeft(TextFix, CDbl(X1))
-                Canvas.SetTop(TextFix, CDbl(Y1 - sizeoflabel.Height * 0.5))
+                Canvas.SetTop(TextFix, Y1 - sizeoflabel.Height * 0.5)
                 CanvasPlPr.Children.Add(TextFix)
 
             End If
@@ -1305,7 +1305,7 @@ Partial Public Class MainWindow
                     X1 = X2 + 5
                     TailSiftX = CSng(TailSiftX + sizeoflabel.Width + 20.0 + 5.0 + 12.0)
                     Canvas.SetLeft(TextFix, CDbl(X1))
-                    Canvas.SetTop(TextFix, CDbl(Y1 - sizeoflabel.Height * 0.5))
+                    Canvas.SetTop(TextFix, Y1 - sizeoflabel.Height * 0.5)
                     CanvasPlPr.Children.Add(TextFix)
                     Recession = True
                 End If
@@ -1369,10 +1369,10 @@ Partial Public Class MainWindow
         sizeoflabel = TextBlk.DesiredSize
         X1 = CSng(CanvasPlPr.Width * 0.5)
         Y1 = CSng(CanvasPlPr.Height * 0.96)
-        Canvas.SetLeft(TextBlk, CDbl(X1 - 1.0 * sizeoflabel.Width - 10.0))
-        Canvas.SetTop(TextBlk, CDbl(Y1 - 0.5 * sizeoflabel.Height))
+        Canvas.SetLeft(TextBlk, X1 - 1.0 * sizeoflabel.Width - 10.0)
+        Canvas.SetTop(TextBlk, Y1 - 0.5 * sizeoflabel.Height)
         CanvasPlPr.Children.Add(TextBlk)
-        NewX = CDbl(X1 - 1.0 * sizeoflabel.Width - 10.0)
+        NewX = X1 - 1.0 * sizeoflabel.Width - 10.0
         'Plan layer
         TextBlk = New TextBlock
         TextBlk.Text = "Plan"
@@ -1385,7 +1385,7 @@ Partial Public Class MainWindow
         TextBlk.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
         sizeoflabel = TextBlk.DesiredSize
         Canvas.SetLeft(TextBlk, CDbl(X1 + 10))
-        Canvas.SetTop(TextBlk, CDbl(Y1 - 0.5 * sizeoflabel.Height))
+        Canvas.SetTop(TextBlk, Y1 - 0.5 * sizeoflabel.Height)
         CanvasPlPr.Children.Add(TextBlk)
         NewY = X1 + 10 + 1.0 * sizeoflabel.Width
         'Upper/Lower if pond is connected to another pond
@@ -1409,8 +1409,8 @@ Partial Public Class MainWindow
             Y1 = CSng(CanvasPlPr.Height * 0.96)
             ' Upper and Lower sit 30 px outside the Profile and Plan toggles. The selected pond
             ' view gets the lighter shade, as Profile does here.
-            Canvas.SetLeft(TextBlk, CDbl(NewX - 30.0 - 1.0 * sizeoflabel.Width))
-            Canvas.SetTop(TextBlk, CDbl(Y1 - 0.5 * sizeoflabel.Height))
+            Canvas.SetLeft(TextBlk, NewX - 30.0 - 1.0 * sizeoflabel.Width)
+            Canvas.SetTop(TextBlk, Y1 - 0.5 * sizeoflabel.Height)
             CanvasPlPr.Children.Add(TextBlk)
             'Lower layer
             TextBlk = New TextBlock
@@ -1427,8 +1427,8 @@ Partial Public Class MainWindow
             TextBlk.FontSize = 20.0
             TextBlk.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
             sizeoflabel = TextBlk.DesiredSize
-            Canvas.SetLeft(TextBlk, CDbl(NewY + 30.0))
-            Canvas.SetTop(TextBlk, CDbl(Y1 - 0.5 * sizeoflabel.Height))
+            Canvas.SetLeft(TextBlk, NewY + 30.0)
+            Canvas.SetTop(TextBlk, Y1 - 0.5 * sizeoflabel.Height)
             CanvasPlPr.Children.Add(TextBlk)
         End If
 

@@ -256,14 +256,14 @@ Partial Public Class PondDesignWindow
         PathCanvas.IsHitTestVisible = False
 
         For X = 0 To nXtics
-            X1 = CSng(XCanvasSch(Xmn + X * XIntvl))
+            X1 = XCanvasSch(Xmn + X * XIntvl)
 
             ' Gridlines run 1% of the canvas height past the bottom row, and labels hang below
             ' that point.
             Y1 = CSng(YCanvasSch(Ymn) + 0.01 * CanvasSch.Height)
 
             X2 = X1
-            Y2 = CSng(YCanvasSch(yMx))
+            Y2 = YCanvasSch(yMx)
             sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
 
@@ -312,7 +312,7 @@ Partial Public Class PondDesignWindow
             ' side.
             X1 = CSng(XCanvasSch(Xmn) - 0.01 * CanvasSch.Width)
             X2 = CSng(XCanvasSch(Xmn + nXtics * XIntvl) + 0.01 * CanvasSch.Width)
-            Y1 = CSng(YCanvasSch(Ymn + iTic * Ystp))
+            Y1 = YCanvasSch(Ymn + iTic * Ystp)
             Y2 = Y1
             sData = sData & " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             sData = sData & " L " & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -439,7 +439,7 @@ Partial Public Class PondDesignWindow
             Y1 = YCanvasSch(CSng(CenterY - 0.5 * TempW(X)))
             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * TempT(X)))
-            Kprf = CSng(Y1)
+            Kprf = Y1
             X2 = Dtmp
             Y2 = YCanvasSch(CSng(CenterY - 0.5 * TempW(X) + Kr))
             sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -492,8 +492,8 @@ Partial Public Class PondDesignWindow
         Lbl.FontSize = 12
         Lbl.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
         lblsize = Lbl.DesiredSize
-        X1 = XCanvasSch(CSng(CenterX))
-        Y1 = YCanvasSch(CSng(CenterY))
+        X1 = XCanvasSch(CenterX)
+        Y1 = YCanvasSch(CenterY)
         Canvas.SetLeft(Lbl, X1 - (0.5 * lblsize.Width))
         Canvas.SetTop(Lbl, Y1 - (0.5 * lblsize.Height))
         CanvasSch.Children.Add(Lbl)
@@ -558,7 +558,7 @@ Partial Public Class PondDesignWindow
 
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WingL))
-                            Kprf = CSng(Y1)
+                            Kprf = Y1
                             X2 = Dtmp
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WingL + Kr))
                             sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -610,7 +610,7 @@ Partial Public Class PondDesignWindow
 
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WL))
-                            Kprf = CSng(Y1)
+                            Kprf = Y1
                             X2 = Dtmp
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WW + Kr))
                             sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -688,7 +688,7 @@ Partial Public Class PondDesignWindow
 
                     Lbl2.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
                     lblsize = Lbl2.DesiredSize
-                    X1 = CSng(X2 + 5)
+                    X1 = X2 + 5
                     ' Advance = label width + 20 swatch + 5 gap before the label + 12 spacing.
                     XstorTargets = CSng(XstorTargets + lblsize.Width + 20 + 5 + 12)
                     Canvas.SetLeft(Lbl2, X1)
@@ -775,7 +775,7 @@ Partial Public Class PondDesignWindow
 
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WingL))
-                            Kprf = CSng(Y1)
+                            Kprf = Y1
                             X2 = Dtmp
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WingL + Kr))
                             sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -827,7 +827,7 @@ Partial Public Class PondDesignWindow
 
                             sData = " M " & Convert.ToString(X1, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y1, CultureInfo.InvariantCulture)
                             Dtmp = XCanvasSch(CSng(CenterX - 0.5 * WL))
-                            Kprf = CSng(Y1)
+                            Kprf = Y1
                             X2 = Dtmp
                             Y2 = YCanvasSch(CSng(CenterY - 0.5 * WW + Kr))
                             sData = sData & " Q " & Convert.ToString(Dtmp, CultureInfo.InvariantCulture) & "," & Convert.ToString(Kprf, CultureInfo.InvariantCulture) & "," & Convert.ToString(X2, CultureInfo.InvariantCulture) & "," & Convert.ToString(Y2, CultureInfo.InvariantCulture)
@@ -895,7 +895,7 @@ Partial Public Class PondDesignWindow
 
                     Lbl.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
                     lblsize = Lbl.DesiredSize
-                    X1 = CSng(X2 + 5)
+                    X1 = X2 + 5
                     XstorTargets = CSng(XstorTargets + lblsize.Width + 20 + 5 + 12)
                     Canvas.SetLeft(Lbl, X1)
                     Canvas.SetTop(Lbl, Y1 - (lblsize.Height * 0.5))

@@ -84,7 +84,7 @@ Partial Public Class WindowIDF
                     ' Only the first two characters are read. For example, "5-min" gives 5 and
                     ' "15-min" gives 15, while "10-min" gives 10 and is not one of the kept
                     ' durations, so that row is skipped.
-                    Duration = CDbl(Val(Strings.Left(LineIn, 2)))
+                    Duration = Val(Strings.Left(LineIn, 2))
                     If Duration = 5 Then
                         RSplit = LineIn.Split(",")
                         For X = 1 To Idf

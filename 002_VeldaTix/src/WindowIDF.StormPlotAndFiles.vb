@@ -210,7 +210,7 @@ Partial Public Class WindowIDF
                 Case Is = "FHA"
                     PrintLine(LineNo, "I = B/(Tc + D)^E)") 'notes for opening file later
                     PrintLine(LineNo, "Equation Coefficients = B, D, E, n/a") 'notes for opening file later
-                Case CStr("Poly")
+                Case "Poly"
                     PrintLine(LineNo, "I = A + BX + CX^2 + DX^3") 'notes for opening file later
                     PrintLine(LineNo, "Equation Coefficients = A, B, C, D") 'notes for opening file later
             End Select
