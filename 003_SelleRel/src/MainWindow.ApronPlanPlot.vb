@@ -96,7 +96,7 @@ Partial Public Class MainWindow
         XTicks = CInt(Int(xMax / ScaleX) + 2)
         If XTicks * ScaleX >= xMax Then xMax = xMax + ScaleX
 
-        YTicks = CInt(4)
+        YTicks = 4
 
         ' Center at zero channel section
 
@@ -173,15 +173,15 @@ Partial Public Class MainWindow
         TopY = BottomY + ScaleY * YTicks
         ' This gives 15% headroom above and 22% of the range below, since the BottomY terms
         ' cancel. For a range of 24, yMax = 27.6 and yMin = -5.28.
-        yMax = BottomY + CDbl(1.15) * (ScaleY * YTicks)
-        yMin = BottomY - CDbl(0.11) * (BottomY + CSng(2) * (ScaleY * YTicks) - BottomY)
+        yMax = BottomY + 1.15 * (ScaleY * YTicks)
+        yMin = BottomY - 0.11 * (BottomY + CSng(2) * (ScaleY * YTicks) - BottomY)
 
         ' Adjust x-axis range top and bottom to center X=0 in canvas
         ' and add margin for axis labels
 
-        xMin = 0 - CDbl(0.125) * (ScaleX * XTicks)
+        xMin = 0 - 0.125 * (ScaleX * XTicks)
         ' This leaves a 12.5% margin on each side. With 8 ticks of 5, xMin = -5 and xMax = 45.
-        xMax = 0 + CDbl(1.125) * (ScaleX * XTicks)
+        xMax = 0 + 1.125 * (ScaleX * XTicks)
 
         BeginX = 0
 
@@ -249,7 +249,7 @@ Partial Public Class MainWindow
             ChartX1 = XCanvas(BeginX + ItemIndex * ScaleX)
             ' Lines run 1% of canvas height below the bottom as tick marks, and labels hang from
             ' that end.
-            ChartY1 = YCanvas(BottomY) + CDbl(0.01) * CanvasCu.Height
+            ChartY1 = YCanvas(BottomY) + 0.01 * CanvasCu.Height
             ChartX2 = ChartX1
             ChartY2 = YCanvas(TopY)
 
@@ -311,8 +311,8 @@ Partial Public Class MainWindow
         For I = 0 To YTicks
 
             ' Lines overshoot by 1% of canvas width on each side as tick marks.
-            ChartX1 = XCanvas(BeginX) - CDbl(0.01) * CanvasCu.Width
-            ChartX2 = XCanvas(BeginX + XTicks * ScaleX) + CDbl(0.01) * CanvasCu.Width
+            ChartX1 = XCanvas(BeginX) - 0.01 * CanvasCu.Width
+            ChartX2 = XCanvas(BeginX + XTicks * ScaleX) + 0.01 * CanvasCu.Width
             ChartY1 = YCanvas(BottomY + I * ScaleY)
             ChartY2 = ChartY1
 
@@ -342,7 +342,7 @@ Partial Public Class MainWindow
             Txt1.FontSize = FontSiz
             Txt1.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
             Txt1Wid = Txt1.DesiredSize
-            Canvas.SetLeft(Txt1, ChartX2 + CDbl(0.01) * CanvasCu.Width)
+            Canvas.SetLeft(Txt1, ChartX2 + 0.01 * CanvasCu.Width)
             Canvas.SetTop(Txt1, ChartY1 - 0.5 * Txt1Wid.Height)
             CanvasCu.Children.Add(Txt1)
 
@@ -363,7 +363,7 @@ Partial Public Class MainWindow
         Txt1.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
         Txt1Wid = Txt1.DesiredSize
 
-        ChartX1 = XCanvas(BeginX) - CDbl(0.01) * CanvasCu.Width
+        ChartX1 = XCanvas(BeginX) - 0.01 * CanvasCu.Width
         ChartY1 = YCanvas(TopY)
 
         Canvas.SetLeft(Txt1, ChartX1 - 1.1 * Txt1Wid.Width)
@@ -380,7 +380,7 @@ Partial Public Class MainWindow
         Txt1.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
         Txt1Wid = Txt1.DesiredSize
 
-        ChartX1 = XCanvas(BeginX + XTicks * ScaleX) + CDbl(0.01) * CanvasCu.Width
+        ChartX1 = XCanvas(BeginX + XTicks * ScaleX) + 0.01 * CanvasCu.Width
         ChartY1 = YCanvas(TopY)
 
         Canvas.SetLeft(Txt1, ChartX1 - 0.5 * Txt1Wid.Width)
@@ -398,7 +398,7 @@ Partial Public Class MainWindow
         Txt1.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
         Txt1Wid = Txt1.DesiredSize
 
-        ChartX1 = XCanvas(BeginX + XTicks * ScaleX * CDbl(0.5))
+        ChartX1 = XCanvas(BeginX + XTicks * ScaleX * 0.5)
         ChartY1 = YCanvas(TopY)
 
         Canvas.SetLeft(Txt1, ChartX1 - 0.5 * Txt1Wid.Width)
@@ -441,7 +441,7 @@ Partial Public Class MainWindow
         ApronPath.Stroke = Brushes.Gray
         ApronPath.StrokeThickness = CDbl(4)
         ApronPath.Fill = Brushes.LightGray
-        ApronPath.Opacity = CDbl(0.8)
+        ApronPath.Opacity = 0.8
 
         ' The outline starts at the outlet width ScourApronWUp, runs straight for DropY when there
         ' is a drop, and flares to ScourApronW at ScourApronL. It is then mirrored back. Without a
@@ -493,7 +493,7 @@ Partial Public Class MainWindow
         Dim HydL As System.Windows.Shapes.Path
 
         HydL = New Path()
-        Fact = CDbl(0.7)
+        Fact = 0.7
 
         If CheckHGLCulv.IsChecked And ErrorHGL = False And CuCurrentCalc(CulvNo) Then
 
@@ -689,7 +689,7 @@ Partial Public Class MainWindow
                         ' The curve's control point is three quarters of a barrel width behind
                         ' OriginX, on the barrel centerline.
                         QX = XCanvas(CSng(OriginX - CulvXL * 0.75))
-                        QY = YCanvas(CSng(OriginY + HStart))
+                        QY = YCanvas(OriginY + HStart)
 
                         ChartX2 = XCanvas(OriginX)
                         ChartY2 = YCanvas(CSng(OriginY + CulvXL * 0.5 - CulvC + HStart))
@@ -739,11 +739,11 @@ Partial Public Class MainWindow
         Txt1Wid = TextClick.DesiredSize
 
         ChartX1 = CanvasCu.Width * 0.5
-        ChartY1 = CanvasCu.Height - Txt1Wid.Height * CDbl(1.9)
+        ChartY1 = CanvasCu.Height - Txt1Wid.Height * 1.9
 
         ' "Section" sits 1.9 of its own widths left of center and "Plan" is centered, both on the
         ' same row.
-        Canvas.SetLeft(TextClick, ChartX1 - CDbl(1.9) * Txt1Wid.Width)
+        Canvas.SetLeft(TextClick, ChartX1 - 1.9 * Txt1Wid.Width)
         Canvas.SetTop(TextClick, ChartY1)
         CanvasCu.Children.Add(TextClick)
 

@@ -176,13 +176,13 @@ Partial Public Class MainWindow
             End If
         Else
             ' Coordinates are shown relative to CenterXx and CenterYy.
-            XText.Text = "X = " + CStr(Format(Me.XWorld(MousePoint.X) - CenterXx, UnitFormat)) + " " + UnitFeet
+            XText.Text = "X = " + Format(Me.XWorld(MousePoint.X) - CenterXx, UnitFormat) + " " + UnitFeet
             'Nicely, the centerx variable is used as an indicator to see if the drawing has been initially loaded.
             'If no drawing loaded, then set to 0.
             If CenterYy = 0 Then
-                YText.Text = "Elev = " + CStr(Format(Me.YWorld(MousePoint.Y) - CenterYy, UnitFormat)) + " " + UnitFeet
+                YText.Text = "Elev = " + Format(Me.YWorld(MousePoint.Y) - CenterYy, UnitFormat) + " " + UnitFeet
             Else
-                YText.Text = "Y = " + CStr(Format(Me.YWorld(MousePoint.Y) - CenterYy, UnitFormat)) + " " + UnitFeet
+                YText.Text = "Y = " + Format(Me.YWorld(MousePoint.Y) - CenterYy, UnitFormat) + " " + UnitFeet
             End If
         End If
     End Sub

@@ -460,9 +460,9 @@ Partial Public Class MainWindow
         If PRise(CulvNo) = 0 Then
             ' With no rise, crestGap falls back to MinPipeSlope / InchesPerFt. The sewer box
             ' corner radius is derived from crestGap.
-            crestGap = CSng(MinPipeSlope / InchesPerFt)
+            crestGap = MinPipeSlope / InchesPerFt
         Else
-            crestGap = CSng(PRise(CulvNo) + DepthOfEmbed)
+            crestGap = PRise(CulvNo) + DepthOfEmbed
         End If
 
         'barrel wall thickness around the barrel
@@ -488,7 +488,7 @@ Partial Public Class MainWindow
                 Else
                     HwElev = HglJunction(CulvNo)
                 End If
-                OffsetHGL = CSng(0 - ((crestGap / 2)))
+                OffsetHGL = 0 - ((crestGap / 2))
                 Outline = New Path
                 Outline.Stroke = Brushes.Green
                 Outline.StrokeThickness = 0
@@ -533,7 +533,7 @@ Partial Public Class MainWindow
                     sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     'Print shelf at INV D + half of new water surface
-                    ChartY2 = YCanvas(CSng(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed))
+                    ChartY2 = YCanvas(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed)
                     sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(BeginX)
@@ -555,7 +555,7 @@ Partial Public Class MainWindow
                     sData = ""
 
                     'draw across bottom of culvert to fill embankment
-                    ChartY1 = YCanvas(CSng(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed))
+                    ChartY1 = YCanvas(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed)
                     ChartX1 = XCanvas(BeginX)
                     sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
@@ -777,7 +777,7 @@ Partial Public Class MainWindow
                     End If  'TEST IF OVERTOPPING
 
                     'draw embankment section
-                    OffsetHGL = CSng(0 - (crestGap / 2))
+                    OffsetHGL = 0 - (crestGap / 2)
                     Outline = New Path
                     Outline.Stroke = EmbankBrushSec
                     Outline.StrokeThickness = 0
@@ -793,7 +793,7 @@ Partial Public Class MainWindow
 
                     ' The first station is drawn at pvtX whatever its own station value, and
                     ' its elevation is carried flat from the left edge of the axis.
-                    ChartX2 = XCanvas(CSng(BeginX + pvtX))
+                    ChartX2 = XCanvas(BeginX + pvtX)
                     ChartY2 = ChartY1
                     sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
@@ -813,7 +813,7 @@ Partial Public Class MainWindow
                     sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     'Print shelf at Y inv elev + half of new water surface
-                    ChartY2 = YCanvas(CSng(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed))
+                    ChartY2 = YCanvas(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed)
                     sData = sData & " L " & Convert.ToString(ChartX2, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY2, CultureInfo.InvariantCulture)
 
                     ChartX2 = XCanvas(BeginX)
@@ -866,7 +866,7 @@ Partial Public Class MainWindow
                     Outline.IsHitTestVisible = False
                     sData = ""
 
-                    ChartY1 = YCanvas(CSng(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed))
+                    ChartY1 = YCanvas(InvD(CulvNo) + (crestGap / 2) + OffsetHGL + DepthOfEmbed)
                     ChartX1 = XCanvas(BeginX)
                     sData = sData & " M " & Convert.ToString(ChartX1, CultureInfo.InvariantCulture) & "," & Convert.ToString(ChartY1, CultureInfo.InvariantCulture)
 
@@ -1160,7 +1160,7 @@ Partial Public Class MainWindow
                     CanvasCu.Children.Add(Outline)
 
                     'draw inside of boxes
-                    m2X(0) = CSng((PSpan(CulvNo) * PipeWallThickness) * BarrelNum2 + wsFall)
+                    m2X(0) = (PSpan(CulvNo) * PipeWallThickness) * BarrelNum2 + wsFall
                     m2Y(0) = InvD(CulvNo) + PRise(CulvNo)
                     m2X(1) = m2X(0) + PSpan(CulvNo)
                     m2Y(1) = m2Y(0)
