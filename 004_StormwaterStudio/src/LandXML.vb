@@ -338,7 +338,7 @@ Module LandXML
                                                             ' one replaces an earlier one. A structure with no
                                                             ' out invert has SrefPipeOut left as Nothing, which
                                                             ' marks it as an outfall from here on.
-                                                            If Prefix = "in" And SCurveCount < 3 And Not CBool(SId(S).Contains("StartNullStruct")) Then                                                        'Flowdir = in for inlet structure and out for outfall struct
+                                                            If Prefix = "in" And SCurveCount < 3 And Not SId(S).Contains("StartNullStruct") Then                                                        'Flowdir = in for inlet structure and out for outfall struct
                                                                 SCurveCount += 1
                                                                 SInvertIn(SCurveCount, S) = ParseInvariant(EL6.Attributes.GetNamedItem("elev").Value)
                                                                 SrefPipeIn(SCurveCount, S) = EL6.Attributes.GetNamedItem("refPipe").Value

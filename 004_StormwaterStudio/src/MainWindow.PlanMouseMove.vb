@@ -59,8 +59,8 @@ Partial Public Class MainWindow
                             Canvas.SetLeft(SnapCir, P.Points(j).X - SnapCir.Width * 0.5)
                             Canvas.SetTop(SnapCir, P.Points(j).Y - SnapCir.Height * 0.5)
                             SnapCir.Visibility = Visibility.Visible
-                            SnapToLine.X = CDbl(P.Points(j).X)
-                            SnapToLine.Y = CDbl(P.Points(j).Y)
+                            SnapToLine.X = P.Points(j).X
+                            SnapToLine.Y = P.Points(j).Y
                             Exit For
                         End If
                     Next
@@ -429,8 +429,8 @@ Partial Public Class MainWindow
             For CursorX = LineNo To LastLineNo
                 ' StartX is reset to the cursor, so each move's delta is only the step since the
                 ' last event. The running total for the status bar uses MStartX.
-                StartX = CDbl(MousePoint.X)
-                StartY = CDbl(MousePoint.Y)
+                StartX = MousePoint.X
+                StartY = MousePoint.Y
                 ' The walk stops at the first later reach that has no downstream line.
                 If DnsLn(CursorX) = 0 And CursorX > LineNo Then Exit For
                 If AngleLock Then

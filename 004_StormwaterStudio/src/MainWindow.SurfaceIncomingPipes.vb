@@ -98,16 +98,16 @@ Partial Public Class MainWindow
                             ' there is InvD plus SLInv times the distance JmpLoc.
                             Dim hj2 As Single = HgJ2(ConnectingScanIndex) - InvD(ConnectingScanIndex) - SLInv(ConnectingScanIndex) * JmpLoc(ConnectingScanIndex)
                             dj2 = PSpan(ConnectingScanIndex) + InSx(ConnectingScanIndex) * hj2 * 2
-                            EndX = XCanvas3(CSng(CenterlineX + JmpLoc(ConnectingScanIndex)))
+                            EndX = XCanvas3(CenterlineX + JmpLoc(ConnectingScanIndex))
                             EndY = YCanvas3(CSng(CenterlineY + dj2 * 0.5))
                             sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                             Dim hj1 As Single = HgJ1(ConnectingScanIndex) - InvD(ConnectingScanIndex) - SLInv(ConnectingScanIndex) * (JmpLoc(ConnectingScanIndex) + JmpLen(ConnectingScanIndex))
                             dj1 = PSpan(ConnectingScanIndex) + InSx(ConnectingScanIndex) * hj1 * 2
-                            EndX = XCanvas3(CSng(CenterlineX + JmpLoc(ConnectingScanIndex) + JmpLen(ConnectingScanIndex)))
+                            EndX = XCanvas3(CenterlineX + JmpLoc(ConnectingScanIndex) + JmpLen(ConnectingScanIndex))
                             EndY = YCanvas3(CSng(CenterlineY + dj1 * 0.5))
                             sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         End If
-                        EndX = XCanvas3(CSng(CenterlineX + PipeLen))
+                        EndX = XCanvas3(CenterlineX + PipeLen)
                         EndY = YCanvas3(CSng(CenterlineY + Du * 0.5))
                         sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         Dim rx, ry As Single
@@ -118,10 +118,10 @@ Partial Public Class MainWindow
                         ' round start cap of the pipe stroke.
                         sData = sData & " A " & Convert.ToString(rx, CultureInfo.InvariantCulture) & "," & Convert.ToString(ry, CultureInfo.InvariantCulture) & ",90,1,1," & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         If Jump(ConnectingScanIndex) Then
-                            EndX = XCanvas3(CSng(CenterlineX + JmpLoc(ConnectingScanIndex) + JmpLen(ConnectingScanIndex)))
+                            EndX = XCanvas3(CenterlineX + JmpLoc(ConnectingScanIndex) + JmpLen(ConnectingScanIndex))
                             EndY = YCanvas3(CSng(CenterlineY - dj1 * 0.5))
                             sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
-                            EndX = XCanvas3(CSng(CenterlineX + JmpLoc(ConnectingScanIndex)))
+                            EndX = XCanvas3(CenterlineX + JmpLoc(ConnectingScanIndex))
                             EndY = YCanvas3(CSng(CenterlineY - dj2 * 0.5))
                             sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)
                         End If
@@ -170,7 +170,7 @@ Partial Public Class MainWindow
                         o = CSng(PipeSpan * 1.1 * d)
                         CurrentX = XCanvas3(CenterlineX)
                         CurrentY = YCanvas3(CSng(CenterlineY + PipeSpan * 0.5 + o))
-                        EndX = XCanvas3(CSng(CenterlineX + PipeLen))
+                        EndX = XCanvas3(CenterlineX + PipeLen)
                         EndY = CurrentY
                         sData = " M " & Convert.ToString(CurrentX, CultureInfo.InvariantCulture) & "," & Convert.ToString(CurrentY, CultureInfo.InvariantCulture)
                         sData = sData & " L " & Convert.ToString(EndX, CultureInfo.InvariantCulture) & "," & Convert.ToString(EndY, CultureInfo.InvariantCulture)

@@ -102,7 +102,7 @@ Partial Public Class MainWindow
             LastLineNo = L
             LineNo = L
             DnsLn(L) = L - 1
-            ReachLengths(L) = CSng({0, 150, 120, 100}(L) * SiFeetFactor)
+            ReachLengths(L) = {0, 150, 120, 100}(L) * SiFeetFactor
             Bearing(L) = {0, 0, 90, 0}(L)
             If L = 1 Then
                 ReachStartXs(L) = xMin + (xMax - xMin) * 0.25
@@ -115,8 +115,8 @@ Partial Public Class MainWindow
             Ycrd(L) = YcrdD(L) + ReachLengths(L) * Math.Sin(Bearing(L) * Math.PI / 180) * -1
             EndElevations(L) = CSng((100 + 1.5 * L) * SiFeetFactor)
             SetLineDefaults(L)
-            If L = 1 Then GroundElevationDown(L) = CSng(99 * SiFeetFactor)
-            PRise(L) = CSng(18 * SiFeetFactor / 12)
+            If L = 1 Then GroundElevationDown(L) = 99 * SiFeetFactor
+            PRise(L) = 18 * SiFeetFactor / 12
             PSpan(L) = PRise(L)
             DefaultInletType = 1
             SetInletDefaults(L)
@@ -125,7 +125,7 @@ Partial Public Class MainWindow
             RC(L) = 0.7
             InTm(L) = 10
         Next
-        InvD(1) = CSng(95 * SiFeetFactor)
+        InvD(1) = 95 * SiFeetFactor
         LineNo = 0
         INeedSaved.ProjectFile = False
         Initialize()
