@@ -1393,7 +1393,7 @@ Partial Public Class MainWindow
                     If WrType(WrNo) = 2 Then
                         SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                     Else
-                        SpanEndX = CSng(MiddleX)
+                        SpanEndX = MiddleX
                     End If
                     SpanEndY = SpanStartY
                     sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
@@ -1507,14 +1507,14 @@ Partial Public Class MainWindow
 
                                 'Upstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
-                                SpanStartY = CSng(MiddleY + VDepth)
+                                SpanStartY = MiddleY + VDepth
                                 sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture) : SpanEndY = SpanStartY
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
 
                                 'Centre portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
-                                SpanStartY = CSng(MiddleY)
+                                SpanStartY = MiddleY
                                 sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture)
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 SpanEndY = SpanStartY
@@ -1522,7 +1522,7 @@ Partial Public Class MainWindow
 
                                 'Downstream portion
                                 SpanStartX = CSng(MiddleX - HalfThick * 0.5)
-                                SpanStartY = CSng(MiddleY - VDepth)
+                                SpanStartY = MiddleY - VDepth
                                 sData = sData + " M " & Convert.ToString(XCanvasWr(SpanStartX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanStartY), CultureInfo.InvariantCulture) : SpanEndY = SpanStartY
                                 SpanEndX = CSng(MiddleX + HalfThick * 0.5)
                                 sData = sData + " L " & Convert.ToString(XCanvasWr(SpanEndX), CultureInfo.InvariantCulture) & "," & Convert.ToString(YCanvasWr(SpanEndY), CultureInfo.InvariantCulture)
