@@ -336,12 +336,14 @@ Partial Public Class MainWindow
             UpdateMRF()
 
         Catch ex As Exception
-            ' The wait cursor is cleared before the message box opens. Values read before the
-            ' failure stay in the arrays.
+            ' The wait cursor is cleared before the message box opens. Startup then drops the
+            ' values read before the failure, so, as after a unit mismatch, no project is open.
             Mouse.OverrideCursor = Nothing
             MsgBox(ex.Message)
             LoadFailed = True
             STXFilename = ""
+            ProjTitle = ""
+            Call Startup()
         Finally
             FileClose(iFile)
         End Try
