@@ -16,6 +16,7 @@ Partial Module CalcMod
         Dim CharLen As Single
         Dim EstL As Single
         Dim A1 As Single
+        Dim CapSized(LastLineNo) As Boolean
 
         Dim YY As Single
         Dim Aby As Single
@@ -612,9 +613,10 @@ Partial Module CalcMod
                                     End If
                             End Select
                         Case 6 ' Next inlet 1/19/8
-                            ' A zero or negative capacity is replaced by this sweep's flow and
-                            ' kept, so later sweeps cap capture at that value.
-                            If InlCap(X) <= 0 Then InlCap(X) = TotalFlow
+                            ' A zero or negative capacity is sized to the flow of each sweep, so it
+                            ' also takes forward bypass that arrives only on later sweeps, and kept.
+                            If InlCap(X) <= 0 Then CapSized(X) = True
+                            If CapSized(X) Then InlCap(X) = TotalFlow
                             If InlCap(X) >= TotalFlow Then
                                 Qc(X) = TotalFlow
                                 Qby(X) = 0
