@@ -279,6 +279,12 @@ Public Class DefineChannel
         '   A duplicate point is a point whose X and Y values are within 0.01 of the X and Y values on the preceding point
         '
         Dim DupCount As Integer = 0
+		' The grid is read first, as on OK, so edits not yet saved are kept.
+		Dim RefSta As Single = ParseCell(StaElGrid(0, 0))
+		For X = 1 To MaxSecPts
+			StaEl(X, 0, SecNo) = ParseCell(StaElGrid(X - 1, 0)) - RefSta
+			StaEl(X, 1, SecNo) = ParseCell(StaElGrid(X - 1, 1))
+		Next X
 	    ' Each pass removes at most one point and rescans from the start, so runs of three or more
 	    ' near-equal points collapse to one.
 	    Do
