@@ -250,8 +250,8 @@ Module UndoRedo
             uMyLabel(i, X).Y = MyLabel(X).Y
         Next
 
-        ' urIndex is held at urMax, so a full history keeps writing to the top slot and rolls on
-        ' each later save.
+        ' urIndex stops at urMax, so a full history rolls on each later save and writes below the
+        ' top slot.
         If undoing = False Then
             urIndex = urIndex + 1
             If urIndex > urMax Then urIndex = urMax
