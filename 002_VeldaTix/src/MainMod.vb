@@ -2333,6 +2333,12 @@ Module MainMod
                         Case "Rectangular"
                             ' A rectangular section's top width equals its bottom width, Hyl.
                             Th = Hyl(HNo)
+                        Case Else
+                            ' Circular and known x/m sections have no top width here (the reach
+                            ' input refuses them for this method), so the run stops.
+                            MessageBox.Show(ReachType(HNo) & " section is not applicable to Muskingum-Cunge method", "Reach Calculation Interruption", MessageBoxButton.OK, MessageBoxImage.Error)
+                            BatchRun = False
+                            Exit Sub
                     End Select
 
                     G = Cl(HNo) / (ReachM(HNo) * AveVelocity(HNo, I))

@@ -132,6 +132,20 @@ Public Class HydrographTests
     End Sub
 
     <Fact>
+    Public Sub MuskingumCungeStopsTheRunOnACircularReach()
+        AllocateArrays()
+        Triangle(1, 10)
+        HNo = 2 : InflowA(2) = 1 : ReachType(2) = "Circular" : Hyl(2) = 2
+        Cl(2) = 1000 : BS(2) = 1 : ReachX(2) = 2 : ReachM(2) = 1.25
+        System.Windows.MessageBox.Shown.Clear()
+        BatchRun = True
+        PreReachMC()
+        ' A pipe has no top width for the weighting factor, so no NaN coefficients are left to route.
+        Assert.Contains("not applicable to Muskingum-Cunge", Assert.Single(System.Windows.MessageBox.Shown))
+        Assert.False(BatchRun)
+    End Sub
+
+    <Fact>
     Public Sub DiversionMethods()
         AllocateArrays()
         Triangle(1, 30)
