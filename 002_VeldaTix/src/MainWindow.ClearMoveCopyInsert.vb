@@ -105,10 +105,11 @@ Partial Public Class MainWindow
                 Else
                     InflowB(Y) = 0
                 End If
-                ' InflowA at or above HNo drops by one, so a reference to HNo itself becomes
-                ' HNo-1.
-                If InflowA(X) >= HNo Then 'hydrograph to be deleted was routed
+                ' InflowA above HNo drops by one. InflowA pointing exactly at HNo is dropped to 0.
+                If InflowA(X) > HNo Then 'hydrograph to be deleted was routed
                     InflowA(Y) = InflowA(X) - 1 'hyd a is routed
+                ElseIf InflowA(X) = HNo Then
+                    InflowA(Y) = 0 'hyd to be deleted - no route
                 Else
                     InflowA(Y) = InflowA(X)
                 End If
@@ -127,9 +128,12 @@ Partial Public Class MainWindow
                 ComboSel(Y, Y) = False
 
             Case "Diversion1", "Diversion2" 'InflowA
-                ' A diversion's InflowA at or above HNo drops by one; one below HNo keeps its number.
+                ' A diversion's InflowA above HNo drops by one and one at HNo is dropped to 0; one
+                ' below HNo keeps its number.
                 If InflowA(X) < HNo Then
                     InflowA(Y) = InflowA(X)
+                ElseIf InflowA(X) = HNo Then
+                    InflowA(Y) = 0
                 Else
                     InflowA(Y) = InflowA(X) - 1
                 End If

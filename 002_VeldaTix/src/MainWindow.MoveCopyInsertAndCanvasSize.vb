@@ -28,9 +28,11 @@ Partial Public Class MainWindow
                 Else
                     InflowB(Y) = 0
                 End If
-                ' Unlike InflowB, an InflowA equal to HNo is not cleared. It moves to HNo-1.
-                If InflowA(X) >= HNo Then
+                ' Like InflowB, an InflowA equal to HNo is dropped to 0.
+                If InflowA(X) > HNo Then
                     InflowA(Y) = InflowA(X) - 1
+                ElseIf InflowA(X) = HNo Then
+                    InflowA(Y) = 0
                 Else
                     InflowA(Y) = InflowA(X)
                 End If
