@@ -39,20 +39,20 @@ Partial Public Class MainWindow
     ''' RouteLowPondName and PondIntEditBut.
     ''' </summary>
     Private Sub RadRouteOptInter_Click(sender As Object, e As RoutedEventArgs) Handles RadRouteOptInter.Click
-        WetPondLabel.Visibility = Windows.Visibility.Visible
-        RouteWetElev.Visibility = Windows.Visibility.Visible
-        LowerPond.Visibility = Windows.Visibility.Collapsed
-        RouteLowPondName.Visibility = Windows.Visibility.Collapsed
-        PondIntEditBut.Visibility = Windows.Visibility.Collapsed
+        WetPondLabel.Visibility = Windows.Visibility.Collapsed
+        RouteWetElev.Visibility = Windows.Visibility.Collapsed
+        LowerPond.Visibility = Windows.Visibility.Visible
+        RouteLowPondName.Visibility = Windows.Visibility.Visible
+        PondIntEditBut.Visibility = Windows.Visibility.Visible
         FPOptBorder.Visibility = Windows.Visibility.Collapsed
         FPOptGrid.Visibility = Windows.Visibility.Collapsed
     End Sub
 
     Private Sub RadRouteOptWet_Click(sender As Object, e As RoutedEventArgs) Handles RadRouteOptWet.Click
-        WetPondLabel.Visibility = Windows.Visibility.Collapsed
-        RouteWetElev.Visibility = Windows.Visibility.Collapsed
-        LowerPond.Visibility = Windows.Visibility.Visible
-        RouteLowPondName.Visibility = Windows.Visibility.Visible
+        WetPondLabel.Visibility = Windows.Visibility.Visible
+        RouteWetElev.Visibility = Windows.Visibility.Visible
+        LowerPond.Visibility = Windows.Visibility.Collapsed
+        RouteLowPondName.Visibility = Windows.Visibility.Collapsed
         PondIntEditBut.Visibility = Windows.Visibility.Collapsed
         FPOptBorder.Visibility = Windows.Visibility.Collapsed
         FPOptGrid.Visibility = Windows.Visibility.Collapsed
