@@ -6,8 +6,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Reads the GPW file strictly line by line with LineInput. Each read must match the file
     ''' layout in count and order; one missing or extra read shifts every later field. A caught
-    ''' exception stops the reading, but the routing options and ConvertGPWtoHYS below still run
-    ''' on whatever was loaded.
+    ''' exception stops the reading and leaves before the routing options and ConvertGPWtoHYS.
     ''' </summary>
     Public Sub OpenGPWFile()
 
@@ -973,8 +972,11 @@ Partial Public Class MainWindow
 
         Catch ex As Exception
 
-            ' Values read before the error stay in place.
+            ' Values read before the error stay in place, but nothing below runs on them.
             MsgBox(ex.Message)
+            ProjTitle = ""
+            HysFilename = ""
+            Exit Sub
 
         Finally
 
@@ -985,7 +987,6 @@ Partial Public Class MainWindow
 
         ' Routing option per component: a Pond Route with PondConnect gets 1; one with
         ' StartElev above 0 gets 2; everything else gets 0. Index 0 is not set by this loop.
-        ' It runs even after a read error.
         For X = 1 To MaxHyd
             If HydType(X) = "Pond Route" Then
                 If PondConnect(X) Then
