@@ -2108,14 +2108,12 @@ Module PondCalcs
         End If
     End Function
 
-    ''' <summary>Pond whose bottom GetElevFromStorage measures from; the pond report sets it to the pond it plots.</summary>
-    Public ElevPond As Integer
     ''' <summary>
     ''' Converter (an AxisConverter) of the stage axis that the pond report's stage-storage chart
-    ''' hangs on its elevation axis: the stage of an elevation above the bottom of pond ElevPond.
+    ''' hangs on its elevation axis: the stage of an elevation above the bottom of pond PndNo.
     ''' </summary>
-    Public Function GetElevFromStorage(ByVal Elevation As Double) As Double
-        Return Elevation - Ele(0, ElevPond)
+    Public Function GetElevFromStorage(ByVal Elevation As Double, ByVal PndNo As Integer) As Double
+        Return Elevation - Ele(0, PndNo)
     End Function
 
 End Module

@@ -95,16 +95,16 @@ Partial Public Class PondReportWindow
         DTchart.View.AxisX.AutoMin = False
         DTchart.View.AxisX.Min = 0
         DTchart.View.AxisX.AutoMax = True
-        ' The converter reads this field each time it runs, so a later call for another pond
-        ' changes the stage shown here.
-        _reportPondNo = PNo
+        ' A lambda cannot capture the ByRef PNo, so a local copy is taken: each page's converter
+        ' keeps its own pond.
+        Dim reportPondNo As Integer = PNo
 
         Dim YAxis As New Axis
         YAxis.AxisType = AxisType.Y
         YAxis.AxisType = AxisType.Y
         YAxis.IsDependent = True
         ' Shows stage rather than elevation: with Ele(0) = 100, elevation 103 reads as 3.
-        YAxis.DependentAxisConverter = Function(x As Double) x - Ele(0, _reportPondNo)
+        YAxis.DependentAxisConverter = Function(x As Double) x - Ele(0, reportPondNo)
         YAxis.Position = AxisPosition.Far
         YAxis.Title = "Stage (" & UnitFeet & ")"
         DTchart.View.Axes.Add(YAxis)

@@ -326,8 +326,7 @@ Partial Public Class PondReportWindow
         ElevationAxis.IsDependent = True
         ' The right-hand axis depends on the primary Y axis. Its labels come from
         ' GetElevFromStorage, so it adds no series.
-        ElevPond = PNo
-        ElevationAxis.DependentAxisConverter = New AxisConverter(AddressOf GetElevFromStorage)
+        ElevationAxis.DependentAxisConverter = New AxisConverter(Function(Elevation As Double) GetElevFromStorage(Elevation, PNo))
         ElevationAxis.Position = AxisPosition.Far
         ' Ind and Pts still hold what the stacking loop left. Ind is ElevationIndex(3), and Pts is
         ' the count from the last component that passed the StorageType test. Equality means no

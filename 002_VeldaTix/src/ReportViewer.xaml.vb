@@ -58,7 +58,7 @@ Partial Public Class PondReportWindow
     End Sub
     Private PageTitle As String()
     Private Contents(,) As String
-    Private _reportPondNo, PHNo As Integer
+    Private PHNo As Integer
 
     Private Const HeavyCheckMark As Char = "✔"c
 
