@@ -292,6 +292,10 @@ Partial Public Class WindowIDF
                     Pr(StormIndex, X, 0) = StormTable.Item(X, 1)
                     Pt(StormIndex, X, 0) = Pt(StormIndex, X - 1, 0) + Pr(StormIndex, X, 0)
                 End If
+            ElseIf X <= Pts Then
+                ' A skipped row adds nothing but keeps the running total for the rows after it. The
+                ' always empty last row may lie one past the Pts rows that Pt holds.
+                Pt(StormIndex, X, 0) = Pt(StormIndex, X - 1, 0)
             End If
         Next
 
