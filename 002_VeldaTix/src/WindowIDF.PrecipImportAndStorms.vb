@@ -265,6 +265,12 @@ Partial Public Class WindowIDF
         Dim M As Integer
         Dim N As Integer
 
+        ' The stored storm is kept so that a table refused below can put it back.
+        Dim OldPt As Single(,,) = Pt.Clone()
+        Dim OldPr As Single(,,) = Pr.Clone()
+        Dim OldDur As Single = StmDur(StormIndex)
+        Dim OldTI As Integer = StmTI(StormIndex)
+
         ' Every return period slice of this storm is cleared, but only slice 0 is refilled from
         ' the grid.
         For Y = 0 To Idf
@@ -300,8 +306,7 @@ Partial Public Class WindowIDF
         Next
 
         ' The largest cumulative value must fall between 0.95 and 1.05. When it does not, the
-        ' arrays already hold the edited values and StmDur is set, but StmTI stays 0 and nothing
-        ' is marked as needing a save.
+        ' stored storm is put back as it was and the grid keeps the edited values.
         If StmDur(StormIndex) > 0 Then
             Dim tPrecip As Single = 0
             N = Pts
@@ -310,6 +315,7 @@ Partial Public Class WindowIDF
             Next
             If tPrecip < 0.95 Or tPrecip > 1.05 Then
                 MsgBox("Warning: Cumulative precipitation values should add up to 1.")
+                Pt = OldPt : Pr = OldPr : StmDur(StormIndex) = OldDur : StmTI(StormIndex) = OldTI
                 Exit Sub
             End If
         End If
