@@ -320,9 +320,10 @@ Module UndoMod
         Dim XX As Integer
         Dim NewLast As Integer
         ' When the slots are full, every snapshot moves down one slot and slot 0 is dropped, so
-        ' the newest snapshot can still be written at the top.
+        ' the newest snapshot is written one slot below the top, and urIndex moves down with it.
         If urStored > urMax Then
             urStored = urMax
+            urIndex = urIndex - 1
             NewLast = 0
             For XX = 0 To urMax - 1
                 NewLast = XX + 1
