@@ -41,87 +41,89 @@ Module UndoMod
                 Next CursorX
 
                 ' Lines below NewLine keep their numbers and data, so copying starts at NewLine.
-                ' Data is read from slot 1 of the undo arrays, which must hold the state before
-                ' the move. Writing from the live arrays in place would overwrite lines not yet
-                ' copied.
+                ' Data is read from the latest undo snapshot, one below urIndex (slot 0 when nothing
+                ' lies below), which must hold the state before the move. Writing from the live arrays
+                ' in place would overwrite lines not yet copied.
+                Dim XX As Integer = urIndex - 1
+                If XX < 0 Then XX = 0
                 For ColumnIndex = NewLine To LastLineNo
                     NL = TotalCount(ColumnIndex)
-                    StartHG(NL) = uStartHG(1, ColumnIndex)
-                    RnId(NL) = uRnId(1, ColumnIndex)
-                    DQ(NL) = uDQ(1, ColumnIndex)
-                    RC(NL) = uRC(1, ColumnIndex)
-                    Area(NL) = uA(1, ColumnIndex)
+                    StartHG(NL) = uStartHG(XX, ColumnIndex)
+                    RnId(NL) = uRnId(XX, ColumnIndex)
+                    DQ(NL) = uDQ(XX, ColumnIndex)
+                    RC(NL) = uRC(XX, ColumnIndex)
+                    Area(NL) = uA(XX, ColumnIndex)
                     For ConnectingScanIndex = 0 To MaxDAPts
-                        DrainArea(NL, ConnectingScanIndex).X = uDrainArea(1, ColumnIndex, ConnectingScanIndex).X
-                        DrainArea(NL, ConnectingScanIndex).Y = uDrainArea(1, ColumnIndex, ConnectingScanIndex).Y
+                        DrainArea(NL, ConnectingScanIndex).X = uDrainArea(XX, ColumnIndex, ConnectingScanIndex).X
+                        DrainArea(NL, ConnectingScanIndex).Y = uDrainArea(XX, ColumnIndex, ConnectingScanIndex).Y
                     Next ConnectingScanIndex
                     For ConnectingScanIndex = 1 To MaxComposite
-                        CompA(NL, ConnectingScanIndex) = uCompA(1, ColumnIndex, ConnectingScanIndex)
-                        CompRC(NL, ConnectingScanIndex) = uCompRC(1, ColumnIndex, ConnectingScanIndex)
-                        CompDesc(NL, ConnectingScanIndex) = uCompDesc(1, ColumnIndex, ConnectingScanIndex)
+                        CompA(NL, ConnectingScanIndex) = uCompA(XX, ColumnIndex, ConnectingScanIndex)
+                        CompRC(NL, ConnectingScanIndex) = uCompRC(XX, ColumnIndex, ConnectingScanIndex)
+                        CompDesc(NL, ConnectingScanIndex) = uCompDesc(XX, ColumnIndex, ConnectingScanIndex)
                     Next ConnectingScanIndex
-                    InTm(NL) = uInTm(1, ColumnIndex)
-                    InL(NL) = uInL(1, ColumnIndex)
-                    InTh(NL) = uInTh(1, ColumnIndex)
-                    DnInl(NL) = uDnInl(1, ColumnIndex)
-                    Inltype(NL) = uInltype(1, ColumnIndex)
-                    WeirOvertop(NL) = uWeirOvertop(1, ColumnIndex)
-                    WeirElev(NL) = uWeirElev(1, ColumnIndex)
-                    WeirLen(NL) = uWeirLen(1, ColumnIndex)
-                    InlSag(NL) = uInlSag(1, ColumnIndex)
-                    InLid(NL) = uInLid(1, ColumnIndex)
-                    DepInl(NL) = uDepInl(1, ColumnIndex)
-                    GutterNv(NL) = uGutterNv(1, ColumnIndex)
-                    InlEdge(NL) = uInlEdge(1, ColumnIndex)
-                    GArea(NL) = uGArea(1, ColumnIndex)
-                    GtL(NL) = uGtL(1, ColumnIndex)
-                    GtW(NL) = uGtW(1, ColumnIndex)
-                    InlCap(NL) = uInlCap(1, ColumnIndex)
-                    InGs(NL) = uInGs(1, ColumnIndex)
-                    InGw(NL) = uInGw(1, ColumnIndex)
-                    InSw(NL) = uInSw(1, ColumnIndex)
-                    InSx(NL) = uInSx(1, ColumnIndex)
-                    ReachLengths(NL) = uRlc(1, ColumnIndex)
-                    InvD(NL) = uInvD(1, ColumnIndex)
-                    InvU(NL) = uInvU(1, ColumnIndex)
-                    SLInv(NL) = uSLInv(1, ColumnIndex)
-                    ManningN(NL) = uNvc(1, ColumnIndex)
-                    PRise(NL) = uPRise(1, ColumnIndex)
-                    DnsLn(NL) = uDnsLn(1, ColumnIndex)
-                    QOutLineNo(NL) = uQOutLineNo(1, ColumnIndex)
-                    OutFallType(NL) = uOutFallType(1, ColumnIndex)
+                    InTm(NL) = uInTm(XX, ColumnIndex)
+                    InL(NL) = uInL(XX, ColumnIndex)
+                    InTh(NL) = uInTh(XX, ColumnIndex)
+                    DnInl(NL) = uDnInl(XX, ColumnIndex)
+                    Inltype(NL) = uInltype(XX, ColumnIndex)
+                    WeirOvertop(NL) = uWeirOvertop(XX, ColumnIndex)
+                    WeirElev(NL) = uWeirElev(XX, ColumnIndex)
+                    WeirLen(NL) = uWeirLen(XX, ColumnIndex)
+                    InlSag(NL) = uInlSag(XX, ColumnIndex)
+                    InLid(NL) = uInLid(XX, ColumnIndex)
+                    DepInl(NL) = uDepInl(XX, ColumnIndex)
+                    GutterNv(NL) = uGutterNv(XX, ColumnIndex)
+                    InlEdge(NL) = uInlEdge(XX, ColumnIndex)
+                    GArea(NL) = uGArea(XX, ColumnIndex)
+                    GtL(NL) = uGtL(XX, ColumnIndex)
+                    GtW(NL) = uGtW(XX, ColumnIndex)
+                    InlCap(NL) = uInlCap(XX, ColumnIndex)
+                    InGs(NL) = uInGs(XX, ColumnIndex)
+                    InGw(NL) = uInGw(XX, ColumnIndex)
+                    InSw(NL) = uInSw(XX, ColumnIndex)
+                    InSx(NL) = uInSx(XX, ColumnIndex)
+                    ReachLengths(NL) = uRlc(XX, ColumnIndex)
+                    InvD(NL) = uInvD(XX, ColumnIndex)
+                    InvU(NL) = uInvU(XX, ColumnIndex)
+                    SLInv(NL) = uSLInv(XX, ColumnIndex)
+                    ManningN(NL) = uNvc(XX, ColumnIndex)
+                    PRise(NL) = uPRise(XX, ColumnIndex)
+                    DnsLn(NL) = uDnsLn(XX, ColumnIndex)
+                    QOutLineNo(NL) = uQOutLineNo(XX, ColumnIndex)
+                    OutFallType(NL) = uOutFallType(XX, ColumnIndex)
                     ' The map is complete before this loop, so the downstream number can be
                     ' translated in the same pass.
                     DnsLn(NL) = TotalCount(DnsLn(NL))
-                    Ang(NL) = uAng(1, ColumnIndex)
-                    PSpan(NL) = uPSpan(1, ColumnIndex)
-                    EndElevations(NL) = uGe(1, ColumnIndex)
-                    GroundElevationDown(NL) = uGeD(1, ColumnIndex)
-                    Benching(NL) = uBench(1, ColumnIndex)
-                    LId(NL) = uLId(1, ColumnIndex)
-                    LType(NL) = uLType(1, ColumnIndex)
-                    ReachEndXs(NL) = uXcrd(1, ColumnIndex)
-                    ReachStartXs(NL) = uXcrdD(1, ColumnIndex)
-                    Ycrd(NL) = uYcrd(1, ColumnIndex)
-                    YcrdD(NL) = uYcrdD(1, ColumnIndex)
-                    InId(NL).X = uInId(1, ColumnIndex).X
-                    InId(NL).Y = uInId(1, ColumnIndex).Y
-                    LnId(NL).X = uLnId(1, ColumnIndex).X
-                    LnId(NL).Y = uLnId(1, ColumnIndex).Y
-                    TcMethod(NL) = uTcMethod(1, ColumnIndex)
-                    BaseNodeCount(NL) = uNb(1, ColumnIndex)
+                    Ang(NL) = uAng(XX, ColumnIndex)
+                    PSpan(NL) = uPSpan(XX, ColumnIndex)
+                    EndElevations(NL) = uGe(XX, ColumnIndex)
+                    GroundElevationDown(NL) = uGeD(XX, ColumnIndex)
+                    Benching(NL) = uBench(XX, ColumnIndex)
+                    LId(NL) = uLId(XX, ColumnIndex)
+                    LType(NL) = uLType(XX, ColumnIndex)
+                    ReachEndXs(NL) = uXcrd(XX, ColumnIndex)
+                    ReachStartXs(NL) = uXcrdD(XX, ColumnIndex)
+                    Ycrd(NL) = uYcrd(XX, ColumnIndex)
+                    YcrdD(NL) = uYcrdD(XX, ColumnIndex)
+                    InId(NL).X = uInId(XX, ColumnIndex).X
+                    InId(NL).Y = uInId(XX, ColumnIndex).Y
+                    LnId(NL).X = uLnId(XX, ColumnIndex).X
+                    LnId(NL).Y = uLnId(XX, ColumnIndex).Y
+                    TcMethod(NL) = uTcMethod(XX, ColumnIndex)
+                    BaseNodeCount(NL) = uNb(XX, ColumnIndex)
                     For ConnectingScanIndex = 1 To 3
-                        SheetNv(NL, ConnectingScanIndex) = uSheetNv(1, ColumnIndex, ConnectingScanIndex)
-                        SheetFl(NL, ConnectingScanIndex) = uSheetFl(1, ColumnIndex, ConnectingScanIndex)
-                        SheetPrecip(NL, ConnectingScanIndex) = uSheetPrecip(1, ColumnIndex, ConnectingScanIndex)
-                        SheetSlope(NL, ConnectingScanIndex) = uSheetSlope(1, ColumnIndex, ConnectingScanIndex)
-                        ShallowFl(NL, ConnectingScanIndex) = uShallowFl(1, ColumnIndex, ConnectingScanIndex)
-                        ShallowSlope(NL, ConnectingScanIndex) = uShallowSlope(1, ColumnIndex, ConnectingScanIndex)
-                        ChannelArea(NL, ConnectingScanIndex) = uChannelArea(1, ColumnIndex, ConnectingScanIndex)
-                        ChannelWp(NL, ConnectingScanIndex) = uChannelWp(1, ColumnIndex, ConnectingScanIndex)
-                        ChannelSlope(NL, ConnectingScanIndex) = uChannelSlope(1, ColumnIndex, ConnectingScanIndex)
-                        ChannelNv(NL, ConnectingScanIndex) = uChannelNv(1, ColumnIndex, ConnectingScanIndex)
-                        ChannelFl(NL, ConnectingScanIndex) = uChannelFl(1, ColumnIndex, ConnectingScanIndex)
+                        SheetNv(NL, ConnectingScanIndex) = uSheetNv(XX, ColumnIndex, ConnectingScanIndex)
+                        SheetFl(NL, ConnectingScanIndex) = uSheetFl(XX, ColumnIndex, ConnectingScanIndex)
+                        SheetPrecip(NL, ConnectingScanIndex) = uSheetPrecip(XX, ColumnIndex, ConnectingScanIndex)
+                        SheetSlope(NL, ConnectingScanIndex) = uSheetSlope(XX, ColumnIndex, ConnectingScanIndex)
+                        ShallowFl(NL, ConnectingScanIndex) = uShallowFl(XX, ColumnIndex, ConnectingScanIndex)
+                        ShallowSlope(NL, ConnectingScanIndex) = uShallowSlope(XX, ColumnIndex, ConnectingScanIndex)
+                        ChannelArea(NL, ConnectingScanIndex) = uChannelArea(XX, ColumnIndex, ConnectingScanIndex)
+                        ChannelWp(NL, ConnectingScanIndex) = uChannelWp(XX, ColumnIndex, ConnectingScanIndex)
+                        ChannelSlope(NL, ConnectingScanIndex) = uChannelSlope(XX, ColumnIndex, ConnectingScanIndex)
+                        ChannelNv(NL, ConnectingScanIndex) = uChannelNv(XX, ColumnIndex, ConnectingScanIndex)
+                        ChannelFl(NL, ConnectingScanIndex) = uChannelFl(XX, ColumnIndex, ConnectingScanIndex)
                     Next ConnectingScanIndex
                 Next ColumnIndex
                 ' Runs after the copy so each inlet link is read in its new position. A map value
