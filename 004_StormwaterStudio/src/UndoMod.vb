@@ -138,14 +138,14 @@ Module UndoMod
                 NL = NewLine
                 For ColumnIndex = El To LastLineNo
                     For CursorX = ColumnIndex + 1 To LastLineNo
-                        ' A line draining into a moved line is numbered right after it, while a
-                        ' line draining into an unmoved line keeps its number. NL advances in both
-                        ' cases.
+                        ' Every line draining into El or into a line already numbered here is
+                        ' upstream of El and takes the next number, also where its downstream
+                        ' line happened to keep its own number.
                         If DnsLn(CursorX) = ColumnIndex And TotalCount(ColumnIndex) > 0 Then
                             If TotalCount(ColumnIndex) <> ColumnIndex Then
                                 TotalCount(CursorX) = NL + 1
                             Else
-                                TotalCount(CursorX) = CursorX
+                                TotalCount(CursorX) = NL + 1
                             End If
                             NL = NL + 1
                         End If
