@@ -913,7 +913,8 @@ NextCheck:
             InL(CursorX) = rInL(ColumnIndex)
             InTh(CursorX) = rInTh(ColumnIndex)
             ' QOutLineNo and DivMateLine are translated by finding where their old targets now sit;
-            ' when no position matches, the current value is kept.
+            ' when no position matches, as for a line without such a link, they are 0.
+            QOutLineNo(CursorX) = 0
             For ConnectingScanIndex = 1 To LastLineNo
                 If AvH(ConnectingScanIndex) = rQOutLineNo(ColumnIndex) Then
                     QOutLineNo(CursorX) = ConnectingScanIndex
@@ -921,6 +922,7 @@ NextCheck:
                 End If
             Next ConnectingScanIndex
             IsDiversion(CursorX) = rIsDiversion(ColumnIndex)
+            DivMateLine(CursorX) = 0
             For ConnectingScanIndex = 1 To LastLineNo
                 If AvH(ConnectingScanIndex) = rDivMateLine(ColumnIndex) Then DivMateLine(CursorX) = ConnectingScanIndex : Exit For
             Next ConnectingScanIndex
