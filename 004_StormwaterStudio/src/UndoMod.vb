@@ -112,6 +112,8 @@ Module UndoMod
                     LnId(NL).Y = uLnId(XX, ColumnIndex).Y
                     TcMethod(NL) = uTcMethod(XX, ColumnIndex)
                     BaseNodeCount(NL) = uNb(XX, ColumnIndex)
+                    IsDiversion(NL) = uIsDiversion(XX, ColumnIndex)
+                    DivMateLine(NL) = uDivMateLine(XX, ColumnIndex)
                     For ConnectingScanIndex = 1 To 3
                         SheetNv(NL, ConnectingScanIndex) = uSheetNv(XX, ColumnIndex, ConnectingScanIndex)
                         SheetFl(NL, ConnectingScanIndex) = uSheetFl(XX, ColumnIndex, ConnectingScanIndex)
@@ -119,6 +121,7 @@ Module UndoMod
                         SheetSlope(NL, ConnectingScanIndex) = uSheetSlope(XX, ColumnIndex, ConnectingScanIndex)
                         ShallowFl(NL, ConnectingScanIndex) = uShallowFl(XX, ColumnIndex, ConnectingScanIndex)
                         ShallowSlope(NL, ConnectingScanIndex) = uShallowSlope(XX, ColumnIndex, ConnectingScanIndex)
+                        ShallowSurface(NL, ConnectingScanIndex) = uShallowSurface(XX, ColumnIndex, ConnectingScanIndex)
                         ChannelArea(NL, ConnectingScanIndex) = uChannelArea(XX, ColumnIndex, ConnectingScanIndex)
                         ChannelWp(NL, ConnectingScanIndex) = uChannelWp(XX, ColumnIndex, ConnectingScanIndex)
                         ChannelSlope(NL, ConnectingScanIndex) = uChannelSlope(XX, ColumnIndex, ConnectingScanIndex)
@@ -126,10 +129,11 @@ Module UndoMod
                         ChannelFl(NL, ConnectingScanIndex) = uChannelFl(XX, ColumnIndex, ConnectingScanIndex)
                     Next ConnectingScanIndex
                 Next ColumnIndex
-                ' Runs after the copy so each inlet link is read in its new position. A map value
-                ' of 0 leaves the link unchanged.
+                ' Runs after the copy so each inlet and diversion-mate link is read in its new
+                ' position. A map value of 0 leaves the link unchanged.
                 For CursorX = 1 To LastLineNo
                     If TotalCount(DnInl(CursorX)) > 0 Then DnInl(CursorX) = TotalCount(DnInl(CursorX))
+                    If TotalCount(DivMateLine(CursorX)) > 0 Then DivMateLine(CursorX) = TotalCount(DivMateLine(CursorX))
                 Next CursorX
             Case Is > El
 
@@ -281,6 +285,8 @@ Module UndoMod
                     LnId(NL).Y = uLnId(XX, ColumnIndex).Y
                     TcMethod(NL) = uTcMethod(XX, ColumnIndex)
                     BaseNodeCount(NL) = uNb(XX, ColumnIndex)
+                    IsDiversion(NL) = uIsDiversion(XX, ColumnIndex)
+                    DivMateLine(NL) = uDivMateLine(XX, ColumnIndex)
                     For ConnectingScanIndex = 1 To 3
                         SheetNv(NL, ConnectingScanIndex) = uSheetNv(XX, ColumnIndex, ConnectingScanIndex)
                         SheetFl(NL, ConnectingScanIndex) = uSheetFl(XX, ColumnIndex, ConnectingScanIndex)
@@ -288,6 +294,7 @@ Module UndoMod
                         SheetSlope(NL, ConnectingScanIndex) = uSheetSlope(XX, ColumnIndex, ConnectingScanIndex)
                         ShallowFl(NL, ConnectingScanIndex) = uShallowFl(XX, ColumnIndex, ConnectingScanIndex)
                         ShallowSlope(NL, ConnectingScanIndex) = uShallowSlope(XX, ColumnIndex, ConnectingScanIndex)
+                        ShallowSurface(NL, ConnectingScanIndex) = uShallowSurface(XX, ColumnIndex, ConnectingScanIndex)
                         ChannelArea(NL, ConnectingScanIndex) = uChannelArea(XX, ColumnIndex, ConnectingScanIndex)
                         ChannelWp(NL, ConnectingScanIndex) = uChannelWp(XX, ColumnIndex, ConnectingScanIndex)
                         ChannelSlope(NL, ConnectingScanIndex) = uChannelSlope(XX, ColumnIndex, ConnectingScanIndex)
@@ -299,6 +306,7 @@ Module UndoMod
                 ' the moved range. A map value of 0 leaves the link unchanged.
                 For CursorX = 1 To LastLineNo
                     If TotalCount(DnInl(CursorX)) > 0 Then DnInl(CursorX) = TotalCount(DnInl(CursorX))
+                    If TotalCount(DivMateLine(CursorX)) > 0 Then DivMateLine(CursorX) = TotalCount(DivMateLine(CursorX))
                 Next CursorX
                 For CursorX = 1 To LastLineNo
                     If TotalCount(QOutLineNo(CursorX)) > 0 Then QOutLineNo(CursorX) = TotalCount(QOutLineNo(CursorX))
@@ -974,6 +982,7 @@ NextCheck:
                 SheetSlope(CursorX, ConnectingScanIndex) = rSheetSlope(ColumnIndex, ConnectingScanIndex)
                 ShallowFl(CursorX, ConnectingScanIndex) = rShallowFl(ColumnIndex, ConnectingScanIndex)
                 ShallowSlope(CursorX, ConnectingScanIndex) = rShallowSlope(ColumnIndex, ConnectingScanIndex)
+                ShallowSurface(CursorX, ConnectingScanIndex) = rShallowSurface(ColumnIndex, ConnectingScanIndex)
                 ChannelArea(CursorX, ConnectingScanIndex) = rChannelArea(ColumnIndex, ConnectingScanIndex)
                 ChannelWp(CursorX, ConnectingScanIndex) = rChannelWp(ColumnIndex, ConnectingScanIndex)
                 ChannelSlope(CursorX, ConnectingScanIndex) = rChannelSlope(ColumnIndex, ConnectingScanIndex)
