@@ -129,10 +129,11 @@ Module UndoMod
                         ChannelFl(NL, ConnectingScanIndex) = uChannelFl(XX, ColumnIndex, ConnectingScanIndex)
                     Next ConnectingScanIndex
                 Next ColumnIndex
-                ' Runs after the copy so each inlet and diversion-mate link is read in its new
-                ' position. A map value of 0 leaves the link unchanged.
+                ' Runs after the copy so each inlet, outflow and diversion-mate link is read in its
+                ' new position. A map value of 0 leaves the link unchanged.
                 For CursorX = 1 To LastLineNo
                     If TotalCount(DnInl(CursorX)) > 0 Then DnInl(CursorX) = TotalCount(DnInl(CursorX))
+                    If TotalCount(QOutLineNo(CursorX)) > 0 Then QOutLineNo(CursorX) = TotalCount(QOutLineNo(CursorX))
                     If TotalCount(DivMateLine(CursorX)) > 0 Then DivMateLine(CursorX) = TotalCount(DivMateLine(CursorX))
                 Next CursorX
             Case Is > El
