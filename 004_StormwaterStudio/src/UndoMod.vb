@@ -1001,8 +1001,10 @@ NextCheck:
         ' DnInl is rebuilt by position rather than by number. A line is matched to its old self by
         ' its truncated end coordinates. Its downstream inlet is then the line whose truncated
         ' coordinates equal the ones saved for that inlet. If several lines share those
-        ' coordinates, the last one found wins.
+        ' coordinates, the last one found wins; a line with no match, as one without a downstream
+        ' inlet, gets 0.
         For CursorX = 1 To LastLineNo
+            DnInl(CursorX) = 0
             For ColumnIndex = 1 To LastLineNo
                 If Fix(ReachEndXs(CursorX)) = OrigLineCoord(ColumnIndex).X And Fix(Ycrd(CursorX)) = OrigLineCoord(ColumnIndex).Y Then
                     For ConnectingScanIndex = 1 To LastLineNo
