@@ -147,11 +147,7 @@ Module UndoMod
                         ' upstream of El and takes the next number, also where its downstream
                         ' line happened to keep its own number.
                         If DnsLn(CursorX) = ColumnIndex And TotalCount(ColumnIndex) > 0 Then
-                            If TotalCount(ColumnIndex) <> ColumnIndex Then
-                                TotalCount(CursorX) = NL + 1
-                            Else
-                                TotalCount(CursorX) = NL + 1
-                            End If
+                            TotalCount(CursorX) = NL + 1
                             NL = NL + 1
                         End If
                     Next CursorX
